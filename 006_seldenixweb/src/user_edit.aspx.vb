@@ -1,0 +1,97 @@
+Imports Microsoft.VisualBasic
+Imports seldenix.common
+Imports seldenix.license
+Imports seldenix.business
+Imports System.Web
+Imports System.Web.HttpApplication
+Imports System.Web.HttpRequest
+Imports System.Web.HttpResponse
+Imports System.Web.HttpServerUtility
+Imports System.Web.HttpApplicationState
+Imports System.Web.HttpSessionState
+Imports System.Web.mail
+
+    
+Public Class user_edit
+    Inherits System.Web.UI.Page
+
+    Protected sMsg, msLicenseError
+    Protected gUguid
+    Protected sActionType, sAction, sUguid, fbDeletePhoto, fsuguid, fsPhoto
+    Protected sPhotoGuid, sDeletePhoto, strSql, objRst
+    Protected bSubmit, bAutoExtendBugrcd, sLockFlag, bDeleteFlag, sNoRecordMsg, strDelete
+    
+    Protected oUser As New seldenix.business.user
+
+#Region " Web Form Designer Generated Code "
+
+    'This call is required by the Web Form Designer.
+    <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
+
+    End Sub
+
+    Private Sub Page_Init(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Init
+        'CODEGEN: This method call is required by the Web Form Designer
+        'Do not modify it using the code editor.
+        InitializeComponent()
+    End Sub
+
+#End Region
+
+    Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        'Put user code to initialize the page here
+        utils.WriteAspHeader()
+        utils.LoginCheck()
+        gUguid = utils.getLoginInfo("gguid")
+        sActionType = UCase(Request.QueryString("acttype") & "")
+        sAction = UCase(Request.QueryString("act") & "")
+        sUguid = Request.QueryString("uguid") & ""
+        If sAction <> "UPDATE" Then
+            utils.NoPermEnd("", "sys_ubrow")
+        End If
+        If sAction = "ADD" Then
+            strSql = "select count(*) from sys_user where isvalid='Y' and ucd<>" & utils.SWSQLEnc("admin") & ""
+            If utils.getRegInfo("MaxUser") & "" <> "0" Then
+                If db.getSQLCount2(utils.dsn, strSql) >= CLng(utils.getRegInfo("MaxUser")) Then
+                    msLicenseError = utils.getRes("sysconfig_res", "msg_userfull")
+                End If
+            End If
+        End If
+        oUser.user_edit_init("", "frmbgadd", "../")
+
+
+        oUser.owe.WELoadAction(sActionType, sAction)
+
+        If sActionType = "SUBMIT" Then
+            oUser.owe.WESetAddModel(True)
+        End If
+
+        If sActionType <> "SUBMIT" Then
+            If sAction <> "ADD" Then
+                strSql = "select * from sys_user where gguid=" & utils.SWSQLEnc(sUguid)
+                If db.OpenDbRst(utils.dsn, strSql, objRst, False) <> 0 Then
+                    Response.Write("DataBase Error!")
+                    Response.End()
+                End If
+                If Not objRst.eof Then
+                    oUser.owe.WELoadDataFromRst(objRst)
+                    sPhotoGuid = objRst("uphotolink").value.ToString
+                Else
+                    sNoRecordMsg = utils.getRes("pub_res", "gsMSG_ComNoRecord")
+                End If
+                objRst.close()
+                objRst = Nothing
+            Else
+                oUser.owe.WELoadDataFromSession()
+            End If
+        End If
+        oUser.owe.WELoadDefaultValue()
+
+        If LCase(oUser.owe.WEGetControlValue("ucd", 12)) = "admin" Then
+            oUser.owe.WESetControlValue("ucd", 10, False)
+            oUser.owe.WESetControlValue("isvalid", 10, False)
+        End If
+
+    End Sub
+
+End Class
