@@ -7,8 +7,8 @@ Partial Public Class CheckFormSetup
     ''' <summary>
     ''' All three init methods fill these same two instances.
     ''' </summary>
-    Public editlib As New common.EditEngine
-    Public WorkflowLibrary As New common.WorkflowService
+    Public editlib As New common.EditPage
+    Public WorkflowLibrary As New common.WorkflowPage
 
     ''' <summary>
     ''' Builds the check-item edit form: edit actions with their field lists, the form's controls,

@@ -7,8 +7,8 @@ Imports seldenix.common.utils
 Public Class EstimateService
 inherits ProjectParamsPage 
 
-	Public editlib As New seldenix.common.EditEngine
-	Public Workflow As New seldenix.common.WorkflowService
+	Public editlib As New seldenix.common.EditPage
+	Public Workflow As New seldenix.common.WorkflowPage
 
 	
 	''' <summary>
@@ -339,7 +339,7 @@ inherits ProjectParamsPage
 		' A non-empty ocaption adds a first option with an empty value. With an empty ocaption,
 		' the first option is the first qualifying project.
 		if ocaption<>"" then
-			gethtmlList=gethtmlList & "<OPTION value=''>" & SHtmlEnc(ocaption) & "</OPTION>" & vbcrlf
+			gethtmlList=gethtmlList & "<OPTION value=''>" & HtmlEncode(ocaption) & "</OPTION>" & vbcrlf
 		end if
 		
 		result=getProjList()
@@ -365,11 +365,11 @@ inherits ProjectParamsPage
 				' one list.
 				if inStr("," & ovalue & ",","," & pguid & ",") >0 then
 					' Selected entries show their col(2) caption between asterisks. Both the id
-					' and the caption pass through SHtmlEnc before being written into the tag.
-					gethtmlList=gethtmlList & "<OPTION value='" & SHtmlEnc(pguid) & "' SELECTED>*" & SHtmlEnc(col(2)) & "*</OPTION>" & vbcrlf
+					' and the caption pass through HtmlEncode before being written into the tag.
+					gethtmlList=gethtmlList & "<OPTION value='" & HtmlEncode(pguid) & "' SELECTED>*" & HtmlEncode(col(2)) & "*</OPTION>" & vbcrlf
 					oselected=true
 				else
-					gethtmlList=gethtmlList & "<OPTION value='" & SHtmlEnc(pguid) & "'>" & SHtmlEnc(col(2)) & "</OPTION>" & vbcrlf
+					gethtmlList=gethtmlList & "<OPTION value='" & HtmlEncode(pguid) & "'>" & HtmlEncode(col(2)) & "</OPTION>" & vbcrlf
 				end if
 			end if
 		next

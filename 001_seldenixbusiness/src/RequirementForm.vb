@@ -12,8 +12,8 @@ Public class RequirementForm
     ''' Both engines are public fields. Every init method calls WEInit or WKSInit and the reset
     ''' methods before adding its rows.
     ''' </summary>
-    public editlib as new seldenix.common.EditEngine()
-    public WorkspaceLibrary as new seldenix.common.WorkflowService()
+    public editlib as new seldenix.common.EditPage()
+    public WorkspaceLibrary as new seldenix.common.WorkflowPage()
     ''' <summary>
     ''' Sets up the report form: its edit actions and fields, then its transitions. It is the only
     ''' init method that calls WEInit without oHost.

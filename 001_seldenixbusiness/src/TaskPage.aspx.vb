@@ -395,9 +395,9 @@ Partial Public Class TaskPage
 
 
                     If LCase(HttpContext.Current.Request.ServerVariables("HTTPS") & "") = "on" Then
-                        GetTaskListHtml = GetTaskListHtml & "	<td  align=middle><a href='https://" & GetServerNm(Uguid) & "/" & getSiteNm() & "/" & link & Opers(1) & "' alt=" & getRes("plan_res", "ptMsgViewDetail", sdeflang) & ">" & SHtmlEnc(Opers(2)) & "</a>" & imgHtmlUrl & "</td>" & vbCrLf
+                        GetTaskListHtml = GetTaskListHtml & "	<td  align=middle><a href='https://" & GetServerNm(Uguid) & "/" & getSiteNm() & "/" & link & Opers(1) & "' alt=" & getRes("plan_res", "ptMsgViewDetail", sdeflang) & ">" & HtmlEncode(Opers(2)) & "</a>" & imgHtmlUrl & "</td>" & vbCrLf
                     Else
-                        GetTaskListHtml = GetTaskListHtml & "	<td  align=middle><a href='http://" & GetServerNm(Uguid) & "/" & getSiteNm() & "/" & link & Opers(1) & "' alt=" & getRes("plan_res", "ptMsgViewDetail", sdeflang) & ">" & SHtmlEnc(Opers(2)) & "</a>" & imgHtmlUrl & "</td>" & vbCrLf
+                        GetTaskListHtml = GetTaskListHtml & "	<td  align=middle><a href='http://" & GetServerNm(Uguid) & "/" & getSiteNm() & "/" & link & Opers(1) & "' alt=" & getRes("plan_res", "ptMsgViewDetail", sdeflang) & ">" & HtmlEncode(Opers(2)) & "</a>" & imgHtmlUrl & "</td>" & vbCrLf
 
                     End If
                 Else
@@ -410,10 +410,10 @@ Partial Public Class TaskPage
                         GetTaskListHtml = GetTaskListHtml & "<td align=middle nowrap>" & ViewWorkState("PREQRSTATE", Opers(0), "") & "</td>" & vbCrLf
 
                     End If
-                    GetTaskListHtml = GetTaskListHtml & "	<td  align=middle><a href=""javascript:" & act & "(" & ns & ", '" & Opers(1) & "');"" alt=" & getRes("plan_res", "ptMsgViewDetail", sdeflang) & ">" & SHtmlEnc(Opers(2)) & "</a>" & imgHtml & "</td>" & vbCrLf
+                    GetTaskListHtml = GetTaskListHtml & "	<td  align=middle><a href=""javascript:" & act & "(" & ns & ", '" & Opers(1) & "');"" alt=" & getRes("plan_res", "ptMsgViewDetail", sdeflang) & ">" & HtmlEncode(Opers(2)) & "</a>" & imgHtml & "</td>" & vbCrLf
                 End If
                 
-                GetTaskListHtml = GetTaskListHtml & "	<td  align=left title='" & SHtmlEnc(Opers(3)) & "'>" & GetBrief(Opers(3), 30) & "</td>" & vbCrLf
+                GetTaskListHtml = GetTaskListHtml & "	<td  align=left title='" & HtmlEncode(Opers(3)) & "'>" & GetBrief(Opers(3), 30) & "</td>" & vbCrLf
                 If (Opers(6) & "") = "" Then
                     GetTaskListHtml = GetTaskListHtml & "	<td  align=middle> &nbsp;</td>" & vbCrLf
                 Else

@@ -6,8 +6,8 @@ Partial Public Class bugr
     ''' <summary>
     ''' All four init methods reset and refill these same two instances.
     ''' </summary>
-    Public editlib As New common.EditEngine
-    Public wkslib As New common.WorkflowService
+    Public editlib As New common.EditPage
+    Public wkslib As New common.WorkflowPage
     ''' <summary>
     ''' Sets up the debug form. First its REPORT_ edit actions and controls, then the REPORT_
     ''' workflow rows and the shared B_ rows. WEInit is called here without a host object, unlike

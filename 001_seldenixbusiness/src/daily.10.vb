@@ -113,7 +113,7 @@ Partial Public Class daily
             End If
 
 
-            sql = "update daily_taskcontent set worktime=" & sumworktime & ",worktime2=" & sumworktime2 & ",checkstate='Y',ucheck='" & utils.getLoginInfo("gguid") & "',checkmemo=" & utils.SWSQLEnc(checkmemo) & ",datecheck=" & utils.SDateTimeEnc(DateTime.Now) & " where gguid='" & tcguidSql & "'"
+            sql = "update daily_taskcontent set worktime=" & sumworktime & ",worktime2=" & sumworktime2 & ",checkstate='Y',ucheck='" & utils.getLoginInfo("gguid") & "',checkmemo=" & utils.SqlEncodeUnicode(checkmemo) & ",datecheck=" & utils.SDateTimeEnc(DateTime.Now) & " where gguid='" & tcguidSql & "'"
             Database.ExecuteSQL("", sql)
             Dim sum1, sum2
             ' These totals cover approved entries only, including the one approved just above.
@@ -175,7 +175,7 @@ Partial Public Class daily
         Else
             ' A rejected entry was never 'Y', so the task totals do not change. The history is
             ' still written and the submitter (uguid) is notified.
-            sql = "update daily_taskcontent set checkstate='X',ucheck='" & utils.getLoginInfo("gguid") & "',checkmemo=" & utils.SWSQLEnc(checkmemo) & ",datecheck=" & utils.SDateTimeEnc(DateTime.Now) & " where gguid='" & tcguidSql & "'"
+            sql = "update daily_taskcontent set checkstate='X',ucheck='" & utils.getLoginInfo("gguid") & "',checkmemo=" & utils.SqlEncodeUnicode(checkmemo) & ",datecheck=" & utils.SDateTimeEnc(DateTime.Now) & " where gguid='" & tcguidSql & "'"
             Database.ExecuteSQL("", sql)
 
             Dim sum1, sum2

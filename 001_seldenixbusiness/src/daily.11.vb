@@ -1,5 +1,6 @@
 Option Strict Off
 Option Explicit On
+Imports seldenix.common
 
 Imports seldenix.common.utils
 Imports System.Data.SqlClient
@@ -111,9 +112,9 @@ Partial Public Class daily
 
         ' Only the type, style and memo change, and mtime is stamped with the current time.
         strsql = "update daily_calendar " &
-              "set caltype=" & SWSQLEnc(caltype) &
-              ",datestyle=" & SWSQLEnc(datestyle) &
-              ",datememo=" & SWSQLEnc(datememo) &
+              "set caltype=" & SqlEncodeUnicode(caltype) &
+              ",datestyle=" & SqlEncodeUnicode(datestyle) &
+              ",datememo=" & SqlEncodeUnicode(datememo) &
               ",mtime=" & SDateTimeEnc(DateTime.Now()) &
              " where gguid='" & Replace(ccguid, "'", "''") & "'"
 
@@ -132,10 +133,10 @@ Partial Public Class daily
             Dim strsql
             ' The existing row for this type and day is deleted before the insert, so repeated
             ' saves leave one row per type and day.
-            strsql = "delete from daily_calendar where caltype=" & SWSQLEnc(caltype) & " and caldate=" & SDateTimeEnc(d_from) & ""
+            strsql = "delete from daily_calendar where caltype=" & SqlEncodeUnicode(caltype) & " and caldate=" & SDateTimeEnc(d_from) & ""
             Database.ExecuteSQL("", strsql)
             strsql = "insert into daily_calendar (gguid,caltype,caldate,datestyle,datememo,uguid,btime) " & _
-                        "values('" & GetGGUID() & "'," & SWSQLEnc(caltype) & "," & SDateTimeEnc(d_from) & "," & SWSQLEnc(datestyle) & "," & SWSQLEnc(datememo) & ",'" & getLoginInfo("gguid") & "'," & SDateTimeEnc(DateTime.Now()) & ")"
+                        "values('" & GetGGUID() & "'," & SqlEncodeUnicode(caltype) & "," & SDateTimeEnc(d_from) & "," & SqlEncodeUnicode(datestyle) & "," & SqlEncodeUnicode(datememo) & ",'" & getLoginInfo("gguid") & "'," & SDateTimeEnc(DateTime.Now()) & ")"
 
 
             Database.ExecuteSQL("", strsql)
@@ -153,7 +154,7 @@ Partial Public Class daily
 
 
         If ocaption <> "" Then
-            strHTML = strHTML & "<OPTION value=''>" & SHtmlEnc(ocaption) & "</OPTION>" & vbCrLf
+            strHTML = strHTML & "<OPTION value=''>" & HtmlEncode(ocaption) & "</OPTION>" & vbCrLf
         End If
 
 
@@ -172,28 +173,28 @@ Partial Public Class daily
             ' requested year falls between the previous row and this one, it is inserted here as a
             ' starred, selected option. For example, with rows 2019 and 2021 and a request for
             ' 2020, the list reads 2019, *2020*, 2021.
-            If curYear < CStr(ovalue) And CStr(ovalue) < CStr(SHtmlEnc(ors("ayear").value.ToString)) Then
-                strHTML = strHTML & "<OPTION value='" & SHtmlEnc(CStr(ovalue)) & "' SELECTED>*" & SHtmlEnc(CStr(ovalue)) & "*</OPTION>" & vbCrLf
+            If curYear < CStr(ovalue) And CStr(ovalue) < CStr(HtmlEncode(ors("ayear").value.ToString)) Then
+                strHTML = strHTML & "<OPTION value='" & HtmlEncode(CStr(ovalue)) & "' SELECTED>*" & HtmlEncode(CStr(ovalue)) & "*</OPTION>" & vbCrLf
                 bSelected = True
             End If
 
-            If CStr(ovalue) = CStr(SHtmlEnc(ors("ayear").value.ToString)) Then
-                strHTML = strHTML & "<OPTION value='" & SHtmlEnc(ors("ayear").value.ToString()) & "' SELECTED>*" & SHtmlEnc(ors("ayear").value.ToString()) & "*</OPTION>" & vbCrLf
+            If CStr(ovalue) = CStr(HtmlEncode(ors("ayear").value.ToString)) Then
+                strHTML = strHTML & "<OPTION value='" & HtmlEncode(ors("ayear").value.ToString()) & "' SELECTED>*" & HtmlEncode(ors("ayear").value.ToString()) & "*</OPTION>" & vbCrLf
                 bSelected = True
                 ' The matched year replaces the requested value, so later rows compare against the
                 ' encoded year text.
-                ovalue = SHtmlEnc(ors("ayear").value.ToString)
+                ovalue = HtmlEncode(ors("ayear").value.ToString)
             Else
-                strHTML = strHTML & "<OPTION value='" & SHtmlEnc(ors("ayear").value.ToString()) & "'>" & SHtmlEnc(ors("ayear").value.ToString()) & "</OPTION>" & vbCrLf
+                strHTML = strHTML & "<OPTION value='" & HtmlEncode(ors("ayear").value.ToString()) & "'>" & HtmlEncode(ors("ayear").value.ToString()) & "</OPTION>" & vbCrLf
             End If
-            curYear = SHtmlEnc(ors("ayear").value.ToString)
+            curYear = HtmlEncode(ors("ayear").value.ToString)
             ors.MoveNext()
         End While
 
         ' The requested year is appended at the end when it is later than every stored year or the
         ' table is empty, so the list always has a selected option.
         If Not bSelected Then
-            strHTML = strHTML & "<OPTION value='" & SHtmlEnc(CStr(ovalue)) & "' SELECTED>*" & SHtmlEnc(CStr(ovalue)) & "*</OPTION>" & vbCrLf
+            strHTML = strHTML & "<OPTION value='" & HtmlEncode(CStr(ovalue)) & "' SELECTED>*" & HtmlEncode(CStr(ovalue)) & "*</OPTION>" & vbCrLf
         End If
 
         getYearHtmlOptions = strHTML
@@ -205,7 +206,7 @@ Partial Public Class daily
         Dim strsql = "SELECT gguid, caltype, caldate, datestyle, datememo, uguid, btime, mtime " & _
             "FROM daily_calendar where 1=1 "
         If scaltype <> "" Then
-            strsql = strsql & " and caltype=" & SWSQLEnc(scaltype) & ""
+            strsql = strsql & " and caltype=" & SqlEncodeUnicode(scaltype) & ""
         End If
         If CStr(syear) <> "" Then
             ' Val turns non-numeric year text into 0.
@@ -213,7 +214,7 @@ Partial Public Class daily
         End If
 
         If sdatetype <> "" Then
-            strsql = strsql & " and datestyle=" & SWSQLEnc(sdatetype) & ""
+            strsql = strsql & " and datestyle=" & SqlEncodeUnicode(sdatetype) & ""
         End If
         strsql = strsql & " order by caldate,caltype"
 

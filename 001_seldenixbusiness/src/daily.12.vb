@@ -99,7 +99,7 @@ Partial Public Class daily
         sDTask = New TaskPage
         ' Picks every task on this calendar whose span overlaps dateFrom to dateTo, with both ends
         ' inclusive.
-        sDSQL1 = "select pguid,gguid,caltype,pstartdate,pfinishdate,pduration from prm_task where pstartdate<=" & SDateTimeEnc(dateTo) & " and pfinishdate>=" & SDateTimeEnc(dateFrom) & " and caltype=" & SWSQLEnc(caltype) & ""
+        sDSQL1 = "select pguid,gguid,caltype,pstartdate,pfinishdate,pduration from prm_task where pstartdate<=" & SDateTimeEnc(dateTo) & " and pfinishdate>=" & SDateTimeEnc(dateFrom) & " and caltype=" & SqlEncodeUnicode(caltype) & ""
 
         OpenDbRst("", sDSQL1, m_dr, False)
         Do While Not m_dr.Eof

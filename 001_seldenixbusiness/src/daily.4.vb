@@ -39,7 +39,7 @@ Partial Public Class daily
         call Database.OpenDbRst("", strSQLCILTYPE, rsCILTYPE,false)
         strCILTYPE = "CALTYPE_" & rsCILTYPE("infovalue").value.ToString()
 
-        strSQL = "select caltype from daily_calendar where caltype = " & utils.SWSQLEnc(strValueOld) & ""
+        strSQL = "select caltype from daily_calendar where caltype = " & utils.SqlEncodeUnicode(strValueOld) & ""
         ExecuteSearch(strSQL, rsCurs)
         ' All usage checks run before any delete, so a refused deletion leaves every table
         ' untouched. -2, -3 and -4 tell which table still uses the type.
@@ -48,14 +48,14 @@ Partial Public Class daily
             Exit Function
         End If
 
-        strSQL = "select caltype from daily_taskcontent where caltype = " & utils.SWSQLEnc(strValueOld) & ""
+        strSQL = "select caltype from daily_taskcontent where caltype = " & utils.SqlEncodeUnicode(strValueOld) & ""
         ExecuteSearch(strSQL, rsCurs)
         If rsCurs.RecordCount <> 0 Then
             DeleteCateType = -3
             Exit Function
         End If
 
-        strSQL = "select caltype from prm_task where caltype = " & utils.SWSQLEnc(strValueOld) & ""
+        strSQL = "select caltype from prm_task where caltype = " & utils.SqlEncodeUnicode(strValueOld) & ""
         ExecuteSearch(strSQL, rsCurs)
         If rsCurs.RecordCount <> 0 Then
             DeleteCateType = -4
@@ -66,14 +66,14 @@ Partial Public Class daily
 
         ' Read the work styles before the delete below; the loop further down still needs them
         ' once the rows are gone.
-        strSQL = "select dworkstyle from daily_workcost where caltype = " & utils.SWSQLEnc(strValueOld) & ""
+        strSQL = "select dworkstyle from daily_workcost where caltype = " & utils.SqlEncodeUnicode(strValueOld) & ""
         ExecuteSearch(strSQL, rsCurs)
-        call Database.ExecuteSQL("","delete from daily_workcost where caltype = " & utils.SWSQLEnc(strValueOld) & "")
+        call Database.ExecuteSQL("","delete from daily_workcost where caltype = " & utils.SqlEncodeUnicode(strValueOld) & "")
 
-        strSQLRes = "select rescode from sys_resource where rescode = " & utils.SWSQLEnc(strCILTYPE)
+        strSQLRes = "select rescode from sys_resource where rescode = " & utils.SqlEncodeUnicode(strCILTYPE)
         call Database.OpenDbRst("", strSQLRes, rsRes,false)
         If Not rsRes.eof Then
-            strSQLRes = "delete from sys_resource where rescode = " & utils.SWSQLEnc(strCILTYPE) & ""
+            strSQLRes = "delete from sys_resource where rescode = " & utils.SqlEncodeUnicode(strCILTYPE) & ""
             call Database.ExecuteSQL("", strSQLRes)
         End If
 
@@ -103,7 +103,7 @@ Partial Public Class daily
         Dim strSQL
         ' Only the description changes. The value must already exist exactly once under CALTYPE,
         ' otherwise return -1.
-        strSQL = "select gguid from sys_infolist where infocode =" & utils.SWSQLEnc("CALTYPE") & " and infovalue = " & utils.SWSQLEnc(strValueNew) & ""
+        strSQL = "select gguid from sys_infolist where infocode =" & utils.SqlEncodeUnicode("CALTYPE") & " and infovalue = " & utils.SqlEncodeUnicode(strValueNew) & ""
         ExecuteSearch(strSQL, rsCurs)
         If rsCurs.RecordCount <> 1 Then
             UpdateCateType = -1
@@ -117,7 +117,7 @@ Partial Public Class daily
         Dim strSQLCILTYPE
         dtmToDay = Date.Now
         strSQL = "update sys_infolist set " _
-        & "infodesc = " & utils.SWSQLEnc(strDesNew) & "," _
+        & "infodesc = " & utils.SqlEncodeUnicode(strDesNew) & "," _
         & "mtime = " & utils.SDateTimeEnc(dtmToDay) & " where gguid = '" _
         & rsCurs("gguid").value.ToString() & "'"
         call Database.ExecuteSQL("", strSQL)
@@ -128,16 +128,16 @@ Partial Public Class daily
         strCILTYPE = "CALTYPE_" & strValueNew
         dtmToDay = Date.Now
         strSQLCILTYPE = "select * from sys_resource" _
-            & " where rescode = " & utils.SWSQLEnc(strCILTYPE) & ""
+            & " where rescode = " & utils.SqlEncodeUnicode(strCILTYPE) & ""
         call Database.OpenDbRst("", strSQLCILTYPE, rsCILTYPE,false)
         ' The resource row may be missing, so insert it; otherwise overwrite it. Either way the
         ' row exists afterwards with the same text in all three language columns.
         If rsCILTYPE.eof Then
             strSQL = "insert into sys_resource(resgroup, rescode, res_932, res_936, res_950, md_932, md_936, md_950) " _
-            & "values('infolist_res'," & utils.SWSQLEnc(strCILTYPE) & "," _
-            & utils.SWSQLEnc(strDesNew) & "," _
-            & utils.SWSQLEnc(strDesNew) & "," _
-            & utils.SWSQLEnc(strDesNew) & "," _
+            & "values('infolist_res'," & utils.SqlEncodeUnicode(strCILTYPE) & "," _
+            & utils.SqlEncodeUnicode(strDesNew) & "," _
+            & utils.SqlEncodeUnicode(strDesNew) & "," _
+            & utils.SqlEncodeUnicode(strDesNew) & "," _
             & utils.SDateTimeEnc(dtmToDay) & "," _
             & utils.SDateTimeEnc(dtmToDay) & "," _
             & utils.SDateTimeEnc(dtmToDay) & ")"
@@ -146,13 +146,13 @@ Partial Public Class daily
         Else
             strSQL = "update sys_resource set " _
             & "resgroup = 'infolist_res'," _
-            & " rescode = " & utils.SWSQLEnc(strCILTYPE) & "," _
-            & " res_932 = " & utils.SWSQLEnc(strDesNew) & "," _
-            & " res_936 = " & utils.SWSQLEnc(strDesNew) & "," _
-            & " res_950 = " & utils.SWSQLEnc(strDesNew) & "," _
+            & " rescode = " & utils.SqlEncodeUnicode(strCILTYPE) & "," _
+            & " res_932 = " & utils.SqlEncodeUnicode(strDesNew) & "," _
+            & " res_936 = " & utils.SqlEncodeUnicode(strDesNew) & "," _
+            & " res_950 = " & utils.SqlEncodeUnicode(strDesNew) & "," _
             & " md_932 = " & utils.SDateTimeEnc(dtmToDay) & "," _
             & " md_936 = " & utils.SDateTimeEnc(dtmToDay) & "," _
-            & " md_950 = " & utils.SDateTimeEnc(dtmToDay) & " where rescode = " & utils.SWSQLEnc(strCILTYPE) & ""
+            & " md_950 = " & utils.SDateTimeEnc(dtmToDay) & " where rescode = " & utils.SqlEncodeUnicode(strCILTYPE) & ""
             call Database.ExecuteSQL("", strSQL)
         End If
         '修改成功，需要重新读取就OK；
@@ -170,7 +170,7 @@ Partial Public Class daily
         Dim strSQL
         Dim i
         Dim intSortID
-        strSQL = "select * from sys_infolist where infocode = " & utils.SWSQLEnc("CALTYPE")
+        strSQL = "select * from sys_infolist where infocode = " & utils.SqlEncodeUnicode("CALTYPE")
         ExecuteSearch(strSQL, rsCurs)
 
         ' The new sort value is the highest existing infosort plus one, never below 2. Sorts 1, 3
@@ -195,8 +195,8 @@ Partial Public Class daily
         Dim strSQLCILTYPE
         dtmToDay = Date.Now
         strSQL = "insert into sys_infolist (gguid,infocode, infovalue,infodesc, infosort,isvalid,btime) " _
-        & "values('" & utils.GetGGUID() & "'," & utils.SWSQLEnc("CALTYPE") & "," _
-        & utils.SWSQLEnc(strValueNew) & "," & utils.SWSQLEnc(strDesNew) & "," & intSortID + 1 & ",'Y'," & utils.SDateTimeEnc(dtmToDay) & ")"
+        & "values('" & utils.GetGGUID() & "'," & utils.SqlEncodeUnicode("CALTYPE") & "," _
+        & utils.SqlEncodeUnicode(strValueNew) & "," & utils.SqlEncodeUnicode(strDesNew) & "," & intSortID + 1 & ",'Y'," & utils.SDateTimeEnc(dtmToDay) & ")"
         call Database.ExecuteSQL("", strSQL)
 
         '向系统资源库中插入这新的情况
@@ -204,32 +204,32 @@ Partial Public Class daily
         strCILTYPE = "CALTYPE_" & strValueNew
         dtmToDay = Date.Now
         strSQLCILTYPE = "insert into sys_resource(resgroup, rescode, res_932, res_936, res_950, md_932, md_936, md_950) " _
-        & "values('infolist_res'," & utils.SWSQLEnc(strCILTYPE) & "," _
-        & utils.SWSQLEnc(strDesNew) & "," _
-        & utils.SWSQLEnc(strDesNew) & "," _
-        & utils.SWSQLEnc(strDesNew) & "," _
+        & "values('infolist_res'," & utils.SqlEncodeUnicode(strCILTYPE) & "," _
+        & utils.SqlEncodeUnicode(strDesNew) & "," _
+        & utils.SqlEncodeUnicode(strDesNew) & "," _
+        & utils.SqlEncodeUnicode(strDesNew) & "," _
         & utils.SDateTimeEnc(dtmToDay) & "," _
         & utils.SDateTimeEnc(dtmToDay) & "," _
         & utils.SDateTimeEnc(dtmToDay) & ")"
         call Database.ExecuteSQL("", strSQLCILTYPE)
 
         '加班情况表daily_workcost的初始化
-        strSQL = "select dworkstyle from daily_workcost where caltype = " & utils.SWSQLEnc(strValueNew) & ""
+        strSQL = "select dworkstyle from daily_workcost where caltype = " & utils.SqlEncodeUnicode(strValueNew) & ""
         ExecuteSearch(strSQL, rsCurs)
         ' Clear leftover cost rows for this value so the four defaults below are not added twice.
         If rsCurs.RecordCount <> 0 Then
-            call Database.ExecuteSQL("","delete from daily_workcost where caltype = " & utils.SWSQLEnc(strValueNew) & "")
+            call Database.ExecuteSQL("","delete from daily_workcost where caltype = " & utils.SqlEncodeUnicode(strValueNew) & "")
         End If
 
         ' Default factors are DWSNORMAL 1.0, DWSOVER 1.5, DWSSPECIAL 2.0 and DWSWEEKEND 3.0, each
         ' stamped with the logged-in user's gguid.
-        strSQL = "insert into daily_workcost(caltype,dworkstyle, changevalue, uguid) values(" & utils.SWSQLEnc(strValueNew) & "," & utils.SWSQLEnc("DWSNORMAL") & ",1.0,'" & utils.getLoginInfo("gguid") & "')"
+        strSQL = "insert into daily_workcost(caltype,dworkstyle, changevalue, uguid) values(" & utils.SqlEncodeUnicode(strValueNew) & "," & utils.SqlEncodeUnicode("DWSNORMAL") & ",1.0,'" & utils.getLoginInfo("gguid") & "')"
         call Database.ExecuteSQL("", strSQL)
-        strSQL = "insert into daily_workcost(caltype,dworkstyle, changevalue, uguid) values(" & utils.SWSQLEnc(strValueNew) & "," & utils.SWSQLEnc("DWSOVER") & ",1.5,'" & utils.getLoginInfo("gguid") & "')"
+        strSQL = "insert into daily_workcost(caltype,dworkstyle, changevalue, uguid) values(" & utils.SqlEncodeUnicode(strValueNew) & "," & utils.SqlEncodeUnicode("DWSOVER") & ",1.5,'" & utils.getLoginInfo("gguid") & "')"
         call Database.ExecuteSQL("", strSQL)
-        strSQL = "insert into daily_workcost(caltype,dworkstyle, changevalue, uguid) values(" & utils.SWSQLEnc(strValueNew) & "," & utils.SWSQLEnc("DWSSPECIAL") & ",2.0,'" & utils.getLoginInfo("gguid") & "')"
+        strSQL = "insert into daily_workcost(caltype,dworkstyle, changevalue, uguid) values(" & utils.SqlEncodeUnicode(strValueNew) & "," & utils.SqlEncodeUnicode("DWSSPECIAL") & ",2.0,'" & utils.getLoginInfo("gguid") & "')"
         call Database.ExecuteSQL("", strSQL)
-        strSQL = "insert into daily_workcost(caltype,dworkstyle, changevalue, uguid) values(" & utils.SWSQLEnc(strValueNew) & "," & utils.SWSQLEnc("DWSWEEKEND") & ",3.0,'" & utils.getLoginInfo("gguid") & "')"
+        strSQL = "insert into daily_workcost(caltype,dworkstyle, changevalue, uguid) values(" & utils.SqlEncodeUnicode(strValueNew) & "," & utils.SqlEncodeUnicode("DWSWEEKEND") & ",3.0,'" & utils.getLoginInfo("gguid") & "')"
         call Database.ExecuteSQL("", strSQL)
 
         utils.resetCollInfo ("CALTYPE")

@@ -14,7 +14,7 @@ Partial Public Class daily
 
         ' A blank calculation type falls back to the first CALTYPE entry by infosort.
         If (caltype & "") = "" Then
-            sql = "select infovalue from sys_infolist where infocode = " & SWSQLEnc("CALTYPE") & " order by infosort"
+            sql = "select infovalue from sys_infolist where infocode = " & SqlEncodeUnicode("CALTYPE") & " order by infosort"
             ExecuteSearch(sql, rs)
 
             If rs.RecordCount > 0 Then
@@ -28,7 +28,7 @@ Partial Public Class daily
             End If
         End If
 
-        sql = "select infovalue, infodesc from sys_infolist where infocode = " & SWSQLEnc("DWORKSTYLE") & " order by infosort"
+        sql = "select infovalue, infodesc from sys_infolist where infocode = " & SqlEncodeUnicode("DWORKSTYLE") & " order by infosort"
         ExecuteSearch(sql, rs)
 
         i = 0
@@ -38,8 +38,8 @@ Partial Public Class daily
             rs.move(0)
             For order = 0 To rs.RecordCount - 1
                 sql = "select dworkstyle,changevalue from daily_workcost where caltype = " _
-                & SWSQLEnc(caltype) _
-                & " and dworkstyle = " & SWSQLEnc(rs("infovalue").value) & ""
+                & SqlEncodeUnicode(caltype) _
+                & " and dworkstyle = " & SqlEncodeUnicode(rs("infovalue").value) & ""
                 ExecuteSearch(sql, rs1)
 
                 ' Each work type needs exactly one cost row for this calculation type; none or
@@ -82,7 +82,7 @@ Partial Public Class daily
         Dim rsCount
         ' The table must have an infosort column, and colName must be readable back from the
         ' result.
-        strSql = "select " & colName & " from " & tableName & " where " & conName & " = " & SWSQLEnc(conValue) & " order by infosort"
+        strSql = "select " & colName & " from " & tableName & " where " & conName & " = " & SqlEncodeUnicode(conValue) & " order by infosort"
         ExecuteSearch(strSql, rs)
         rsCount = rs.RecordCount
 
@@ -121,7 +121,7 @@ Partial Public Class daily
                 ' memodata and workStyle are matched by index and need at least count items; blank
                 ' entries leave their value unchanged.
                 If memodata(i) & "" <> "" Then
-                    strSql = "update daily_workcost set changevalue = " & SWSQLEnc(memodata(i)) & ", uguid = " & SWSQLEnc(getLoginInfo("gguid")) & " where caltype = " & SWSQLEnc(caltype) & " and dworkstyle = " & SWSQLEnc(workStyle(i)) & ""
+                    strSql = "update daily_workcost set changevalue = " & SqlEncodeUnicode(memodata(i)) & ", uguid = " & SqlEncodeUnicode(getLoginInfo("gguid")) & " where caltype = " & SqlEncodeUnicode(caltype) & " and dworkstyle = " & SqlEncodeUnicode(workStyle(i)) & ""
                     Call Database.ExecuteSQL("", strSql)
                     resetWorkCostInfo(caltype, workStyle(i))
                 End If
@@ -157,7 +157,7 @@ Partial Public Class daily
         Dim sql
 
         sql = "select wcate,worktime, workcontent,isovertime from daily_workcontent " & _
-              "where daily_workcontent.tcguid = " & SWSQLEnc(tcguid) & " order by  rownum"
+              "where daily_workcontent.tcguid = " & SqlEncodeUnicode(tcguid) & " order by  rownum"
 
         ExecuteSearch(sql, rs)
 

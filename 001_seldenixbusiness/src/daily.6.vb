@@ -15,11 +15,11 @@ Partial Public Class daily
                "daily_taskcontent.datestyle as datestyle" & _
                " from daily_workcontent,daily_taskcontent" & _
                " where daily_workcontent.tcguid=daily_taskcontent.gguid and daily_workcontent.tcguid = " & _
-                SWSQLEnc(tcguid)
+                SqlEncodeUnicode(tcguid)
 
         ' "all" or an empty category means no category filter.
         If (strSearchWCate <> "all") And (strSearchWCate <> "") Then
-            sSQL = sSQL & " and wcate = " & SWSQLEnc(strSearchWCate)
+            sSQL = sSQL & " and wcate = " & SqlEncodeUnicode(strSearchWCate)
         End If
 
         sSQL = sSQL & " order by  rownum"
@@ -105,7 +105,7 @@ Partial Public Class daily
             sSQL = "select distinct sys_project.gguid as projguid, sys_project.isvalid as isprojvalid " & _
                    " from sys_project,daily_taskcontent " & _
                    " where daily_taskcontent.pguid=sys_project.gguid and " & _
-                   " daily_taskcontent.uguid=" & SWSQLEnc(uguid) & " and daily_taskcontent.inputdate=" & SDateTimeEnc(inputDate) & ""
+                   " daily_taskcontent.uguid=" & SqlEncodeUnicode(uguid) & " and daily_taskcontent.inputdate=" & SDateTimeEnc(inputDate) & ""
             call OpenDbRst("", sSQL, rst, False)
 
             ReDim mGetExistProjectList(rst.RecordCount - 1)
@@ -144,7 +144,7 @@ Partial Public Class daily
                " FROM daily_workcontent ,daily_taskcontent" & _
                " where daily_workcontent.isovertime='N' and " & _
                "daily_workcontent.tcguid = daily_taskcontent.gguid and " & _
-               " daily_taskcontent.uguid=" & SWSQLEnc(uguid) & " and daily_taskcontent.inputdate=" & SDateTimeEnc(inputDate) & ""
+               " daily_taskcontent.uguid=" & SqlEncodeUnicode(uguid) & " and daily_taskcontent.inputdate=" & SDateTimeEnc(inputDate) & ""
         ' Response.End stops the request here, so the recordset below is only read after a
         ' successful query.
         If OpenDbRst("", sSQL, rst, True) <> 0 Then
@@ -165,7 +165,7 @@ Partial Public Class daily
               " FROM daily_workcontent ,daily_taskcontent" & _
               " where daily_workcontent.isovertime='Y' and " & _
               "daily_workcontent.tcguid = daily_taskcontent.gguid " & "and " & _
-              " daily_taskcontent.uguid=" & SWSQLEnc(uguid) & " and daily_taskcontent.inputdate=" & SDateTimeEnc(inputDate) & ""
+              " daily_taskcontent.uguid=" & SqlEncodeUnicode(uguid) & " and daily_taskcontent.inputdate=" & SDateTimeEnc(inputDate) & ""
         If OpenDbRst("", sSQL, rst, True) <> 0 Then
             HttpContext.Current.Response.Write(getRes("pub_res", "gsDataBaseError"))
             HttpContext.Current.Response.End()
@@ -184,7 +184,7 @@ Partial Public Class daily
 
 
         GetTaskContentValue = ""
-        sSQL = "select " & scode & " from daily_taskcontent where pguid=" & SWSQLEnc(pguid) & " and tguid =" & SWSQLEnc(tguid) & " and uguid=" & SWSQLEnc(uguid) & " and inputdate=" & SDateTimeEnc(inputDate) & ""
+        sSQL = "select " & scode & " from daily_taskcontent where pguid=" & SqlEncodeUnicode(pguid) & " and tguid =" & SqlEncodeUnicode(tguid) & " and uguid=" & SqlEncodeUnicode(uguid) & " and inputdate=" & SDateTimeEnc(inputDate) & ""
 
         If OpenDbRst("", sSQL, rst, True) <> 0 Then
             HttpContext.Current.Response.Write(getRes("pub_res", "gsDataBaseError"))
@@ -203,7 +203,7 @@ Partial Public Class daily
 
 
         GetTaskContentValue2 = ""
-        sSQL = "select " & scode & " from daily_taskcontent where gguid=" & SWSQLEnc(tcguid)
+        sSQL = "select " & scode & " from daily_taskcontent where gguid=" & SqlEncodeUnicode(tcguid)
 
         If OpenDbRst("", sSQL, rst, True) <> 0 Then
             HttpContext.Current.Response.Write(getRes("pub_res", "gsDataBaseError"))
@@ -221,7 +221,7 @@ Partial Public Class daily
     Public Function GetTaskContentValue3(ByVal pguid, ByVal tguid, ByVal uguid, ByVal inputDate, ByRef otcguid, ByRef ocaltype, ByRef oprogress, ByRef ochecker, ByRef odatecheck, ByRef ocheckstate, ByRef ocheckmemo)
 
         Dim sSQL, rst
-        sSQL = "select gguid,caltype,progress,ucheck,datecheck,checkstate,checkmemo from daily_taskcontent where pguid=" & SWSQLEnc(pguid) & " and tguid =" & SWSQLEnc(tguid) & " and uguid=" & SWSQLEnc(uguid) & " and inputdate=" & SDateTimeEnc(inputDate) & ""
+        sSQL = "select gguid,caltype,progress,ucheck,datecheck,checkstate,checkmemo from daily_taskcontent where pguid=" & SqlEncodeUnicode(pguid) & " and tguid =" & SqlEncodeUnicode(tguid) & " and uguid=" & SqlEncodeUnicode(uguid) & " and inputdate=" & SDateTimeEnc(inputDate) & ""
 
         If OpenDbRst("", sSQL, rst, True) <> 0 Then
             HttpContext.Current.Response.Write(getRes("pub_res", "gsDataBaseError"))

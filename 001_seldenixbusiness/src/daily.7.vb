@@ -130,7 +130,7 @@ Partial Public Class daily
         Dim List, item, str
         str = ""
         If ocaption <> "" Then
-            str = str & "<OPTION value=''>" & utils.SHtmlEnc(ocaption) & "</OPTION>"
+            str = str & "<OPTION value=''>" & utils.HtmlEncode(ocaption) & "</OPTION>"
         End If
         List = utils.getWorkCateList()
         For Each item In List
@@ -140,9 +140,9 @@ Partial Public Class daily
                 If Not bonlyvalid Or bonlyvalid and UCase(item(8)) = "Y" Then
                     ' The selected entry is marked with asterisks around its caption.
                     If ovalue = item(0) Then
-                        str = str & "<OPTION value='" & utils.SHtmlEnc(item(0)) & "' SELECTED>*" & utils.SHtmlEnc(item(2)) & "*</OPTION>"
+                        str = str & "<OPTION value='" & utils.HtmlEncode(item(0)) & "' SELECTED>*" & utils.HtmlEncode(item(2)) & "*</OPTION>"
                     Else
-                        str = str & "<OPTION value='" & utils.SHtmlEnc(item(0)) & "'>" & utils.SHtmlEnc(item(2)) & "</OPTION>"
+                        str = str & "<OPTION value='" & utils.HtmlEncode(item(0)) & "'>" & utils.HtmlEncode(item(2)) & "</OPTION>"
                     End If
                 End If
             End If
@@ -154,7 +154,7 @@ Partial Public Class daily
         Dim info, aValue, aCaption, str, i
         str = ""
         If ocaption <> "" Then
-            str = str & "<OPTION value=''>" & utils.SHtmlEnc(ocaption) & "</OPTION>"
+            str = str & "<OPTION value=''>" & utils.HtmlEncode(ocaption) & "</OPTION>"
         End If
 
         info = utils.getWorkCateInfo(wccode)
@@ -169,9 +169,9 @@ Partial Public Class daily
                     ' sub-types together.
                     If Not bonlyvalid Or bonlyvalid and UCase(info(8)) = "Y" Then
                         If aValue(i) = ovalue Then
-                            str = str & "<OPTION value='" & utils.SHtmlEnc(aValue(i)) & "' SELECTED>*" & utils.SHtmlEnc(aCaption(i)) & "*</OPTION>"
+                            str = str & "<OPTION value='" & utils.HtmlEncode(aValue(i)) & "' SELECTED>*" & utils.HtmlEncode(aCaption(i)) & "*</OPTION>"
                         Else
-                            str = str & "<OPTION value='" & utils.SHtmlEnc(aValue(i)) & "'>" & utils.SHtmlEnc(aCaption(i)) & "</OPTION>"
+                            str = str & "<OPTION value='" & utils.HtmlEncode(aValue(i)) & "'>" & utils.HtmlEncode(aCaption(i)) & "</OPTION>"
                         End If
                     End If
                 Next

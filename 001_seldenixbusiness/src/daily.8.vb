@@ -16,7 +16,7 @@ Partial Public Class daily
         Dim sql
         sql = "SELECT gguid, tcguid, wcate, wsubcate, insertvalue, updatevalue, deletevalue, worktime, " _
             & " worktimefmt, worktime2, isovertime, workcontent, workmemo " _
-            & " FROM daily_workcontent where tcguid=" & utils.SSQLEnc(tcguid) & " order by rownum"
+            & " FROM daily_workcontent where tcguid=" & utils.SqlEncode(tcguid) & " order by rownum"
         ' Ordering by rownum returns work items in the order SaveWorkContent numbered them.
         Database.OpenDbRst("", sql, sysRst, False)
         ' An empty result gives ReDim re(-1), a zero-length array, so callers get an empty list
@@ -65,7 +65,7 @@ Partial Public Class daily
     ''' </summary>
     Public Function DeleteWorkContentByTCGUID(ByVal tcguid)
         Dim sql
-        sql = "delete from daily_workcontent where tcguid=" & utils.SSQLEnc(tcguid)
+        sql = "delete from daily_workcontent where tcguid=" & utils.SqlEncode(tcguid)
         Database.ExecuteSQL("", sql)
     End Function
 
@@ -85,19 +85,19 @@ Partial Public Class daily
         & "(gguid, tcguid, wcate, wsubcate, insertvalue, updatevalue, deletevalue, worktime, " _
         & " worktimefmt, worktime2, isovertime, workcontent, workmemo,rownum)" _
         & " values(" _
-        & utils.SSQLEnc(gguid) & "," _
-        & utils.SSQLEnc(tcguid) & "," _
-        & utils.SWSQLEnc(wcate) & "," _
-        & utils.SWSQLEnc(fmtTaskMemoForSaveDB(wsubcate)) & "," _
+        & utils.SqlEncode(gguid) & "," _
+        & utils.SqlEncode(tcguid) & "," _
+        & utils.SqlEncodeUnicode(wcate) & "," _
+        & utils.SqlEncodeUnicode(fmtTaskMemoForSaveDB(wsubcate)) & "," _
         & CLng("0" & insertvalue) & "," _
         & CLng("0" & updatevalue) & "," _
         & CLng("0" & deletevalue) & "," _
         & CLng("0" & utils.WorkTimeConvert(Math.Round(worktime, 2), 2, 1)) & "," _
         & CLng(worktimefmt) & "," _
         & CLng("0" & utils.WorkTimeConvert(Math.Round(worktime2, 2), 2, 1)) & "," _
-        & utils.SSQLEnc(isovertime) & "," _
-        & utils.SWSQLEnc(Left(workcontent, 200)) & "," _
-        & utils.SWSQLEnc(Left(workmemo, 200)) & "," _
+        & utils.SqlEncode(isovertime) & "," _
+        & utils.SqlEncodeUnicode(Left(workcontent, 200)) & "," _
+        & utils.SqlEncodeUnicode(Left(workmemo, 200)) & "," _
         & CLng("0" & rownum) _
         & ") "
         Database.ExecuteSQL("", rst)
@@ -117,24 +117,24 @@ ByVal progress, ByVal isCheck, ByVal progressold)
             rst = "insert into daily_taskcontent" _
             & "(gguid, caltype, inputdate,datestyle,pguid,tguid, uguid, progress,inputtime,progressold,checkstate)" _
             & " values(" _
-            & utils.SSQLEnc(tcguid) & "," _
-            & utils.SWSQLEnc(caltype) & "," _
+            & utils.SqlEncode(tcguid) & "," _
+            & utils.SqlEncodeUnicode(caltype) & "," _
             & utils.SDateTimeEnc(inputdate) & "," _
-            & utils.SWSQLEnc(datestyle) & "," _
-            & utils.SSQLEnc(pguid) & "," _
-            & utils.SSQLEnc(tguid) & "," _
-            & utils.SSQLEnc(uguid) & "," _
+            & utils.SqlEncodeUnicode(datestyle) & "," _
+            & utils.SqlEncode(pguid) & "," _
+            & utils.SqlEncode(tguid) & "," _
+            & utils.SqlEncode(uguid) & "," _
             & CStr(CLng("0" & progress) * 100) & "," _
             & utils.SDateTimeEnc(Date.Now()) & "," _
             & CLng("0" & progressold) & "," _
-            & utils.SSQLEnc("N") & ")"
+            & utils.SqlEncode("N") & ")"
         Else
             ' A checked entry is left untouched and the call returns False.
             If GetTaskContentValue2(tcguid, "checkstate") = "Y" Then
                 Return re
             End If
             ' Only caltype and progress change, and the entry goes back to unchecked.
-            rst = "update daily_taskcontent set caltype=" & utils.SWSQLEnc(caltype) & " ,progress=" & CLng("0" & progress) * 100 & ",checkstate=" & utils.SSQLEnc("N") & " where gguid=" & utils.SSQLEnc(tcguid)
+            rst = "update daily_taskcontent set caltype=" & utils.SqlEncodeUnicode(caltype) & " ,progress=" & CLng("0" & progress) * 100 & ",checkstate=" & utils.SqlEncode("N") & " where gguid=" & utils.SqlEncode(tcguid)
 
         End If
         Database.ExecuteSQL("", rst)

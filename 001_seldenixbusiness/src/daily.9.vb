@@ -56,7 +56,7 @@ Partial Public Class daily
                 workcost = 1
             End If
 
-            sql = "update daily_workcontent set worktime2=worktime*" & workcost & " where tcguid=" & SWSQLEnc(tcguid)
+            sql = "update daily_workcontent set worktime2=worktime*" & workcost & " where tcguid=" & SqlEncodeUnicode(tcguid)
             ExecuteSQL("", sql)
 
             ' Must run after the day-rate update so overtime rows are overwritten with the
@@ -66,12 +66,12 @@ Partial Public Class daily
                 If workcost = "" Or workcost Is Nothing Then
                     workcost = 1
                 End If
-                sql = "update daily_workcontent set worktime2=worktime*" & workcost & " where tcguid=" & SWSQLEnc(tcguid) & " and isovertime='Y'"
+                sql = "update daily_workcontent set worktime2=worktime*" & workcost & " where tcguid=" & SqlEncodeUnicode(tcguid) & " and isovertime='Y'"
                 ExecuteSQL("", sql)
             End If
 
             ' Summed only after both weighting updates so worktime2 reflects the final factors.
-            sql = "select sum(worktime) as sumworktime,sum(worktime2) as sumworktime2 from daily_workcontent where tcguid=" & SWSQLEnc(tcguid)
+            sql = "select sum(worktime) as sumworktime,sum(worktime2) as sumworktime2 from daily_workcontent where tcguid=" & SqlEncodeUnicode(tcguid)
             OpenDbRst("", sql, rs, False)
             If Not rs.Eof Then
                 cworktime = rs.Fields("sumworktime").Value.ToString
@@ -91,18 +91,18 @@ Partial Public Class daily
                 End If
             End If
 
-            sql = "update daily_taskcontent set datestyle=" & SWSQLEnc(datestyle) & _
+            sql = "update daily_taskcontent set datestyle=" & SqlEncodeUnicode(datestyle) & _
                 ",worktime=" & cworktime & _
                 ",worktime2=" & cworktime2 & _
-                ",checkstate='Y',ucheck=" & SWSQLEnc(getLoginInfo("gguid")) & _
-                ",checkmemo=" & SWSQLEnc(checkmemo) & _
-                ",datecheck=" & SDateTimeEnc(Now) & " where gguid=" & SWSQLEnc(tcguid)
+                ",checkstate='Y',ucheck=" & SqlEncodeUnicode(getLoginInfo("gguid")) & _
+                ",checkmemo=" & SqlEncodeUnicode(checkmemo) & _
+                ",datecheck=" & SDateTimeEnc(Now) & " where gguid=" & SqlEncodeUnicode(tcguid)
             ExecuteSQL("", sql)
 
             ' Runs after this entry is marked 'Y' so its hours are included in the approved task
             ' totals.
-            pworktime = getSQLCount2("", "select sum(worktime) from daily_taskcontent where tguid=" & SWSQLEnc(tguid) & " and checkstate='Y' ")
-            preworktime = getSQLCount2("", "select sum(worktime2) from daily_taskcontent where tguid=" & SWSQLEnc(tguid) & " and checkstate='Y'")
+            pworktime = getSQLCount2("", "select sum(worktime) from daily_taskcontent where tguid=" & SqlEncodeUnicode(tguid) & " and checkstate='Y' ")
+            preworktime = getSQLCount2("", "select sum(worktime2) from daily_taskcontent where tguid=" & SqlEncodeUnicode(tguid) & " and checkstate='Y'")
 
             If pworktime & "" = "" Then pworktime = 0
             If preworktime & "" = "" Then preworktime = 0
@@ -138,12 +138,12 @@ Partial Public Class daily
                         getRes("infolist_res", "task_changesource_DAILYCHECK"), dailydateset)
                     sql = "update prm_task set prm_task.state='Y',prm_task.progress=" & (progress * 100) & ",worktime=" & pworktime & _
                         ",worktime2=" & preworktime & _
-                        "  where prm_task.gguid=" & SWSQLEnc(tguid)
+                        "  where prm_task.gguid=" & SqlEncodeUnicode(tguid)
                 Else
                     tkinfo.AddTaskHistory(pguid, tguid, "DAILYCHECK", "old", "old", "old", "old", "old", progress * 100, "old", pworktime, preworktime, _
                         getRes("infolist_res", "task_changesource_DAILYCHECK"), dailydateset)
                     sql = "update prm_task set prm_task.progress=" & (progress * 100) & ",worktime=" & pworktime & ",worktime2=" & preworktime & _
-                        "  where prm_task.gguid = " & SWSQLEnc(tguid)
+                        "  where prm_task.gguid = " & SqlEncodeUnicode(tguid)
                 End If
                 ExecuteSQL("", sql)
             End If
@@ -151,9 +151,9 @@ Partial Public Class daily
         Else
             ' Rejection applies no weighting and refreshes real work time instead of recalculating
             ' progress.
-            sql = "update daily_taskcontent set checkstate='X',ucheck=" & SWSQLEnc(getLoginInfo("gguid")) & _
-                ",checkmemo=" & SWSQLEnc(checkmemo) & _
-                ",datecheck=" & SDateTimeEnc(Now) & " where gguid=" & SWSQLEnc(tcguid)
+            sql = "update daily_taskcontent set checkstate='X',ucheck=" & SqlEncodeUnicode(getLoginInfo("gguid")) & _
+                ",checkmemo=" & SqlEncodeUnicode(checkmemo) & _
+                ",datecheck=" & SDateTimeEnc(Now) & " where gguid=" & SqlEncodeUnicode(tcguid)
             ExecuteSQL("", sql)
             tkinfo.AddTaskHistory(pguid, tguid, "DAILYCHECK", "old", "old", "old", "old", "old", progress * 100, "old", pworktime, preworktime, _
                 getRes("infolist_res", "task_changesource_DAILYCHECK"), dailydateset)

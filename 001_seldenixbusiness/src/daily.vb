@@ -92,13 +92,13 @@ Partial Public Class daily
             If strUguid = "all" Then
                 strSql = "select gguid from daily_taskcontent where checkstate = 'Y' "
             Else
-                strSql = "select gguid from daily_taskcontent where checkstate = 'Y' and uguid = " & utils.SSQLEnc(strUguid)
+                strSql = "select gguid from daily_taskcontent where checkstate = 'Y' and uguid = " & utils.SqlEncode(strUguid)
             End If
             If strUguid = "all" Then
                 strSql = "select gguid from daily_taskcontent where checkstate = 'Y' "
             End If
             If strPguid <> "" And strPguid Is Nothing = False Then
-                strSql = strSql & " and pguid = " & utils.SSQLEnc(strPguid)
+                strSql = strSql & " and pguid = " & utils.SqlEncode(strPguid)
             End If
             '如果设置了只看自己项目的日报，则看自己负责的所有的项目list，过滤掉不是自己的工程的日报
             If utils.getConfigInfo("sys_viewotherproject") <> "Y" Then
@@ -111,7 +111,7 @@ Partial Public Class daily
                             If (iLoop <> 0) Then
                                 strSql = strSql & " or "
                             End If
-                            strSql = strSql & " pguid=" & utils.SSQLEnc(strPguidList(iLoop))
+                            strSql = strSql & " pguid=" & utils.SqlEncode(strPguidList(iLoop))
                         Next
                         strSql = strSql & " )"
                     End If

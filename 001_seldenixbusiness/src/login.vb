@@ -10,9 +10,9 @@ Inherits Page
         Dim tmsg As Object = ""
         Dim sql
         If suser = "__NTLOGIN__" Then
-            sql = "select gguid, ucd, pwd, isvalid from sys_user where ntaccount=" & SWSQLEnc(spwd) & ""
+            sql = "select gguid, ucd, pwd, isvalid from sys_user where ntaccount=" & SqlEncodeUnicode(spwd) & ""
         Else
-            sql = "select gguid, ucd, pwd, isvalid from sys_user where ucd=" & SWSQLEnc(suser) & ""
+            sql = "select gguid, ucd, pwd, isvalid from sys_user where ucd=" & SqlEncodeUnicode(suser) & ""
         End If
         Database.OpenDbRst("", sql, rst, False)
         If rst.Eof Then
@@ -25,7 +25,7 @@ Inherits Page
             Return tmsg
         End If
         If suser <> "__NTLOGIN__" Then
-            If rst.fields("pwd").Value.ToString & "" <> SodickEncode(spwd) & "" Then
+            If rst.fields("pwd").Value.ToString & "" <> DordatraEncode(spwd) & "" Then
                 tmsg = getRes("login_res", "msLOGIN_FAIL2")
                 rst = Nothing
                 Return tmsg

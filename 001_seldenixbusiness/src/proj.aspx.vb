@@ -102,32 +102,32 @@ Public Class ProjectManagementPage
     ''' </summary>
     Function DeleteData(ByVal pguid)
         Dim strSQL, strTmp1, pname
-        strSQL = "select count(*) from sys_pmodule where pguid=" & utils.SSQLEnc(pguid) & ""
+        strSQL = "select count(*) from sys_pmodule where pguid=" & utils.SqlEncode(pguid) & ""
 
         strTmp1 = ""
         If Database.getSQLCount2(strTmp1, strSQL) > 0 Then
             DeleteData = utils.getRes("sysconfig_res", "strProj_DErr_Module")
             Exit Function
         End If
-        strSQL = "select count(*) from sys_pver where pguid=" & utils.SSQLEnc(pguid) & ""
+        strSQL = "select count(*) from sys_pver where pguid=" & utils.SqlEncode(pguid) & ""
         strTmp1 = ""
         If Database.getSQLCount2(strTmp1, strSQL) > 0 Then
             DeleteData = utils.getRes("sysconfig_res", "strProj_DErr_Version")
             Exit Function
         End If
-        strSQL = "select count(*) from sys_pmember where pguid=" & utils.SSQLEnc(pguid) & ""
+        strSQL = "select count(*) from sys_pmember where pguid=" & utils.SqlEncode(pguid) & ""
         strTmp1 = ""
         If Database.getSQLCount2(strTmp1, strSQL) > 0 Then
             DeleteData = utils.getRes("sysconfig_res", "strProj_DErr_Member")
             Exit Function
         End If
-        strSQL = "select count(*) from chkr where pguid=" & utils.SSQLEnc(pguid) & ""
+        strSQL = "select count(*) from chkr where pguid=" & utils.SqlEncode(pguid) & ""
         strTmp1 = ""
         If Database.getSQLCount2(strTmp1, strSQL) > 0 Then
             DeleteData = utils.getRes("sysconfig_res", "strProj_DErr_Chkr")
             Exit Function
         End If
-        strSQL = "select count(*) from bugr where pguid=" & utils.SSQLEnc(pguid) & ""
+        strSQL = "select count(*) from bugr where pguid=" & utils.SqlEncode(pguid) & ""
         strTmp1 = ""
         If Database.getSQLCount2(strTmp1, strSQL) > 0 Then
             DeleteData = utils.getRes("sysconfig_res", "strProj_DErr_Bugr")
@@ -135,7 +135,7 @@ Public Class ProjectManagementPage
         End If
         ' Read before the delete so the log entry can still name the project.
         pname = utils.getProjValue(pguid, "pname")
-        strSQL = "delete from sys_project where gguid=" & utils.SSQLEnc(pguid) & ""
+        strSQL = "delete from sys_project where gguid=" & utils.SqlEncode(pguid) & ""
         strTmp1 = ""
         Call Database.ExecuteSQL(strTmp1, strSQL)
         DeleteData = ""
@@ -152,7 +152,7 @@ Public Class ProjectManagementPage
         If fspguid = "" Then
             ' On insert, pcd is fixed to the encoded empty string, and btime and mtime both get
             ' the current time.
-            strSQL = "insert into sys_project(gguid, pcd,pname,padmin,pstatus,pdesc, isvalid,btime,mtime) values(?," & utils.SWSQLEnc("") & ",?,?,?,?, ?,?,?)"
+            strSQL = "insert into sys_project(gguid, pcd,pname,padmin,pstatus,pdesc, isvalid,btime,mtime) values(?," & utils.SqlEncodeUnicode("") & ",?,?,?,?, ?,?,?)"
         Else
             strSQL = "update sys_project set pname=?,padmin=?,pstatus=?,pdesc=?,isvalid=?,mtime=? where gguid=?"
         End If

@@ -412,7 +412,7 @@ Public Class selfcheck
         Dim CalCount, sSQLCount, objRst
 
         CheckPermForSelfCheck = False
-        sSQLCount = "select count(sys_user.gguid) as cnt from sys_user  where sys_user.ucd=" & utils.SWSQLEnc(ucd) & " and sys_user.pwd=" & utils.SWSQLEnc(pwd) & " and sys_user.isvalid= 'Y' "
+        sSQLCount = "select count(sys_user.gguid) as cnt from sys_user  where sys_user.ucd=" & utils.SqlEncodeUnicode(ucd) & " and sys_user.pwd=" & utils.SqlEncodeUnicode(pwd) & " and sys_user.isvalid= 'Y' "
         CalCount = Database.getSQLCount2("", sSQLCount)
         If CalCount > 0 Then
             CheckPermForSelfCheck = True

@@ -64,14 +64,14 @@ Partial Class TaskPage
         Dim sCols As String
         ' Selects parents of the project that have at least one typed child in state P or N,
         ' where that child is assigned to this user or to nobody (empty testuguid).
-        sWhere = sWhere & "where pguid=" & seldenix.common.utils.SWSQLEnc(pGuid) & " and gguid in "
+        sWhere = sWhere & "where pguid=" & seldenix.common.utils.SqlEncodeUnicode(pGuid) & " and gguid in "
         sWhere = sWhere & "(select prm_task_relation.parentguid from prm_task as parent,prm_task as child,prm_task_relation "
-        sWhere = sWhere & "	where prm_task_relation.pguid = " & seldenix.common.utils.SWSQLEnc(pGuid) & " "
+        sWhere = sWhere & "	where prm_task_relation.pguid = " & seldenix.common.utils.SqlEncodeUnicode(pGuid) & " "
         sWhere = sWhere & "	and prm_task_relation.parentguid = parent.gguid "
         sWhere = sWhere & "	and prm_task_relation.childguid = child.gguid "
-        sWhere = sWhere & "	and child.tasktp<>" & seldenix.common.utils.SWSQLEnc("") & " "
+        sWhere = sWhere & "	and child.tasktp<>" & seldenix.common.utils.SqlEncodeUnicode("") & " "
         sWhere = sWhere & "	and (child.state='P' or child.state='N') "
-        sWhere = sWhere & "	and (child.testuguid=" & seldenix.common.utils.SWSQLEnc(uGuid) & " or child.testuguid='') "
+        sWhere = sWhere & "	and (child.testuguid=" & seldenix.common.utils.SqlEncodeUnicode(uGuid) & " or child.testuguid='') "
         sWhere = sWhere & ")"
 
         sCols = "select tlevel,gguidp,gguid,tasktp,name,state,masteruguid,testuguid,"
@@ -130,11 +130,11 @@ Partial Class TaskPage
             currDate = Date.Now.Date
             ' An empty testuguid passed the query as "unassigned", so it is labelled with
             ' ptAllProjPerson instead of a blank name.
-            tmpExeUName = SHtmlEnc(getUserValue(tmpTestUguid, "uname"))
+            tmpExeUName = HtmlEncode(getUserValue(tmpTestUguid, "uname"))
             If Trim(tmpExeUName) = "" Then
                 tmpExeUName = getRes("mytask_res", "ptAllProjPerson", sdeflang)
             End If
-            tmpcheckName = SHtmlEnc(getUserValue(tmpGcheckUguid, "uname"))
+            tmpcheckName = HtmlEncode(getUserValue(tmpGcheckUguid, "uname"))
 
             tmpWorkPerson = tmpMasterUguid
             tmpUname = getUserValue(tmpWorkPerson, "uname")
@@ -205,14 +205,14 @@ Partial Class TaskPage
                 End If
             End If
             If showTp = 0 Then          '  showStyle       
-                x = x & "	<td nowrap align=""left"" title=""" & SHtmlEnc(tmpMemo) & """>" & Chr(13) & Chr(10)
+                x = x & "	<td nowrap align=""left"" title=""" & HtmlEncode(tmpMemo) & """>" & Chr(13) & Chr(10)
                 x = x & "		" & OutputMailTaskState(tmpTlevel, tmpTaskTp, tmpTaskState, sdeflang) & "<a " & tmpStockName & " href=""" & _
-                     GetRootHttp2(uGuid) & "pprm/plan_detail_frame.aspx?lastpcd=" & pGuid & "&tiid=" & tmpGuid & """ target=_top>" & SHtmlEnc(GetBrief(tmpName, 50)) & "</a></td>" & Chr(13) & Chr(10)
+                     GetRootHttp2(uGuid) & "pprm/plan_detail_frame.aspx?lastpcd=" & pGuid & "&tiid=" & tmpGuid & """ target=_top>" & HtmlEncode(GetBrief(tmpName, 50)) & "</a></td>" & Chr(13) & Chr(10)
 
 
 
             Else
-                x = x & "	<td nowrap align=""left"" title=""" & SHtmlEnc(tmpMemo) & """>" & Chr(13) & Chr(10)
+                x = x & "	<td nowrap align=""left"" title=""" & HtmlEncode(tmpMemo) & """>" & Chr(13) & Chr(10)
                 x = x & "		" & tmplft
                 If CanMDataInput() Then
                     If tmpTaskTp = "" Then          '列表显示  19029
@@ -226,7 +226,7 @@ Partial Class TaskPage
                     x = x & "	<a " & tmpStockName & " href=""javascript:showdetailplan(" & iTDcount + 1 & ", '" & tmpGuid & "',0);"" alt=" & getRes("plan_res", "ptMsgViewDetail") & " >" & Chr(13) & Chr(10)
                 End If
 
-                x = x & SHtmlEnc(GetBrief(tmpName, 50)) & "</a></td>" & Chr(13) & Chr(10)
+                x = x & HtmlEncode(GetBrief(tmpName, 50)) & "</a></td>" & Chr(13) & Chr(10)
             End If
 
 
@@ -234,7 +234,7 @@ Partial Class TaskPage
             If tmpAvguid & "" = "" Then
                 ProjVname = "&nbsp;"
             Else
-                ProjVname = SHtmlEnc(getProjVerValue(pGuid, tmpAvguid, "pvname"))
+                ProjVname = HtmlEncode(getProjVerValue(pGuid, tmpAvguid, "pvname"))
             End If
             If ProjVname & "" = "" Then
                 ProjVname = "&nbsp;"

@@ -1,4 +1,5 @@
 Imports System
+Imports seldenix.common
 Imports System.Data.OleDb
 Imports Microsoft.VisualBasic
 Imports Microsoft.VisualBasic.DateAndTime
@@ -169,21 +170,21 @@ Partial Public Class TaskPage : Inherits System.Web.UI.Page
               " values (" & _
                      "'" & sTGuid & "'," & _
                      "'" & sTGuidP & "'," & _
-                     seldenix.common.utils.SWSQLEnc(strTaskphase) & "," & _
-                     seldenix.common.utils.SWSQLEnc(strTasktp) & "," & _
-                     seldenix.common.utils.SWSQLEnc(strTaskName) & "," & _
+                     seldenix.common.utils.SqlEncodeUnicode(strTaskphase) & "," & _
+                     seldenix.common.utils.SqlEncodeUnicode(strTasktp) & "," & _
+                     seldenix.common.utils.SqlEncodeUnicode(strTaskName) & "," & _
                      "'" & Replace(strPguid, "'", "''") & "'," & _
                      "'" & Replace(strVguid, "'", "''") & "'," & _
                      "'" & Replace(strUguid_ms, "'", "''") & "'," & _
                      "'" & Replace(strUguid_wk, "'", "''") & "'," & _
                      "'" & Replace(strUguid_cn, "'", "''") & "'," & _
-                     seldenix.common.utils.SWSQLEnc(strCalType) & "," & _
+                     seldenix.common.utils.SqlEncodeUnicode(strCalType) & "," & _
                      seldenix.common.utils.SDateTimeEnc(strDtbegin_act) & "," & _
                      seldenix.common.utils.SDateTimeEnc(strDtend_act) & "," & _
                      seldenix.common.utils.SDateTimeEnc(strDtbegin) & "," & _
                      seldenix.common.utils.SDateTimeEnc(strDtend) & "," & _
                      "'" & Replace(strState, "'", "''") & "'," & _
-                     seldenix.common.utils.SWSQLEnc(strMemo) & "," & _
+                     seldenix.common.utils.SqlEncodeUnicode(strMemo) & "," & _
                      "'" & Replace(strUguid, "'", "''") & "'," & _
                      CDbl(strIniProgress).ToString(System.Globalization.CultureInfo.InvariantCulture) & "," & _
                      sSortID & "," & _
@@ -193,8 +194,8 @@ Partial Public Class TaskPage : Inherits System.Web.UI.Page
                      CDbl(strDur).ToString(System.Globalization.CultureInfo.InvariantCulture) & "*60" & "," & _
                      "1," & _
                      "'" & Replace(strTrace, "'", "''") & "'," & _
-                     seldenix.common.utils.SWSQLEnc(strPriority) & "," & _
-                     seldenix.common.utils.SWSQLEnc(strSeverity) & "," & _
+                     seldenix.common.utils.SqlEncodeUnicode(strPriority) & "," & _
+                     seldenix.common.utils.SqlEncodeUnicode(strSeverity) & "," & _
                      sTaskGuid2 & "," & _
                      "3" & "," & _
                      sAveragework & "," & _

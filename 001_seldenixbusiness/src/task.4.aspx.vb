@@ -19,7 +19,7 @@ Partial Public Class TaskPage
 
 
 
-        sSQL = "select testuguid, pduration, pstartdate, pfinishdate, pspandate, progress, state, worktime,worktime2 from prm_task where gguid=" & utils.SSQLEnc(tguid)
+        sSQL = "select testuguid, pduration, pstartdate, pfinishdate, pspandate, progress, state, worktime,worktime2 from prm_task where gguid=" & utils.SqlEncode(tguid)
         ' Any database error ends the response, so nothing below runs.
         If Database.OpenDbRst("", sSQL, testrst, False) <> 0 Then
             HttpContext.Current.Response.Write(utils.getRes("pub_res", "gsDataBaseError"))
@@ -126,7 +126,7 @@ Partial Public Class TaskPage
 
                 ' The earliest DAILYCHECK entry after the report date marks the upper limit of the
                 ' entries moved below.
-                sSQL = "select top 1 report_date,mtime from prm_task_history where tguid = " & utils.SSQLEnc(tguid)
+                sSQL = "select top 1 report_date,mtime from prm_task_history where tguid = " & utils.SqlEncode(tguid)
                 sSQL = sSQL & " and changesource='DAILYCHECK'"
                 sSQL = sSQL & " and report_date>" & utils.SDateTimeEnc(report_date)
 
@@ -161,8 +161,8 @@ Partial Public Class TaskPage
                 ' later daily check exists, only entries dated before that check are moved.
                 sSQL = "update prm_task_history "
                 sSQL = sSQL & " set report_date=" & utils.SDateTimeEnc(report_date)
-                sSQL = sSQL & " , report_date_mtime=" & utils.SWSQLEnc(sdate)
-                sSQL = sSQL & "where tguid = " & utils.SSQLEnc(tguid)
+                sSQL = sSQL & " , report_date_mtime=" & utils.SqlEncodeUnicode(sdate)
+                sSQL = sSQL & "where tguid = " & utils.SqlEncode(tguid)
                 sSQL = sSQL & " and changesource<>'DAILYCHECK'"
 
 
@@ -176,8 +176,8 @@ Partial Public Class TaskPage
 
                 ' Hours passed by the caller are replaced by the sum of approved (checkstate 'Y')
                 ' hours entered up to the report date.
-                worktime = Database.getSQLCount2("", "select sum(worktime) from daily_taskcontent where tguid=" & utils.SSQLEnc(tguid) & " and checkstate='Y' and inputdate<=" & utils.SDateTimeEnc(report_date))
-                worktime2 = Database.getSQLCount2("", "select sum(worktime2) from daily_taskcontent where tguid=" & utils.SSQLEnc(tguid) & " and checkstate='Y'And inputdate <= " & utils.SDateTimeEnc(report_date))
+                worktime = Database.getSQLCount2("", "select sum(worktime) from daily_taskcontent where tguid=" & utils.SqlEncode(tguid) & " and checkstate='Y' and inputdate<=" & utils.SDateTimeEnc(report_date))
+                worktime2 = Database.getSQLCount2("", "select sum(worktime2) from daily_taskcontent where tguid=" & utils.SqlEncode(tguid) & " and checkstate='Y'And inputdate <= " & utils.SDateTimeEnc(report_date))
 
             Else
                 report_dateY = "N"
@@ -200,13 +200,13 @@ Partial Public Class TaskPage
 
         ' CInt raises an error on non-numeric duration or progress and rounds halves to even, so
         ' 2.5 becomes 2.
-        sSQL = "insert into prm_task_history(gguid,tguid,pguid,changetype,changesource,workuguid,pduration,pstartdate,pfinishdate,pspandate,worktime,worktime2,progress,state,memo,uguid,mtime,report_date,report_date_mtime) values('" & utils.GetGGUID() & "'," & utils.SSQLEnc(tguid & "") & "," & utils.SSQLEnc(pguid & "") & "," & utils.SWSQLEnc(pchangetype) & "," & utils.SWSQLEnc(changesource) & "," & utils.SSQLEnc(workuguid & "") & "," & CInt(pduration) & "," & utils.SDateTimeEnc(pstartdate) & "," & utils.SDateTimeEnc(pfinishdate) & "," & SqlNumber(pspandate) & "," & SqlNumber(worktime) & "," & SqlNumber(worktime2) & "," & CInt(progress) & "," & utils.SSQLEnc(state & "") & "," & utils.SWSQLEnc(memo) & ",'" & utils.getLoginInfo("gguid") & "'," & utils.SDateTimeEnc(mdate) & "," & utils.SDateTimeEnc(report_date) & "," & utils.SWSQLEnc(sdate) & ")"
+        sSQL = "insert into prm_task_history(gguid,tguid,pguid,changetype,changesource,workuguid,pduration,pstartdate,pfinishdate,pspandate,worktime,worktime2,progress,state,memo,uguid,mtime,report_date,report_date_mtime) values('" & utils.GetGGUID() & "'," & utils.SqlEncode(tguid & "") & "," & utils.SqlEncode(pguid & "") & "," & utils.SqlEncodeUnicode(pchangetype) & "," & utils.SqlEncodeUnicode(changesource) & "," & utils.SqlEncode(workuguid & "") & "," & CInt(pduration) & "," & utils.SDateTimeEnc(pstartdate) & "," & utils.SDateTimeEnc(pfinishdate) & "," & SqlNumber(pspandate) & "," & SqlNumber(worktime) & "," & SqlNumber(worktime2) & "," & CInt(progress) & "," & utils.SqlEncode(state & "") & "," & utils.SqlEncodeUnicode(memo) & ",'" & utils.getLoginInfo("gguid") & "'," & utils.SDateTimeEnc(mdate) & "," & utils.SDateTimeEnc(report_date) & "," & utils.SqlEncodeUnicode(sdate) & ")"
         Database.ExecuteSQL("", sSQL)
 
         ' Each history entry dated after the report date has its hours recounted up to its own
         ' date. This keeps their totals consistent with the back-dated entry.
         If report_dateY = "Y" Then
-            sSQL = "select  gguid,report_date from prm_task_history where tguid = " & utils.SSQLEnc(tguid)
+            sSQL = "select  gguid,report_date from prm_task_history where tguid = " & utils.SqlEncode(tguid)
 
             sSQL = sSQL & " and report_date>" & utils.SDateTimeEnc(report_date)
 
@@ -223,14 +223,14 @@ Partial Public Class TaskPage
                     ' check above has already run.
                     report_dateY = mdate.Date.ToString
 
-                    worktime = Database.getSQLCount2("", "select sum(worktime) from daily_taskcontent where tguid=" & utils.SSQLEnc(tguid) & " and checkstate='Y' and inputdate<=" & utils.SDateTimeEnc(report_dateY))
+                    worktime = Database.getSQLCount2("", "select sum(worktime) from daily_taskcontent where tguid=" & utils.SqlEncode(tguid) & " and checkstate='Y' and inputdate<=" & utils.SDateTimeEnc(report_dateY))
 
-                    worktime2 = Database.getSQLCount2("", "select sum(worktime2) from daily_taskcontent where tguid=" & utils.SSQLEnc(tguid) & " and checkstate='Y'And inputdate <= " & utils.SDateTimeEnc(report_dateY))
+                    worktime2 = Database.getSQLCount2("", "select sum(worktime2) from daily_taskcontent where tguid=" & utils.SqlEncode(tguid) & " and checkstate='Y'And inputdate <= " & utils.SDateTimeEnc(report_dateY))
 
                     sSQL = "update prm_task_history "
                     sSQL = sSQL & " set worktime=" & worktime
                     sSQL = sSQL & " , worktime2=" & worktime2
-                    sSQL = sSQL & "where  gguid=" & utils.SSQLEnc(testrst("gguid").Value.ToString & "")
+                    sSQL = sSQL & "where  gguid=" & utils.SqlEncode(testrst("gguid").Value.ToString & "")
 
                     Database.ExecuteSQL("", sSQL)
 

@@ -12,7 +12,7 @@ Partial Public Class TaskPage
     ''' </summary>
     Public aValue(9) As Object
     Public gCountTR As Integer = 0
-    Protected objList As New seldenix.common.ItemCollection
+    Protected objList As New seldenix.common.GridPage
     ''@desc 获取需要处理的任务列表
     ''@param pguid ――项目GUID,变量类型[string];条件(包含‘’)
     ''@param uguid ――用户GUID,变量类型[string];条件(不包含‘’)
@@ -62,9 +62,9 @@ Partial Public Class TaskPage
                 ' testuguid. For TCONF, DCONF and ACONF, works in state N are matched to
                 ' checkuguid. Both kinds only take tasks in state P or Y, and put pfinishdate in
                 ' field 5 where the single-table queries have btime.
-                sSql = "select w.state as state,w.mainguid as cguid,chkr.chkrcd as chkrcd,chkr.chkroutline as chkroutline,t.vguid as vguid,t.pfinishdate as pfinishdate,chkr.checkuguid,w.gguid,w.tguid,chkr.attachfiles0 as attachfiles0 from  prm_works w,chkr,prm_task t  where  w.tasktp=" & seldenix.common.utils.SWSQLEnc("CHKR") & " and w.tguid =t.gguid and (w.state='P' or w.state='W') and t.pguid='" & Pguid & "' and w.mainguid = chkr.gguid  and t.testuguid='" & Uguid & "' and (t.state='P' or t.state='Y') order by chkr.btime desc"
+                sSql = "select w.state as state,w.mainguid as cguid,chkr.chkrcd as chkrcd,chkr.chkroutline as chkroutline,t.vguid as vguid,t.pfinishdate as pfinishdate,chkr.checkuguid,w.gguid,w.tguid,chkr.attachfiles0 as attachfiles0 from  prm_works w,chkr,prm_task t  where  w.tasktp=" & seldenix.common.utils.SqlEncodeUnicode("CHKR") & " and w.tguid =t.gguid and (w.state='P' or w.state='W') and t.pguid='" & Pguid & "' and w.mainguid = chkr.gguid  and t.testuguid='" & Uguid & "' and (t.state='P' or t.state='Y') order by chkr.btime desc"
             Case "C_TCONF"
-                sSql = "select w.state as state,w.mainguid as cguid,chkr.chkrcd as chkrcd,chkr.chkroutline as chkroutline,t.vguid as vguid,t.pfinishdate as pfinishdate,t.testuguid,w.gguid,w.tguid,chkr.attachfiles0 as attachfiles0 from  prm_works w,chkr,prm_task t  where  w.tasktp=" & seldenix.common.utils.SWSQLEnc("CHKR") & " and w.tguid =t.gguid and (w.state='N') and t.pguid='" & Pguid & "' and w.mainguid = chkr.gguid  and t.checkuguid='" & Uguid & "' and (t.state='P' or t.state='Y') order by chkr.btime desc"
+                sSql = "select w.state as state,w.mainguid as cguid,chkr.chkrcd as chkrcd,chkr.chkroutline as chkroutline,t.vguid as vguid,t.pfinishdate as pfinishdate,t.testuguid,w.gguid,w.tguid,chkr.attachfiles0 as attachfiles0 from  prm_works w,chkr,prm_task t  where  w.tasktp=" & seldenix.common.utils.SqlEncodeUnicode("CHKR") & " and w.tguid =t.gguid and (w.state='N') and t.pguid='" & Pguid & "' and w.mainguid = chkr.gguid  and t.checkuguid='" & Uguid & "' and (t.state='P' or t.state='Y') order by chkr.btime desc"
             Case "B_NOPASS"
                 sSql = "select state,gguid,bugrcd,bugroutline,vguid,btime,checkuguid,attachfiles0 from bugr where state='W' and uguid='" & Uguid & "' and pguid='" & Pguid & "' order by btime desc"
             Case "B_CHECK"
@@ -74,13 +74,13 @@ Partial Public Class TaskPage
             Case "B_DEBUG"
                 ' DEBUG and DCONF use work type BUGRR, while TEST and TCONF use BUGRT, so the two
                 ' defect lists stay apart.
-                sSql = "select w.state as state,w.mainguid as cguid,bugr.bugrcd,bugr.bugroutline,t.vguid as vguid,t.pfinishdate as pfinishdate,t.checkuguid,w.gguid,w.tguid ,bugr.attachfiles0 as attachfiles0 from  prm_works w,bugr,prm_task t  where  w.tasktp=" & seldenix.common.utils.SWSQLEnc("BUGRR") & " and w.tguid =t.gguid and (w.state='P' or w.state='W') and t.pguid='" & Pguid & "' and w.mainguid = bugr.gguid  and t.testuguid='" & Uguid & "' and (t.state='P' or t.state='Y') order by bugr.btime desc"
+                sSql = "select w.state as state,w.mainguid as cguid,bugr.bugrcd,bugr.bugroutline,t.vguid as vguid,t.pfinishdate as pfinishdate,t.checkuguid,w.gguid,w.tguid ,bugr.attachfiles0 as attachfiles0 from  prm_works w,bugr,prm_task t  where  w.tasktp=" & seldenix.common.utils.SqlEncodeUnicode("BUGRR") & " and w.tguid =t.gguid and (w.state='P' or w.state='W') and t.pguid='" & Pguid & "' and w.mainguid = bugr.gguid  and t.testuguid='" & Uguid & "' and (t.state='P' or t.state='Y') order by bugr.btime desc"
             Case "B_DCONF"
-                sSql = "select w.state as state,w.mainguid as cguid,bugr.bugrcd,bugr.bugroutline,t.vguid as vguid,t.pfinishdate as pfinishdate,t.testuguid ,w.gguid,w.tguid,bugr.attachfiles0 as attachfiles0 from  prm_works w,bugr,prm_task t  where  w.tasktp=" & seldenix.common.utils.SWSQLEnc("BUGRR") & " and w.tguid =t.gguid and (w.state='N') and t.pguid='" & Pguid & "' and w.mainguid = bugr.gguid  and t.checkuguid='" & Uguid & "' and (t.state='P' or t.state='Y') order by bugr.btime desc"
+                sSql = "select w.state as state,w.mainguid as cguid,bugr.bugrcd,bugr.bugroutline,t.vguid as vguid,t.pfinishdate as pfinishdate,t.testuguid ,w.gguid,w.tguid,bugr.attachfiles0 as attachfiles0 from  prm_works w,bugr,prm_task t  where  w.tasktp=" & seldenix.common.utils.SqlEncodeUnicode("BUGRR") & " and w.tguid =t.gguid and (w.state='N') and t.pguid='" & Pguid & "' and w.mainguid = bugr.gguid  and t.checkuguid='" & Uguid & "' and (t.state='P' or t.state='Y') order by bugr.btime desc"
             Case "B_TEST"
-                sSql = "select w.state as state,w.mainguid as cguid,bugr.bugrcd,bugr.bugroutline,t.vguid as vguid,t.pfinishdate as pfinishdate,t.checkuguid,w.gguid,w.tguid,bugr.attachfiles0 as attachfiles0 from  prm_works w,bugr,prm_task t  where  w.tasktp=" & seldenix.common.utils.SWSQLEnc("BUGRT") & " and w.tguid =t.gguid and (w.state='P' or w.state='W') and t.pguid='" & Pguid & "' and w.mainguid = bugr.gguid  and t.testuguid='" & Uguid & "' and (t.state='P' or t.state='Y') order by bugr.btime desc"
+                sSql = "select w.state as state,w.mainguid as cguid,bugr.bugrcd,bugr.bugroutline,t.vguid as vguid,t.pfinishdate as pfinishdate,t.checkuguid,w.gguid,w.tguid,bugr.attachfiles0 as attachfiles0 from  prm_works w,bugr,prm_task t  where  w.tasktp=" & seldenix.common.utils.SqlEncodeUnicode("BUGRT") & " and w.tguid =t.gguid and (w.state='P' or w.state='W') and t.pguid='" & Pguid & "' and w.mainguid = bugr.gguid  and t.testuguid='" & Uguid & "' and (t.state='P' or t.state='Y') order by bugr.btime desc"
             Case "B_TCONF"
-                sSql = "select w.state as state,w.mainguid as cguid,bugr.bugrcd,bugr.bugroutline,t.vguid as vguid,t.pfinishdate as pfinishdate,t.testuguid,w.gguid,w.tguid,bugr.attachfiles0 as attachfiles0 from  prm_works w,bugr,prm_task t  where  w.tasktp=" & seldenix.common.utils.SWSQLEnc("BUGRT") & " and w.tguid =t.gguid and (w.state='N') and t.pguid='" & Pguid & "' and w.mainguid = bugr.gguid  and t.checkuguid='" & Uguid & "' and (t.state='P' or t.state='Y') order by bugr.btime desc"
+                sSql = "select w.state as state,w.mainguid as cguid,bugr.bugrcd,bugr.bugroutline,t.vguid as vguid,t.pfinishdate as pfinishdate,t.testuguid,w.gguid,w.tguid,bugr.attachfiles0 as attachfiles0 from  prm_works w,bugr,prm_task t  where  w.tasktp=" & seldenix.common.utils.SqlEncodeUnicode("BUGRT") & " and w.tguid =t.gguid and (w.state='N') and t.pguid='" & Pguid & "' and w.mainguid = bugr.gguid  and t.checkuguid='" & Uguid & "' and (t.state='P' or t.state='Y') order by bugr.btime desc"
             Case "R_NOPASS"
                 sSql = "select state,gguid,reqrcd,reqroutline,vguid,btime,checkuguid,attachfiles0 from reqr where state='W' and uguid='" & Uguid & "' and pguid='" & Pguid & "' order by btime desc"
             Case "R_NEEDANALY"
@@ -94,9 +94,9 @@ Partial Public Class TaskPage
             Case "R_CONF"
                 sSql = "select state,gguid,reqrcd,reqroutline,vguid,btime,uguid,attachfiles0 from reqr where state='N' and pguid='" & Pguid & "' order by btime desc"
             Case "R_ANALY"
-                sSql = "select w.state as state,w.mainguid as cguid,reqr.reqrcd,reqr.reqroutline,t.vguid as vguid,t.pfinishdate as pfinishdate,reqr.checkuguid,w.gguid,w.tguid,reqr.attachfiles0 as attachfiles0 from  prm_works w,reqr,prm_task t  where  w.tasktp=" & seldenix.common.utils.SWSQLEnc("REQR") & " and w.tguid =t.gguid and (w.state='P' or w.state='W') and t.pguid='" & Pguid & "' and w.mainguid = reqr.gguid  and t.testuguid='" & Uguid & "' and (t.state='P' or t.state='Y') order by reqr.btime desc"
+                sSql = "select w.state as state,w.mainguid as cguid,reqr.reqrcd,reqr.reqroutline,t.vguid as vguid,t.pfinishdate as pfinishdate,reqr.checkuguid,w.gguid,w.tguid,reqr.attachfiles0 as attachfiles0 from  prm_works w,reqr,prm_task t  where  w.tasktp=" & seldenix.common.utils.SqlEncodeUnicode("REQR") & " and w.tguid =t.gguid and (w.state='P' or w.state='W') and t.pguid='" & Pguid & "' and w.mainguid = reqr.gguid  and t.testuguid='" & Uguid & "' and (t.state='P' or t.state='Y') order by reqr.btime desc"
             Case "R_ACONF"
-                sSql = "select w.state as state,w.mainguid as cguid,reqr.reqrcd,reqr.reqroutline,t.vguid as vguid,t.pfinishdate as pfinishdate,t.testuguid,w.gguid,w.tguid,reqr.attachfiles0 as attachfiles0 from  prm_works w,reqr,prm_task t  where  w.tasktp=" & seldenix.common.utils.SWSQLEnc("REQR") & " and w.tguid =t.gguid and (w.state='N') and t.pguid='" & Pguid & "' and w.mainguid = reqr.gguid  and t.checkuguid='" & Uguid & "' and (t.state='P' or t.state='Y') order by reqr.btime desc"
+                sSql = "select w.state as state,w.mainguid as cguid,reqr.reqrcd,reqr.reqroutline,t.vguid as vguid,t.pfinishdate as pfinishdate,t.testuguid,w.gguid,w.tguid,reqr.attachfiles0 as attachfiles0 from  prm_works w,reqr,prm_task t  where  w.tasktp=" & seldenix.common.utils.SqlEncodeUnicode("REQR") & " and w.tguid =t.gguid and (w.state='N') and t.pguid='" & Pguid & "' and w.mainguid = reqr.gguid  and t.checkuguid='" & Uguid & "' and (t.state='P' or t.state='Y') order by reqr.btime desc"
         End Select
 
         ' An unknown Funtp leaves sSql as Nothing, which compares equal to "". No query runs and

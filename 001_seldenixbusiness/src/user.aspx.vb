@@ -4,7 +4,7 @@ Imports seldenix.common.utils
 Imports seldenix.common.Database
 Public Class UserPage
 	Inherits System.Web.UI.Page
-	Public Editor As New EditEngine
+	Public Editor As New EditPage
 	Public Function SearchData(ByVal oRst, ByVal sWorkerID, ByVal sUCd, ByVal sUName, ByVal sDepartment, ByVal sPosition, ByVal sStatus, ByVal sValid, ByVal sOrderBy)
 		Dim cmdData = CreateObject("ADODB.COMMAND")
 		Dim dbconn, sSQL, Err
@@ -109,13 +109,13 @@ Public Class UserPage
 	''' </summary>
 	Public Function DeleteData(uguid, photoGuid)
 		Dim sSQL, ignore, sSQLUCD
-		sSQL = "select count(*) from sys_project where padmin=" & SSQLEnc(uguid) & " or tadmin=" & SSQLEnc(uguid) & ""
+		sSQL = "select count(*) from sys_project where padmin=" & SqlEncode(uguid) & " or tadmin=" & SqlEncode(uguid) & ""
 		ignore = ""
 		If getSQLCount2(ignore, sSQL) > 0 Then
 			DeleteData = getRes("sysconfig_res", "msDeleteEerror")
 			Exit Function
 		End If
-		sSQL = "select count(*) from sys_pmember where uguid=" & SSQLEnc(uguid) & ""
+		sSQL = "select count(*) from sys_pmember where uguid=" & SqlEncode(uguid) & ""
 		ignore = ""
 		If getSQLCount2(ignore, sSQL) > 0 Then
 			DeleteData = getRes("sysconfig_res", "msDeleteEerror")
@@ -125,11 +125,11 @@ Public Class UserPage
 		' The login code is read before the row is deleted, because the log entry below needs it.
 		sSQLUCD = getUserValue(uguid, "ucd")
 
-		sSQL = "delete from sys_user where gguid=" & SSQLEnc(uguid) & ""
+		sSQL = "delete from sys_user where gguid=" & SqlEncode(uguid) & ""
 		ignore = ""
 		ExecuteSQL(ignore, sSQL)
 
-		sSQL = "delete from prm_files where gguid=" & SWSQLEnc(photoGuid) & ""
+		sSQL = "delete from prm_files where gguid=" & SqlEncodeUnicode(photoGuid) & ""
 		ignore = ""
 		ExecuteSQL(ignore, sSQL)
 
@@ -158,18 +158,18 @@ Public Class UserPage
 			sSQL = "insert into sys_user(gguid, ucd,uname,pwd,ntaccount,department, " _
 			 & " positionlevel,isvalid,status,icq,oicq,email,homepage, " _
 			 & "template,hitcount,landcounts,iscustomer,btime,mtime) " _
-			 & "values(" & SSQLEnc(GetGGUID()) & ", " & SWSQLEnc(fsucd) & "," & SWSQLEnc(fsuname) & "," & SWSQLEnc(DordatraEncode(fspassword)) & "," & SWSQLEnc(fsnt) & "," & SWSQLEnc(fsdepart) & "," _
-			 & SWSQLEnc(fslevel) & "," & SSQLEnc(fsstate) & ",'Y'," & SWSQLEnc(fsicq) & "," & SWSQLEnc(fsoicq) & "," & SWSQLEnc(fsemail) & ", " _
-			 & SWSQLEnc(fshomepage) & ", " & _
+			 & "values(" & SqlEncode(GetGGUID()) & ", " & SqlEncodeUnicode(fsucd) & "," & SqlEncodeUnicode(fsuname) & "," & SqlEncodeUnicode(DordatraEncode(fspassword)) & "," & SqlEncodeUnicode(fsnt) & "," & SqlEncodeUnicode(fsdepart) & "," _
+			 & SqlEncodeUnicode(fslevel) & "," & SqlEncode(fsstate) & ",'Y'," & SqlEncodeUnicode(fsicq) & "," & SqlEncodeUnicode(fsoicq) & "," & SqlEncodeUnicode(fsemail) & ", " _
+			 & SqlEncodeUnicode(fshomepage) & ", " & _
 			 "1,0,0,'N'," & _
 			 SDateTimeEnc(Now()) & "," & SDateTimeEnc(Now()) & ")"
 		Else
-			sSQL = "update sys_user set ucd=" & SSQLEnc(fsucd) & ",uname=" & SWSQLEnc(fsuname) & ",ntaccount=" & SWSQLEnc(fsnt) _
-			& ",department=" & SWSQLEnc(fsdepart) _
-			& ",positionlevel=" & SWSQLEnc(fslevel) _
-			& ",isvalid=" & SWSQLEnc(fsstate) _
-			& ",icq=" & SWSQLEnc(fsicq) & ", oicq=" & SWSQLEnc(fsoicq) & ", email=" & SWSQLEnc(fsemail) & ", homepage=" & SWSQLEnc(fshomepage) _
-			& " where gguid=" & SSQLEnc(fsuguid) & ""
+			sSQL = "update sys_user set ucd=" & SqlEncode(fsucd) & ",uname=" & SqlEncodeUnicode(fsuname) & ",ntaccount=" & SqlEncodeUnicode(fsnt) _
+			& ",department=" & SqlEncodeUnicode(fsdepart) _
+			& ",positionlevel=" & SqlEncodeUnicode(fslevel) _
+			& ",isvalid=" & SqlEncodeUnicode(fsstate) _
+			& ",icq=" & SqlEncodeUnicode(fsicq) & ", oicq=" & SqlEncodeUnicode(fsoicq) & ", email=" & SqlEncodeUnicode(fsemail) & ", homepage=" & SqlEncodeUnicode(fshomepage) _
+			& " where gguid=" & SqlEncode(fsuguid) & ""
 		End If
 
 		conn.Execute(sSQL)
@@ -215,8 +215,8 @@ Public Class UserPage
 	''' </summary>
 	Public Function CheckUserData(conn, uguid, ucd, ntaccount)
 		Dim sSQL
-		sSQL = "select count(*) from sys_user where ucd=" & SWSQLEnc(ucd) & ""
-		If uguid <> "" Then sSQL = sSQL & " and gguid<>" & SSQLEnc(uguid) & ""
+		sSQL = "select count(*) from sys_user where ucd=" & SqlEncodeUnicode(ucd) & ""
+		If uguid <> "" Then sSQL = sSQL & " and gguid<>" & SqlEncode(uguid) & ""
 		Dim lCount As Long = 0
 		lCount = getSQLCount3(conn, sSQL)
 
@@ -266,8 +266,8 @@ Public Class UserPage
 		If sLogstatus = "" Then sLogstatus = 1
 		If CLng(nActionType) >= CLng(sLogstatus) Then
 			sSQL = "insert into sys_log(gguid, uguid, uip, logtime, logtp, description, objguid) " _
-			& "values(" & SSQLEnc(GetGGUID()) & "," & SSQLEnc(sLogUser) & "," & SWSQLEnc(sLogUserIP) _
-			& "," & SDateTimeEnc(Now()) & "," & SWSQLEnc(sLogType) & "," & SWSQLEnc(sLogDesc) & "," & SSQLEnc(sObjGuid) & ")"
+			& "values(" & SqlEncode(GetGGUID()) & "," & SqlEncode(sLogUser) & "," & SqlEncodeUnicode(sLogUserIP) _
+			& "," & SDateTimeEnc(Now()) & "," & SqlEncodeUnicode(sLogType) & "," & SqlEncodeUnicode(sLogDesc) & "," & SqlEncode(sObjGuid) & ")"
 			conn.Execute(sSQL)
 			lValue = 1
 		End If
@@ -287,7 +287,7 @@ Public Class UserPage
 	''' Sets up the user edit form. The reset sizes must equal the number of actions and controls
 	''' added: 5 actions and 37 controls.
 	''' </summary>
-	Public Function user_edit_init(sPguid, sForm, sPathRoot)
+	Public Function user_edit_init(sPguid, sForm, Optional sPathRoot = "")
 		'Initialize variables
 
 		Editor.WEInit(sPguid, sForm, sPathRoot)

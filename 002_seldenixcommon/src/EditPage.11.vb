@@ -66,7 +66,7 @@ Partial Public Class EditPage
                                 If (sControlType = "INPUT" And sFieldName = "PASSWORD") _
                                    Or (sControlType = "UCONTROL" And sFieldName = "MEDIT2") Then
                                     garrWEControls(j)(giWEValue) = _
-                                        utils.SodickDecode(garrWEControls(j)(giWEValue))
+                                        utils.DordatraDecode(garrWEControls(j)(giWEValue))
                                 End If
 
                                 ' A null field reads as an empty string, so it is turned into "0"

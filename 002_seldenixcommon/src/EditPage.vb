@@ -135,7 +135,7 @@ Partial Public Class EditPage
     ''' <summary>
     ''' Sets every column except the caption cell class, which stays "".
     ''' </summary>
-    Public Function WEAddControlExt(ByVal sName, ByVal sFieldName, ByVal sShowType, ByVal sShowType2, ByVal sFieldType, ByVal sCaption, ByVal sMax, ByVal bSession, ByVal sValueStyle, ByVal sValueTDStyle, ByVal bCanInput, ByVal bCanEmpty, ByVal sValue, ByVal sValue2, ByVal sMin, ByVal sDefaultValue, ByVal sTag)
+    Public Function WEAddControlExt(ByVal sName, ByVal sFieldName, ByVal sShowType, ByVal sShowType2, ByVal sFieldType, ByVal sCaption, Optional ByVal sMax = "", Optional ByVal bSession = False, Optional ByVal sValueStyle = "", Optional ByVal sValueTDStyle = "", Optional ByVal bCanInput = False, Optional ByVal bCanEmpty = True, Optional ByVal sValue = "", Optional ByVal sValue2 = "", Optional ByVal sMin = "", Optional ByVal sDefaultValue = "", Optional ByVal sTag = "")
         Dim arrTmp(17)
         arrTmp(giWEName) = sName
         arrTmp(giWEFieldName) = sFieldName

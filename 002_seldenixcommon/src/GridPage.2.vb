@@ -149,7 +149,7 @@ Partial Public Class GridPage
         Next
         WGBuildSearchSQL = sSQLWhere
     End Function
-    Function WGBuildOrderBySQL(ByVal sDefOrderBy, ByVal sFixOrderBy)
+    Function WGBuildOrderBySQL(ByVal sDefOrderBy, Optional ByVal sFixOrderBy = "")
         Dim strOrderBy
         Dim x
         Dim xx

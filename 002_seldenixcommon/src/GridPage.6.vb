@@ -209,7 +209,7 @@ Partial Public Class GridPage
                 Case "decode"
                     sValue = oRecordSet(sFieldName).Value.ToString()
 
-                    sResult = SodickDecode(sValue)
+                    sResult = DordatraDecode(sValue)
                     ' CSV gets plain text. Every other show type gets HTML.
                     If gsWGShowType = "CSV" Then
                         sResult = ConvertHTML2Text(sResult)
@@ -219,7 +219,7 @@ Partial Public Class GridPage
                 Case "encode"
                     sValue = oRecordSet(sFieldName).Value.ToString()
 
-                    sResult = SodickEncode(sValue)
+                    sResult = DordatraEncode(sValue)
                     If gsWGShowType = "CSV" Then
                         sResult = ConvertHTML2Text(sResult)
                     Else

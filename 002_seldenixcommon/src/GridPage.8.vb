@@ -73,7 +73,7 @@ Partial Public Class GridPage
     Function WGClear()
         goWGRecordSet = Nothing
     End Function
-    Function WGAddUDFColumns(ByVal sPGuid, ByVal sTable, ByVal sObjType, ByVal sIfList)
+    Function WGAddUDFColumns(ByVal sPGuid, ByVal sTable, ByVal sObjType, Optional ByVal sIfList = "")
         Dim I = 0
         Dim sReturn = ""
         Dim arrProjUdfList

@@ -88,11 +88,11 @@ Partial Public Class GridPage
         ReDim garrWGColumn(iCount - 1)
         giWGColumn = 0
     End Function
-    Public Function WGAddSearch(ByVal sFieldName, ByVal sSearchType, ByVal sValue, ByVal sMore)
+    Public Function WGAddSearch(ByVal sFieldName, ByVal sSearchType, ByVal sValue, Optional ByVal sMore = "")
         garrWGSearch(giWGSearch) = New Object() {sFieldName, sSearchType, sValue, sMore}
         giWGSearch = giWGSearch + 1
     End Function
-    Public Function WGAddColumn(ByVal sFieldName, ByVal sShowType, ByVal sSortFieldName, ByVal sCaption, ByVal sWidth, ByVal sTdAlign, ByVal sTdMore)
+    Public Function WGAddColumn(ByVal sFieldName, ByVal sShowType, ByVal sSortFieldName, ByVal sCaption, ByVal sWidth, ByVal sTdAlign, Optional ByVal sTdMore = "")
         ' This always sets sIfList to "Y". Use WGAddColumn2 to choose it.
         garrWGColumn(giWGColumn) = New Object() {sFieldName, sShowType, sSortFieldName, sCaption, sWidth, sTdAlign, sTdMore, "Y"}
         giWGColumn = giWGColumn + 1

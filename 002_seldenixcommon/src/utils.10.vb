@@ -94,6 +94,9 @@ Partial Public Module utils
         objEnc = Nothing
     End Function
 
+    '数据库连接名（空为站点的数据库）
+    Public dsn As String = ""
+
     '从系统信息产生数据库链接
     Public Function GetConnectionString()
         Dim sCnt, DbSvr, DbUser, DbPW, DbCat

@@ -187,7 +187,7 @@ Partial Public Module utils
         End If
     End Function
 
-    Public Function WriteLog2(ByVal sLogType, ByVal sLogDesc, ByVal nActionType, ByVal sObjGuid)
+    Public Function WriteLog2(ByVal sLogType, ByVal sLogDesc, Optional ByVal nActionType = 1, Optional ByVal sObjGuid = "")
         Dim sSql, sLogLimit, sTmpVal, bInLog
         bInLog = 0 '是否需要写入日志
         sTmpVal = sObjGuid

@@ -98,7 +98,7 @@ End Function
 ''' Each argument fills the next %s, %d (year-month-day) or %t (date and time) marker, e.g.
 ''' SFormat2("%s is 50%% of %s", "a", "b") gives "a is 50% of b".
 ''' </summary>
-Public Function SFormat(ByVal str, ByVal rgArgs)
+Public Function SFormat(ByVal str, ByVal ParamArray rgArgs())
 
     Dim ichT			' Working index variable
     Dim fFound				' Flag: format mark found?
@@ -108,6 +108,7 @@ Public Function SFormat(ByVal str, ByVal rgArgs)
 
     ichT = 0
     ichPrev = 1
+    If UBound(rgArgs) = 0 AndAlso IsArray(rgArgs(0)) Then rgArgs = rgArgs(0)
 
     ' For each found format marker, replace it with the appropriate parameter
     For Each vbarg As Object In rgArgs

@@ -83,6 +83,11 @@ Partial Public Module utils
         HttpContext.Current.Response.Expires = -1000
     End Function
 
+    '页面底部的版权信息
+    Public Function WriteAspCopy()
+        HttpContext.Current.Response.Write("<p align=""center"">" & getRes("pub_res", "gsMailCopyright") & "</p>")
+    End Function
+
     Public Function LoginCheck()
         Dim strQueryString As Object
         Dim ServerName As Object, url As Object

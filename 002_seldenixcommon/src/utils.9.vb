@@ -138,7 +138,7 @@ Partial Public Module utils
     End Function
 
     'projlist select for a string list of available projects
-    Public Function getAllUProjList(ByVal uguid, ByVal ovalue, ByVal bonlyvalid)
+    Public Function getAllUProjList(ByVal uguid, Optional ByVal ovalue = "", Optional ByVal bonlyvalid = False)
         Dim ofield, ocontent, orst, ol, ssub, oval, b
 
         ocontent = ""

@@ -474,7 +474,7 @@ old1:
             Else
                 xElm = CreateElement(xDoc, xElm.ParentNode, "module")
             End If
-            modName = utils.PModLeftSpace(arrModule(0)) & utils.SHtmlEnc(arrModule(4))
+            modName = utils.PModLeftSpace(arrModule(0)) & utils.HtmlEncode(arrModule(4))
             CreateAttr(xDoc, xElm, "gguid", arrModule(2))
             CreateAttr(xDoc, xElm, "name", modName)
             i = i + 1
@@ -589,9 +589,9 @@ old1:
                     xElm = CreateElement(xDoc, xElm.ParentNode, eName)
                 End If
                 '将人员信息写入
-                CreateAttr(xDoc, xElm, "uguid", utils.SHtmlEnc(sMemUcd))
-                CreateAttr(xDoc, xElm, "ucd", utils.SHtmlEnc(arrUser(1)))
-                CreateAttr(xDoc, xElm, "uname", utils.SHtmlEnc(arrUser(2)))
+                CreateAttr(xDoc, xElm, "uguid", utils.HtmlEncode(sMemUcd))
+                CreateAttr(xDoc, xElm, "ucd", utils.HtmlEncode(arrUser(1)))
+                CreateAttr(xDoc, xElm, "uname", utils.HtmlEncode(arrUser(2)))
             Else
                 For Each arrMem In rstMem
                     If arrMem(0) = sMemUcd Then
@@ -603,9 +603,9 @@ old1:
                                 xElm = CreateElement(xDoc, xElm.ParentNode, eName)
                             End If
                             '将人员信息写入
-                            CreateAttr(xDoc, xElm, "uguid", utils.SHtmlEnc(sMemUcd))
-                            CreateAttr(xDoc, xElm, "ucd", utils.SHtmlEnc(arrUser(1)))
-                            CreateAttr(xDoc, xElm, "uname", utils.SHtmlEnc(arrUser(2)))
+                            CreateAttr(xDoc, xElm, "uguid", utils.HtmlEncode(sMemUcd))
+                            CreateAttr(xDoc, xElm, "ucd", utils.HtmlEncode(arrUser(1)))
+                            CreateAttr(xDoc, xElm, "uname", utils.HtmlEncode(arrUser(2)))
                         End If
                     End If
                 Next
@@ -660,7 +660,7 @@ old1:
         taskpriority = xNode.Attributes("priority").Value
         taskseverity = xNode.Attributes("severity").Value
         issubproj = xNode.Attributes("isdirectory").Value
-        Dim otask As New seldenix.business.task
+        Dim otask As New seldenix.business.TaskPage
         '未实施状态不允许修改开始时间、结束时间
         Select Case UCase(issubproj)
             Case "Y"
@@ -715,24 +715,24 @@ old1:
                 SqlTotal = SqlTotal & "update prm_task set gguidp ='" & SQLStrEnc(tParentGguid) & _
                        "',tasktp ='" & SQLStrEnc(tasktp) & _
                         "',sortid ='" & sortid & _
-                        "',taskphase =" & utils.SWSQLEnc(phase) & _
-                        ",name =" & utils.SWSQLEnc(taskname) & _
+                        "',taskphase =" & utils.SqlEncodeUnicode(phase) & _
+                        ",name =" & utils.SqlEncodeUnicode(taskname) & _
                         ",vguid='" & SQLStrEnc(version) & _
                         "',masteruguid='" & SQLStrEnc(mastercd) & _
                         "',testuguid='" & SQLStrEnc(testercd) & _
                         "',checkuguid='" & SQLStrEnc(checkercd) & _
-                        "',caltype=" & utils.SWSQLEnc(caltype) & _
+                        "',caltype=" & utils.SqlEncodeUnicode(caltype) & _
                         ",startdate=" & utils.SDateTimeEnc(starttime) & _
                         ",finishdate=" & utils.SDateTimeEnc(endtime) & _
                         ",pstartdate=" & utils.SDateTimeEnc(starttime) & _
                         ",pfinishdate=" & utils.SDateTimeEnc(endtime) & _
                         ",state='" & SQLStrEnc(state) & _
-                        "',taskmemo=" & utils.SWSQLEnc(memo) & _
+                        "',taskmemo=" & utils.SqlEncodeUnicode(memo) & _
                         ",progress=" & CDbl(progress) & _
                         ",mtime=" & utils.SDateTimeEnc(utils.GetNowTime()) & _
                         ",pduration=" & Math.Round(CDbl(worktime), 1) & "*60,pdurationfmt=1" & "," & _
                         "iftrace='" & SQLStrEnc(iftrace) & _
-                        "',priority=" & utils.SWSQLEnc(taskpriority) & ",severity=" & utils.SWSQLEnc(taskseverity) & ",tlevel=" & iflevel & ",pspandate=" & sSpanDate & ",ptaskoverload=" & arrCAT & " where gguid='" & SQLStrEnc(tGGUID) & "'" & vbCrLf
+                        "',priority=" & utils.SqlEncodeUnicode(taskpriority) & ",severity=" & utils.SqlEncodeUnicode(taskseverity) & ",tlevel=" & iflevel & ",pspandate=" & sSpanDate & ",ptaskoverload=" & arrCAT & " where gguid='" & SQLStrEnc(tGGUID) & "'" & vbCrLf
             Else    '如果相关信息木有改过则更新tlevel
                 SqlTotal = SqlTotal & "update prm_task set gguidp ='" & SQLStrEnc(tParentGguid) & "',tasktp ='" & SQLStrEnc(tasktp) & "',sortid ='" & sortid & "',tlevel=" & iflevel & " where gguid='" & SQLStrEnc(tGGUID) & "'" & vbCrLf
             End If
@@ -800,7 +800,7 @@ old1:
         Else
             tParentGguid = Getgguidp(tGGUID, iflevel)
             '更新SQL
-            Dim otask As New seldenix.business.task
+            Dim otask As New seldenix.business.TaskPage
             SqlTotal = ""
             arrCAT = utils.CalculateAverageWorkTime(CDbl(worktime) * 60, starttime, endtime, caltype, sSpanDate)
             sTHGUID = otask.AddTaskHistory(pguid, tGGUID, "EXCELEDIT", testercd, CDbl(worktime) * 60, starttime, endtime, sSpanDate, progress, state, "old", "old", sPlanchangereason, "")
@@ -811,20 +811,20 @@ old1:
                 "iftrace,priority,severity,pspandate,pspandatefmt,ptaskoverload,worktime,worktime2) " & _
                 "values ('" & SQLStrEnc(tGGUID) & _
                         "','" & SQLStrEnc(tParentGguid) & _
-                        "'," & utils.SWSQLEnc(phase) & _
-                        "," & utils.SWSQLEnc(tasktp) & _
-                        "," & utils.SWSQLEnc(taskname) & _
+                        "'," & utils.SqlEncodeUnicode(phase) & _
+                        "," & utils.SqlEncodeUnicode(tasktp) & _
+                        "," & utils.SqlEncodeUnicode(taskname) & _
                         ",'" & SQLStrEnc(pguid) & _
                 "','" & SQLStrEnc(version) & _
                 "','" & SQLStrEnc(mastercd) & "','" & SQLStrEnc(testercd) & _
                 "','" & SQLStrEnc(checkercd) & _
-                        "'," & utils.SWSQLEnc(caltype) & _
+                        "'," & utils.SqlEncodeUnicode(caltype) & _
                         "," & utils.SDateTimeEnc(starttime) & _
                         "," & utils.SDateTimeEnc(endtime) & _
                         "," & utils.SDateTimeEnc(starttime) & _
                         "," & utils.SDateTimeEnc(endtime) & _
                         ",'" & SQLStrEnc(state) & _
-                        "'," & utils.SWSQLEnc(memo) & _
+                        "'," & utils.SqlEncodeUnicode(memo) & _
                         ",'" & uguid & _
                         "'," & CDbl(progress) & _
                         "," & Getsortid(pguid, tParentGguid) & _
@@ -833,8 +833,8 @@ old1:
                          "," & iflevel & _
                          "," & CDbl(worktime) & _
                          "*60,1," & _
-                        "'" & SQLStrEnc(iftrace) & "'," & utils.SWSQLEnc(taskpriority) & _
-                        "," & utils.SWSQLEnc(taskseverity) _
+                        "'" & SQLStrEnc(iftrace) & "'," & utils.SqlEncodeUnicode(taskpriority) & _
+                        "," & utils.SqlEncodeUnicode(taskseverity) _
                          & "," & sSpanDate & ",3," & arrCAT & ",0,0)" & vbCrLf
             ExecSQLCmd(SqlTotal)
             otask.UpdateTaskRealWorkTime(tGGUID)
@@ -930,7 +930,7 @@ old1:
         Return Nothing
     End Function
     Private Function Getsortid(ByVal projectguid As String, ByVal tguidp As String) As String
-        Dim oTask As New seldenix.business.task
+        Dim oTask As New seldenix.business.TaskPage
         Return oTask.getSonSortID(projectguid, tguidp)
     End Function
 
@@ -1077,14 +1077,14 @@ old1:
         sSQL = "insert reqr(gguid,uguid,reqrcd,projphase,reqrtp,priority,severity,vguid,reqrenv,mguid," & _
                     "reqroutline,reqrdesigndesc,reqrexpectation,pguid,btime) " & _
                     "values('" + gguid + "','" + uguid + _
-                    "'," & utils.SWSQLEnc(reqrcd) & "," & utils.SWSQLEnc(projphase) & "," & utils.SWSQLEnc(reqrtp) & _
-                    "," & utils.SWSQLEnc(priority) & "," & utils.SWSQLEnc(severity) & "," & utils.SWSQLEnc(version) & _
-                    "," & utils.SWSQLEnc(testenv) & "," & utils.SWSQLEnc(mguid) & "," & utils.SWSQLEnc(reqroutline) & "," & utils.SWSQLEnc(utils.DordatraEncode(reqrdesigndesc)) & _
-                    "," & utils.SWSQLEnc(reqrexpectation) & ",'" & SQLStrEnc(pguid) & "'," & utils.SDateTimeEnc(System.DateTime.Now.AddSeconds(rowcount)) & ")" '时间顺续，否则可能出现依赖关系中顺序反序的情况
+                    "'," & utils.SqlEncodeUnicode(reqrcd) & "," & utils.SqlEncodeUnicode(projphase) & "," & utils.SqlEncodeUnicode(reqrtp) & _
+                    "," & utils.SqlEncodeUnicode(priority) & "," & utils.SqlEncodeUnicode(severity) & "," & utils.SqlEncodeUnicode(version) & _
+                    "," & utils.SqlEncodeUnicode(testenv) & "," & utils.SqlEncodeUnicode(mguid) & "," & utils.SqlEncodeUnicode(reqroutline) & "," & utils.SqlEncodeUnicode(utils.DordatraEncode(reqrdesigndesc)) & _
+                    "," & utils.SqlEncodeUnicode(reqrexpectation) & ",'" & SQLStrEnc(pguid) & "'," & utils.SDateTimeEnc(System.DateTime.Now.AddSeconds(rowcount)) & ")" '时间顺续，否则可能出现依赖关系中顺序反序的情况
         ExecSQLCmd(sSQL)
 
-        Dim acti As New reqr
-        Dim wks As New seldenix.common.wks
+        Dim acti As New RequirementForm
+        Dim wks As New seldenix.common.WorkflowPage
         Call utils.WriteLog2("REQR", acti.ptLOG_CADD(), 3, gguid)
         wks.WKSChangeStateForExcelInput("reqr", pguid, gguid, "", "SUBMIT", "R__N", "Y", reqroutline, "")
     End Sub
@@ -1121,14 +1121,14 @@ old1:
         sSQL = "insert chkr(gguid,uguid,chkrcd,projphase,testtp,priority,severity,vguid,testenv,mguid," & _
                     "chkroutline,chkrtestdesc,chkrexpectation,pguid,btime) " & _
                     "values('" + gguid + "','" + uguid + _
-                    "'," & utils.SWSQLEnc(chkrcd) & "," & utils.SWSQLEnc(projphase) & "," & utils.SWSQLEnc(chkrtp) & _
-                    "," & utils.SWSQLEnc(priority) & "," & utils.SWSQLEnc(severity) & "," & utils.SWSQLEnc(version) & _
-                    "," & utils.SWSQLEnc(testenv) & "," & utils.SWSQLEnc(mguid) & "," & utils.SWSQLEnc(chkroutline) & "," & utils.SWSQLEnc(utils.DordatraEncode(chkrtestdesc)) & _
-                    "," & utils.SWSQLEnc(chkrexpectation) & ",'" & SQLStrEnc(pguid) & "'," & utils.SDateTimeEnc(System.DateTime.Now.AddSeconds(rowcount)) & ")" '时间顺续，否则可能出现依赖关系中顺序反序的情况
+                    "'," & utils.SqlEncodeUnicode(chkrcd) & "," & utils.SqlEncodeUnicode(projphase) & "," & utils.SqlEncodeUnicode(chkrtp) & _
+                    "," & utils.SqlEncodeUnicode(priority) & "," & utils.SqlEncodeUnicode(severity) & "," & utils.SqlEncodeUnicode(version) & _
+                    "," & utils.SqlEncodeUnicode(testenv) & "," & utils.SqlEncodeUnicode(mguid) & "," & utils.SqlEncodeUnicode(chkroutline) & "," & utils.SqlEncodeUnicode(utils.DordatraEncode(chkrtestdesc)) & _
+                    "," & utils.SqlEncodeUnicode(chkrexpectation) & ",'" & SQLStrEnc(pguid) & "'," & utils.SDateTimeEnc(System.DateTime.Now.AddSeconds(rowcount)) & ")" '时间顺续，否则可能出现依赖关系中顺序反序的情况
         ExecSQLCmd(sSQL)
 
-        Dim acti As New chkr
-        Dim wks As New seldenix.common.wks
+        Dim acti As New CheckFormSetup
+        Dim wks As New seldenix.common.WorkflowPage
         Call utils.WriteLog2("REQR", acti.ptLOG_CADD(), 3, gguid)
         wks.WKSChangeStateForExcelInput("chkr", pguid, gguid, "", "SUBMIT", "C__N", "Y", chkroutline, "")
     End Sub
@@ -1170,15 +1170,15 @@ old1:
         sSQL = "insert bugr(gguid,uguid,bugrcd,projphase,bugrtp,priority,severity,vguid,softenv,hardenv,testlanguage,reshow,willdate,mguid," & _
                     "bugroutline,bugrdesc,pguid,btime) " & _
                     "values('" + gguid + "','" + uguid + _
-                    "'," & utils.SWSQLEnc(bugrcd) & "," & utils.SWSQLEnc(projphase) & "," & utils.SWSQLEnc(bugrtp) & _
-                    "," & utils.SWSQLEnc(priority) & "," & utils.SWSQLEnc(severity) & "," & utils.SWSQLEnc(version) & _
-                    "," & utils.SWSQLEnc(softenv) & "," & utils.SWSQLEnc(hardenv) & "," & utils.SWSQLEnc(testlanguage) & "," & utils.SWSQLEnc(reappear) & _
-                    "," & utils.SWSQLEnc(willdate) & "," & utils.SWSQLEnc(mguid) & "," & utils.SWSQLEnc(bugroutline) & "," & utils.SWSQLEnc(utils.DordatraEncode(bugrdesc)) & _
+                    "'," & utils.SqlEncodeUnicode(bugrcd) & "," & utils.SqlEncodeUnicode(projphase) & "," & utils.SqlEncodeUnicode(bugrtp) & _
+                    "," & utils.SqlEncodeUnicode(priority) & "," & utils.SqlEncodeUnicode(severity) & "," & utils.SqlEncodeUnicode(version) & _
+                    "," & utils.SqlEncodeUnicode(softenv) & "," & utils.SqlEncodeUnicode(hardenv) & "," & utils.SqlEncodeUnicode(testlanguage) & "," & utils.SqlEncodeUnicode(reappear) & _
+                    "," & utils.SqlEncodeUnicode(willdate) & "," & utils.SqlEncodeUnicode(mguid) & "," & utils.SqlEncodeUnicode(bugroutline) & "," & utils.SqlEncodeUnicode(utils.DordatraEncode(bugrdesc)) & _
                     ",'" & SQLStrEnc(pguid) & "'," & utils.SDateTimeEnc(System.DateTime.Now.AddSeconds(rowcount)) & ")" '时间顺续，否则可能出现依赖关系中顺序反序的情况
         ExecSQLCmd(sSQL)
 
         Dim acti As New bugr
-        Dim wks As New seldenix.common.wks
+        Dim wks As New seldenix.common.WorkflowPage
         Call utils.WriteLog2("REQR", acti.ptLOG_CADD(), 3, gguid)
         wks.WKSChangeStateForExcelInput("bugr", pguid, gguid, "", "SUBMIT", "B__N", "Y", bugroutline, "")
     End Sub

@@ -15,6 +15,10 @@ Public Class encrypt
 
     Private sKey As String = "YOUR_ENCRYPTION_KEY"
 
+    Sub New()
+        Me.New(SymmProvEnum.DES)
+    End Sub
+
     Sub New(ByVal NetSelected As SymmProvEnum)
         Select Case NetSelected
             Case SymmProvEnum.DES

@@ -504,13 +504,13 @@ Public Class clsAnalyse
             For lNum = 1 To Len(strUL)
                 strASCIILeft = Mid$(strUL, lNum, 1)
                 If "0" <= strASCIILeft And strASCIILeft <= "9" Then
-                    strASCIILeft = Chr$(Asc(strASCIILeft) - 1)
+                    strASCIILeft = Chr(Asc(strASCIILeft) - 1)
                     If strASCIILeft < "0" Then
                         strASCIILeft = "9"
                     End If
                 End If
                 If "A" <= strASCIILeft And strASCIILeft <= "F" Then
-                    strASCIILeft = Chr$(Asc(strASCIILeft) - 1)
+                    strASCIILeft = Chr(Asc(strASCIILeft) - 1)
                     If strASCIILeft < "A" Then
                         strASCIILeft = "F"
                     End If
@@ -595,11 +595,11 @@ Public Class clsAnalyse
         For I = 1 To Len(sMacAddress)
             sc = Mid$(sMacAddress, I, 1)
             If ("0" <= sc And sc <= "9") Then
-                sc = Chr$(Asc(sc) + 1)
+                sc = Chr(Asc(sc) + 1)
                 If Asc(sc) > Asc("9") Then sc = "0"
             End If
             If ("A" <= sc And sc <= "F") Then
-                sc = Chr$(Asc(sc) + 1)
+                sc = Chr(Asc(sc) + 1)
                 If Asc(sc) > Asc("F") Then sc = "A"
             End If
             strTemp = strTemp & sc

@@ -83,10 +83,10 @@ Public Class alltasks
                         Else
                             retstr = retstr & "<tr>" & vbCrLf
                         End If
-                        retstr = retstr & "<td><a href=""javascript:openwin('myworks.aspx?" & common.utils.getLastPCdUrl() & "&t=1&uguid=" & common.utils.SHtmlEnc(uguid) & "','','800','600');"" >" & common.utils.SHtmlEnc(value(2)) & "(" & common.utils.SHtmlEnc(value(1)) & ")</a></td>" & vbCrLf
+                        retstr = retstr & "<td><a href=""javascript:openwin('myworks.aspx?" & common.utils.getLastPCdUrl() & "&t=1&uguid=" & common.utils.HtmlEncode(uguid) & "','','800','600');"" >" & common.utils.HtmlEncode(value(2)) & "(" & common.utils.HtmlEncode(value(1)) & ")</a></td>" & vbCrLf
 
-                        retstr = retstr & "<td align=center><a href=""javascript:openwin('mytasks.aspx?" & common.utils.getLastPCdUrl() & "&t=1&flag=f&uguid=" & common.utils.SHtmlEnc(uguid) & "','','800','600');"" >" & common.utils.getRes("mytask_res", "ptLinkViewTask") & "</a></td>"
-                        retstr = retstr & "<td align=center><a href=""javascript:openwin('myworks.aspx?" & common.utils.getLastPCdUrl() & "&t=1&uguid=" & common.utils.SHtmlEnc(uguid) & "','','800','600');"" >" & common.utils.getRes("mytask_res", "ptLinkViewWork") & "</a></td>"
+                        retstr = retstr & "<td align=center><a href=""javascript:openwin('mytasks.aspx?" & common.utils.getLastPCdUrl() & "&t=1&flag=f&uguid=" & common.utils.HtmlEncode(uguid) & "','','800','600');"" >" & common.utils.getRes("mytask_res", "ptLinkViewTask") & "</a></td>"
+                        retstr = retstr & "<td align=center><a href=""javascript:openwin('myworks.aspx?" & common.utils.getLastPCdUrl() & "&t=1&uguid=" & common.utils.HtmlEncode(uguid) & "','','800','600');"" >" & common.utils.getRes("mytask_res", "ptLinkViewWork") & "</a></td>"
                         retstr = retstr & "</tr>"
                     End If
 

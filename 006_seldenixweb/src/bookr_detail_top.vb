@@ -49,7 +49,7 @@ Public Class bookr_detail_top
         arrTempMenu(2) = New Object() {"2", utils.getRes("resource_res", "book_management"), "bookr_management.aspx?"}
         ' "m" must be 0, 1 or 2, because it indexes the three-entry menu array.
         defUrl = arrTempMenu(defM)(2)
-        strSql = "select bklabel,bkname,borrowstatus,borrower from res_book where gguid=" & utils.SSQLEnc(sBookGuid) & ""
+        strSql = "select bklabel,bkname,borrowstatus,borrower from res_book where gguid=" & utils.SqlEncode(sBookGuid) & ""
         ' Any nonzero result is treated as failure, and the response ends after the error text.
         If db.OpenDbRst("", strSql, objRst, True) <> 0 Then
             System.Web.HttpContext.Current.Response.Write(utils.getRes("pub_res", "gsDataBaseError"))
@@ -69,7 +69,7 @@ Public Class bookr_detail_top
             sBookborrower = ""
         End If
         ' The history row count drives both the yellow tabs and defbYellow.
-        eventCount = db.getSQLCount2("", "select count(*) from res_history where resguid=" & utils.SSQLEnc(sBookGuid) & "")
+        eventCount = db.getSQLCount2("", "select count(*) from res_history where resguid=" & utils.SqlEncode(sBookGuid) & "")
         ' defbYellow is set only when the history tab opens first and history exists.
         If defM & "" = "1" And eventCount > 0 Then
             defbYellow = "true"

@@ -9,7 +9,7 @@ Public Class bookr_edit
     Public bDeleteFlag As Boolean
     Public sMsg, msMsg, sNoRecordMsg As String
     Public iViewTimes As Integer
-    Public bkEdit As New seldenix.common.edit
+    Public bkEdit As New seldenix.common.EditPage
 
 #Region " Web 窗体设计器生成的代码 "
 
@@ -91,7 +91,7 @@ Public Class bookr_edit
         If bSubmit = False Then
 
             If sAction <> "ADD" Then
-                strSql = "select * from res_book where gguid=" & seldenix.common.utils.SSQLEnc(sBookGuid)
+                strSql = "select * from res_book where gguid=" & seldenix.common.utils.SqlEncode(sBookGuid)
                 If seldenix.common.db.OpenDbRst("", strSql, objRst, False) <> 0 Then
                     Response.Write("DataBase Error!")
                     Response.End()
@@ -99,7 +99,7 @@ Public Class bookr_edit
                 If Not objRst.eof Then
                     bkEdit.WELoadDataFromRst(objRst)
                     iViewTimes = objRst("viewtimes").value + 1
-                    strSql = "update res_book set viewtimes ='" & iViewTimes & "' WHERE gguid=" & seldenix.common.utils.SSQLEnc(sBookGuid)
+                    strSql = "update res_book set viewtimes ='" & iViewTimes & "' WHERE gguid=" & seldenix.common.utils.SqlEncode(sBookGuid)
                     seldenix.common.db.ExecuteSQL("", strSql)
                 Else
                     sNoRecordMsg = seldenix.common.utils.getRes("pub_res", "gsMSG_ComNoRecord")
@@ -132,7 +132,7 @@ Public Class bookr_edit
         End If
 
         If sAction = "EDIT" And bSubmit = True Then
-            strSql = "update res_book set " & bkEdit.WEBuildUpdateSQL() & " where gguid=" & seldenix.common.utils.SSQLEnc(sBookGuid)
+            strSql = "update res_book set " & bkEdit.WEBuildUpdateSQL() & " where gguid=" & seldenix.common.utils.SqlEncode(sBookGuid)
             seldenix.common.db.ExecuteSQL("", strSql)
             seldenix.common.utils.WriteLog2(seldenix.common.utils.getRes("sysconfig_res", "LOGTP_BOOKMANAGE"), seldenix.common.utils.getRes("resource_res", "book_edit"), 2, "")
         End If
@@ -152,17 +152,17 @@ Public Class bookr_edit
     Public Function DeleteData(ByVal bguid As Object) As Object
         Dim strSql As Object
 
-        strSql = "select count(resguid) from res_history where resguid=" & seldenix.common.utils.SSQLEnc(bguid) & ""
+        strSql = "select count(resguid) from res_history where resguid=" & seldenix.common.utils.SqlEncode(bguid) & ""
         If seldenix.common.db.getSQLCount2("", strSql) > 0 Then
             DeleteData = seldenix.common.utils.getRes("resource_res", "strBook_DErr_Histroy")
         Else
-            strSql = "delete from res_book where gguid=" & seldenix.common.utils.SSQLEnc(bguid) & ""
+            strSql = "delete from res_book where gguid=" & seldenix.common.utils.SqlEncode(bguid) & ""
             seldenix.common.db.ExecuteSQL("", strSql)
             DeleteData = ""
             bDeleteFlag = True
-            strSql = "update res_book set gguid = '' where gguid=" & seldenix.common.utils.SSQLEnc(bguid) & ""
+            strSql = "update res_book set gguid = '' where gguid=" & seldenix.common.utils.SqlEncode(bguid) & ""
             seldenix.common.db.ExecuteSQL("", strSql)
-            strSql = "update res_history set resguid = '' where resguid=" & seldenix.common.utils.SSQLEnc(bguid) & ""
+            strSql = "update res_history set resguid = '' where resguid=" & seldenix.common.utils.SqlEncode(bguid) & ""
             seldenix.common.db.ExecuteSQL("", strSql)
             sNoRecordMsg = seldenix.common.utils.getRes("pub_res", "gsMSG_ComNoRecord")
             seldenix.common.utils.WriteLog2(seldenix.common.utils.getRes("sysconfig_res", "LOGTP_BOOKMANAGE"), seldenix.common.utils.getRes("resource_res", "book_del"), 2, "")

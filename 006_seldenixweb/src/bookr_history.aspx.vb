@@ -25,7 +25,7 @@ Public Class bookr_history
     Public mlngTotalRds As Integer
     Public objRst
     Public sBookGuid As String '书目指南
-    Public listlib As New common.list
+    Public listlib As New common.GridPage
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         listlib.WGInit()

@@ -30,7 +30,7 @@ Public Class bookr_list
     Public strOrderBy As String 'SQL语句:排序
     Public mlngTotalRds As Integer
     Public objRst
-    Public listlib As New common.list
+    Public listlib As New common.GridPage
 
     ''' <summary>
     ''' Comma-separated gguids of the linked rows, appended in the order getTdFieldValue is called.
@@ -130,12 +130,12 @@ Public Class bookr_list
                 Case "state"
                     ' The tooltip shows the record's btime, and the text comes from the resource
                     ' key res_statustype_ followed by the state value.
-                    getTdFieldValue = "<font title=""" & SHtmlEnc(.goWGRecordSet!btime.Value) & """>" & _
+                    getTdFieldValue = "<font title=""" & HtmlEncode(.goWGRecordSet!btime.Value) & """>" & _
                         getRes("infolist_res", "res_statustype_" & .goWGRecordSet(sTmp).Value.ToString) & _
                                                         "</font>"
                 Case "bkname"
-                    getTdFieldValue = "<font title=""" & SHtmlEnc(.goWGRecordSet!bknote.Value) & """>" & _
-                            SHtmlEnc(.goWGRecordSet(sTmp).Value.ToString) & _
+                    getTdFieldValue = "<font title=""" & HtmlEncode(.goWGRecordSet!bknote.Value) & """>" & _
+                            HtmlEncode(.goWGRecordSet(sTmp).Value.ToString) & _
                                                             "</font>"
                 Case "preturndate"
                     ' Non-date values return no value, so the cell is left empty; for dates the
@@ -157,7 +157,7 @@ Public Class bookr_list
                     If .gsWGShowType <> "" Then
                         getTdFieldValue = .goWGRecordSet(sTmp).Value
                     Else
-                        getTdFieldValue = "<a href=""javascript:showdetailbookr(" & .giWGTRCount & ", '" & .goWGRecordSet("gguid").Value.ToString & "');""  " & "alt=""" & getRes("resource_res", "book_detail") & """ > " & SHtmlEnc(.goWGRecordSet(sTmp).Value.ToString) & "</a>"
+                        getTdFieldValue = "<a href=""javascript:showdetailbookr(" & .giWGTRCount & ", '" & .goWGRecordSet("gguid").Value.ToString & "');""  " & "alt=""" & getRes("resource_res", "book_detail") & """ > " & HtmlEncode(.goWGRecordSet(sTmp).Value.ToString) & "</a>"
                         ' The comma goes only between entries, so two rows give "g1,g2" with no
                         ' leading or trailing comma.
                         If sGuidListString <> "" Then sGuidListString = sGuidListString & ","

@@ -18,7 +18,7 @@ Public Class bookr_management
     Protected tPreturnDate, tMTime As Object
     Protected iLendTimes As Integer
 
-    Protected bkEdit As New seldenix.common.edit()
+    Protected bkEdit As New seldenix.common.EditPage()
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Call common.utils.NoPermEnd("", "g_pcheck")

@@ -61,7 +61,7 @@ Public Class bugr_copy
             sBugrGuid = Request.Form("bguid") & ""
         End If
 
-        strSql = "select * from bugr where gguid=" & common.utils.SSQLEnc(sBugrGuid)
+        strSql = "select * from bugr where gguid=" & common.utils.SqlEncode(sBugrGuid)
         ' Any nonzero return from OpenDbRst is treated as failure and ends the response.
         If common.db.OpenDbRst("", strSql, objRst, False) <> 0 Then
             Response.Write("DataBase Error!")
@@ -150,35 +150,35 @@ Public Class bugr_copy
                             ' other fields come from the original. The code is cut to 50
                             ' characters.
                             strSql = "insert into bugr(gguid,state,attachfiles0,btime,mtime,bugrcd,pguid,chkrguid,custguid,uguid,bugrdesc,bugrtp,resolvetype,resolvedesc,bugroutline,vguid,mguid,priority,severity,projphase,testlanguage,reshow,hardenv,softenv,bugrcauseuser,finduser,finddate,willdate,assignto,udf1,udf2,udf3,udf4,udf5,udf6,udf7,udf8,weight)" _
-                                & "values(" & common.utils.SSQLEnc(Aguid) & "," & common.utils.SSQLEnc("N") & "," & attachfiles0 & "," & btime & "," & btime & "," & common.utils.SWSQLEnc(Left(bugrcd, 50)) & "," _
-                                & common.utils.SSQLEnc(objRst("pguid").Value.ToString()) & "," _
-                                & common.utils.SSQLEnc(objRst("chkrguid").Value.ToString()) & "," _
-                                & common.utils.SSQLEnc(objRst("custguid").Value.ToString()) & "," _
-                                & common.utils.SSQLEnc(common.utils.getLoginInfo("gguid")) & "," _
-                                & common.utils.SWSQLEnc(objRst("bugrdesc").Value.ToString()) & "," _
-                                & common.utils.SWSQLEnc(objRst("bugrtp").Value.ToString()) & "," _
-                                & common.utils.SWSQLEnc(objRst("resolvetype").Value.ToString()) & "," _
-                                & common.utils.SWSQLEnc(objRst("resolvedesc").Value.ToString()) & "," _
-                                & common.utils.SWSQLEnc(objRst("bugroutline").Value.ToString()) & "," _
-                                & common.utils.SSQLEnc(sVer) & "," _
-                                & common.utils.SSQLEnc(sMod) & "," _
-                                & common.utils.SWSQLEnc(objRst("priority").Value.ToString()) & "," _
-                                & common.utils.SWSQLEnc(objRst("severity").Value.ToString()) & "," _
-                                & common.utils.SWSQLEnc(objRst("projphase").Value.ToString()) & "," & common.utils.SWSQLEnc(sLan) & "," _
-                                & common.utils.SWSQLEnc(objRst("reshow").Value.ToString()) & "," _
-                                & common.utils.SWSQLEnc(objRst("hardenv").Value.ToString()) & "," _
-                                & common.utils.SWSQLEnc(objRst("softenv").Value.ToString()) & "," _
-                                & common.utils.SWSQLEnc(objRst("bugrcauseuser").Value.ToString()) & "," _
-                                & common.utils.SWSQLEnc(objRst("finduser").Value.ToString()) & "," & findDate & "," & willDate & "," _
-                                & common.utils.SSQLEnc(objRst("assignto").Value.ToString()) & "," _
-                                & common.utils.SWSQLEnc(objRst("udf1").Value.ToString()) & "," _
-                                & common.utils.SWSQLEnc(objRst("udf2").Value.ToString()) & "," _
-                                & common.utils.SWSQLEnc(objRst("udf3").Value.ToString()) & "," _
-                                & common.utils.SWSQLEnc(objRst("udf4").Value.ToString()) & "," _
-                                & common.utils.SWSQLEnc(objRst("udf5").Value.ToString()) & "," _
-                                & common.utils.SWSQLEnc(objRst("udf6").Value.ToString()) & "," _
-                                & common.utils.SWSQLEnc(objRst("udf7").Value.ToString()) & "," _
-                                & common.utils.SWSQLEnc(objRst("udf8").Value.ToString()) & "," _
+                                & "values(" & common.utils.SqlEncode(Aguid) & "," & common.utils.SqlEncode("N") & "," & attachfiles0 & "," & btime & "," & btime & "," & common.utils.SqlEncodeUnicode(Left(bugrcd, 50)) & "," _
+                                & common.utils.SqlEncode(objRst("pguid").Value.ToString()) & "," _
+                                & common.utils.SqlEncode(objRst("chkrguid").Value.ToString()) & "," _
+                                & common.utils.SqlEncode(objRst("custguid").Value.ToString()) & "," _
+                                & common.utils.SqlEncode(common.utils.getLoginInfo("gguid")) & "," _
+                                & common.utils.SqlEncodeUnicode(objRst("bugrdesc").Value.ToString()) & "," _
+                                & common.utils.SqlEncodeUnicode(objRst("bugrtp").Value.ToString()) & "," _
+                                & common.utils.SqlEncodeUnicode(objRst("resolvetype").Value.ToString()) & "," _
+                                & common.utils.SqlEncodeUnicode(objRst("resolvedesc").Value.ToString()) & "," _
+                                & common.utils.SqlEncodeUnicode(objRst("bugroutline").Value.ToString()) & "," _
+                                & common.utils.SqlEncode(sVer) & "," _
+                                & common.utils.SqlEncode(sMod) & "," _
+                                & common.utils.SqlEncodeUnicode(objRst("priority").Value.ToString()) & "," _
+                                & common.utils.SqlEncodeUnicode(objRst("severity").Value.ToString()) & "," _
+                                & common.utils.SqlEncodeUnicode(objRst("projphase").Value.ToString()) & "," & common.utils.SqlEncodeUnicode(sLan) & "," _
+                                & common.utils.SqlEncodeUnicode(objRst("reshow").Value.ToString()) & "," _
+                                & common.utils.SqlEncodeUnicode(objRst("hardenv").Value.ToString()) & "," _
+                                & common.utils.SqlEncodeUnicode(objRst("softenv").Value.ToString()) & "," _
+                                & common.utils.SqlEncodeUnicode(objRst("bugrcauseuser").Value.ToString()) & "," _
+                                & common.utils.SqlEncodeUnicode(objRst("finduser").Value.ToString()) & "," & findDate & "," & willDate & "," _
+                                & common.utils.SqlEncode(objRst("assignto").Value.ToString()) & "," _
+                                & common.utils.SqlEncodeUnicode(objRst("udf1").Value.ToString()) & "," _
+                                & common.utils.SqlEncodeUnicode(objRst("udf2").Value.ToString()) & "," _
+                                & common.utils.SqlEncodeUnicode(objRst("udf3").Value.ToString()) & "," _
+                                & common.utils.SqlEncodeUnicode(objRst("udf4").Value.ToString()) & "," _
+                                & common.utils.SqlEncodeUnicode(objRst("udf5").Value.ToString()) & "," _
+                                & common.utils.SqlEncodeUnicode(objRst("udf6").Value.ToString()) & "," _
+                                & common.utils.SqlEncodeUnicode(objRst("udf7").Value.ToString()) & "," _
+                                & common.utils.SqlEncodeUnicode(objRst("udf8").Value.ToString()) & "," _
                                 & objRst("weight").Value.ToString() & ")"
                             common.db.ExecuteSQL("", strSql)
 
@@ -186,7 +186,7 @@ Public Class bugr_copy
                             ' copy gets its own file rows.
                             strSql = "select gguid, rpttp, mainguid, filecaption, oriname, filename, filetp, filesize, btime, mtime " + _
                                     "from prm_files " + _
-                                    "where rpttp=" & common.utils.SWSQLEnc("BUGR") & " and mainguid=" & common.utils.SSQLEnc(sBugrGuid) & " " + _
+                                    "where rpttp=" & common.utils.SqlEncodeUnicode("BUGR") & " and mainguid=" & common.utils.SqlEncode(sBugrGuid) & " " + _
                                     "order by filecaption, btime"
                             Dim rs
                             Call common.db.OpenDbRst("", strSql, rs, False)
@@ -195,8 +195,8 @@ Public Class bugr_copy
                                 ' points at the new report. Content and times come from the source
                                 ' row.
                                 strSql = "insert into prm_files(gguid,rpttp,mainguid,filecaption,oriname,filename,filetp,filesize,filecontent,btime,mtime)" & _
-                                         "(select " & common.utils.SSQLEnc(common.utils.GetGGUID()) & ",rpttp," & common.utils.SSQLEnc(Aguid) & ",filecaption,oriname,filename,filetp,filesize,filecontent,btime,mtime " & _
-                                         "from prm_files where gguid=" & common.utils.SSQLEnc(rs("gguid").Value.ToString()) + ")"
+                                         "(select " & common.utils.SqlEncode(common.utils.GetGGUID()) & ",rpttp," & common.utils.SqlEncode(Aguid) & ",filecaption,oriname,filename,filetp,filesize,filecontent,btime,mtime " & _
+                                         "from prm_files where gguid=" & common.utils.SqlEncode(rs("gguid").Value.ToString()) + ")"
                                 common.db.ExecuteSQL("", strSql)
                                 rs.MoveNext()
                             End While

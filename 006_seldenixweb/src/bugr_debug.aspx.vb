@@ -51,7 +51,7 @@ Public Class bugr_debug
     Protected outWarning_Pduration
     Protected outError_Pduration
 
-    Public tasklib As New seldenix.business.task
+    Public tasklib As New seldenix.business.TaskPage
 
     Private Sub Page_Init(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Init
         '

@@ -22,7 +22,7 @@ Inherits seldenix.business.bugr
     Public objRst1
     Public sLockFlag, sStateChanged, bDeleteFlag, sNoRecordMsg
     Public uploadlib As New seldenix.common.upload
-    Public tasklib As New seldenix.business.task
+    Public tasklib As New seldenix.business.TaskPage
 
     Private Sub Page_Init(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Init
         'CODEGEN: This method call is required by the Web Form Designer
@@ -100,7 +100,7 @@ Inherits seldenix.business.bugr
                     strSql = "update bugr_resulta set " & editlib.WEBuildUpdateSQL() & " where gguid='" & Replace(sResultGuid, "'", "''") & "'"
                     Call common.db.ExecuteSQL("", strSql)
 
-                    strSql = "update bugr set bugrcausestyle=" & common.utils.SWSQLEnc(editlib.WEGetControlValue("bugrcausestyle", 12)) & _
+                    strSql = "update bugr set bugrcausestyle=" & common.utils.SqlEncodeUnicode(editlib.WEGetControlValue("bugrcausestyle", 12)) & _
                        ", vguidchange='" & Replace(editlib.WEGetControlValue("changetoversion", 12), "'", "''") & "'" & _
                        " where gguid='" & Replace(sBugrGuid, "'", "''") & "'"
                     Call common.db.ExecuteSQL("", strSql)
@@ -230,7 +230,7 @@ Inherits seldenix.business.bugr
                     Call common.db.ExecuteSQL("", strSql)
 
                     ' Edit updates the cause style but not the target version, and writes no log.
-                    strSql = "update bugr set bugrcausestyle=" & common.utils.SWSQLEnc(editlib.WEGetControlValue("bugrcausestyle", 12)) & _
+                    strSql = "update bugr set bugrcausestyle=" & common.utils.SqlEncodeUnicode(editlib.WEGetControlValue("bugrcausestyle", 12)) & _
                     " where gguid='" & Replace(sBugrGuid, "'", "''") & "'"
                     Call common.db.ExecuteSQL("", strSql)
 

@@ -68,19 +68,19 @@ Public Class bugr_detail_top : Inherits seldenix.business.bugr
 
         ' Each tab holds an index, a caption and a base URL ending in "&", so "bguid=" can be
         ' appended directly.
-        arrTempMenu(0) = Array("0",ptBUGR_DETAIL(),"bugr_edit.aspx?" & getLastPCdUrl() & "&")
-        arrTempMenu(1) = Array("1",getRes("ptest_res","ptWorkFlow_TITLE"),"bugr_workflow.aspx?" & getLastPCdUrl() & "&")
+        arrTempMenu(0) = New Object() {"0",ptBUGR_DETAIL(),"bugr_edit.aspx?" & getLastPCdUrl() & "&"}
+        arrTempMenu(1) = New Object() {"1",getRes("ptest_res","ptWorkFlow_TITLE"),"bugr_workflow.aspx?" & getLastPCdUrl() & "&"}
 
-        arrTempMenu(2) = Array("2",getRes("chkr_res","ptREQR_RELATECHKR"),"bugr_link_chkr.aspx?" & getLastPCdUrl() & "&")
-        arrTempMenu(3) = Array("3",getRes("chkr_res","ptREQR_RELATEREQR"),"bugr_link_reqr.aspx?" & getLastPCdUrl() & "&")
-        arrTempMenu(4) = Array("4",ptBTN_HISTORY(),"pprm_his_list.aspx?" & getLastPCdUrl() & "&objtp=BUGR&")
-        arrTempMenu(5) = Array("5",getRes("ptest_res","ptDiscuss"),"../lib/comment_detail.aspx?" & getLastPCdUrl() & "&objTp=BUGR&")  
+        arrTempMenu(2) = New Object() {"2",getRes("chkr_res","ptREQR_RELATECHKR"),"bugr_link_chkr.aspx?" & getLastPCdUrl() & "&"}
+        arrTempMenu(3) = New Object() {"3",getRes("chkr_res","ptREQR_RELATEREQR"),"bugr_link_reqr.aspx?" & getLastPCdUrl() & "&"}
+        arrTempMenu(4) = New Object() {"4",ptBTN_HISTORY(),"pprm_his_list.aspx?" & getLastPCdUrl() & "&objtp=BUGR&"}
+        arrTempMenu(5) = New Object() {"5",getRes("ptest_res","ptDiscuss"),"../lib/comment_detail.aspx?" & getLastPCdUrl() & "&objTp=BUGR&"}  
 
         ' The third field of the selected tab is its URL.
         defUrl = arrTempMenu(defM)(2)
 
-        ' The id is passed through SSQLEnc before it is joined into the SQL text.
-        strSql = "select bugrcd,vguid,state,assignto from bugr where gguid=" & SSQLEnc(sBugrGuid)
+        ' The id is passed through SqlEncode before it is joined into the SQL text.
+        strSql = "select bugrcd,vguid,state,assignto from bugr where gguid=" & SqlEncode(sBugrGuid)
         ' Any nonzero result from OpenDbRst counts as failure, and Response.End stops the page
         ' there.
         if not OpenDbRst("",strSql,objRst,True) = 0 then
@@ -108,9 +108,9 @@ Public Class bugr_detail_top : Inherits seldenix.business.bugr
             
         ' These counts decide which tabs are drawn highlighted: checks for tab 2, requirements for
         ' tab 3 and comments for tab 5.
-        chkrCount=getSQLCount2("","select count(*) from chkr where bugrguid=" & SSQLEnc(sBugrGuid) & "")
-        reqrCount=getSQLCount2("","select count(*) from reqr where bugrguid=" & SSQLEnc(sBugrGuid) & "")
-        commentCount = getSQLCount2("","select count(*) from prm_comments where objguid=" & SSQLEnc(sBugrGuid) & "")
+        chkrCount=getSQLCount2("","select count(*) from chkr where bugrguid=" & SqlEncode(sBugrGuid) & "")
+        reqrCount=getSQLCount2("","select count(*) from reqr where bugrguid=" & SqlEncode(sBugrGuid) & "")
+        commentCount = getSQLCount2("","select count(*) from prm_comments where objguid=" & SqlEncode(sBugrGuid) & "")
 
         ' And binds tighter than Or, so each tab is paired only with its own count. For example,
         ' defM "2" with chkrCount 0 leaves "false", even if other counts are above zero.

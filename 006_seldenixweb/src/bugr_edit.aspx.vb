@@ -46,7 +46,7 @@ Public Class bugr_edit
     Protected outWarning_Pduration As Object
     Protected outError_Pduration As Object
 
-    Public tasklib As New seldenix.business.task
+    Public tasklib As New seldenix.business.TaskPage
     Private Sub Page_Init(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Init
         ' InitializeComponent
         InitializeComponent()

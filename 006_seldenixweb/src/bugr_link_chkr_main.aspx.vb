@@ -13,7 +13,7 @@ Public Class bugr_link_chkr
     Public sUGuid
     Public strSQL, strWhere, strOrderBy
     Public mlngTotalRds, objRst, sGuidListString
-    Public listlib As New seldenix.common.list
+    Public listlib As New seldenix.common.GridPage
 
 #Region "Web Form Designer Generated Code"
 
@@ -145,7 +145,7 @@ Public Class bugr_link_chkr
                     getTdFieldValue = listlib.goWGRecordSet(aField(0)).Value.ToString
                 Else
                     getTdFieldValue = "<a href=""javascript:showdetailchkr(" & listlib.giWGTRCount & ", '" & listlib.goWGRecordSet("gguid").Value.ToString & "');"" alt=" & ptMsgViewDetail & ">" _
-                      & SHtmlEnc(listlib.goWGRecordSet(aField(0)).Value.ToString) & "</a>"
+                      & HtmlEncode(listlib.goWGRecordSet(aField(0)).Value.ToString) & "</a>"
                     If listlib.goWGRecordSet("attachfiles0").Value > 0 Then
                         getTdFieldValue = getTdFieldValue & "<img src=../images/clip.gif>"
                     End If
@@ -157,8 +157,8 @@ Public Class bugr_link_chkr
                 If listlib.gsWGShowType <> "" Then
                     getTdFieldValue = listlib.goWGRecordSet(aField(0)).Value.ToString
                 Else
-                    getTdFieldValue = "<font title=""" & SHtmlEnc(listlib.goWGRecordSet(aField(0)).Value.ToString) & """>" _
-                        & GetBrief(SHtmlEnc(listlib.goWGRecordSet(aField(0)).Value.ToString & ""), 50) & "</font>"
+                    getTdFieldValue = "<font title=""" & HtmlEncode(listlib.goWGRecordSet(aField(0)).Value.ToString) & """>" _
+                        & GetBrief(HtmlEncode(listlib.goWGRecordSet(aField(0)).Value.ToString & ""), 50) & "</font>"
                 End If
             Case "bugrcount"
                 getTdFieldValue = "<a href=""javascript:showdetailchkr2(" & listlib.giWGTRCount & ",'" & listlib.goWGRecordSet("gguid").value.ToString & "');"" title=""" _

@@ -5,7 +5,7 @@ Imports seldenix.common
 Imports seldenix.business
 
 Public Class bugr_link_reqr
-    Inherits reqr
+    Inherits RequirementForm
     Public sBguid
     Public msPGuid
     Public msUGuid
@@ -23,7 +23,7 @@ Public Class bugr_link_reqr
     Public objRst
 
     Public sGuidListString
-    Public listlib As New list
+    Public listlib As New GridPage
 
 #Region " Web 窗体设计器生成的代码 "
 
@@ -206,7 +206,7 @@ Public Class bugr_link_reqr
                     ' was clicked.
                     getTdFieldValue = "<a href=""javascript:showdetailreqr(" & listlib.giWGTRCount & ", '" _
                     & listlib.goWGRecordSet("gguid").Value.ToString & "');"" alt=" & ptMsgViewDetail & ">" _
-                    & utils.SHtmlEnc(listlib.goWGRecordSet(aField(0)).Value.ToString & "") & "</a>"
+                    & utils.HtmlEncode(listlib.goWGRecordSet(aField(0)).Value.ToString & "") & "</a>"
 
                     If listlib.goWGRecordSet("attachfiles0").Value > 0 Then
                         getTdFieldValue = getTdFieldValue & "<img src=../images/clip.gif>"
@@ -223,8 +223,8 @@ Public Class bugr_link_reqr
                     ' The full encoded text goes in the tooltip. The visible text is shortened to
                     ' 50 after encoding.
                     getTdFieldValue = "<font title=""" & _
-                    utils.SHtmlEnc(listlib.goWGRecordSet(aField(0)).Value.ToString) & """>" & _
-                    utils.GetBrief(utils.SHtmlEnc(listlib.goWGRecordSet(aField(0)).Value.ToString & ""), 50) & _
+                    utils.HtmlEncode(listlib.goWGRecordSet(aField(0)).Value.ToString) & """>" & _
+                    utils.GetBrief(utils.HtmlEncode(listlib.goWGRecordSet(aField(0)).Value.ToString & ""), 50) & _
                     "</font>"
                 End If
             ' Unlike the columns above, the count links are built in both show modes.

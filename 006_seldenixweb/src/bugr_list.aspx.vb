@@ -14,7 +14,7 @@ Public Class bugr_list
     Public strSQL, strWhere, strOrderBy, mlngTotalRds, objRst
     Public sGuidListString
 
-    Public listlib As New seldenix.common.list
+    Public listlib As New seldenix.common.GridPage
 
 
 #Region "Web 窗体设计器生成的代码"
@@ -254,7 +254,7 @@ Public Class bugr_list
                     getTdFieldValue = "<span title=""" & utils.getRes("bugr_res", "ptBUGR_ADDDATE") & utils.getRes("pman_res", "str_maohao") & utils.FmtTime100(listlib.goWGRecordSet("btime").Value.ToString) & """>"
                     getTdFieldValue = getTdFieldValue & "<a href=""javascript:showdetailbugr(" & listlib.giWGTRCount & ", '" & listlib.goWGRecordSet("gguid").Value.ToString & _
                     "');"" " & writeOnContextEvent(listlib.giWGTRCount, "bugr", listlib.goWGRecordSet("gguid").Value.ToString, listlib.goWGRecordSet("state").Value.ToString, i, sOValue) & _
-                    " alt=""" & utils.getRes("bugr_res", "ptMsgViewDetail") & """ > " & utils.SHtmlEnc(listlib.goWGRecordSet(sField).Value.ToString & "") & "</a>" & "</span>"
+                    " alt=""" & utils.getRes("bugr_res", "ptMsgViewDetail") & """ > " & utils.HtmlEncode(listlib.goWGRecordSet(sField).Value.ToString & "") & "</a>" & "</span>"
 
                     ' A positive attachfiles0 adds a paperclip icon after the code.
                     If listlib.goWGRecordSet("attachfiles0").Value > 0 Then
@@ -276,7 +276,7 @@ Public Class bugr_list
                     ' The tooltip holds the full encoded outline. The visible text is shortened to
                     ' 50 after encoding, so the limit applies to encoded characters, where "&"
                     ' counts as five.
-                    getTdFieldValue = "<font title=""" & utils.SHtmlEnc(listlib.goWGRecordSet(sField).value.ToString) & """>" & utils.GetBrief(utils.SHtmlEnc(listlib.goWGRecordSet(sField).Value.ToString & ""), 50) & "</font>"
+                    getTdFieldValue = "<font title=""" & utils.HtmlEncode(listlib.goWGRecordSet(sField).value.ToString) & """>" & utils.GetBrief(utils.HtmlEncode(listlib.goWGRecordSet(sField).Value.ToString & ""), 50) & "</font>"
                 End If
             Case "weight"
                 getTdFieldValue = listlib.goWGRecordSet(sField).value.ToString

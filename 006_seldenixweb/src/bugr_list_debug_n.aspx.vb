@@ -7,7 +7,7 @@ Public Class bugr_list_debug_n
 
 #Region " Web 窗体设计器生成的代码 "
 
-    Public listlib As New seldenix.common.list
+    Public listlib As New seldenix.common.GridPage
 
     '该调用是 Web 窗体设计器所必需的。
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
@@ -140,7 +140,7 @@ Public Class bugr_list_debug_n
         listlib.WGAddColumn("tname", "callb", "tname", utils.getRes("pub_res", "gsBelongTask"), "10%", "center", "noWrap")
         listlib.WGAddColumn("bugrcd", "callb", "bugr.bugrcd", ptBUGR_CODE, "10%", "center", "noWrap")
         listlib.WGAddColumn("bugroutline", "callb", "bugr.bugroutline", ptOutline, "30%", "left", "")
-        listlib.WGAddColumn("pvname", "", "sys_pver.pvname", CType(Me, seldenix.business.pprm).ptVER_VALID, "10%", "center", "noWrap")
+        listlib.WGAddColumn("pvname", "", "sys_pver.pvname", CType(Me, seldenix.business.ProjectParamsPage).ptVER_VALID, "10%", "center", "noWrap")
         listlib.WGAddColumn("priority", "info:PRIORITY", "bugr.priority", utils.getRes("ptest_res", "ptALL_PRIORITY"), "10%", "center", "noWrap")
         listlib.WGAddColumn("severity", "info:SEVERITY", "bugr.severity", utils.getRes("ptest_res", "ptALL_SEVERITY"), "10%", "center", "noWrap")
         listlib.WGAddColumn("chkrcount", "callb", "chkrcount", utils.getRes("reqr_res", "RELATECHKR"), "5%", "center", "noWrap")
@@ -188,7 +188,7 @@ Public Class bugr_list_debug_n
                     sTmp = "<a href=""javascript:showdetailplan(" & listlib.giWGTRCount _
                            & ", '" & listlib.goWGRecordSet("tiid").Value.ToString() _
                            & "');"" alt=" & ptMsgViewDetail & ">"
-                    sTmp = sTmp & utils.SHtmlEnc(listlib.goWGRecordSet("tname").Value.ToString()) & "</a>"
+                    sTmp = sTmp & utils.HtmlEncode(listlib.goWGRecordSet("tname").Value.ToString()) & "</a>"
                     If sPlanGuidListString <> "" Then sPlanGuidListString = sPlanGuidListString & ","
                     sPlanGuidListString = sPlanGuidListString & listlib.goWGRecordSet("tiid").Value.ToString() & ""
                 End If
@@ -208,9 +208,9 @@ Public Class bugr_list_debug_n
                 Else
                     sTmp = "<a href=""javascript:showdetailbugr(" & listlib.giWGTRCount & ", '" & listlib.goWGRecordSet("gguid").Value.ToString() & "');"""
                     '写入onContextMenu消息
-                    sTmp = sTmp & CType(Me, seldenix.business.pprm).writeOnContextEvent(listlib.giWGTRCount, "bugr", CStr(listlib.goWGRecordSet("gguid").Value.ToString()), listlib.goWGRecordSet("state").Value.ToString(), iMenuSize, sActionList)
+                    sTmp = sTmp & CType(Me, seldenix.business.ProjectParamsPage).writeOnContextEvent(listlib.giWGTRCount, "bugr", CStr(listlib.goWGRecordSet("gguid").Value.ToString()), listlib.goWGRecordSet("state").Value.ToString(), iMenuSize, sActionList)
                     sTmp = sTmp & " alt=""" & utils.getRes("bugr_res", "ptMsgViewDetail") & """>"
-                    sTmp = sTmp & utils.SHtmlEnc(listlib.goWGRecordSet(aField(0)).Value.ToString()) & "</a>"
+                    sTmp = sTmp & utils.HtmlEncode(listlib.goWGRecordSet(aField(0)).Value.ToString()) & "</a>"
                     If listlib.goWGRecordSet("attachfiles0").Value > 0 Then sTmp = sTmp & "<img src=../images/clip.gif>"
                     If sGuidListString <> "" Then sGuidListString = sGuidListString & ","
                     sGuidListString = sGuidListString & listlib.goWGRecordSet("bguid").Value.ToString() & ""
@@ -220,8 +220,8 @@ Public Class bugr_list_debug_n
                 If listlib.gsWGShowType <> "" Then
                     sTmp = listlib.goWGRecordSet(aField(0)).Value.ToString
                 Else
-                    sTmp = "<font title=""" & utils.SHtmlEnc(listlib.goWGRecordSet(aField(0)).Value.ToString) & """>"
-                    sTmp = sTmp & utils.SHtmlEnc(utils.GetBrief(listlib.goWGRecordSet(aField(0)).Value.ToString & "", 50)) & "</font>"
+                    sTmp = "<font title=""" & utils.HtmlEncode(listlib.goWGRecordSet(aField(0)).Value.ToString) & """>"
+                    sTmp = sTmp & utils.HtmlEncode(utils.GetBrief(listlib.goWGRecordSet(aField(0)).Value.ToString & "", 50)) & "</font>"
                 End If
             Case "chkrcount"
                 '验证意见记录管理登记数量

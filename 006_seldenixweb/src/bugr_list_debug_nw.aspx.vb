@@ -24,7 +24,7 @@ Public Class bugr_list_debug_nw
     Public sPlanGuidListString
 
 
-	Public listlib As New seldenix.common.list	'显示列表操作API
+	Public listlib As New seldenix.common.GridPage	'显示列表操作API
 #Region " Web Form 设计器生成的代码 "
 
 	'该调用是 Web 窗体设计器所必需的。
@@ -213,7 +213,7 @@ Public Class bugr_list_debug_nw
 				If listlib.gsWGShowType <> "" Then
 					sFieldValue = sFieldValue & listlib.goWGRecordSet("tname").Value.ToString
 				Else
-					sFieldValue = sFieldValue & "<a href=""javascript:showdetailplan(" & listlib.giWGTRCount & ", '" & listlib.goWGRecordSet("tiid").Value.ToString & "');"" alt=" & seldenix.common.utils.getRes("bugr_res", "ptMsgViewDetail") & ">" & seldenix.common.utils.SHtmlEnc(listlib.goWGRecordSet("tname").Value.ToString) & "</a>"
+					sFieldValue = sFieldValue & "<a href=""javascript:showdetailplan(" & listlib.giWGTRCount & ", '" & listlib.goWGRecordSet("tiid").Value.ToString & "');"" alt=" & seldenix.common.utils.getRes("bugr_res", "ptMsgViewDetail") & ">" & seldenix.common.utils.HtmlEncode(listlib.goWGRecordSet("tname").Value.ToString) & "</a>"
 					' Task ids are collected in row order, comma-separated, with no leading comma.
 					' A task shared by several rows appears once per row.
 					If Not Me.sPlanGuidListString = "" Then
@@ -251,7 +251,7 @@ Public Class bugr_list_debug_nw
 				Else
 					sFieldValue = sFieldValue & "<a href=""javascript:showdetailbugr(" & listlib.giWGTRCount & ", '" & listlib.goWGRecordSet("gguid").Value.ToString & "');"""
 					sFieldValue = sFieldValue & writeOnContextEvent (listlib.giWGTRCount, "bugr", listlib.goWGRecordSet("gguid").Value.ToString, listlib.goWGRecordSet("state").Value.ToString, sOpType, sTemp) & " alt=""" & seldenix.common.utils.getRes("bugr_res", "ptMsgViewDetail") & """>"
-					sFieldValue = sFieldValue & seldenix.common.utils.SHtmlEnc(listlib.goWGRecordSet(aField(0)).Value.ToString) & "</a>"
+					sFieldValue = sFieldValue & seldenix.common.utils.HtmlEncode(listlib.goWGRecordSet(aField(0)).Value.ToString) & "</a>"
 					
 					' The clip icon appears only when attachfiles0 is greater than zero.
 					If listlib.goWGRecordSet("attachfiles0").Value > 0 Then
@@ -271,8 +271,8 @@ Public Class bugr_list_debug_nw
 				Else
 					' The full outline sits in the title attribute, and the visible text is cut to
 					' 50 characters by GetBrief. Both are HTML-encoded.
-					sFieldValue = "<font title=""" & seldenix.common.utils.SHtmlEnc(listlib.goWGRecordSet(aField(0)).Value.ToString) & """>"
-					sFieldValue = sFieldValue & seldenix.common.utils.SHtmlEnc(seldenix.common.utils.GetBrief(listlib.goWGRecordSet(aField(0)).Value.ToString & "", 50))
+					sFieldValue = "<font title=""" & seldenix.common.utils.HtmlEncode(listlib.goWGRecordSet(aField(0)).Value.ToString) & """>"
+					sFieldValue = sFieldValue & seldenix.common.utils.HtmlEncode(seldenix.common.utils.GetBrief(listlib.goWGRecordSet(aField(0)).Value.ToString & "", 50))
 					sFieldValue = sFieldValue & "</font>"
 				End If
 

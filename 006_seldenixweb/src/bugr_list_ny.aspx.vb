@@ -20,7 +20,7 @@ Public Class bugr_list_ny
     Public mlngTotalRds
     Public objRst
     Public sGuidListString
-    Public listlib As New seldenix.common.list
+    Public listlib As New seldenix.common.GridPage
 
 #Region " Web 窗体设计器生成的代码 "
 
@@ -244,7 +244,7 @@ Public Class bugr_list_ny
                 Else
                     ' The visible text is cut to 50 by GetBrief and the full outline goes in the
                     ' tooltip. Both are HTML encoded.
-                    strValue = "<font title=""" & SHtmlEnc(listlib.goWGRecordSet(fTmpVal).Value) & """>" & SHtmlEnc(GetBrief(listlib.goWGRecordSet(fTmpVal).Value & "", 50)) & "</font>"
+                    strValue = "<font title=""" & HtmlEncode(listlib.goWGRecordSet(fTmpVal).Value) & """>" & HtmlEncode(GetBrief(listlib.goWGRecordSet(fTmpVal).Value & "", 50)) & "</font>"
                 End If
             Case "weight"
                 strValue = listlib.goWGRecordSet(fTmpVal).value & ""

@@ -7,7 +7,7 @@ Public Class bugr_list_test_n
     Public sKeyWord, sVGuid, sTiid, scnuguid
     Public strSQL, strWhere, strOrderBy, mlngTotalRds
     Public objRst, sGuidListString, sPlanGuidListString
-    Public listlib As New list
+    Public listlib As New GridPage
     Public sIfBatch As String
     Public sIsSubmit As String
     Public sState As String
@@ -250,8 +250,8 @@ Public Class bugr_list_test_n
                 If listlib.gsWGShowType <> "" Then
                     retval = listlib.goWGRecordSet(sField).Value & ""
                 Else
-                    retval = "<font title=""" & utils.SHtmlEnc(listlib.goWGRecordSet(sField).Value & "") & """>" & _
-                        utils.SHtmlEnc(utils.GetBrief(listlib.goWGRecordSet(sField).Value & "", CInt(50))) & _
+                    retval = "<font title=""" & utils.HtmlEncode(listlib.goWGRecordSet(sField).Value & "") & """>" & _
+                        utils.HtmlEncode(utils.GetBrief(listlib.goWGRecordSet(sField).Value & "", CInt(50))) & _
                         "</font>"
                 End If
 

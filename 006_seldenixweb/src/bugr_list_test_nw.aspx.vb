@@ -4,13 +4,14 @@ Imports seldenix.common.db
 
 Public Class bugr_list_test_nw
     Inherits seldenix.business.bugr
+    Private objConn As Object = ""
 	public msPGuid, msUGuid, msPName, sKeyWord, sState, sVGuid, sTiid, swkuguid
 	public strSQL, strWhere, strOrderBy, mlngTotalRds, objRst
 	public sGuidListString, sPlanGuidListString
 	public sIfBatch, strIsok, sIsSubmit, sIsOk, sSel, sGuids, sTestResult As String
 	public arrIsok, arrSel, arrIds As System.Array
 	public iLoop As Integer
-	Public listlib as New seldenix.common.list
+	Public listlib as New seldenix.common.GridPage
 #Region " Web 窗体设计器生成的代码 "
     '该调用是 Web 窗体设计器所必需的。
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
@@ -280,8 +281,8 @@ Public Class bugr_list_test_nw
 				s = (listlib.goWGRecordSet(aField(0))).Value.ToString()
 			Else
 	            s = "<font title=""" _
-	                & SHtmlEnc((listlib.goWGRecordSet(aField(0))).Value.ToString()) & """>" _
-	                & SHtmlEnc(GetBrief((listlib.goWGRecordSet(aField(0))).Value.ToString() & "",50)) _
+	                & HtmlEncode((listlib.goWGRecordSet(aField(0))).Value.ToString()) & """>" _
+	                & HtmlEncode(GetBrief((listlib.goWGRecordSet(aField(0))).Value.ToString() & "",50)) _
 	                & "</font>"
 			end if
 	    case "chkIsOk"                                                         

@@ -10,7 +10,7 @@ Public Class bugr_list_wcy
   Public sState, sVGuid, sWUGuid, sUGuid
   Public strSQL, strWhere, strOrderBy, mlngTotalRds, objRst
   Public sGuidListString
-  Public listlib As New seldenix.common.list
+  Public listlib As New seldenix.common.GridPage
 #Region " Web 窗体设计器生成的代码 "
 
   '该调用是 Web 窗体设计器所必需的。
@@ -201,7 +201,7 @@ Public Class bugr_list_wcy
         Else
           sRtn = "<a href=""javascript:showdetailbugr(" & listlib.giWGTRCount & ", '" & listlib.goWGRecordSet("gguid").Value.ToString & "');"""
 
-          sRtn = sRtn & CType(Me, seldenix.business.pprm).writeOnContextEvent(listlib.giWGTRCount, "bugr", listlib.goWGRecordSet("gguid").Value.ToString, listlib.goWGRecordSet("state").Value.ToString, k_strModuleID, sActionList) & " alt="""
+          sRtn = sRtn & CType(Me, seldenix.business.ProjectParamsPage).writeOnContextEvent(listlib.giWGTRCount, "bugr", listlib.goWGRecordSet("gguid").Value.ToString, listlib.goWGRecordSet("state").Value.ToString, k_strModuleID, sActionList) & " alt="""
           sRtn = sRtn & getRes("bugr_res", "ptMsgViewDetail")
           sRtn = sRtn & """>" & listlib.goWGRecordSet(sField).Value.ToString
           sRtn = sRtn & "</a>"
@@ -216,8 +216,8 @@ Public Class bugr_list_wcy
         If listlib.gsWGShowType <> "" Then
           sRtn = listlib.goWGRecordSet(sField).Value.ToString
         Else
-          sRtn = "<font title=""" & SHtmlEnc(listlib.goWGRecordSet(sField).Value.ToString) & """>"
-          sRtn = sRtn & GetBrief(SHtmlEnc(listlib.goWGRecordSet(sField).Value.ToString & ""), 50)
+          sRtn = "<font title=""" & HtmlEncode(listlib.goWGRecordSet(sField).Value.ToString) & """>"
+          sRtn = sRtn & GetBrief(HtmlEncode(listlib.goWGRecordSet(sField).Value.ToString & ""), 50)
           sRtn = sRtn & "</font>"
         End If
       Case "chkrcount"

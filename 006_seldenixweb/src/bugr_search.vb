@@ -23,7 +23,7 @@ Public Class bugr_search
     ''' tform adds the selection column.
     ''' </summary>
     Public tform, ttitle, tvalue As Object
-    Public listlib As New seldenix.common.list
+    Public listlib As New seldenix.common.GridPage
 
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
 
@@ -352,7 +352,7 @@ Public Class bugr_search
                 End If
             Case "bugrcd"
                 If listlib.gsWGShowType <> "" Then
-                    rtnHtml = SHtmlEnc(listlib.goWGRecordSet(aField(0)).Value.ToString)
+                    rtnHtml = HtmlEncode(listlib.goWGRecordSet(aField(0)).Value.ToString)
                 Else
                     Dim myActionList As String
                     myActionList = wkslib.WKSGetActionList(getLastPCd(), "", listlib.goWGRecordSet("gguid").Value.ToString, listlib.goWGRecordSet("state").Value.ToString, listlib.goWGRecordSet("pausestate").Value.ToString, listlib.goWGRecordSet("pauseuguid").Value.ToString, listlib.goWGRecordSet("lockuguid").Value.ToString, False)
@@ -360,7 +360,7 @@ Public Class bugr_search
                     ' context-menu handlers.
                     rtnHtml = "<a href=""javascript:showdetailbugr(" & listlib.giWGTRCount & ", '" & listlib.goWGRecordSet("gguid").Value.ToString & "');"""
                     rtnHtml = rtnHtml & writeOnContextEvent(listlib.giWGTRCount, "bugr", listlib.goWGRecordSet("gguid").Value.ToString, listlib.goWGRecordSet("state").Value.ToString, tmpState, myActionList) & " alt=""" & ptMsgViewDetail & """>"
-                    rtnHtml = rtnHtml & SHtmlEnc(listlib.goWGRecordSet(aField(0)).Value.ToString) & "</a>"
+                    rtnHtml = rtnHtml & HtmlEncode(listlib.goWGRecordSet(aField(0)).Value.ToString) & "</a>"
                     ' attachfiles0 above zero marks a report with attachments and adds the clip
                     ' icon.
                     If listlib.goWGRecordSet("attachfiles0").Value > 0 Then
@@ -373,11 +373,11 @@ Public Class bugr_search
                 End If
             Case "bugroutline"
                 If listlib.gsWGShowType <> "" Then
-                    rtnHtml = SHtmlEnc(listlib.goWGRecordSet(aField(0)).Value.ToString)
+                    rtnHtml = HtmlEncode(listlib.goWGRecordSet(aField(0)).Value.ToString)
                 Else
                     ' The full encoded outline goes in the tooltip; the visible text is shortened
                     ' by GetBrief with 50.
-                    rtnHtml = "<font title=""" & SHtmlEnc(listlib.goWGRecordSet(aField(0)).Value.ToString) & """>" & GetBrief(SHtmlEnc(listlib.goWGRecordSet(aField(0)).Value.ToString & ""), 50) & "</font>"
+                    rtnHtml = "<font title=""" & HtmlEncode(listlib.goWGRecordSet(aField(0)).Value.ToString) & """>" & GetBrief(HtmlEncode(listlib.goWGRecordSet(aField(0)).Value.ToString & ""), 50) & "</font>"
                 End If
             Case "chkrcount"
                 rtnHtml = "<a href=""javascript:showdetailbugr2(" & listlib.giWGTRCount & ",'" & listlib.goWGRecordSet("gguid").value.ToString & "');"" "
@@ -434,7 +434,7 @@ Public Class bugr_search
                         rtnHtml = rtnHtml & " checked"
                     End If
                     rtnHtml = rtnHtml & " >"
-                    rtnHtml = rtnHtml & "<LABEL for=" & formAction & "_" & infoIndex & ">" & SHtmlEnc(sysInfo(1)) & "</LABEL>" & vbCrLf & "&nbsp;&nbsp;"
+                    rtnHtml = rtnHtml & "<LABEL for=" & formAction & "_" & infoIndex & ">" & HtmlEncode(sysInfo(1)) & "</LABEL>" & vbCrLf & "&nbsp;&nbsp;"
                 End If
             End If
         Next

@@ -111,11 +111,11 @@ Public Class bugr_test
 
             If Not sLockUguid = "" Then
                 sLockFlag = "&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;[" & _
-                            CType(Me, seldenix.business.pprm).ptPPRM_NOEDITMGS1() & _
+                            CType(Me, seldenix.business.ProjectParamsPage).ptPPRM_NOEDITMGS1() & _
                             "<font color=red>" & _
                             getUserValue(sLockUguid, "uname") & _
                             "&lt;" & sLockTime & _
-                   "&gt;</font>" & CType(Me, seldenix.business.pprm).ptPPRM_NOEDITMSG2() & "]"
+                   "&gt;</font>" & CType(Me, seldenix.business.ProjectParamsPage).ptPPRM_NOEDITMSG2() & "]"
             End If
         Else
             sNoRecordMsg = getRes("pub_res", "gsMSG_ComNoRecord")
@@ -153,7 +153,7 @@ Public Class bugr_test_back
     Public bDeleteFlag
     Public sNoRecordMsg
 
-    Public tasklib As New seldenix.business.task
+    Public tasklib As New seldenix.business.TaskPage
     Public uploadlib As New seldenix.common.upload
 
 

@@ -26,7 +26,7 @@ Public Class bugr_workflow
     Protected outIsControl, outMax_Worktime, outWarning_FinishDate, outError_FinishDate, outWarning_Pduration, _
         outError_Pduration
 
-    Public tasklib As New seldenix.business.task
+    Public tasklib As New seldenix.business.TaskPage
 
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
 
@@ -159,7 +159,7 @@ Public Class bugr_workflow
         End If
 
         '取得Bug基本信息
-        strSql = "select bugrcd,bugroutline,uguid,btime,checkuguid,checkresult,checktime,state,vguid,resolvedesc,bugrdesc,mguid from bugr where bugr.gguid=" & utils.SWSQLEnc("" & sBugrGuid)
+        strSql = "select bugrcd,bugroutline,uguid,btime,checkuguid,checkresult,checktime,state,vguid,resolvedesc,bugrdesc,mguid from bugr where bugr.gguid=" & utils.SqlEncodeUnicode("" & sBugrGuid)
         If db.OpenDbRst("", strSql, objRst, False) <> 0 Then
             Response.Write(utils.getRes("pub_res", "gsDataBaseError"))
             Response.End()
@@ -229,11 +229,11 @@ Public Class bugr_workflow
         If strTp = "BUGRR" Then
             '查看所有工作包需求
             sURL = "bugr_debug.aspx"
-            strQuery = "select c.gguid as wiid, c.tguid as tiid, c.mainguid, c.state, prm_task.gguidp as tiidp, prm_task.gguid as tguid, prm_task.name, prm_task.testuguid,prm_task.checkuguid, prm_task.state as tstate, br.uguid, br.btime as finishdate,prm_task.pfinishdate, br.lockuguid,br.locktime,br.pausestate,br.pauseuguid,br.pausetime,br.changeoutline from ((prm_works c left join prm_task on c.tguid = prm_task.gguid) inner JOIN bugr_resulta as br on c.gguid = br.wguid)where c.mainguid = " & utils.SWSQLEnc("" & sBugrGuid) & " and c.tasktp=" & utils.SWSQLEnc(strTp) & " order by prm_task.pfinishdate"
+            strQuery = "select c.gguid as wiid, c.tguid as tiid, c.mainguid, c.state, prm_task.gguidp as tiidp, prm_task.gguid as tguid, prm_task.name, prm_task.testuguid,prm_task.checkuguid, prm_task.state as tstate, br.uguid, br.btime as finishdate,prm_task.pfinishdate, br.lockuguid,br.locktime,br.pausestate,br.pauseuguid,br.pausetime,br.changeoutline from ((prm_works c left join prm_task on c.tguid = prm_task.gguid) inner JOIN bugr_resulta as br on c.gguid = br.wguid)where c.mainguid = " & utils.SqlEncodeUnicode("" & sBugrGuid) & " and c.tasktp=" & utils.SqlEncodeUnicode(strTp) & " order by prm_task.pfinishdate"
         ElseIf strTp = "BUGRT" Then
             '查看所有BUG测试
             sURL = "bugr_test.aspx"
-            strQuery = "select c.gguid as wiid, c.tguid as tiid, c.mainguid, c.state, prm_task.gguidp as tiidp, prm_task.gguid as tguid, prm_task.name, prm_task.testuguid,prm_task.checkuguid, prm_task.state as tstate, br.uguid, br.btime as finishdate,prm_task.pfinishdate, br.lockuguid,br.locktime,br.pausestate,br.pauseuguid,br.pausetime,br.testresult ,br.isok as isok from ((prm_works c left join prm_task on c.tguid = prm_task.gguid) inner JOIN bugr_resultb as br on c.gguid = br.wguid)where c.mainguid = " & utils.SWSQLEnc("" & sBugrGuid) & " and c.tasktp=" & utils.SWSQLEnc(strTp) & " order by prm_task.pfinishdate"
+            strQuery = "select c.gguid as wiid, c.tguid as tiid, c.mainguid, c.state, prm_task.gguidp as tiidp, prm_task.gguid as tguid, prm_task.name, prm_task.testuguid,prm_task.checkuguid, prm_task.state as tstate, br.uguid, br.btime as finishdate,prm_task.pfinishdate, br.lockuguid,br.locktime,br.pausestate,br.pauseuguid,br.pausetime,br.testresult ,br.isok as isok from ((prm_works c left join prm_task on c.tguid = prm_task.gguid) inner JOIN bugr_resultb as br on c.gguid = br.wguid)where c.mainguid = " & utils.SqlEncodeUnicode("" & sBugrGuid) & " and c.tasktp=" & utils.SqlEncodeUnicode(strTp) & " order by prm_task.pfinishdate"
         End If
 
 
@@ -252,9 +252,9 @@ Public Class bugr_workflow
                 strNum = 0
                 '?待处理，未执行完成，再测试统一放在执行中
                 If strTp = "BUGRR" Then
-                    strNum = db.getSQLCount2("", "select count(*) from bugr_resulta where wguid=" & utils.SWSQLEnc(rst("wiid").Value.ToString))
+                    strNum = db.getSQLCount2("", "select count(*) from bugr_resulta where wguid=" & utils.SqlEncodeUnicode(rst("wiid").Value.ToString))
                 ElseIf strTp = "BUGRT" Then
-                    strNum = db.getSQLCount2("", "select count(*) from bugr_resultb where wguid=" & utils.SWSQLEnc(rst("wiid").Value.ToString))
+                    strNum = db.getSQLCount2("", "select count(*) from bugr_resultb where wguid=" & utils.SqlEncodeUnicode(rst("wiid").Value.ToString))
                 End If
 
                 GetTestList = GetTestList & "<tr height=""20"">" & vbCrLf
@@ -274,7 +274,7 @@ Public Class bugr_workflow
                 If Not utils.getPerm(gPguid, "task_tbrow") Then
 
                     '0304add,如果没有任务管理权限，则不可查看所有任务信息
-                    GetTestList = GetTestList & "[" & utils.getCollInfo("pTASKSTATE", rst("tstate").Value.ToString & "", "") & "]" & utils.SHtmlEnc(rst("name").Value.ToString)
+                    GetTestList = GetTestList & "[" & utils.getCollInfo("pTASKSTATE", rst("tstate").Value.ToString & "", "") & "]" & utils.HtmlEncode(rst("name").Value.ToString)
 
                 Else
 
@@ -282,7 +282,7 @@ Public Class bugr_workflow
 
                     GetTestList = GetTestList & "[" & utils.getCollInfo("pTASKSTATE", rst("tstate").Value.ToString & "", "") & "]"
 
-                    GetTestList = GetTestList & utils.GetBrief(utils.SHtmlEnc(rst("name").Value.ToString), 50) & "</a>" & vbCrLf
+                    GetTestList = GetTestList & utils.GetBrief(utils.HtmlEncode(rst("name").Value.ToString), 50) & "</a>" & vbCrLf
 
                     If sGuidListString <> "" Then
                         sGuidListString = sGuidListString & ","
@@ -296,7 +296,7 @@ Public Class bugr_workflow
 
                 GetTestList = GetTestList & "</td>" & vbCrLf
                 sList = utils.getRes("bug_res", "MSGBUG") & msgBugCd
-                sList = utils.SHtmlEnc(Replace(Replace(sList, "\", "\\"), "'", "\'"))
+                sList = utils.HtmlEncode(Replace(Replace(sList, "\", "\\"), "'", "\'"))
                 strtitle = Server.UrlEncode("pprm/bugr_detail_frame.aspx?lastpcd=" & gPguid & "&bguid=" & sBugrGuid)
                 GetTestList = GetTestList & "<td align=center><a href='#' onclick=""javascript:SendMsg('" & rst("testuguid").Value.ToString & "','" & sList & "','" & strtitle & "');"">" & utils.getUserValue(sTaskUser, "uname") & "</a></td>" & vbCrLf
                 GetTestList = GetTestList & "<td align=center><a href='#' onclick=""javascript:SendMsg('" & rst("checkuguid").Value.ToString & "','" & sList & "','" & strtitle & "');"">" & utils.getUserValue(sCheckUser, "uname") & "</a></td>" & vbCrLf
@@ -305,10 +305,10 @@ Public Class bugr_workflow
 
                 '变更单显示
                 If strTp = "BUGRR" Then
-                    GetTestList = GetTestList & "<td title='" & utils.SHtmlEnc(rst("changeoutline").Value.ToString) & "'>" & utils.GetBrief(utils.SHtmlEnc(rst("changeoutline").Value.ToString), 20) & "&nbsp;" & "</td>" & vbCrLf
+                    GetTestList = GetTestList & "<td title='" & utils.HtmlEncode(rst("changeoutline").Value.ToString) & "'>" & utils.GetBrief(utils.HtmlEncode(rst("changeoutline").Value.ToString), 20) & "&nbsp;" & "</td>" & vbCrLf
 
                 ElseIf strTp = "BUGRT" Then
-                    GetTestList = GetTestList & "<td title='" & utils.SHtmlEnc(rst("testresult").Value.ToString) & "'>" & utils.GetBrief(utils.SHtmlEnc(rst("testresult").Value.ToString), 20) & "&nbsp;" & "</td>" & vbCrLf
+                    GetTestList = GetTestList & "<td title='" & utils.HtmlEncode(rst("testresult").Value.ToString) & "'>" & utils.GetBrief(utils.HtmlEncode(rst("testresult").Value.ToString), 20) & "&nbsp;" & "</td>" & vbCrLf
                 Else
                     GetTestList = GetTestList & "<td>&nbsp;</td>" & vbCrLf
                 End If

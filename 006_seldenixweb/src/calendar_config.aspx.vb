@@ -108,7 +108,7 @@ Public Class calendar_config
 			if itemPur(4) = "" then
 				GetRowHtml = GetRowHtml & "&nbsp;" & vbcrlf
 			else
-				GetRowHtml = GetRowHtml & utils.SHtmlEnc(itemPur(4)) & vbcrlf
+				GetRowHtml = GetRowHtml & utils.HtmlEncode(itemPur(4)) & vbcrlf
 			end if
 			GetRowHtml = GetRowHtml & "	</TD>" & vbcrlf
 

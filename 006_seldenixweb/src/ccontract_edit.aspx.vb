@@ -27,7 +27,7 @@ Public Class ccontract_edit
     Protected sLockFlag, bDeleteFlag
     Protected sMsg, sNoRecordMsg
     Protected oForm As New upload         'form提交处理类
-    Protected oEdit As New edit      '表单数据保存处理类
+    Protected oEdit As New EditPage      '表单数据保存处理类
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         WriteAspHeader()
         LoginCheck()

@@ -16,7 +16,7 @@ Public Class ccontract_list
 
     Protected msCGuid, sKeyWord, sPguid, strSQL, strWhere, strOrderBy
     Protected mlngTotalRds, objRst, sGuidListString, sGuidListString2
-    Protected oList As New seldenix.common.list
+    Protected oList As New seldenix.common.GridPage
 
 #Region " Web 窗体设计器生成的代码 "
 

@@ -27,7 +27,7 @@ Public Class cevent_edit : Inherits System.Web.UI.Page
     Protected sCustMemberGuid
 
     Protected oForm As New seldenix.common.upload
-    Protected oEdit As New seldenix.common.edit
+    Protected oEdit As New seldenix.common.EditPage
 
 #Region " Web 窗体设计器生成的代码 "
 

@@ -17,7 +17,7 @@ Public Class cevent_list
     Protected objRst 'object    'Recordset对象
     Protected sGuidListString 'string
     Protected sGuidListString2 'string
-    Protected oList As New common.list
+    Protected oList As New common.GridPage
 
     'This call is required by the Web Form Designer.
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()

@@ -5,7 +5,7 @@ Imports seldenix.common
 ''' Frame page that holds the record guid list used for previous and next navigation.
 ''' </summary>
 Public Class chkr_detail_frame
-    Inherits seldenix.business.chkr
+    Inherits seldenix.business.CheckFormSetup
 
     Public sCguid
     Public defM

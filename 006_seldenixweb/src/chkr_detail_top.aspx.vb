@@ -6,7 +6,7 @@ Imports seldenix.common
 ''' the close link.
 ''' </summary>
 Public Class chkr_detail_top
-    Inherits seldenix.business.chkr
+    Inherits seldenix.business.CheckFormSetup
 
     Public defM, defUrl
     Public strSql, objRst
@@ -85,7 +85,7 @@ Public Class chkr_detail_top
         arrTempMenu(4) = New Object() {"4", utils.getRes("ptest_res", "ptDiscuss"), "../lib/comment_detail.aspx?" & utils.getLastPCdUrl() & "&" & "objTp=CHKR" & "&"}
         defUrl = arrTempMenu(defM)(2)
 
-        strSql = "select chkrcd,vguid,state,assignto from chkr where gguid=" & utils.SSQLEnc(sChkrGuid)
+        strSql = "select chkrcd,vguid,state,assignto from chkr where gguid=" & utils.SqlEncode(sChkrGuid)
         ' A nonzero result means the query failed, so the page stops here.
         If db.OpenDbRst("", strSql, objRst, True) <> 0 Then
             Response.Write(utils.getRes("pub_res", "gsDataBaseError"))
@@ -109,10 +109,10 @@ Public Class chkr_detail_top
 
         '获取相关BUG数
 
-        bugrCount = db.getSQLCount2("", "select count(*) from bugr where chkrguid=" & utils.SSQLEnc(sChkrGuid) & "")
+        bugrCount = db.getSQLCount2("", "select count(*) from bugr where chkrguid=" & utils.SqlEncode(sChkrGuid) & "")
 
         '获取相关评论数
-        commentCount = db.getSQLCount2("", "select count(*) from prm_comments where objguid=" & utils.SSQLEnc(sChkrGuid) & "")
+        commentCount = db.getSQLCount2("", "select count(*) from prm_comments where objguid=" & utils.SqlEncode(sChkrGuid) & "")
         ' This uses the same tests as DspMenu's yellow tabs, so both must change together. For
         ' example, m=2 with 3 linked bugs gives "true".
         If (defM = "2" And bugrCount > 0) Or (defM = "4" And commentCount > 0) Then

@@ -3,12 +3,12 @@ Imports seldenix.business
 Imports seldenix.common
 
 Public Class chkr_edit
-    Inherits seldenix.business.chkr
+    Inherits seldenix.business.CheckFormSetup
     Public sActionType, sAction, sAddUguid
     Public sStateChanged, sLockFlag, sLockUguid, sLockTime, sPauseState, sPauseUguid, sPauseTime, gPguid, gUguid, sChkrGuid, sState, newTaskGuid As Object
     Public sTiidp, sNodeType, sTaskname, sTaskphase, sTasktp, sUguid_ms, sUguid_wk, sUguid_cn, sCalType, sDur As Object
     Public sTrace, sTaskMemo, sVguid, sDtbegin_act, sDtend_act, strSql, objRst, sNoRecordMsg As Object
-    Public tasklib As New task()
+    Public tasklib As New TaskPage()
     Public sFrom As Object
     Public mguid As Object
     Protected outIsControl, outMax_Worktime, outWarning_FinishDate, outError_FinishDate, outWarning_Pduration, outError_Pduration As Object

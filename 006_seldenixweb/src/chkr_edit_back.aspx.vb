@@ -13,7 +13,7 @@ Imports seldenix.business
 Imports seldenix.common
 
 Public Class chkr_edit_back
-    Inherits business.chkr
+    Inherits business.CheckFormSetup
 #Region " Web Form Designer Generated Code "
 
     'This call is required by the Web Form Designer.
@@ -30,7 +30,7 @@ Public Class chkr_edit_back
 #End Region
     '=========================================================================================
     Public uploadlib As New upload
-    Public tasklib As New business.task
+    Public tasklib As New business.TaskPage
     '=========================================================================================
     '表单对象定义
     '-----------------------------------------------------------------------------------------
@@ -86,7 +86,7 @@ Public Class chkr_edit_back
 
         '发现並捕捉示警資訊:
         sState = editlib.WEGetControlValue("state", 12)
-        sNewState = wkslib.WKSGetState("chkr", sChkrGuid)
+        sNewState = WorkflowLibrary.WKSGetState("chkr", sChkrGuid)
         If (InStr(sActionType, "CHANGESTATE") = 0) And Not (sState = sNewState) Then sStateChanged = utils.SFormat1(utils.getRes("pub_res", "gs_State_Changed"), utils.getCollInfo("pCHKRSTATE", sNewState, ""))
 
         If sStateChanged <> "" Then
@@ -98,7 +98,7 @@ Public Class chkr_edit_back
             Select Case sActionType
                 Case ""
                     '请示基本信息
-                    wkslib.WKSChangeState("chkr", gPguid, sChkrGuid, sState, sActionType, sAction, sIfContinue, "", "")
+                    WorkflowLibrary.WKSChangeState("chkr", gPguid, sChkrGuid, sState, sActionType, sAction, sIfContinue, "", "")
 
                 Case "SUBMIT"
                     sChkrGuid = utils.GetGGUID()
@@ -111,7 +111,7 @@ Public Class chkr_edit_back
                     db.ExecuteSQL("", strSql)
 
                     utils.WriteLog2("CHKR", ptLOG_CADD(), 3, sChkrGuid)
-                    wkslib.WKSChangeState("chkr", gPguid, sChkrGuid, sState, sActionType, sAction, sIfContinue, editlib.WEGetControlValue("chkroutline", 12), "")
+                    WorkflowLibrary.WKSChangeState("chkr", gPguid, sChkrGuid, sState, sActionType, sAction, sIfContinue, editlib.WEGetControlValue("chkroutline", 12), "")
                 Case "MODIFY"
                     '保存上传的附件
                     uploadlib.saveAllFile("CHKR", sChkrGuid)
@@ -120,7 +120,7 @@ Public Class chkr_edit_back
                     db.ExecuteSQL("", strSql)
                     Select Case sAction
                         Case "C_N_Y"
-                            wkslib.WKSChangeState("chkr", gPguid, sChkrGuid, sState, sActionType, sAction, sIfContinue, editlib.WEGetControlValue("checkresult", 12), "")
+                            WorkflowLibrary.WKSChangeState("chkr", gPguid, sChkrGuid, sState, sActionType, sAction, sIfContinue, editlib.WEGetControlValue("checkresult", 12), "")
                             utils.WriteLog2("CHKR", ptLOG_C3(), 3, sChkrGuid)
                             If sIfContinue = "Y" And (uploadlib.getForm("addnewtask") & "" = "Y" Or uploadlib.getForm("sel_task") <> "") Then
                                 If uploadlib.getForm("addnewtask") & "" = "Y" Then
@@ -165,32 +165,32 @@ Public Class chkr_edit_back
                                     newTaskGuid = uploadlib.getForm("sel_task") & ""
                                 End If
 
-                                sWorkGuid = wkslib.WKSAssignWork("CHKR", newTaskGuid, sChkrGuid)
-                                wkslib.WKSChangeReportState("chkr", "chkr_result", gPguid, sChkrGuid, sWorkGuid, "P", "REPORT_SUBMIT", ("W__P"), sIfContinue, "", "")
+                                sWorkGuid = WorkflowLibrary.WKSAssignWork("CHKR", newTaskGuid, sChkrGuid)
+                                WorkflowLibrary.WKSChangeReportState("chkr", "chkr_result", gPguid, sChkrGuid, sWorkGuid, "P", "REPORT_SUBMIT", ("W__P"), sIfContinue, "", "")
                             End If
                         Case "C_N_W", "C_N_Z"
-                            wkslib.WKSChangeState("chkr", gPguid, sChkrGuid, sState, sActionType, sAction, sIfContinue, editlib.WEGetControlValue("checkresult", 12), "")
+                            WorkflowLibrary.WKSChangeState("chkr", gPguid, sChkrGuid, sState, sActionType, sAction, sIfContinue, editlib.WEGetControlValue("checkresult", 12), "")
                         Case Else
-                            wkslib.WKSChangeState("chkr", gPguid, sChkrGuid, sState, sActionType, sAction, sIfContinue, "", "")
+                            WorkflowLibrary.WKSChangeState("chkr", gPguid, sChkrGuid, sState, sActionType, sAction, sIfContinue, "", "")
                     End Select
                     Select Case sAction
                         Case "C_N_W"
                             utils.WriteLog2("CHKR", ptLOG_C2(), 3, sChkrGuid)
                     End Select
                 Case "CHANGESTATE"
-                    wkslib.WKSChangeState("chkr", gPguid, sChkrGuid, sState, sActionType, sAction, sIfContinue, editlib.WEGetControlValue("state", 16), "")
+                    WorkflowLibrary.WKSChangeState("chkr", gPguid, sChkrGuid, sState, sActionType, sAction, sIfContinue, editlib.WEGetControlValue("state", 16), "")
                 Case "EDITP"
                     '保存上传的附件
                     uploadlib.saveAllFile("CHKR", sChkrGuid)
                     strSql = "update chkr set " & editlib.WEBuildUpdateSQL() & " where gguid='" & Replace(sChkrGuid & "", "'", "''") & "'"
                     db.ExecuteSQL("", strSql)
-                    wkslib.WKSChangeState("chkr", gPguid, sChkrGuid, sState, sActionType, sAction, sIfContinue, "", "")
+                    WorkflowLibrary.WKSChangeState("chkr", gPguid, sChkrGuid, sState, sActionType, sAction, sIfContinue, "", "")
                 Case "DELETE"
                     ChkrDel(sChkrGuid)
-                    wkslib.WKSChangeState("chkr", gPguid, sChkrGuid, sState, sActionType, sAction, sIfContinue, "", "")
+                    WorkflowLibrary.WKSChangeState("chkr", gPguid, sChkrGuid, sState, sActionType, sAction, sIfContinue, "", "")
                     utils.WriteLog2("CHKR", ptLOG_CDEL(), 3, sChkrGuid)
                 Case "UNLOCK"
-                    wkslib.WKSChangeState("chkr", gPguid, sChkrGuid, sState, sActionType, sAction, sIfContinue, "", "")
+                    WorkflowLibrary.WKSChangeState("chkr", gPguid, sChkrGuid, sState, sActionType, sAction, sIfContinue, "", "")
             End Select
 
         End If

@@ -25,7 +25,7 @@ Public Class chkr_link_bugr
     '增加一个相关bugr表单的参数
     Public sGuidListString
     '***************************************************************************
-    Public listlib As New seldenix.common.list
+    Public listlib As New seldenix.common.GridPage
     '***************************************************************************
 #Region " Web Form Designer Generated Code "
 
@@ -263,10 +263,10 @@ Public Class chkr_link_bugr
             If listlib.gsWGShowType <> "" Then
                 txt = listlib.goWGRecordSet(aField).Value.ToString
             Else
-                txt = "<font title=""" & seldenix.common.utils.SHtmlEnc(listlib.goWGRecordSet(aField).Value.ToString) & """>"
+                txt = "<font title=""" & seldenix.common.utils.HtmlEncode(listlib.goWGRecordSet(aField).Value.ToString) & """>"
                 ' The outline is cut to 50 characters by GetBrief, and the full encoded text stays
                 ' in the title attribute.
-                txt = txt & seldenix.common.utils.GetBrief(seldenix.common.utils.SHtmlEnc(listlib.goWGRecordSet(aField).Value.ToString & ""), 50) & "</font>"
+                txt = txt & seldenix.common.utils.GetBrief(seldenix.common.utils.HtmlEncode(listlib.goWGRecordSet(aField).Value.ToString & ""), 50) & "</font>"
             End If
             sReturnValue = sReturnValue & txt
 

@@ -9,7 +9,7 @@ Imports System.Web.UI.HtmlControls
 Imports seldenix.common
 
 Public Class chkr_list
-    Inherits seldenix.business.chkr
+    Inherits seldenix.business.CheckFormSetup
 
 
     Public msPGuid
@@ -27,7 +27,7 @@ Public Class chkr_list
     Public objRst
     Public sGuidListString
 
-    Public listlib As New seldenix.common.list
+    Public listlib As New seldenix.common.GridPage
 
 #Region " Web Form Designer Generated Code "
 
@@ -232,16 +232,16 @@ Public Class chkr_list
 
             Case "chkrcd"
                 If listlib.gsWGShowType <> "" Then
-                    getTdFieldValue = SHtmlEnc(listlib.goWGRecordSet(sFld).Value.ToString())
+                    getTdFieldValue = HtmlEncode(listlib.goWGRecordSet(sFld).Value.ToString())
                 Else
                     Dim str1 As String
-                    str1 = wkslib.WKSGetActionList(getLastPCd(), "", listlib.goWGRecordSet("gguid").Value.ToString(), listlib.goWGRecordSet("state").Value.ToString(), listlib.goWGRecordSet("pausestate").Value.ToString(), listlib.goWGRecordSet("pauseuguid").Value.ToString(), listlib.goWGRecordSet("lockuguid").Value.ToString(), False)
+                    str1 = WorkflowLibrary.WKSGetActionList(getLastPCd(), "", listlib.goWGRecordSet("gguid").Value.ToString(), listlib.goWGRecordSet("state").Value.ToString(), listlib.goWGRecordSet("pausestate").Value.ToString(), listlib.goWGRecordSet("pauseuguid").Value.ToString(), listlib.goWGRecordSet("lockuguid").Value.ToString(), False)
                     ' The code links to the record detail and carries the context-menu actions
                     ' built above for this row.
                     getTdFieldValue = "<a href=""javascript:showdetailchkr(" & listlib.giWGTRCount & ", '" & _
                         listlib.goWGRecordSet("gguid").Value.ToString() & "');"" " & _
                         writeOnContextEvent(listlib.giWGTRCount, "chkr", listlib.goWGRecordSet("gguid").Value.ToString(), listlib.goWGRecordSet("state").Value.ToString(), lngTRCount, str1) & _
-                        " alt=""" & ptMsgViewDetail() & """>" & SHtmlEnc(listlib.goWGRecordSet(sFld).Value.ToString()) & "</a>"
+                        " alt=""" & ptMsgViewDetail() & """>" & HtmlEncode(listlib.goWGRecordSet(sFld).Value.ToString()) & "</a>"
 
                     ' A clip icon marks records whose attachfiles0 value is above zero.
                     If listlib.goWGRecordSet("attachfiles0").Value > 0 Then
@@ -257,11 +257,11 @@ Public Class chkr_list
 
             Case "chkroutline"
                 If listlib.gsWGShowType <> "" Then
-                    getTdFieldValue = SHtmlEnc(listlib.goWGRecordSet(sFld).Value.ToString())
+                    getTdFieldValue = HtmlEncode(listlib.goWGRecordSet(sFld).Value.ToString())
                 Else
                     ' The full outline goes in the tooltip and the cell shows at most 50
                     ' characters. The text is encoded before it is shortened.
-                    getTdFieldValue = "<font " & "title=""" & SHtmlEnc(listlib.goWGRecordSet(sFld).Value.ToString()) & """>" & GetBrief(SHtmlEnc(listlib.goWGRecordSet(sFld).Value.ToString() & ""), 50) & "</font>"
+                    getTdFieldValue = "<font " & "title=""" & HtmlEncode(listlib.goWGRecordSet(sFld).Value.ToString()) & """>" & GetBrief(HtmlEncode(listlib.goWGRecordSet(sFld).Value.ToString() & ""), 50) & "</font>"
                 End If
             Case "weight"
                 getTdFieldValue = listlib.goWGRecordSet(sFld).value.ToString

@@ -6,13 +6,13 @@ Imports System.Web.UI.WebControls
 Imports seldenix.common
 
 Public Class chkr_list_ny
-    Inherits seldenix.business.chkr
+    Inherits seldenix.business.CheckFormSetup
     Public msPGuid, msUGuid, msPName
     Public sKeyWord, sVGuid, sSearchVGuid, sMGuid, sUGuid
     Public strSQL, strWhere, strOrderBy
     Public mlngTotalRds, objRst, sGuidListString
-    Public listlib As New seldenix.common.list
-    Public tasklib As New seldenix.business.task
+    Public listlib As New seldenix.common.GridPage
+    Public tasklib As New seldenix.business.TaskPage
     Public uploadlib As New seldenix.common.upload
     Public sNodeType, sTaskname, sInitTaskname, sUguid_ms, sUguid_cn, sDur, sCalType, sTrace, sTaskMemo
     Public sActionType, sAction, sState, sIfContinue, sTiidp, sTaskphase, sUguid_wk
@@ -144,14 +144,14 @@ Public Class chkr_list_ny
                     If sState = "N" Then
                         strSQL = "update chkr set checkresult='" & Replace(sChkRslt, "'", "''") & "',checkuguid='" & Replace(sUguid_ms & "", "'", "''") & "',checktime=" & SDateTimeEnc(Date.Now) & " where gguid='" & Replace(sCguid, "'", "''") & "'"
                         Call ExecuteSQL("", strSQL)
-                        Call wkslib.WKSChangeState("CHKR", msPGuid, sCguid, sState, sActionType, sAction, sIfContinue, sChkRslt, "")
+                        Call WorkflowLibrary.WKSChangeState("CHKR", msPGuid, sCguid, sState, sActionType, sAction, sIfContinue, sChkRslt, "")
 
                         Call WriteLog2("CHKR", ptLOG_C3(), 3, sCguid)
                     End If
                     '更改工作状态
                     If sState = "N" Or sState = "Y" Or sState = "T" Or sState = "V" Then
-                        sWorkGuid = wkslib.WKSAssignWork("CHKR", newTaskGuid, sCguid)
-                        Call wkslib.WKSChangeReportState("CHKR", "chkr_result", msPGuid, sCguid, sWorkGuid, "P", "REPORT_SUBMIT", "W__P", sIfContinue, "", "")
+                        sWorkGuid = WorkflowLibrary.WKSAssignWork("CHKR", newTaskGuid, sCguid)
+                        Call WorkflowLibrary.WKSChangeReportState("CHKR", "chkr_result", msPGuid, sCguid, sWorkGuid, "P", "REPORT_SUBMIT", "W__P", sIfContinue, "", "")
                     End If
                 End If
             Next
@@ -220,8 +220,8 @@ Public Class chkr_list_ny
 
         listlib.WGAddColumn("chkroutline", "callb", "chkr.chkroutline", ptCHKR_FUN_DESC, "30%", "left", "")
 
-        listlib.WGAddColumn("pvname", "", "sys_pver.pvname", CType(Me, seldenix.business.pprm).ptVER_VALID(), "10%", "center", "noWrap")
-        listlib.WGAddColumn("pmname", "", "sys_pmodule.pmname", CType(Me, seldenix.business.pprm).ptMD_NAME(), "10%", "center", "noWrap")
+        listlib.WGAddColumn("pvname", "", "sys_pver.pvname", CType(Me, seldenix.business.ProjectParamsPage).ptVER_VALID(), "10%", "center", "noWrap")
+        listlib.WGAddColumn("pmname", "", "sys_pmodule.pmname", CType(Me, seldenix.business.ProjectParamsPage).ptMD_NAME(), "10%", "center", "noWrap")
 
         '需求优先级:--- 需求严重度:---
         listlib.WGAddColumn("priority", "info:PRIORITY", "chkr.priority", getRes("ptest_res", "ptALL_PRIORITY"), "10%", "center", "noWrap")
@@ -241,13 +241,13 @@ Public Class chkr_list_ny
 
         If listlib.gsWGShowType <> "" Then
 
-            listlib.WGAddColumn2("projphase", "info:PROJPHASE", "chkr.projphase", CType(Me, seldenix.business.pprm).ptC_ProjPhase(), "5%", "center", "noWrap", "N")
+            listlib.WGAddColumn2("projphase", "info:PROJPHASE", "chkr.projphase", CType(Me, seldenix.business.ProjectParamsPage).ptC_ProjPhase(), "5%", "center", "noWrap", "N")
             listlib.WGAddColumn2("testenv", "", "chkr.testenv", ptCHKR_ENVI, "5%", "center", "noWrap", "N")
             listlib.WGAddColumn2("chkrtestdesc", "decode", "chkr.chkrtestdesc", ptCHKR_OPERATION, "5%", "center", "noWrap", "N")
             listlib.WGAddColumn2("chkrexpectation", "", "chkr.chkrexpectation", ptCHKR_RESULT, "5%", "center", "noWrap", "N")
             listlib.WGAddColumn2("reqrguid", "reqr", "chkr.reqrguid", getRes("chkr_res", "ptCHKR_DEMID"), "5%", "center", "noWrap", "N")
             listlib.WGAddColumn2("bugrguid", "bugr", "chkr.bugrguid", getRes("chkr_res", "ptCHKR_BUGID"), "5%", "center", "noWrap", "N")
-            listlib.WGAddColumn2("vguidchange", "pver", "chkr.vguidchange", CType(Me, seldenix.business.pprm).ptCHANGEVER(), "5%", "center", "noWrap", "N")
+            listlib.WGAddColumn2("vguidchange", "pver", "chkr.vguidchange", CType(Me, seldenix.business.ProjectParamsPage).ptCHANGEVER(), "5%", "center", "noWrap", "N")
             listlib.WGAddColumn2("testtp", "info:prm_testtype", "chkr.testtp", getRes("chkr_res", "ptCHKR_TYPE"), "5%", "center", "noWrap", "N")
             '确认结果 
             listlib.WGAddColumn2("checkresult", "", "chkr.checkresult", getRes("ptest_res", "pt_MEMO_CONF"), "5%", "center", "noWrap", "N")
@@ -293,10 +293,10 @@ Public Class chkr_list_ny
                 If listlib.gsWGShowType <> "" Then
                     temp2 = listlib.goWGRecordSet(temp).Value.ToString()
                 Else
-                    sCheckUguid = wkslib.WKSGetActionList(getLastPCd(), "", listlib.goWGRecordSet("gguid").Value.ToString(), listlib.goWGRecordSet("state").Value.ToString(), listlib.goWGRecordSet("pausestate").Value.ToString(), listlib.goWGRecordSet("pauseuguid").Value.ToString(), listlib.goWGRecordSet("lockuguid").Value.ToString(), False)
+                    sCheckUguid = WorkflowLibrary.WKSGetActionList(getLastPCd(), "", listlib.goWGRecordSet("gguid").Value.ToString(), listlib.goWGRecordSet("state").Value.ToString(), listlib.goWGRecordSet("pausestate").Value.ToString(), listlib.goWGRecordSet("pauseuguid").Value.ToString(), listlib.goWGRecordSet("lockuguid").Value.ToString(), False)
                     temp2 = "<a href=""javascript:showdetailchkr(" & listlib.giWGTRCount & ", '" & listlib.goWGRecordSet("gguid").Value.ToString() & "');"""
-                    temp2 = temp2 & CType(Me, seldenix.business.pprm).writeOnContextEvent(listlib.giWGTRCount, "chkr", listlib.goWGRecordSet("gguid").Value.ToString(), listlib.goWGRecordSet("state").Value.ToString(), Width, sCheckUguid) & " alt=""" & ptMsgViewDetail & """>"
-                    temp2 = temp2 & SHtmlEnc(listlib.goWGRecordSet(temp).Value.ToString()) & "</a>"
+                    temp2 = temp2 & CType(Me, seldenix.business.ProjectParamsPage).writeOnContextEvent(listlib.giWGTRCount, "chkr", listlib.goWGRecordSet("gguid").Value.ToString(), listlib.goWGRecordSet("state").Value.ToString(), Width, sCheckUguid) & " alt=""" & ptMsgViewDetail & """>"
+                    temp2 = temp2 & HtmlEncode(listlib.goWGRecordSet(temp).Value.ToString()) & "</a>"
 
                     If listlib.goWGRecordSet("attachfiles0").Value > 0 Then temp2 = temp2 & "<img src=../images/clip.gif>"
                     If sGuidListString <> "" Then
@@ -309,8 +309,8 @@ Public Class chkr_list_ny
                 If listlib.gsWGShowType <> "" Then
                     temp2 = listlib.goWGRecordSet(temp).Value.ToString()
                 Else
-                    temp2 = "<font title=""" & SHtmlEnc(listlib.goWGRecordSet(temp).Value.ToString()) & """>"
-                    temp2 = temp2 & GetBrief(SHtmlEnc(listlib.goWGRecordSet(temp).Value.ToString() & ""), 50) & "</font>"
+                    temp2 = "<font title=""" & HtmlEncode(listlib.goWGRecordSet(temp).Value.ToString()) & """>"
+                    temp2 = temp2 & GetBrief(HtmlEncode(listlib.goWGRecordSet(temp).Value.ToString() & ""), 50) & "</font>"
                 End If
             Case "gguid"
                 If listlib.gsWGShowType.ToString() & "" = "" Then

@@ -11,7 +11,7 @@ Imports System.Web.UI.HtmlControls
 Imports seldenix.common
 
 Public Class chkr_list_test_n
-    Inherits seldenix.business.chkr
+    Inherits seldenix.business.CheckFormSetup
 
 #Region "p"
     Public msPGuid, msUGuid, msPName, sKeyWord, sVGuid, sTiid, sMGuid, scnuguid
@@ -20,7 +20,7 @@ Public Class chkr_list_test_n
 #End Region
 
 #Region "k"
-    Public listlib As New seldenix.common.list
+    Public listlib As New seldenix.common.GridPage
 #End Region
 
 #Region "h"
@@ -85,7 +85,7 @@ Public Class chkr_list_test_n
 
                     WriteLog2("CHKR", ptLOG_C6(), 3, arrIds(0))
                     If sState = "N" Then
-                        wkslib.WKSChangeReportState("chkr", "chkr_result", msPGuid, arrIds(2), arrIds(0), "N", "REPORT_MODIFY", "W_N_Y", "Y", sCheckResult, "")
+                        WorkflowLibrary.WKSChangeReportState("chkr", "chkr_result", msPGuid, arrIds(2), arrIds(0), "N", "REPORT_MODIFY", "W_N_Y", "Y", sCheckResult, "")
                     End If
                 End If
             Next
@@ -248,7 +248,7 @@ Public Class chkr_list_test_n
                 If listLib.gsWGShowType <> "" Then
                     rtn = listLib.goWGRecordSet(sField).Value.ToString()
                 Else
-                    strActionList = wkslib.WKSGetActionList(getLastPCd(), "", listLib.goWGRecordSet("gguid").Value.ToString(), _
+                    strActionList = WorkflowLibrary.WKSGetActionList(getLastPCd(), "", listLib.goWGRecordSet("gguid").Value.ToString(), _
                                                                 listLib.goWGRecordSet("state").Value.ToString(), _
                                                                 listLib.goWGRecordSet("pausestate").Value.ToString(), _
                                                                 listLib.goWGRecordSet("pauseuguid").Value.ToString(), _
@@ -269,8 +269,8 @@ Public Class chkr_list_test_n
                 If listLib.gsWGShowType <> "" Then
                     rtn = listLib.goWGRecordSet(sField).Value.ToString()
                 Else
-                    rtn = "<font title=""" & seldenix.common.utils.SHtmlEnc(listLib.goWGRecordSet(sField).Value.ToString()) & """>" & _
-                        seldenix.common.utils.GetBrief(seldenix.common.utils.SHtmlEnc(listLib.goWGRecordSet(sField).Value.ToString() & ""), 50) & _
+                    rtn = "<font title=""" & seldenix.common.utils.HtmlEncode(listLib.goWGRecordSet(sField).Value.ToString()) & """>" & _
+                        seldenix.common.utils.GetBrief(seldenix.common.utils.HtmlEncode(listLib.goWGRecordSet(sField).Value.ToString() & ""), 50) & _
                         "</font>"
                 End If
             Case "gguid"

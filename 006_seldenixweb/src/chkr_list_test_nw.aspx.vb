@@ -1,6 +1,6 @@
 Imports seldenix.common
 
-Public Class chkr_list_test_nw : Inherits seldenix.business.chkr   ' 改变Inherits类型时，请同时修改aspx文件Inherits属性
+Public Class chkr_list_test_nw : Inherits seldenix.business.CheckFormSetup   ' 改变Inherits类型时，请同时修改aspx文件Inherits属性
 
 
    Public msPGuid
@@ -11,7 +11,7 @@ Public Class chkr_list_test_nw : Inherits seldenix.business.chkr   ' 改变Inher
    Public strSQL, strWhere, strOrderBy
    Public mlngTotalRds
    Public objRst, sGuidListString, sPlanGuidListString
-   Public listlib As New seldenix.common.list
+   Public listlib As New seldenix.common.GridPage
    Public sIfBatch, strIsok, sIsOk, sSel, sGuids, sTestResult As String
    Public arrIsok, arrSel, arrIds As System.Array
    Public iLoop As Integer
@@ -77,19 +77,19 @@ Public Class chkr_list_test_nw : Inherits seldenix.business.chkr   ' 改变Inher
 
                Select Case Me.sState
                   Case "P"
-                     Call Me.wkslib.WKSChangeReportState("chkr", "chkr_result", Me.msPGuid, arrIds(2), arrIds(0), "P", "REPORT_SUBMIT", "W_P_N", "Y", sTestResult, "")
+                     Call Me.WorkflowLibrary.WKSChangeReportState("chkr", "chkr_result", Me.msPGuid, arrIds(2), arrIds(0), "P", "REPORT_SUBMIT", "W_P_N", "Y", sTestResult, "")
                      Me.strSQL = "update chkr_result set testresult='" & Replace(sTestResult, "'", "''") & "',isok='" & sIsOk & "',uguid='" & msUGuid & "',btime=" & utils.SDateTimeEnc(Now()) & _
                                  " where gguid='" & Replace(arrIds(3), "'", "''") & "'"
                      Call seldenix.common.db.ExecuteSQL("", Me.strSQL)
 
                   Case "N"
-                     Call Me.wkslib.WKSChangeReportState("chkr", "chkr_result", Me.msPGuid, arrIds(2), arrIds(0), "N", "REPORT_MODIFY", "W_N_N", "Y", sTestResult, "")
+                     Call Me.WorkflowLibrary.WKSChangeReportState("chkr", "chkr_result", Me.msPGuid, arrIds(2), arrIds(0), "N", "REPORT_MODIFY", "W_N_N", "Y", sTestResult, "")
                      Me.strSQL = "update chkr_result set testresult='" & Replace(sTestResult, "'", "''") & "',isok='" & sIsOk & "',uguid='" & msUGuid & "',mtime=" & utils.SDateTimeEnc(Now()) & _
                                  " where gguid='" & Replace(arrIds(3), "'", "''") & "'"
                      Call seldenix.common.db.ExecuteSQL("", Me.strSQL)
 
                   Case "W"
-                     Call Me.wkslib.WKSChangeReportState("chkr", "chkr_result", Me.msPGuid, arrIds(2), arrIds(0), "W", "REPORT_MODIFY", "W_W_N", "Y", sTestResult, "")
+                     Call Me.WorkflowLibrary.WKSChangeReportState("chkr", "chkr_result", Me.msPGuid, arrIds(2), arrIds(0), "W", "REPORT_MODIFY", "W_W_N", "Y", sTestResult, "")
                      Me.strSQL = "update chkr_result set testresult='" & Replace(sTestResult, "'", "''") & "',isok='" & sIsOk & "',uguid='" & msUGuid & "',mtime=" & utils.SDateTimeEnc(Now()) & _
                                  " where gguid='" & Replace(arrIds(3), "'", "''") & "'"
                      Call seldenix.common.db.ExecuteSQL("", Me.strSQL)
@@ -249,7 +249,7 @@ Public Class chkr_list_test_nw : Inherits seldenix.business.chkr   ' 改变Inher
             If listlib.gsWGShowType & "" <> "" Then
                sTdHtml = listlib.goWGRecordSet(sField).Value.ToString()
             Else
-               stAttatch = wkslib.WKSGetActionList(utils.getLastPCd(), "", listlib.goWGRecordSet("gguid").Value.ToString(), listlib.goWGRecordSet("state").Value.ToString(), listlib.goWGRecordSet("pausestate").Value.ToString(), listlib.goWGRecordSet("pauseuguid").Value.ToString(), listlib.goWGRecordSet("lockuguid").Value.ToString, False) '功能按钮
+               stAttatch = WorkflowLibrary.WKSGetActionList(utils.getLastPCd(), "", listlib.goWGRecordSet("gguid").Value.ToString(), listlib.goWGRecordSet("state").Value.ToString(), listlib.goWGRecordSet("pausestate").Value.ToString(), listlib.goWGRecordSet("pauseuguid").Value.ToString(), listlib.goWGRecordSet("lockuguid").Value.ToString, False) '功能按钮
                sTdHtml = sTdHtml & "<a href=""javascript:showdetailchkr(" & listlib.giWGTRCount & ", '" & CStr(listlib.goWGRecordSet("gguid").Value.ToString) & "');"""
                sTdHtml = sTdHtml & writeOnContextEvent(listlib.giWGTRCount, "chkr", CStr(listlib.goWGRecordSet("gguid").value.ToString), CStr(listlib.goWGRecordSet("state").value.ToString), c_stWINDOW_SIZE, stAttatch) & " alt=""" & ptMsgViewDetail & """"
                sTdHtml = sTdHtml & ">" & listlib.goWGRecordSet(sField).Value.ToString() & "</a>"
@@ -267,8 +267,8 @@ Public Class chkr_list_test_nw : Inherits seldenix.business.chkr   ' 改变Inher
             If listlib.gsWGShowType & "" <> "" Then
                sTdHtml = sTdHtml & listlib.goWGRecordSet(sField).Value.ToString()
             Else
-               sTdHtml = sTdHtml & "<font title=""" & utils.SHtmlEnc(listlib.goWGRecordSet(sField).Value.ToString()) & """>"
-               sTdHtml = sTdHtml & utils.GetBrief(utils.SHtmlEnc(listlib.goWGRecordSet(sField).Value.ToString() & ""), 50)
+               sTdHtml = sTdHtml & "<font title=""" & utils.HtmlEncode(listlib.goWGRecordSet(sField).Value.ToString()) & """>"
+               sTdHtml = sTdHtml & utils.GetBrief(utils.HtmlEncode(listlib.goWGRecordSet(sField).Value.ToString() & ""), 50)
                sTdHtml = sTdHtml & "</font>"
             End If
          Case "chkIsOk"

@@ -4,7 +4,7 @@ Imports seldenix.common
 
 
 Public Class chkr_workflow
-    Inherits business.chkr
+    Inherits business.CheckFormSetup
 
 #Region " Web 窗体设计器生成的代码 "
 
@@ -33,7 +33,7 @@ Public Class chkr_workflow
     Public sWorkGuid, mguid
     Public sTasktp, sTiidp, sNodeType, sVguid, sTaskname, sTaskphase, sUguid_ms, sUguid_wk, sUguid_cn, sCalType, sDur, sTrace, sTaskMemo, sFlag, sDtbegin, sDtend, sDtbegin_act, sDtend_act, newTaskGuid
 
-    Public tasklib As New seldenix.business.task
+    Public tasklib As New seldenix.business.TaskPage
 
     Public sFrom
     Protected sChkrID As String
@@ -122,8 +122,8 @@ Public Class chkr_workflow
                     newTaskGuid = Request.Form("sel_task") & ""
                 End If
 
-                sWorkGuid = wkslib.WKSAssignWork("CHKR", newTaskGuid, sChkrGuid)
-                wkslib.WKSChangeReportState("chkr", "chkr_result", gPguid, sChkrGuid, sWorkGuid, "P", "REPORT_SUBMIT", "W__P", "Y", "", "")
+                sWorkGuid = WorkflowLibrary.WKSAssignWork("CHKR", newTaskGuid, sChkrGuid)
+                WorkflowLibrary.WKSChangeReportState("chkr", "chkr_result", gPguid, sChkrGuid, sWorkGuid, "P", "REPORT_SUBMIT", "W__P", "Y", "", "")
 
                 utils.WriteLog2("CHKR", ptLOG_C3, 3, sChkrGuid)
             End If
@@ -185,7 +185,7 @@ Public Class chkr_workflow
         Dim strSql
         Dim sMsg, sURL As String
         strSql = "select c.gguid,c.tguid as tiid,c.mainguid as chkrguid,c.state, prm_task.gguidp as gguidp, prm_task.name, prm_task.gguid as tguid,  prm_task.state as tstate,prm_task.testuguid,prm_task.checkuguid,chkr_result.btime as finishdate, chkr_result.lockuguid,chkr_result.locktime,chkr_result.pausestate,chkr_result.testresult, prm_task.pfinishdate,chkr_result.pauseuguid,chkr_result.pausetime,chkr_result.isok " & _
-                " from ((prm_works c left join prm_task on c.tguid = prm_task.gguid)  inner join chkr_result on chkr_result.wguid = c.gguid)  where c.mainguid = '" & Replace(sChkrGuid & "", "'", "''") & "' and c.tasktp=" & utils.SWSQLEnc("CHKR") & ""
+                " from ((prm_works c left join prm_task on c.tguid = prm_task.gguid)  inner join chkr_result on chkr_result.wguid = c.gguid)  where c.mainguid = '" & Replace(sChkrGuid & "", "'", "''") & "' and c.tasktp=" & utils.SqlEncodeUnicode("CHKR") & ""
 
         If db.OpenDbRst("", strSql, objTmpRst, False) <> 0 Then
             Response.Write(utils.getRes("pub_res", "gsDataBaseError"))
@@ -227,7 +227,7 @@ Public Class chkr_workflow
                 sTmpContent = sTmpContent & "<td align=center><a href='#' onclick=""javascript:SendMsg('" & objTmpRst("checkuguid").Value.ToString & "','" & sMsg & "','" & sURL & "');"">" & utils.getUserValue(objTmpRst("checkuguid").Value.ToString, "uname") & "</a></td>" & vbCrLf
 
                 sTmpContent = sTmpContent & "<td align=center>" & utils.FmtTime2(objTmpRst("pfinishdate").Value.ToString) & "</td>" & vbCrLf
-                sTmpContent = sTmpContent & "<td title='" & utils.SHtmlEnc(objTmpRst("testresult").Value.ToString) & "'>" & utils.GetBrief(utils.SHtmlEnc(objTmpRst("testresult").Value.ToString), 20) & "&nbsp;"
+                sTmpContent = sTmpContent & "<td title='" & utils.HtmlEncode(objTmpRst("testresult").Value.ToString) & "'>" & utils.GetBrief(utils.HtmlEncode(objTmpRst("testresult").Value.ToString), 20) & "&nbsp;"
                 sTmpContent = sTmpContent & "</td>" & vbCrLf
                 sTmpContent = sTmpContent & "<td align=center>"
                 If objTmpRst("state").Value.ToString = "Y" Then

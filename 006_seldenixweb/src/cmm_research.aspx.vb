@@ -203,7 +203,7 @@ Public Class cmm_research
 
         ' An existing row for this user decides between update and insert, so resubmitting
         ' overwrites the earlier answers instead of adding a row.
-        sSQL = "select count(*) from _cmm_research where uguid=" & SSQLEnc(sUguid)
+        sSQL = "select count(*) from _cmm_research where uguid=" & SqlEncode(sUguid)
         Dim o As Object = ""
         If getSQLCount2(o, sSQL) > 0 Then
             sSQL = "update _cmm_research set "
@@ -213,92 +213,92 @@ Public Class cmm_research
             GetOptionValue("opt1", Controls)
             ' The stored answer is the checked button's ID, such as "opt3_2", not just the choice
             ' number.
-            sSQL = sSQL & " opt1=" & SSQLEnc(sName)
+            sSQL = sSQL & " opt1=" & SqlEncode(sName)
 
             GetOptionValue("opt2", Controls)
-            sSQL = sSQL & ", opt2=" & SSQLEnc(sName)
+            sSQL = sSQL & ", opt2=" & SqlEncode(sName)
 
             GetOptionValue("opt3", Controls)
-            sSQL = sSQL & ", opt3=" & SSQLEnc(sName)
+            sSQL = sSQL & ", opt3=" & SqlEncode(sName)
 
             GetOptionValue("opt4", Controls)
-            sSQL = sSQL & ", opt4=" & SSQLEnc(sName)
+            sSQL = sSQL & ", opt4=" & SqlEncode(sName)
 
             GetOptionValue("opt5", Controls)
-            sSQL = sSQL & ", opt5=" & SSQLEnc(sName)
+            sSQL = sSQL & ", opt5=" & SqlEncode(sName)
 
             GetOptionValue("opt6", Controls)
-            sSQL = sSQL & ", opt6=" & SSQLEnc(sName)
+            sSQL = sSQL & ", opt6=" & SqlEncode(sName)
 
             GetOptionValue("opt7", Controls)
-            sSQL = sSQL & ", opt7=" & SSQLEnc(sName)
+            sSQL = sSQL & ", opt7=" & SqlEncode(sName)
 
             GetOptionValue("opt8", Controls)
-            sSQL = sSQL & ", opt8=" & SSQLEnc(sName)
+            sSQL = sSQL & ", opt8=" & SqlEncode(sName)
 
             GetOptionValue("opt9", Controls)
-            sSQL = sSQL & ", opt9=" & SSQLEnc(sName)
+            sSQL = sSQL & ", opt9=" & SqlEncode(sName)
 
             GetOptionValue("opt10", Controls)
-            sSQL = sSQL & ", opt10=" & SSQLEnc(sName)
+            sSQL = sSQL & ", opt10=" & SqlEncode(sName)
 
             GetOptionValue("opt11", Controls)
-            sSQL = sSQL & ", opt11=" & SSQLEnc(sName)
+            sSQL = sSQL & ", opt11=" & SqlEncode(sName)
 
             GetOptionValue("opt12", Controls)
-            sSQL = sSQL & ", opt12=" & SSQLEnc(sName)
+            sSQL = sSQL & ", opt12=" & SqlEncode(sName)
 
             GetOptionValue("opt13", Controls)
-            sSQL = sSQL & ", opt13=" & SSQLEnc(sName)
+            sSQL = sSQL & ", opt13=" & SqlEncode(sName)
 
-            ' Free-text fields go through SWSQLEnc, while option IDs and keys go through SSQLEnc.
-            sSQL = sSQL & ", manyi=" & SWSQLEnc(manyi.Text)
-            sSQL = sSQL & ", bumanyi=" & SWSQLEnc(bumanyi.Text)
-            sSQL = sSQL & ", other=" & SWSQLEnc(other.Text)
-            sSQL = sSQL & ", total=" & SWSQLEnc(total.Text)
+            ' Free-text fields go through SqlEncodeUnicode, while option IDs and keys go through SqlEncode.
+            sSQL = sSQL & ", manyi=" & SqlEncodeUnicode(manyi.Text)
+            sSQL = sSQL & ", bumanyi=" & SqlEncodeUnicode(bumanyi.Text)
+            sSQL = sSQL & ", other=" & SqlEncodeUnicode(other.Text)
+            sSQL = sSQL & ", total=" & SqlEncodeUnicode(total.Text)
             ' Both branches set isok to 'Y' along with the answers.
-            sSQL = sSQL & ",isok='Y' where uguid=" & SSQLEnc(sUguid)
+            sSQL = sSQL & ",isok='Y' where uguid=" & SqlEncode(sUguid)
 
         Else
             sSQL = "insert into _cmm_research(gguid,uguid,opt1,opt2,opt3,opt4,opt5,opt6,opt7,opt8,opt9,opt10,opt11,opt12,opt13,manyi,bumanyi,other,total,isok)"
             ' A new gguid is generated only on insert. The update branch keeps the row's existing
             ' gguid.
-            sSQL = sSQL & "values(" & SSQLEnc(GetGGUID)
-            sSQL = sSQL & "," & SSQLEnc(sUguid)
+            sSQL = sSQL & "values(" & SqlEncode(GetGGUID)
+            sSQL = sSQL & "," & SqlEncode(sUguid)
 
             ' The values must follow the column order in the insert list above: gguid, uguid, opt1
             ' to opt13, then the four text fields.
             GetOptionValue("opt1", Controls)
-            sSQL = sSQL & "," & SSQLEnc(sName)
+            sSQL = sSQL & "," & SqlEncode(sName)
             GetOptionValue("opt2", Controls)
-            sSQL = sSQL & "," & SSQLEnc(sName)
+            sSQL = sSQL & "," & SqlEncode(sName)
             GetOptionValue("opt3", Controls)
-            sSQL = sSQL & "," & SSQLEnc(sName)
+            sSQL = sSQL & "," & SqlEncode(sName)
             GetOptionValue("opt4", Controls)
-            sSQL = sSQL & "," & SSQLEnc(sName)
+            sSQL = sSQL & "," & SqlEncode(sName)
             GetOptionValue("opt5", Controls)
-            sSQL = sSQL & "," & SSQLEnc(sName)
+            sSQL = sSQL & "," & SqlEncode(sName)
             GetOptionValue("opt6", Controls)
-            sSQL = sSQL & "," & SSQLEnc(sName)
+            sSQL = sSQL & "," & SqlEncode(sName)
             GetOptionValue("opt7", Controls)
-            sSQL = sSQL & "," & SSQLEnc(sName)
+            sSQL = sSQL & "," & SqlEncode(sName)
             GetOptionValue("opt8", Controls)
-            sSQL = sSQL & "," & SSQLEnc(sName)
+            sSQL = sSQL & "," & SqlEncode(sName)
             GetOptionValue("opt9", Controls)
-            sSQL = sSQL & "," & SSQLEnc(sName)
+            sSQL = sSQL & "," & SqlEncode(sName)
             GetOptionValue("opt10", Controls)
-            sSQL = sSQL & "," & SSQLEnc(sName)
+            sSQL = sSQL & "," & SqlEncode(sName)
             GetOptionValue("opt11", Controls)
-            sSQL = sSQL & "," & SSQLEnc(sName)
+            sSQL = sSQL & "," & SqlEncode(sName)
             GetOptionValue("opt12", Controls)
-            sSQL = sSQL & "," & SSQLEnc(sName)
+            sSQL = sSQL & "," & SqlEncode(sName)
             GetOptionValue("opt13", Controls)
-            sSQL = sSQL & "," & SSQLEnc(sName)
+            sSQL = sSQL & "," & SqlEncode(sName)
 
-            sSQL = sSQL & "," & SWSQLEnc(manyi.Text)
-            sSQL = sSQL & "," & SWSQLEnc(bumanyi.Text)
-            sSQL = sSQL & "," & SWSQLEnc(other.Text)
-            sSQL = sSQL & "," & SWSQLEnc(total.Text)
+            sSQL = sSQL & "," & SqlEncodeUnicode(manyi.Text)
+            sSQL = sSQL & "," & SqlEncodeUnicode(bumanyi.Text)
+            sSQL = sSQL & "," & SqlEncodeUnicode(other.Text)
+            sSQL = sSQL & "," & SqlEncodeUnicode(total.Text)
             sSQL = sSQL & ",'Y')"
         End If
         o = ""

@@ -15,7 +15,7 @@ Public Class comment_add
     Protected gUguid, gPguid, gPname, sAction
     Protected strUname, strSql, objRst, objGuid, objTp, sGguid, sObjTp, sObjGuid, sTitle, sComments, addtime
     Protected objUpload As New upload
-    Protected wkslib As New wks
+    Protected wkslib As New WorkflowPage
     Protected AttCount As Integer
 
 #Region " Web 窗体设计器生成的代码 "
@@ -47,7 +47,7 @@ Public Class comment_add
         If sAction = "del" Then
             objUpload.delAllFile("COMMENT", sGguid)
             '删除上传的附件和图片
-            strSql = "delete from prm_comments where gguid = " & utils.SSQLEnc(sGguid)
+            strSql = "delete from prm_comments where gguid = " & utils.SqlEncode(sGguid)
             db.ExecuteSQL("", strSql)
             objUpload.delAllFile("COMMENT", sGguid)
             Response.Redirect("comment_detail.aspx?" & utils.getLastPCdUrl & "&objguid=" & objGuid & "&objtp=" & objTp)
@@ -65,7 +65,7 @@ Public Class comment_add
             sGguid = utils.GetGGUID()
 
             strSql = "insert into prm_comments (gguid,objtp,objsubtp,objguid,objsubguid,title,comments,uguid,btime)" & vbTab
-            strSql = strSql & "values ('" & sGguid & "'," & utils.SWSQLEnc(objTp) & "," & utils.SWSQLEnc("") & "," & utils.SSQLEnc(objGuid) & ",''," & utils.SWSQLEnc(sTitle) & "," & utils.SWSQLEnc(sComments) & ",'" & gUguid & "'," & utils.SDateTimeEnc(utils.GetNowTime()) & ")"
+            strSql = strSql & "values ('" & sGguid & "'," & utils.SqlEncodeUnicode(objTp) & "," & utils.SqlEncodeUnicode("") & "," & utils.SqlEncode(objGuid) & ",''," & utils.SqlEncodeUnicode(sTitle) & "," & utils.SqlEncodeUnicode(sComments) & ",'" & gUguid & "'," & utils.SDateTimeEnc(utils.GetNowTime()) & ")"
             db.ExecuteSQL("", strSql)
 
             '保存文件到文件服务器',必须在执行SQL语句后执行
@@ -91,7 +91,7 @@ Public Class comment_add
                         If Not IsDBNull(tmpRef) And tmpRef(1) = "Y" Then tmpStr = tmpStr & tmpRef(0) & ","
                     Next
                 ElseIf Mid(tmpUser, 1, 1) = "[" Then
-                    strSql = "SELECT gguid FROM sys_user WHERE isvalid ='Y' AND department=" & utils.SSQLEnc(Replace(Replace(tmpUser, "[", ""), "]", ""))
+                    strSql = "SELECT gguid FROM sys_user WHERE isvalid ='Y' AND department=" & utils.SqlEncode(Replace(Replace(tmpUser, "[", ""), "]", ""))
                     If db.OpenDbRst("", strSql, objRst, False) <> 0 Then
                         Response.Write(utils.getRes("pub_res", "gsDataBaseError"))
                         Response.End()
@@ -122,7 +122,7 @@ Public Class comment_add
             objUpload.doRequest()
             sTitle = objUpload.getForm("txt_title") & ""
             sComments = objUpload.getForm("ta_Desc") & ""
-            strSql = "update prm_comments set title=" & utils.SWSQLEnc(sTitle) & ",comments = " & utils.SWSQLEnc(sComments) & ",mtime =" & utils.SDateTimeEnc(utils.GetNowTime()) & " where gguid=" & utils.SSQLEnc(sGguid)
+            strSql = "update prm_comments set title=" & utils.SqlEncodeUnicode(sTitle) & ",comments = " & utils.SqlEncodeUnicode(sComments) & ",mtime =" & utils.SDateTimeEnc(utils.GetNowTime()) & " where gguid=" & utils.SqlEncode(sGguid)
             db.ExecuteSQL("", strSql)
             objUpload.saveAllFile("COMMENT", sGguid)
             Response.Redirect("comment_detail.aspx?" & utils.getLastPCdUrl & "&objguid=" & objGuid & "&objtp=" & objTp)
@@ -130,7 +130,7 @@ Public Class comment_add
 
 
         If sGguid <> "" Then
-            strSql = "select * from prm_comments where gguid=" & utils.SSQLEnc(sGguid)
+            strSql = "select * from prm_comments where gguid=" & utils.SqlEncode(sGguid)
             If db.OpenDbRst("", strSql, objRst, True) <> 0 Then
                 Response.Write(utils.getRes("pub_res", "gsDataBaseError"))
                 Response.End()
@@ -156,13 +156,13 @@ Public Class comment_add
         Dim ofrmhtml, farrMemList, tmpRef
         ofrmhtml = vbCrLf
         If (ocaption <> "") Then
-            ofrmhtml = ofrmhtml & "<OPTION value=''>" & utils.SHtmlEnc(ocaption) & "</OPTION>" & vbCrLf
+            ofrmhtml = ofrmhtml & "<OPTION value=''>" & utils.HtmlEncode(ocaption) & "</OPTION>" & vbCrLf
         End If
 
         farrMemList = utils.getProjList()
         For Each tmpRef In farrMemList
             If Not bonlyvalid Or (bonlyvalid And UCase(tmpRef(6) & "") = "Y") Then
-                ofrmhtml = ofrmhtml & "<OPTION value='<" & utils.SHtmlEnc(tmpRef(0)) & ">'>" & utils.SHtmlEnc("<" & tmpRef(2) & ">") & "</OPTION>" & vbCrLf
+                ofrmhtml = ofrmhtml & "<OPTION value='<" & utils.HtmlEncode(tmpRef(0)) & ">'>" & utils.HtmlEncode("<" & tmpRef(2) & ">") & "</OPTION>" & vbCrLf
             End If
         Next
         getProjListHtmlOptions2 = ofrmhtml
@@ -173,20 +173,20 @@ Public Class comment_add
         Dim ofrmhtml, farrMemList, tmpRef
         ofrmhtml = vbCrLf
         If (ocaption <> "") Then
-            ofrmhtml = ofrmhtml & "<OPTION value=''>" & utils.SHtmlEnc(ocaption) & "</OPTION>" & vbCrLf
+            ofrmhtml = ofrmhtml & "<OPTION value=''>" & utils.HtmlEncode(ocaption) & "</OPTION>" & vbCrLf
         End If
         ofrmhtml = ofrmhtml & "<OPTION value=''> -------- </OPTION>" & vbCrLf
 
         farrMemList = utils.getCollList("user_department", "")
         For Each tmpRef In farrMemList
-            ofrmhtml = ofrmhtml & "<OPTION value='[" & utils.SHtmlEnc(tmpRef(0)) & "]'>" & utils.SHtmlEnc("[" & tmpRef(1) & "]") & "</OPTION>" & vbCrLf
+            ofrmhtml = ofrmhtml & "<OPTION value='[" & utils.HtmlEncode(tmpRef(0)) & "]'>" & utils.HtmlEncode("[" & tmpRef(1) & "]") & "</OPTION>" & vbCrLf
         Next
         getDepartmentListHtmlOptions = ofrmhtml
     End Function
 
     Function InitAdd()
         strSql = "select top 1 comments,uguid,btime from prm_comments  "
-        strSql = strSql & " where objTp=" & utils.SSQLEnc(objTp) & " and objguid=" & utils.SSQLEnc(objGuid)
+        strSql = strSql & " where objTp=" & utils.SqlEncode(objTp) & " and objguid=" & utils.SqlEncode(objGuid)
         strSql = strSql & " order by btime desc"
 
         If db.OpenDbRst("", strSql, objRst, False) <> 0 Then

@@ -19,7 +19,7 @@ Public Class comment_detail
 	Protected mlngTotalRds
 	Protected strOrderBy '本页面用于排序用
 	Protected gPguid
-	Protected objList as new seldenix.common.list
+	Protected objList as new seldenix.common.GridPage
 
 #Region " Web 窗体设计器生成的代码 "
 

@@ -251,12 +251,12 @@ Public Class commlib
                     If InStr("," & oValue & ",", "," & node(2) & ",") > 0 Then
                         ListItem.Value = node(2)
                         ListItem.Selected = True
-                        ListItem.Text = seldenix.common.utils.PModLeftSpace(node(0)) & seldenix.common.utils.SHtmlEnc(node(4))
+                        ListItem.Text = seldenix.common.utils.PModLeftSpace(node(0)) & seldenix.common.utils.HtmlEncode(node(4))
                         ddlInput.Items.Add(ListItem)
                         ListItem = New System.Web.UI.WebControls.ListItem
                     Else
                         ListItem.Value = node(2)
-                        ListItem.Text = seldenix.common.utils.PModLeftSpace(node(0)) & seldenix.common.utils.SHtmlEnc(node(4))
+                        ListItem.Text = seldenix.common.utils.PModLeftSpace(node(0)) & seldenix.common.utils.HtmlEncode(node(4))
                         ddlInput.Items.Add(ListItem)
                         ListItem = New System.Web.UI.WebControls.ListItem
                     End If
@@ -395,7 +395,7 @@ Public Class commlib
                             sValueList = sValueList & seldenix.common.utils.IIf((Trim(CType(ctl, System.Web.UI.WebControls.TextBox).Text).ToString() = ""), "null", seldenix.common.utils.SDateTimeEnc(Trim(CType(ctl, System.Web.UI.WebControls.TextBox).Text)).ToString()) & ","
                         Case "H"
                         Case Else
-                            sValueList = sValueList & seldenix.common.utils.SWSQLEnc(Trim(CType(ctl, System.Web.UI.WebControls.TextBox).Text)).ToString() & ","
+                            sValueList = sValueList & seldenix.common.utils.SqlEncodeUnicode(Trim(CType(ctl, System.Web.UI.WebControls.TextBox).Text)).ToString() & ","
                     End Select
                 End If
             End If
@@ -425,7 +425,7 @@ Public Class commlib
                         sUpdateSQL = sUpdateSQL & ctl.ID & " = " & seldenix.common.utils.IIf((Trim(CType(ctl, System.Web.UI.WebControls.TextBox).Text).ToString() = ""), "null", seldenix.common.utils.SDateTimeEnc(Trim(CType(ctl, System.Web.UI.WebControls.TextBox).Text)).ToString()) & ","
                     Case "H"
                     Case Else
-                        sUpdateSQL = sUpdateSQL & ctl.ID & " = " & seldenix.common.utils.SWSQLEnc(Trim(CType(ctl, System.Web.UI.WebControls.TextBox).Text)).ToString() & ","
+                        sUpdateSQL = sUpdateSQL & ctl.ID & " = " & seldenix.common.utils.SqlEncodeUnicode(Trim(CType(ctl, System.Web.UI.WebControls.TextBox).Text)).ToString() & ","
                 End Select
             End If
             genUpdateSQL(ctl.Controls, sUpdateSQL)

@@ -51,7 +51,7 @@ Public Class cust_detail_top
         ' and this lookup fails.
         defUrl = arrTempMenu(defM)(2)
 
-        strSql = "select gguid,custname,custcd,crelation,ctraceuser,ctype from cust where gguid=" & seldenix.common.utils.SSQLEnc(msCGuid) & ""
+        strSql = "select gguid,custname,custcd,crelation,ctraceuser,ctype from cust where gguid=" & seldenix.common.utils.SqlEncode(msCGuid) & ""
         Dim db As Object = ""
         ' A nonzero result means the query failed; Response.End stops the page so nothing below
         ' runs without a recordset.
@@ -67,8 +67,8 @@ Public Class cust_detail_top
             sCtraceUser = objRst("ctraceuser").value.ToString
             sCustType = objRst("ctype").value.ToString
         End If
-        eventCount = getSQLCount2("", "select count(*) from cust_event where cguid=" & seldenix.common.utils.SSQLEnc(msCGuid) & "")
-        contractCount = getSQLCount2("", "select count(*) from cust_contract where cguid=" & seldenix.common.utils.SSQLEnc(msCGuid) & "")
+        eventCount = getSQLCount2("", "select count(*) from cust_event where cguid=" & seldenix.common.utils.SqlEncode(msCGuid) & "")
+        contractCount = getSQLCount2("", "select count(*) from cust_contract where cguid=" & seldenix.common.utils.SqlEncode(msCGuid) & "")
         ' defM is a string "1" or "2" when it comes from the query, but the number 0 by default,
         ' so it is compared as text. Only the selected tab counts, and only if it holds records.
         If (defM & "" = "1" And eventCount > 0) Or (defM & "" = "2" And contractCount > 0) Then

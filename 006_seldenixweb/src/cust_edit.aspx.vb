@@ -10,7 +10,7 @@ Public Class cust_edit
     Protected cguid, strSql, objRst, bSubmit, bAutoExtendBugrcd, sLockFlag, bDeleteFlag
     Protected sMsg, msMsg, sNoRecordMsg, sCTraceUserGuid
     Protected sReadForLst, sReadForTxt, sClass
-    Protected oEdit As New seldenix.common.edit
+    Protected oEdit As New seldenix.common.EditPage
 
 #Region " Web Form Designer Generated Code "
     'This call is required by the Web Form Designer.
@@ -107,7 +107,7 @@ Public Class cust_edit
 
         If Not bSubmit Then
             If sAction <> "ADD" Then
-                strSql = "select * from cust where gguid=" & SSQLEnc(cguid)
+                strSql = "select * from cust where gguid=" & SqlEncode(cguid)
                 If OpenDbRst(, strSql, objRst, False) <> 0 Then
                     Response.Write("DataBase Error!")
                     Response.End()
@@ -153,7 +153,7 @@ Public Class cust_edit
         'EDIT
         If sAction = "EDIT" And bSubmit Then
             strSql = "update cust set " & oEdit.WEBuildUpdateSQL() _
-                & " where gguid=" & SSQLEnc(cguid)
+                & " where gguid=" & SqlEncode(cguid)
             ExecuteSQL(, strSql)
             WriteLog2(getRes("sysconfig_res", "LOGTP_CUSTMANAGE"), getRes("pcrm_res", "pcrm_cust_edit"), 2, "")
         End If
@@ -181,29 +181,29 @@ Public Class cust_edit
 
     Public Function DeleteData(cguid)
         Dim strSql
-        strSql = "select count(gguid) from cust_event where cguid=" & SSQLEnc(cguid) & ""
+        strSql = "select count(gguid) from cust_event where cguid=" & SqlEncode(cguid) & ""
         If getSQLCount2(, strSql) > 0 Then
             DeleteData = getRes("pcrm_res", "strCust_DErr_Event")
             Exit Function
         End If
 
-        strSql = "select count(gguid) from cust_contract where cguid=" & SSQLEnc(cguid) & ""
+        strSql = "select count(gguid) from cust_contract where cguid=" & SqlEncode(cguid) & ""
         If getSQLCount2(, strSql) > 0 Then
             DeleteData = getRes("pcrm_res", "strCust_DErr_Contract")
             Exit Function
         End If
 
         'Delete record
-        strSql = "delete from cust where gguid=" & SSQLEnc(cguid) & ""
+        strSql = "delete from cust where gguid=" & SqlEncode(cguid) & ""
         ExecuteSQL(, strSql)
 
         DeleteData = ""
         bDeleteFlag = True
 
-        strSql = "update bugr set custguid = '' where custguid=" & SSQLEnc(cguid) & ""
+        strSql = "update bugr set custguid = '' where custguid=" & SqlEncode(cguid) & ""
         ExecuteSQL(, strSql)
 
-        strSql = "update reqr set custguid = '' where custguid=" & SSQLEnc(cguid) & ""
+        strSql = "update reqr set custguid = '' where custguid=" & SqlEncode(cguid) & ""
         ExecuteSQL(, strSql)
 
         sNoRecordMsg = getRes("pub_res", "gsMSG_ComNoRecord")

@@ -1,7 +1,7 @@
 Imports System.Web.UI
 Public Class cust_link_event
     Inherits System.Web.UI.Page
-    Protected oList As New common.list
+    Protected oList As New common.GridPage
     Protected msCGuid
     Protected sKeyWord
     Protected sEventPhase

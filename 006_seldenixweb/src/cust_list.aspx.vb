@@ -16,7 +16,7 @@ Public Class cust_list
     Protected mlngTotalRds
     Protected objRst
     Protected sGuidListString
-    Protected oList As New seldenix.common.list
+    Protected oList As New seldenix.common.GridPage
 
     Private Sub Page_Init(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Init
         'CODEGEN: This method call is required by the Web Form Designer

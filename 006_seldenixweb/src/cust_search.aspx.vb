@@ -7,7 +7,7 @@ Public Class cust_search
     Inherits System.Web.UI.Page
 
     Protected msCGuid, strSQL, strWhere, strOrderBy, mlngTotalRds, objRst, sGuidListString, tform, ttitle, tvalue
-    Protected oList As New list, oEdit As New edit
+    Protected oList As New GridPage, oEdit As New EditPage
 
 #Region " Web Form Designer Generated Code "
 
@@ -233,7 +233,7 @@ Public Class cust_search
                 if oList.gsWGShowType <> "" then
                     sValue = oList.goWGRecordSet(sFieldName).Value.ToString()
                 else
-                    tFieldData = SHtmlEnc(oList.goWGRecordSet(sFieldName).Value.ToString())
+                    tFieldData = HtmlEncode(oList.goWGRecordSet(sFieldName).Value.ToString())
                     ' An empty code is replaced by a non-breaking space so the cell still holds
                     ' something to click.
                     If tFieldData & "" = "" Then tFieldData = "&nbsp;"
@@ -310,7 +310,7 @@ Public Class cust_search
                         preDelChkBoxs = preDelChkBoxs & " checked"
                     End If
                     preDelChkBoxs = preDelChkBoxs & " >"
-                    preDelChkBoxs = preDelChkBoxs & "<LABEL for=" & formAction & "_" & iFlag & ">" & SHtmlEnc(sSetting(1)) & "</LABEL>" & vbCrLf & "&nbsp;&nbsp;"
+                    preDelChkBoxs = preDelChkBoxs & "<LABEL for=" & formAction & "_" & iFlag & ">" & HtmlEncode(sSetting(1)) & "</LABEL>" & vbCrLf & "&nbsp;&nbsp;"
                 End If
             End If
         Next

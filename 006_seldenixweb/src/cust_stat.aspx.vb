@@ -86,10 +86,10 @@ Public Class cust_stat
 		Dim i,subnums,othernums,sumnums,sqlGetnum
 		Dim perc,percother
 		For Each i In utils.getCollList(SubCateDetail,"")
-			sqlGetnum = "select count(gguid) as sub_nums from cust where " & dbKeyword & " =" & Utils.SWSqlEnc(i(0)) & ""
+			sqlGetnum = "select count(gguid) as sub_nums from cust where " & dbKeyword & " =" & Utils.SqlEncodeUnicode(i(0)) & ""
 			Dim sqlGetOtherNum 
 			sqlGetOtherNum = "select count(gguid) as sub_nums_other from cust where " & dbKeyword & "" & _
-						" not in(select infovalue from sys_infolist where infocode = " & Utils.SWSqlEnc(SubCateDetail) & ") or " & dbKeyword & "=" & Utils.SWSqlEnc("") & _
+						" not in(select infovalue from sys_infolist where infocode = " & Utils.SqlEncodeUnicode(SubCateDetail) & ") or " & dbKeyword & "=" & Utils.SqlEncodeUnicode("") & _
 						" or " & dbKeyword & " is NULL "
 			Dim sqlGetSumnum
 			sqlGetSumnum = "select count(gguid) as sum_nums from cust"

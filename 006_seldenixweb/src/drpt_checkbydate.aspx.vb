@@ -206,13 +206,13 @@ Public Class drpt_checkbydate
                 state = getCollInfo("TCSTATE", objRst("checkstate").Value.ToString(), "")
                 If objRst("checkstate").Value.ToString() = "Y" Then
                     state = "<font title=""" & getRes("pdaily_res", "msCHECK_MAN") & ":" _
-                      & SHtmlEnc(getUserValue(objRst("ucheck").Value.ToString() & "", "uname")) _
+                      & HtmlEncode(getUserValue(objRst("ucheck").Value.ToString() & "", "uname")) _
                       & Chr(13) & Chr(10) & getRes("pdaily_res", "msCHECK_TIME") & ":" _
                       & objRst("datecheck").Value.ToString() & """>" & state & "</font>"
                 Else
                     If objRst("checkstate").Value.ToString() = "X" Then
                         state = "<font color = ""red"" title=""" & getRes("pdaily_res", "msCHECK_MAN") & ":" _
-                        & SHtmlEnc(getUserValue(objRst("ucheck").Value.ToString() & "", "uname")) _
+                        & HtmlEncode(getUserValue(objRst("ucheck").Value.ToString() & "", "uname")) _
                         & Chr(13) & Chr(10) & getRes("pdaily_res", "msCHECK_TIME") & ":" _
                         & objRst("datecheck").Value.ToString() & """>" & state & "</font>"
                     Else
@@ -258,17 +258,17 @@ Public Class drpt_checkbydate
                 fOtherTime = fTotalTime - fTime
                 fOtherOverTime = fTotalOverTime - fOverTime
 
-                disname = SHtmlEnc(objRst("name").Value.ToString()) & ""
+                disname = HtmlEncode(objRst("name").Value.ToString()) & ""
                 If disname = "" Then
                     disname = "&nbsp;"
                 End If
 
-                disuname = SHtmlEnc(objRst("uname").Value.ToString()) & ""
+                disuname = HtmlEncode(objRst("uname").Value.ToString()) & ""
                 If disuname = "" Then
                     disuname = "&nbsp;"
                 End If
 
-                dispname = SHtmlEnc(objRst("pname").Value.ToString()) & ""
+                dispname = HtmlEncode(objRst("pname").Value.ToString()) & ""
                 If dispname = "" Then
                     dispname = "&nbsp;"
                 End If
@@ -298,7 +298,7 @@ Public Class drpt_checkbydate
                 & "	<td " & rowW & " title = """ & fullpath & """ align=left>" & disname & "</td>" & vbCrLf
 
                 GetList = GetList _
-                    & "	<td " & rowW & " align=left>" & SHtmlEnc(objRst("pvname").Value.ToString()) & "&nbsp;</td>" & vbCrLf
+                    & "	<td " & rowW & " align=left>" & HtmlEncode(objRst("pvname").Value.ToString()) & "&nbsp;</td>" & vbCrLf
                 If rowW = "" Then
                     GetList = GetList _
                         & "	<td colSpan = 3>&nbsp;</td>" & vbCrLf

@@ -61,7 +61,7 @@ Public Class drpt_monthcheck_gm
         GetUserNm(uguid, ucode, uname)
 
         'debug 用二级审核改造，20070410
-        strSql = "SELECT COUNT(*) FROM sys_user WHERE seniormember<>''AND  gguid=" & SSQLEnc(uguid)
+        strSql = "SELECT COUNT(*) FROM sys_user WHERE seniormember<>''AND  gguid=" & SqlEncode(uguid)
         result = ""
         If (getSQLCount2(result, strSql) > 0) Then
             bHasHeader = True
@@ -76,7 +76,7 @@ Public Class drpt_monthcheck_gm
             strtime = sYear & "/" & sMonth & "/1"
             getReportDuration(strtime, sdate1, sdate2)
             syearmonth = sYear & Right("00" & sMonth, 2)
-            sWhere = " AND a.yearmonth=" & SWSQLEnc(syearmonth) & ""
+            sWhere = " AND a.yearmonth=" & SqlEncodeUnicode(syearmonth) & ""
 
         ElseIf Trim(Request.QueryString("sear")) = "search" Then
             sYear = Request.QueryString("year")
@@ -84,7 +84,7 @@ Public Class drpt_monthcheck_gm
             strtime = sYear & "/" & sMonth & "/1"
             getReportDuration(strtime, sdate1, sdate2)
             syearmonth = sYear & Right("00" & sMonth, 2)
-            sWhere = " AND a.yearmonth=" & SWSQLEnc(syearmonth) & ""
+            sWhere = " AND a.yearmonth=" & SqlEncodeUnicode(syearmonth) & ""
 
         ElseIf Trim(Request.Form("submi")) = "submit" Then
             sYear = Request.Form("txtYear")
@@ -138,7 +138,7 @@ Public Class drpt_monthcheck_gm
             result = sYear & " /" & sMonth & "/1"
             getReportDuration(result, sdate1, sdate2)
             syearmonth = sYear & Right("00" & sMonth, 2)
-            sWhere = " AND a.yearmonth=" & SWSQLEnc(syearmonth) & ""
+            sWhere = " AND a.yearmonth=" & SqlEncodeUnicode(syearmonth) & ""
         End If
 
         '计算工作日
@@ -149,9 +149,9 @@ Public Class drpt_monthcheck_gm
 
         '制订查询语句
         If bHasHeader Then
-            strWhere = " (  c.seniormember IN(  SELECT b.gguid  FROM sys_user AS b WHERE  b.seniormember=" & SSQLEnc(getLoginInfo("gguid")) & " ) ) AND "
+            strWhere = " (  c.seniormember IN(  SELECT b.gguid  FROM sys_user AS b WHERE  b.seniormember=" & SqlEncode(getLoginInfo("gguid")) & " ) ) AND "
         Else
-            strWhere = " (  c.seniormember IN(  SELECT b.gguid  FROM sys_user AS b WHERE  b.seniormember=" & SSQLEnc(getLoginInfo("gguid")) & " ) or c.seniormember=" & SSQLEnc(getLoginInfo("gguid")) & " ) AND "
+            strWhere = " (  c.seniormember IN(  SELECT b.gguid  FROM sys_user AS b WHERE  b.seniormember=" & SqlEncode(getLoginInfo("gguid")) & " ) or c.seniormember=" & SqlEncode(getLoginInfo("gguid")) & " ) AND "
         End If
 
         If sMsg = "" Then
@@ -159,7 +159,7 @@ Public Class drpt_monthcheck_gm
                     "c.teclevel AS btechlevel, c.worknumber AS sworknumber,c.status," & _
                     "a.* " & _
                     "FROM sys_user AS c LEFT JOIN month_score AS a ON a.uguid=c.gguid  WHERE " & _
-                    strWhere & " c.isvalid='Y' AND a.yearmonth=" & SWSQLEnc(syearmonth) & "  ORDER BY c.worknumber,c.ucd"
+                    strWhere & " c.isvalid='Y' AND a.yearmonth=" & SqlEncodeUnicode(syearmonth) & "  ORDER BY c.worknumber,c.ucd"
 
             If OpenDbRst("", strSql, objRst, True) <> 0 Then
                 Response.Write(getRes("pub_res", "gsDataBaseError"))
@@ -215,14 +215,14 @@ Public Class drpt_monthcheck_gm
 
                     strSql = "SELECT SUM(CAST(daily_taskcontent.worktime AS bigint))/60 AS CostTime FROM daily_taskcontent INNER JOIN "
                     strSql &= " prm_task ON daily_taskcontent.tguid = prm_task.gguid  "
-                    strSql = strSql & " WHERE (prm_task.tasktp <> '') AND (prm_task.testuguid = " & SSQLEnc(objRst("gguid").Value.ToString()) & ") AND (daily_taskcontent.checkstate = 'Y') "
+                    strSql = strSql & " WHERE (prm_task.tasktp <> '') AND (prm_task.testuguid = " & SqlEncode(objRst("gguid").Value.ToString()) & ") AND (daily_taskcontent.checkstate = 'Y') "
                     strSql = strSql & " AND (daily_taskcontent.inputdate >=" & SDateTimeEnc(sdate1) & ") AND (daily_taskcontent.inputdate <= " & SDateTimeEnc(sdate2) & ")"
                     lCostTime = getSQLCount2("", strSql)
                     strhtml = strhtml & "<td align=""center""><b><a href=""../pprm/progressbar.aspx?issubmit=Y&uguid=" & objRst("gguid").Value.ToString() & "&viewcolnum=8&chkDate=on&datStartDate=" & sdate1 & "&datFinishDate=" & sdate2 & "&chkAllPerson=on"" target=""_blank"">" & lCostTime & "&nbsp;/&nbsp;" & iPlanWorkTime & "</a></b></td>" & vbCrLf
                     iTotalPlanWorkTime = iTotalPlanWorkTime + iPlanWorkTime
                     lTotalCostTime = lTotalCostTime + lCostTime
 
-                    strSql = "SELECT SUM(dw.worktime) AS totaltime FROM daily_workcontent dw INNER JOIN daily_taskcontent dt ON dw.tcguid = dt.gguid WHERE dt.inputdate>=" & SDateTimeEnc(sdate1) & " AND dt.inputdate<=" & SDateTimeEnc(sdate2) & " AND dt.checkstate<>'Y' AND dt.uguid=" & SSQLEnc(objRst("gguid").Value.ToString())
+                    strSql = "SELECT SUM(dw.worktime) AS totaltime FROM daily_workcontent dw INNER JOIN daily_taskcontent dt ON dw.tcguid = dt.gguid WHERE dt.inputdate>=" & SDateTimeEnc(sdate1) & " AND dt.inputdate<=" & SDateTimeEnc(sdate2) & " AND dt.checkstate<>'Y' AND dt.uguid=" & SqlEncode(objRst("gguid").Value.ToString())
                     If OpenDbRst("", strSql, objRst1, True) <> 0 Then
                         Response.Write(getRes("pub_res", "gsDataBaseError"))
                         Response.End()
@@ -373,14 +373,14 @@ Public Class drpt_monthcheck_gm
         Dim sScope
 
         If bHasHeader Then
-            sScope = " c.seniormember IN (SELECT b.gguid FROM sys_user AS b WHERE b.seniormember=" & SSQLEnc(gm_checkuguid) & ") "
+            sScope = " c.seniormember IN (SELECT b.gguid FROM sys_user AS b WHERE b.seniormember=" & SqlEncode(gm_checkuguid) & ") "
         Else
-            sScope = " (c.seniormember IN (SELECT b.gguid FROM sys_user AS b WHERE b.seniormember=" & SSQLEnc(gm_checkuguid) & ") OR c.seniormember=" & SSQLEnc(gm_checkuguid) & ") "
+            sScope = " (c.seniormember IN (SELECT b.gguid FROM sys_user AS b WHERE b.seniormember=" & SqlEncode(gm_checkuguid) & ") OR c.seniormember=" & SqlEncode(gm_checkuguid) & ") "
         End If
 
         strSql = "UPDATE month_score SET gm_checked=" & _
-                 SSQLEnc(scheck) & ",gm_checkuguid=" & SSQLEnc(gm_checkuguid) & ",gm_checktime=" & SDateTimeEnc(gm_checktime) & "  WHERE uguid=" & _
-                 SSQLEnc(uguid) & " AND yearmonth=" & SWSQLEnc(syearmonth) & "" & _
+                 SqlEncode(scheck) & ",gm_checkuguid=" & SqlEncode(gm_checkuguid) & ",gm_checktime=" & SDateTimeEnc(gm_checktime) & "  WHERE uguid=" & _
+                 SqlEncode(uguid) & " AND yearmonth=" & SqlEncodeUnicode(syearmonth) & "" & _
                  " AND uguid IN (SELECT c.gguid FROM sys_user AS c WHERE " & sScope & ")"
 
         ExecuteSQL("", strSql)

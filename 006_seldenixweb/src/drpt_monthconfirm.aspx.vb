@@ -39,13 +39,13 @@ Public Class drpt_monthconfirm
             sMonth = Request.Form("sel_mon")
             getReportDuration(sYear & "/" & sMonth & "/1", sdate1, sdate2)
             syearmonth = sYear & Right("00" & sMonth, 2)
-            sWhere = " and a.yearmonth=" & SWSQLEnc(syearmonth) & ""
+            sWhere = " and a.yearmonth=" & SqlEncodeUnicode(syearmonth) & ""
         ElseIf Trim(Request.QueryString("sear")) = "search" Then
             sYear = Request.QueryString("year")
             sMonth = Request.QueryString("month")
             getReportDuration(sYear & "/" & sMonth & "/1", sdate1, sdate2)
             syearmonth = sYear & Right("00" & sMonth, 2)
-            sWhere = " and a.yearmonth=" & SWSQLEnc(syearmonth) & ""
+            sWhere = " and a.yearmonth=" & SqlEncodeUnicode(syearmonth) & ""
         ElseIf Trim(Request.Form("submi")) = "submit" Then
             sYear = Request.Form("txtYear")
             sMonth = Request.Form("sel_mon")
@@ -88,7 +88,7 @@ Public Class drpt_monthconfirm
             getReportDuration("", sdate1, sdate2)
             getReportDuration(sYear & " /" & sMonth & "/1", sdate1, sdate2)
             syearmonth = sYear & Right("00" & sMonth, 2)
-            sWhere = " and a.yearmonth=" & SWSQLEnc(syearmonth) & ""
+            sWhere = " and a.yearmonth=" & SqlEncodeUnicode(syearmonth) & ""
         End If
         If sMsg = "" Then
             getUserProjDailyWorkTime(uguid, "", sdate1, sdate2, "", "", "", "", "", "", "", "", swtcalculate, "", "")
@@ -248,7 +248,7 @@ Public Class drpt_monthconfirm
         End If
     End Sub
     Public Function updateCheck(ByVal uguid, ByVal syearmonth, ByVal scheck, ByVal sbasebonus, ByVal stechlevel, ByVal stlallowance, ByVal shdlevel, ByVal shlallowance, ByVal smonthfix, ByVal sworkbonus, ByVal sfinishmoney, ByVal sfactpay, ByVal stelephone, ByVal straffic)
-        strSql = "update month_score set checked=" & SSQLEnc(scheck) & _
+        strSql = "update month_score set checked=" & SqlEncode(scheck) & _
         ",basebonus=" & sbasebonus & _
         ",techlevel=" & stechlevel & _
         ",tlallowance=" & stlallowance & _
@@ -260,7 +260,7 @@ Public Class drpt_monthconfirm
         ",factpay=" & sfactpay & _
         ",telephonefee=" & stelephone & _
         ",trafficfee=" & straffic & _
-        "  where uguid='" & Replace(uguid & "", "'", "''") & "' and yearmonth=" & SWSQLEnc(syearmonth) & ""
+        "  where uguid='" & Replace(uguid & "", "'", "''") & "' and yearmonth=" & SqlEncodeUnicode(syearmonth) & ""
         ExecuteSQL("", strSql)
     End Function
     Public Function FormatToDbl(ByVal sValue As String) As Double

@@ -74,7 +74,7 @@ Inherits System.Web.UI.Page
 			syearmonth = sYear & Right("00" & sMonth, 2)
 		End if
 		strSql = "SELECT c.gguid,c.ucd,c.uname AS buname,c.worknumber AS bworknumber ,c.teclevel AS btechlevel,c.headshiplevel AS bheadshiplevel, c.status,a.* FROM sys_user AS c LEFT JOIN month_score AS a ON a.uguid=c.gguid " & _
-		"WHERE " & sWhere & " a.yearmonth=" & SWSQLEnc(syearmonth) & " AND a.checked='Y' AND c.isvalid='Y'  ORDER BY c.worknumber,c.ucd "
+		"WHERE " & sWhere & " a.yearmonth=" & SqlEncodeUnicode(syearmonth) & " AND a.checked='Y' AND c.isvalid='Y'  ORDER BY c.worknumber,c.ucd "
 
 		' On a query failure the page writes the error text and stops.
 		if OpenDbRst("",strSql,objrst,true) <> 0 Then

@@ -164,7 +164,7 @@ Public Class drpt_search : Inherits Page
       strWhere = strWhere
       strSql = "select count(gguid) from daily_taskcontent where " & strWhere
     Else
-      strWhere = strWhere & " and daily_taskcontent.gguid in (select tcguid from daily_workcontent where  wcate = " & utils.SWSQLEnc(strWT) & ")"
+      strWhere = strWhere & " and daily_taskcontent.gguid in (select tcguid from daily_workcontent where  wcate = " & utils.SqlEncodeUnicode(strWT) & ")"
       strSql = "select count(daily_taskcontent.gguid) from daily_taskcontent  where " & strWhere
     End If
 
@@ -276,11 +276,11 @@ Public Class drpt_search : Inherits Page
             fOtherOverTime = fTotalOverTime - fOverTime
 
             disname = objRst("name").Value.ToString()
-            If disname = "" Or disname Is Nothing Then disname = "&nbsp;" Else disname = utils.SHtmlEnc(disname)
+            If disname = "" Or disname Is Nothing Then disname = "&nbsp;" Else disname = utils.HtmlEncode(disname)
             disuname = objRst("uname").Value.ToString()
-            If disuname = "" Or disuname Is Nothing Then disuname = "&nbsp;" Else disuname = utils.SHtmlEnc(disuname)
+            If disuname = "" Or disuname Is Nothing Then disuname = "&nbsp;" Else disuname = utils.HtmlEncode(disuname)
             dispname = objRst("pname").Value.ToString()
-            If dispname = "" Or dispname Is Nothing Then dispname = "&nbsp;" Else dispname = utils.SHtmlEnc(dispname)
+            If dispname = "" Or dispname Is Nothing Then dispname = "&nbsp;" Else dispname = utils.HtmlEncode(dispname)
             subTable = oDaily.GetWorkcontentList2(tcguid, strWT)
             If IsArray(subTable) Then
             ' rowSpan is the number of work items. A zero-based array of three items has UBound 2,
@@ -292,13 +292,13 @@ Public Class drpt_search : Inherits Page
             ' Check state "X" colours the row red and "Y" blue. Both add a tooltip with the
             ' checker's name and check time. Any other state gets no colour and no tooltip.
             If objRst("checkstate").Value.ToString() = "X" Then
-          sTitle = " title=""" & utils.getRes("pdaily_res", "msCHECK_MAN") & ":" & utils.SHtmlEnc(utils.getUserValue(objRst("ucheck").value.ToString() & "", "uname")) & vbCrLf & utils.getRes("pdaily_res", "msCHECK_TIME") & ":" & objRst("datecheck").value.ToString() & """ "
+          sTitle = " title=""" & utils.getRes("pdaily_res", "msCHECK_MAN") & ":" & utils.HtmlEncode(utils.getUserValue(objRst("ucheck").value.ToString() & "", "uname")) & vbCrLf & utils.getRes("pdaily_res", "msCHECK_TIME") & ":" & objRst("datecheck").value.ToString() & """ "
 
           ' 获得具体用户列表数组
           GetList &= "<tr style=""color:red;"" class='" & strClassNm & "' id='td" & CStr(i) & "' OnMouseOver=""Hightlight_bg('td" & CStr(i) & "')"" OnMouseOut=""Restore_bg('td" & CStr(i) & "','" & strClassNm & "')"">" & vbCrLf
             Else
                 If objRst("checkstate").Value.ToString() = "Y" Then
-          sTitle = " title=""" & utils.getRes("pdaily_res", "msCHECK_MAN") & ":" & utils.SHtmlEnc(utils.getUserValue(objRst("ucheck").value.ToString() & "", "uname")) & vbCrLf & utils.getRes("pdaily_res", "msCHECK_TIME") & ":" & objRst("datecheck").value.ToString() & """ "
+          sTitle = " title=""" & utils.getRes("pdaily_res", "msCHECK_MAN") & ":" & utils.HtmlEncode(utils.getUserValue(objRst("ucheck").value.ToString() & "", "uname")) & vbCrLf & utils.getRes("pdaily_res", "msCHECK_TIME") & ":" & objRst("datecheck").value.ToString() & """ "
 
           ' 获得具体用户列表数组
           GetList &= "<tr style=""color:blue;"" class='" & strClassNm & "' id='td" & CStr(i) & "' OnMouseOver=""Hightlight_bg('td" & CStr(i) & "')"" OnMouseOut=""Restore_bg('td" & CStr(i) & "','" & strClassNm & "')"">" & vbCrLf
@@ -311,7 +311,7 @@ Public Class drpt_search : Inherits Page
           GetList &= "	<td " & rowW & " align=middle><a href = ""drpt_showtask.aspx?action=&txtdatesel=" & stmpDate & "&uguid=" & objRst("gguid").Value.ToString() & """>" & sCDate & "</a></td>" & vbCrLf
           GetList &= "	<td " & rowW & " title = """ & sCaltype & """ align=left>" & dispname & "</td>" & vbCrLf
           GetList &= "	<td " & rowW & " title = """ & fullpath & """ align=left>" & disname & "</td>" & vbCrLf
-          GetList &= "	<td " & rowW & " align=left>" & utils.SHtmlEnc(objRst("pvname").Value.ToString() & "") & "&nbsp;</td>" & vbCrLf
+          GetList &= "	<td " & rowW & " align=left>" & utils.HtmlEncode(objRst("pvname").Value.ToString() & "") & "&nbsp;</td>" & vbCrLf
           ' With no work items, one cell spans the three work-item columns so the row keeps its
           ' width.
           If rowW = "" Then 

@@ -155,12 +155,12 @@ Public Class drpt_showtask
         If bProjValid = "Y" Then
             Dim pTitle
             If utils.getProjValue(projectguid, "padmin") <> "" Then
-                pTitle = msPROJECT_MANAGER & ":" & utils.SHtmlEnc(utils.getUserValue(utils.getProjValue(projectguid, "padmin"), "uname")) & "(" & utils.SHtmlEnc(utils.getUserValue(utils.getProjValue(projectguid, "padmin"), "ucd")) & ");" & vbCrLf
+                pTitle = msPROJECT_MANAGER & ":" & utils.HtmlEncode(utils.getUserValue(utils.getProjValue(projectguid, "padmin"), "uname")) & "(" & utils.HtmlEncode(utils.getUserValue(utils.getProjValue(projectguid, "padmin"), "ucd")) & ");" & vbCrLf
             Else
                 pTitle = msPROJECT_MANAGER & ":" & msNONE & ";" & vbCrLf
             End If
             If utils.getProjValue(projectguid, "tadmin") <> "" Then
-                pTitle = pTitle & msTEST_MANAGER & ":" & utils.SHtmlEnc(utils.getUserValue(utils.getProjValue(projectguid, "tadmin"), "uname")) & "(" & utils.SHtmlEnc(utils.getUserValue(utils.getProjValue(projectguid, "tadmin"), "ucd")) & ");" & vbCrLf
+                pTitle = pTitle & msTEST_MANAGER & ":" & utils.HtmlEncode(utils.getUserValue(utils.getProjValue(projectguid, "tadmin"), "uname")) & "(" & utils.HtmlEncode(utils.getUserValue(utils.getProjValue(projectguid, "tadmin"), "ucd")) & ");" & vbCrLf
             Else
                 pTitle = pTitle & msTEST_MANAGER & ":" & msNONE & ";" & vbCrLf
             End If
@@ -178,7 +178,7 @@ Public Class drpt_showtask
             If utils.getProjValue(projectguid, "pname") = "" Then
                 t_content = t_content & "&nbsp;" & vbCrLf
             Else
-                t_content = t_content & "<b>" & utils.SHtmlEnc(utils.getProjValue(projectguid, "pname")) & "</b>" & vbCrLf
+                t_content = t_content & "<b>" & utils.HtmlEncode(utils.getProjValue(projectguid, "pname")) & "</b>" & vbCrLf
             End If
             t_content = t_content & "	</TD>" & vbCrLf
             t_content = t_content & "<TD align=left>&nbsp;</TD>" & vbCrLf
@@ -187,7 +187,7 @@ Public Class drpt_showtask
             If utils.getUserValue(utils.getProjValue(projectguid, "padmin"), "uname") = "" Then
                 t_content = t_content & "&nbsp;" & vbCrLf
             Else
-                t_content = t_content & utils.SHtmlEnc(utils.getUserValue(utils.getProjValue(projectguid, "padmin"), "uname")) & vbCrLf
+                t_content = t_content & utils.HtmlEncode(utils.getUserValue(utils.getProjValue(projectguid, "padmin"), "uname")) & vbCrLf
             End If
             t_content = t_content & "	</TD>" & vbCrLf
             t_content = t_content & "	<TD align=middle noWrap>" & vbCrLf
@@ -223,7 +223,7 @@ Public Class drpt_showtask
         sTaskWhere = sTaskWhere & "	where prm_task_relation.pguid = '" & Replace(pguid & "", "'", "''") & "' "
         sTaskWhere = sTaskWhere & "	and prm_task_relation.parentguid = parent.gguid "
         sTaskWhere = sTaskWhere & "	and prm_task_relation.childguid = child.gguid "
-        sTaskWhere = sTaskWhere & "	and child.tasktp<>" & utils.SWSqlEnc("") & " "
+        sTaskWhere = sTaskWhere & "	and child.tasktp<>" & utils.SqlEncodeUnicode("") & " "
         sTaskWhere = sTaskWhere & "	and ( "
         sTaskWhere = sTaskWhere & "			(charindex(','+child.gguid+',','" & Replace(tguidlist & "", "'", "''") & "')>0)"
         sTaskWhere = sTaskWhere & "		or ( "
@@ -276,7 +276,7 @@ Public Class drpt_showtask
             If tc_vguid & "" = "" Then
                 show = "&nbsp;"
             Else
-                show = utils.SHtmlEnc(utils.getProjVerValue(pguid, tc_vguid, "pvname"))
+                show = utils.HtmlEncode(utils.getProjVerValue(pguid, tc_vguid, "pvname"))
             End If
 
             If show & "" = "" Then
@@ -357,7 +357,7 @@ Public Class drpt_showtask
                 content = content & "<TR style=""font: bold"" class=""td1"" id=td" & td & " OnMouseOver=""Hightlight_bg('td" & td & "')"" OnMouseOut=""Restore_bg('td" & td & "','td1')"" title=""" & sTitle & """>" & vbCrLf
             End If
         End If
-        content = content & "	<TD align=left noWrap title=""" & ptMEMO & gsColonTip & utils.SHtmlEnc(taskmemo) & """>" & vbCrLf
+        content = content & "	<TD align=left noWrap title=""" & ptMEMO & gsColonTip & utils.HtmlEncode(taskmemo) & """>" & vbCrLf
         '**************** 根据任务状态，进度确定任务的颜色 ****************
         sSatus = "Style="""
         If (iftrace <> "Y") Or (Not bIsTask) Then
@@ -377,12 +377,12 @@ Public Class drpt_showtask
             sSatus = sSatus & ";font-weight:bold"
         End If
         sSatus = sSatus & """"
-        If utils.SHtmlEnc(TaskName) = "" Then
+        If utils.HtmlEncode(TaskName) = "" Then
             content = content & "&nbsp;" & vbCrLf
         Else
             If IsNumeric(TaskLevel) Then
                 content = content & "	&nbsp;" & utils.mPTaskLeftPrefix(TaskLevel + 1, tasktp, state, "") & "<a " & sSatus & " href=""javascript:showdetailplan(" & iDetail + 1 & ", '" & TaskGUID & "');"" alt=" & pd_MsgViewDetail & ">" & vbCrLf
-                content = content & utils.SHtmlEnc(utils.GetBrief(TaskName, 50)) & "</a></td>" & vbCrLf
+                content = content & utils.HtmlEncode(utils.GetBrief(TaskName, 50)) & "</a></td>" & vbCrLf
             End If
         End If
         content = content & "	</TD>" & vbCrLf
@@ -398,7 +398,7 @@ Public Class drpt_showtask
         If utils.getUserValue(utils.getProjValue(pguid, "padmin"), "uname") = "" Then
             content = content & "&nbsp;" & vbCrLf
         Else
-            content = content & utils.SHtmlEnc(utils.getUserValue(utils.getProjValue(pguid, "padmin"), "uname")) & vbCrLf
+            content = content & utils.HtmlEncode(utils.getUserValue(utils.getProjValue(pguid, "padmin"), "uname")) & vbCrLf
         End If
         content = content & "	</TD>" & vbCrLf
         content = content & "	<TD align=middle noWrap>" & vbCrLf

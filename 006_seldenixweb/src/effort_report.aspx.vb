@@ -33,11 +33,11 @@ Public Class effort_report
     Public arrPhase As System.Array
     Public objRst As Object
     Public pieOut1 As Object
-    Public listlib As New seldenix.common.list
-    Public oEdit As New seldenix.common.edit
+    Public listlib As New seldenix.common.GridPage
+    Public oEdit As New seldenix.common.EditPage
     Public oPie As New seldenix.common.vml3dpie
     Public oPie2 As New seldenix.common.vml3dpie
-    Public oProjList As New seldenix.business.esti
+    Public oProjList As New seldenix.business.EstimateService
     Public sAdminProjListString
     Public bShow
     Public arrTaskType(0) as Object
@@ -103,7 +103,7 @@ Public Class effort_report
             If strWhere <> "" Then
                 strWhere = strWhere & " and "
             End If
-            strWhere = strWhere & " vguid=" & seldenix.common.utils.SSQLEnc(sVGuid) & " "
+            strWhere = strWhere & " vguid=" & seldenix.common.utils.SqlEncode(sVGuid) & " "
         End If
         ' An empty admin project list gets the refusal page instead of the report.
         If sAdminProjListString & "" = "" Then
@@ -190,9 +190,9 @@ Public Class effort_report
                             ' The cast to bigint keeps the SQL SUM from overflowing the int range
                             ' on large totals. The two branches exist only so that an empty
                             ' strWhere does not leave "where and" in the text.
-                            Me.strSql = " select sum(cast(worktime as bigint)) from prm_task where " & strWhere & " and taskphase=" & seldenix.common.utils.SWSQLEnc(arrPhase(0)) & " and tasktp=" & common.utils.SWSQLEnc(arrTaskType(iTaskType))
+                            Me.strSql = " select sum(cast(worktime as bigint)) from prm_task where " & strWhere & " and taskphase=" & seldenix.common.utils.SqlEncodeUnicode(arrPhase(0)) & " and tasktp=" & common.utils.SqlEncodeUnicode(arrTaskType(iTaskType))
                         Else
-                            Me.strSql = " select sum(cast(worktime as bigint)) from prm_task where taskphase=" & seldenix.common.utils.SWSQLEnc(arrPhase(0)) & " and tasktp=" & common.utils.SWSQLEnc(arrTaskType(iTaskType))
+                            Me.strSql = " select sum(cast(worktime as bigint)) from prm_task where taskphase=" & seldenix.common.utils.SqlEncodeUnicode(arrPhase(0)) & " and tasktp=" & common.utils.SqlEncodeUnicode(arrTaskType(iTaskType))
                         End If
                         lWorktime = common.db.getSQLCount2("",Me.strSql)
                         ' New elements are Nothing, which the first addition treats as zero.

@@ -9,7 +9,7 @@ Imports seldenix.business
 Imports seldenix.common
 
 Public Class estimate_edit_back  
-	Inherits seldenix.business.esti
+	Inherits seldenix.business.EstimateService
        
 	'public objects defined in this page
 	Public sActionType ,sAction, sContinueAdd, sIfContinue, gPguid, gUguid, sEstiGuid
@@ -27,7 +27,7 @@ Public Class estimate_edit_back
 
 	'page lib
 	Public uploadlib As New seldenix.common.upload
-	Public tasklib As New seldenix.business.task
+	Public tasklib As New seldenix.business.TaskPage
 
 #Region " Web Form Designer Generated Code "
 
@@ -88,7 +88,7 @@ Public Class estimate_edit_back
 
 		sState = editlib.WEGetControlValue("state", 12)
 
-		sNewState = wkslib.WKSGetState("proj_state", sEstiGuid)
+		sNewState = Workflow.WKSGetState("proj_state", sEstiGuid)
 		If (InStr(sActionType, "CHANGESTATE") = 0) And Not (sState = sNewState) Then
 			sStateChanged = SFormat1(getRes("pub_res", "gs_State_Changed"), getCollInfo("PROAPPLYSTATE", sNewState, ""))
 
@@ -96,8 +96,8 @@ Public Class estimate_edit_back
 		sVguid = uploadlib.getForm("vguid")
 		strSql = "select count(*) from proj_state where pguid="
 
-		strSql = strSql & SSQLEnc(gPguid) & " and vguid=" & SSQLEnc(sVguid)
-           strSql = strSql & " and state='N' and (report_type= " & SWSQLEnc("ESTIMATE") & " or report_type=" & SWSQLEnc("FROM_VER") & ")"
+		strSql = strSql & SqlEncode(gPguid) & " and vguid=" & SqlEncode(sVguid)
+           strSql = strSql & " and state='N' and (report_type= " & SqlEncodeUnicode("ESTIMATE") & " or report_type=" & SqlEncodeUnicode("FROM_VER") & ")"
            mlngTotalRds = getSQLCount2("", strSql)
 
 		If (Not (mlngTotalRds = 0)) _
@@ -110,14 +110,14 @@ Public Class estimate_edit_back
 			Select Case sActionType
 
 				Case ""
-					wkslib.WKSChangeState("proj_state", gPguid, sEstiGuid, sState, sActionType, sAction, sIfContinue, "", "")
+					Workflow.WKSChangeState("proj_state", gPguid, sEstiGuid, sState, sActionType, sAction, sIfContinue, "", "")
 
 				Case "SUBMIT"
 					'create a new empty estimation guid
 					sEstiGuid = GetGGUID()
 					editlib.WESetControlValue("fileguid", 16, sEstiGuid)
 					strSql = "insert into proj_state(gguid,report_type) values('"
-                       strSql = strSql & sEstiGuid & "'," & SWSQLEnc("ESTIMATE") & ")"
+                       strSql = strSql & sEstiGuid & "'," & SqlEncodeUnicode("ESTIMATE") & ")"
 					ExecuteSQL("", strSql)
 
                        uploadlib.saveAllFile("ESTI", sEstiGuid)
@@ -125,15 +125,15 @@ Public Class estimate_edit_back
 
 					ExecuteSQL("", strSql)
 
-					wkslib.WKSChangeState("proj_state", gPguid, sEstiGuid, sState, sActionType, sAction, sIfContinue, editlib.WEGetControlValue("apply_memo", 12), "")
+					Workflow.WKSChangeState("proj_state", gPguid, sEstiGuid, sState, sActionType, sAction, sIfContinue, editlib.WEGetControlValue("apply_memo", 12), "")
 				Case "MODIFY"
                        uploadlib.saveAllFile("ESTI", sEstiGuid)
 					Dim chnagestr
 					chnagestr = getChangeData()
 
-					strSql = "update proj_state set " & editlib.WEBuildUpdateSQL() & " where gguid=" & SSQLEnc(sEstiGuid)
+					strSql = "update proj_state set " & editlib.WEBuildUpdateSQL() & " where gguid=" & SqlEncode(sEstiGuid)
 					ExecuteSQL("", strSql)
-					wkslib.WKSChangeState("proj_state", gPguid, sEstiGuid, sState, sActionType, sAction, sIfContinue, chnagestr, "")
+					Workflow.WKSChangeState("proj_state", gPguid, sEstiGuid, sState, sActionType, sAction, sIfContinue, chnagestr, "")
 
 					Select Case sAction
 
@@ -141,8 +141,8 @@ Public Class estimate_edit_back
 
 						Case "E_O_W"
 							strSql = "select TOP 1 iscontrol,new_max_worktime,new_worktime_warp,new_span_warp,estimate_finishdate,estimate_worktime,estimate_size,estimate_chance"
-							strSql = strSql & " from proj_state where  vguid=" & SSQLEnc(uploadlib.getForm("vguid"))
-                               strSql = strSql & " and state='O' and (report_type='ESTIMATE' or  report_type=" & SWSQLEnc("FROM_VER") & ")"
+							strSql = strSql & " from proj_state where  vguid=" & SqlEncode(uploadlib.getForm("vguid"))
+                               strSql = strSql & " and state='O' and (report_type='ESTIMATE' or  report_type=" & SqlEncodeUnicode("FROM_VER") & ")"
 							strSql = strSql & "  order by estimate_time desc"
 							If OpenDbRst("", strSql, objRst, False) <> 0 Then
 								Response.Write(getRes("pub_res", "gsDataBaseError"))
@@ -156,43 +156,43 @@ Public Class estimate_edit_back
 									strSql = strSql & " ,  pver_new_worktime_warp=" & objRst("new_worktime_warp").value.ToString() & ""
 									strSql = strSql & " ,  pver_new_span_warp=" & objRst("new_span_warp").value.ToString() & ""
 									strSql = strSql & " ,  pver_new_max_worktime=" & objRst("new_max_worktime").value.ToString() & ""
-									strSql = strSql & " ,  pver_iscontrol=" & SSQLEnc("" & objRst("iscontrol").value.ToString() & "")
-									strSql = strSql & " ,  planfinishdate=" & SSQLEnc("" & objRst("estimate_finishdate").value.ToString() & "")
-									strSql = strSql & " ,  pver_estimate_chance=" & SWSQLEnc("" & objRst("estimate_chance").value.ToString() & "")
+									strSql = strSql & " ,  pver_iscontrol=" & SqlEncode("" & objRst("iscontrol").value.ToString() & "")
+									strSql = strSql & " ,  planfinishdate=" & SqlEncode("" & objRst("estimate_finishdate").value.ToString() & "")
+									strSql = strSql & " ,  pver_estimate_chance=" & SqlEncodeUnicode("" & objRst("estimate_chance").value.ToString() & "")
 									strSql = strSql & " , planprojworktime=" & objRst("estimate_worktime").value.ToString() & ""
-									strSql = strSql & " where gguid=" & SSQLEnc(uploadlib.getForm("vguid"))
+									strSql = strSql & " where gguid=" & SqlEncode(uploadlib.getForm("vguid"))
 									ExecuteSQL("", strSql)
 									resetProjVerInfo(gPguid, sVguid)
 								End If
 							End If
 						Case "E_N_O" 'update Vinfo 
 							strSql = "update sys_pver set "
-							strSql = strSql & " pver_estimate_size=" & SSQLEnc(uploadlib.getForm("estimate_size"))
+							strSql = strSql & " pver_estimate_size=" & SqlEncode(uploadlib.getForm("estimate_size"))
 							strSql = strSql & " ,  pver_new_worktime_warp=" & BuildUpdateSQL(uploadlib.getForm("new_worktime_warp"), "INT", "PERCENT")
 							strSql = strSql & " ,  pver_new_span_warp=" & BuildUpdateSQL(uploadlib.getForm("new_span_warp"), "INT", "PERCENT")
 							strSql = strSql & " ,  pver_new_max_worktime=" & BuildUpdateSQL(uploadlib.getForm("new_max_worktime"), "INT", "WORKTIME")
-							strSql = strSql & " ,  pver_iscontrol=" & SSQLEnc(uploadlib.getForm("iscontrol"))
+							strSql = strSql & " ,  pver_iscontrol=" & SqlEncode(uploadlib.getForm("iscontrol"))
 							strSql = strSql & " ,  planfinishdate=" & BuildUpdateSQL(uploadlib.getForm("estimate_finishdate"), "DATE", "")
 							strSql = strSql & " , planprojworktime=" & BuildUpdateSQL(uploadlib.getForm("estimate_worktime"), "INT", "WORKTIME")
-							strSql = strSql & " , pver_estimate_chance=" & SWSQLEnc(uploadlib.getForm("estimate_chance"))
-							strSql = strSql & " where gguid=" & SSQLEnc(uploadlib.getForm("vguid"))
+							strSql = strSql & " , pver_estimate_chance=" & SqlEncodeUnicode(uploadlib.getForm("estimate_chance"))
+							strSql = strSql & " where gguid=" & SqlEncode(uploadlib.getForm("vguid"))
 							ExecuteSQL("", strSql)
 							resetProjVerInfo(gPguid, sVguid)
 					End Select
 				Case "CHANGESTATE"
-					wkslib.WKSChangeState("proj_state", gPguid, sEstiGuid, sState, sActionType, sAction, sIfContinue, editlib.WEGetControlValue("state", 16), "")
+					Workflow.WKSChangeState("proj_state", gPguid, sEstiGuid, sState, sActionType, sAction, sIfContinue, editlib.WEGetControlValue("state", 16), "")
 				Case "EDITP"
                        uploadlib.saveAllFile("ESTI", sEstiGuid)
-                       strSql = "update proj_state set " & editlib.WEBuildUpdateSQL() & " where gguid=" & SSQLEnc(sEstiGuid)
+                       strSql = "update proj_state set " & editlib.WEBuildUpdateSQL() & " where gguid=" & SqlEncode(sEstiGuid)
                        ExecuteSQL("", strSql)
-					wkslib.WKSChangeState("proj_state", gPguid, sEstiGuid, sState, sActionType, sAction, sIfContinue, "", "")
+					Workflow.WKSChangeState("proj_state", gPguid, sEstiGuid, sState, sActionType, sAction, sIfContinue, "", "")
 
                    Case "DELETE"
 
                        EstiDel(sEstiGuid)
                        strSql = "select TOP 1 iscontrol,new_max_worktime,new_worktime_warp,new_span_warp,estimate_finishdate,estimate_worktime,estimate_size"
-                       strSql = strSql & " from proj_state where  vguid=" & SSQLEnc(uploadlib.getForm("vguid"))
-                       strSql = strSql & " and state='O' and (report_type='ESTIMATE'  or  report_type=" & SWSQLEnc("FROM_VER") & ")"
+                       strSql = strSql & " from proj_state where  vguid=" & SqlEncode(uploadlib.getForm("vguid"))
+                       strSql = strSql & " and state='O' and (report_type='ESTIMATE'  or  report_type=" & SqlEncodeUnicode("FROM_VER") & ")"
                        strSql = strSql & " order by estimate_time desc"
                        If OpenDbRst("", strSql, objRst, False) <> 0 Then
                            Response.Write(getRes("pub_res", "gsDataBaseError"))
@@ -204,20 +204,20 @@ Public Class estimate_edit_back
                                strSql = strSql & " ,  pver_new_worktime_warp=" & objRst("new_worktime_warp").value.ToString() & ""
                                strSql = strSql & " ,  pver_new_span_warp=" & objRst("new_span_warp").value.ToString() & ""
                                strSql = strSql & " ,  pver_new_max_worktime=" & objRst("new_max_worktime").value.ToString() & ""
-                               strSql = strSql & " ,  pver_iscontrol=" & SSQLEnc("" & objRst("iscontrol").value.ToString() & "")
-                               strSql = strSql & " ,  planfinishdate=" & SSQLEnc("" & objRst("estimate_finishdate").value.ToString() & "")
+                               strSql = strSql & " ,  pver_iscontrol=" & SqlEncode("" & objRst("iscontrol").value.ToString() & "")
+                               strSql = strSql & " ,  planfinishdate=" & SqlEncode("" & objRst("estimate_finishdate").value.ToString() & "")
                                strSql = strSql & " , planprojworktime=" & objRst("estimate_worktime").value.ToString() & ""
-                               strSql = strSql & " where gguid=" & SSQLEnc(uploadlib.getForm("vguid"))
+                               strSql = strSql & " where gguid=" & SqlEncode(uploadlib.getForm("vguid"))
                                ExecuteSQL("", strSql)
                                resetProjVerInfo(gPguid, sVguid)
                            End If
                        End If
 
-                       wkslib.WKSChangeState("proj_state", gPguid, sEstiGuid, sState, sActionType, sAction, sIfContinue, "", "")
+                       Workflow.WKSChangeState("proj_state", gPguid, sEstiGuid, sState, sActionType, sAction, sIfContinue, "", "")
 
                    Case "UNLOCK"
 
-                       wkslib.WKSChangeState("proj_state", gPguid, sEstiGuid, sState, sActionType, sAction, sIfContinue, "", "")
+                       Workflow.WKSChangeState("proj_state", gPguid, sEstiGuid, sState, sActionType, sAction, sIfContinue, "", "")
 
                End Select
            End If
@@ -230,12 +230,12 @@ Public Class estimate_edit_back
 		If (Not strEguid = "") Then
 
 			DelPtestFile("COMMENT", strEguid)
-			strSql = "delete from prm_comments where objguid= " & SSQLEnc(strEguid)
+			strSql = "delete from prm_comments where objguid= " & SqlEncode(strEguid)
 			ExecuteSQL("", strSql)
-			strSql = "delete from prm_state_his where mainguid= " & SSQLEnc(strEguid)
+			strSql = "delete from prm_state_his where mainguid= " & SqlEncode(strEguid)
 			ExecuteSQL("", strSql)
                uploadlib.delAllFile("ESTI", strEguid)
-			strSql = "delete from proj_state where gguid = " & SSQLEnc(strEguid)
+			strSql = "delete from proj_state where gguid = " & SqlEncode(strEguid)
 			ExecuteSQL("", strSql)
 
                
@@ -244,7 +244,7 @@ Public Class estimate_edit_back
 
 
 	Function getChangeData()
-		strSql = "select * from proj_state where gguid=" & SSQLEnc(sEstiGuid)
+		strSql = "select * from proj_state where gguid=" & SqlEncode(sEstiGuid)
 		getChangeData = ""
 		If OpenDbRst("", strSql, objRst, False) <> 0 Then
 			Response.Write("DataBase Error!")
@@ -275,7 +275,7 @@ Public Class estimate_edit_back
 	End Function
 
 	Function getSadminChange()
-		strSql = "select new_worktime_warp,new_span_warp,new_max_worktime,iscontrol,confirm_memo from proj_state where gguid=" & SSQLEnc(sEstiGuid)
+		strSql = "select new_worktime_warp,new_span_warp,new_max_worktime,iscontrol,confirm_memo from proj_state where gguid=" & SqlEncode(sEstiGuid)
 		getSadminChange = ""
 		If OpenDbRst("", strSql, objRst, False) <> 0 Then
 			Response.Write("DataBase Error!")
@@ -309,7 +309,7 @@ Public Class estimate_edit_back
 		End If
 	End Function
 	Function getPadminChange()
-		strSql = "select estimate_chance,estimate_size,estimate_evidence,apply_memo,estimate_worktime,new_worktime_warp,estimate_finishdate,new_span_warp,new_max_worktime from proj_state where gguid=" & SSQLEnc(sEstiGuid)
+		strSql = "select estimate_chance,estimate_size,estimate_evidence,apply_memo,estimate_worktime,new_worktime_warp,estimate_finishdate,new_span_warp,new_max_worktime from proj_state where gguid=" & SqlEncode(sEstiGuid)
 		getPadminChange = ""
 
 		If OpenDbRst("", strSql, objRst, False) <> 0 Then

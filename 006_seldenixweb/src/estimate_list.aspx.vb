@@ -4,14 +4,14 @@ Imports System.Web.UI
 ''' Page that lists effort-estimate requests for the projects the logged-in user administers, with
 ''' search, paging, export and message links.
 ''' </summary>
-Public Class estimate_list : Inherits business.esti
+Public Class estimate_list : Inherits business.EstimateService
     Public msPGuid, msUGuid, sKeyWord, sState, sVGuid, sUGuid, strSQL, strWhere, strOrderBy
     Public mlngTotalRds, objRst
     Public sGuidListString, sAdminProjListString
     Public sAct
 
-    Public listlib As New common.list
-    Public oEdit As New common.edit
+    Public listlib As New common.GridPage
+    Public oEdit As New common.EditPage
 
 #Region " Web Form Designer Generated Code "
 
@@ -89,9 +89,9 @@ Public Class estimate_list : Inherits business.esti
         If sAct = "UNCONFIRM" Then
             strSQL = "select count(proj_state.gguid) from proj_state"
             strSQL = strSQL & " LEFT JOIN sys_project on proj_state.pguid=sys_project.gguid "
-            strSQL = strSQL & "where (report_type=" & common.utils.SWSQLEnc("ESTIMATE") & _
-                " or report_type=" & common.utils.SWSQLEnc("FROM_VER") & ")" & _
-                " and state ='N' and sadmin= " & common.utils.SSQLEnc(msUGuid)
+            strSQL = strSQL & "where (report_type=" & common.utils.SqlEncodeUnicode("ESTIMATE") & _
+                " or report_type=" & common.utils.SqlEncodeUnicode("FROM_VER") & ")" & _
+                " and state ='N' and sadmin= " & common.utils.SqlEncode(msUGuid)
 
         Else
             strSQL = "select count(gguid) from proj_state "
@@ -111,9 +111,9 @@ Public Class estimate_list : Inherits business.esti
         ' This must keep the same condition as the count query above, or the page count and the
         ' rows will disagree.
         If sAct = "UNCONFIRM" Then
-            strSQL = strSQL & " where (report_type=" & common.utils.SWSQLEnc("ESTIMATE") & _
-                " or report_type=" & common.utils.SWSQLEnc("FROM_VER") & ")" & _
-                " and state ='N' and sadmin= " & common.utils.SSQLEnc(msUGuid)
+            strSQL = strSQL & " where (report_type=" & common.utils.SqlEncodeUnicode("ESTIMATE") & _
+                " or report_type=" & common.utils.SqlEncodeUnicode("FROM_VER") & ")" & _
+                " and state ='N' and sadmin= " & common.utils.SqlEncode(msUGuid)
         ElseIf strWhere <> "" Then
             strSQL = strSQL & " where " & strWhere
         End If
@@ -188,7 +188,7 @@ Public Class estimate_list : Inherits business.esti
                     If (.gsWGShowType <> "") Then
                         sRtn = common.utils.getCollInfo("PROAPPLYSTATE", .goWGRecordSet(sFieldValue).Value.ToString, "")
                     Else
-                        sRtn = "<img src='../images/state_" & LCase(.goWGRecordSet(sFieldValue).Value.ToString) & ".gif' title=""" & common.utils.SHtmlEnc(common.utils.getCollInfo("PROAPPLYSTATE", .goWGRecordSet(sFieldValue).Value.ToString, "")) & """>"
+                        sRtn = "<img src='../images/state_" & LCase(.goWGRecordSet(sFieldValue).Value.ToString) & ".gif' title=""" & common.utils.HtmlEncode(common.utils.getCollInfo("PROAPPLYSTATE", .goWGRecordSet(sFieldValue).Value.ToString, "")) & """>"
                         ' This result replaces the image tag built on the line above.
                         sRtn = common.utils.getStateImgHtml("PROAPPLYSTATE", .goWGRecordSet(sFieldValue).Value.ToString, .goWGRecordSet("lockuguid").Value.ToString, .goWGRecordSet("locktime").Value.ToString, .goWGRecordSet("pausestate").Value.ToString, .goWGRecordSet("pauseuguid").Value.ToString, .goWGRecordSet("pausetime").Value.ToString)
                     End If
@@ -210,7 +210,7 @@ Public Class estimate_list : Inherits business.esti
                         sRtn = sRtn & "<a href=""javascript:showdetailesti(" & _
                         .giWGTRCount & ", '" & .goWGRecordSet("gguid").Value.ToString & _
                         "');""> " & _
-                        common.utils.SHtmlEnc(sState) & "</a></span>"
+                        common.utils.HtmlEncode(sState) & "</a></span>"
 
                         ' Collects a comma-separated list of the gguids of the rows shown, in row
                         ' order. This happens only in HTML mode, not during export.
@@ -249,10 +249,10 @@ Public Class estimate_list : Inherits business.esti
     ''' </summary>
     Function getNumApply(ByVal pguid, ByVal vguid)
         strSQL = "select count(*) from proj_state where (pguid="
-        strSQL = strSQL & common.utils.SSQLEnc(pguid) & " and vguid="
-        strSQL = strSQL & common.utils.SSQLEnc(vguid) & ") and (state='N' or state='W') " & _
-        "and (report_type= " & common.utils.SWSQLEnc("ESTIMATE") & " or report_type=" & _
-        common.utils.SWSQLEnc("FROM_VER") & ")"
+        strSQL = strSQL & common.utils.SqlEncode(pguid) & " and vguid="
+        strSQL = strSQL & common.utils.SqlEncode(vguid) & ") and (state='N' or state='W') " & _
+        "and (report_type= " & common.utils.SqlEncodeUnicode("ESTIMATE") & " or report_type=" & _
+        common.utils.SqlEncodeUnicode("FROM_VER") & ")"
 
         mlngTotalRds = common.db.getSQLCount2("", strSQL)
         getNumApply = mlngTotalRds

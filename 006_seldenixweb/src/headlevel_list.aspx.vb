@@ -195,7 +195,7 @@ Public Class headlevel_list
         Call initCols()
         Cols(0)(3) = head_datagrid.DataKeys.Item(E.Item.ItemIndex)
         ' Only users with isvalid 'Y' block deletion, so inactive holders do not.
-        sqlstr_userchk = "select gguid from sys_user where headshiplevel = " + utils.SWSQLEnc(Cols(0)(3)) + " and isvalid=" + "'Y'"
+        sqlstr_userchk = "select gguid from sys_user where headshiplevel = " + utils.SqlEncodeUnicode(Cols(0)(3)) + " and isvalid=" + "'Y'"
         str = ""
         ' The level is deleted only when no active user holds it. Otherwise an error message is
         ' shown.

@@ -13,7 +13,7 @@ Public Class home_all
     Protected sIp
     Protected sTime
     Protected strWelcome
-    Protected olist As New seldenix.common.list
+    Protected olist As New seldenix.common.GridPage
 
 #Region " Web Form Designer Generated Code "
 

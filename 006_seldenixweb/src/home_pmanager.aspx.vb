@@ -11,7 +11,7 @@ Public Class home_pmanager
     Protected sIp
     Protected sTime
     Protected strWelcome
-    Protected olist As New common.list '创建list对象
+    Protected olist As New common.GridPage '创建list对象
     Protected strSQL
 
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
@@ -31,7 +31,7 @@ Public Class home_pmanager
 
     ''' <summary>
     ''' The field, table and condition are concatenated as given. Every value inside sWhere must
-    ''' already be passed through SSQLEnc, as the callers here do.
+    ''' already be passed through SqlEncode, as the callers here do.
     ''' </summary>
     Function GetNum(ByVal sField, ByVal sTable, ByVal sWhere)
         Dim sSQL, nErr
@@ -91,7 +91,7 @@ Public Class home_pmanager
         mm = 0
 
         Dim doc As New System.Collections.Specialized.NameValueCollection
-        Dim sSQL = "select max(pfinishdate)  from prm_task where pguid=" & common.utils.SSQLEnc(pguid) & " and vguid=" & common.utils.SSQLEnc(vguid)
+        Dim sSQL = "select max(pfinishdate)  from prm_task where pguid=" & common.utils.SqlEncode(pguid) & " and vguid=" & common.utils.SqlEncode(vguid)
         ' On a database error, the error text is written and Response.End stops the request, so
         ' nothing after this point runs.
         If common.db.OpenDbRst("", sSQL, oRS, False) <> 0 Then
@@ -123,7 +123,7 @@ Public Class home_pmanager
         End If
         doc.Add("assigned_span_warp", CType(nn, String))
         ''begin!计算工作量
-        sSQL = "select sum(cast(pduration as bigint)) from prm_task where pguid=" & common.utils.SSQLEnc(pguid) & " and vguid=" & common.utils.SSQLEnc(vguid) & " and tasktp<>''"
+        sSQL = "select sum(cast(pduration as bigint)) from prm_task where pguid=" & common.utils.SqlEncode(pguid) & " and vguid=" & common.utils.SqlEncode(vguid) & " and tasktp<>''"
         doc.Add("assigned_worktime", CType(common.db.getSQLCount2("", sSQL), String))
         sPuser = common.utils.getProjVerValue(pguid, vguid, "planprojworktime") & ""
         ' Planned worktime that is empty or not numeric is stored as 0, which leaves
@@ -168,7 +168,7 @@ Public Class home_pmanager
         strSQL = strSQL & "from sys_project p "
         strSQL = strSQL & "left join sys_user upadmin on p.padmin=upadmin.gguid "
         strSQL = strSQL & "left join sys_user usadmin on p.sadmin=usadmin.gguid "
-        strSQL = strSQL & "where (p.padmin=" & common.utils.SSQLEnc(sUGuid) & " or p.sadmin=" & common.utils.SSQLEnc(sUGuid) & ") and p.isvalid='Y' "
+        strSQL = strSQL & "where (p.padmin=" & common.utils.SqlEncode(sUGuid) & " or p.sadmin=" & common.utils.SqlEncode(sUGuid) & ") and p.isvalid='Y' "
         Response.Write("<br><br>")
 
         Call common.db.OpenDbRst("", strSQL, oRS, False)
@@ -180,17 +180,17 @@ Public Class home_pmanager
             sSadmin = Server.HtmlEncode(oRS("sadmin").Value.ToString())
             sPadmin = Server.HtmlEncode(oRS("padmin").Value.ToString())
             sPname = Server.HtmlEncode(oRS("pname").Value.ToString())
-            nNpstateNum = GetNum("gguid", "sys_pver", "pguid=" & common.utils.SSQLEnc(sPguid))
-            nPstateNum = GetNum("gguid", "prm_task", "pguid=" & common.utils.SSQLEnc(sPguid) & " and tasktp<>'' and (state='P') ")
+            nNpstateNum = GetNum("gguid", "sys_pver", "pguid=" & common.utils.SqlEncode(sPguid))
+            nPstateNum = GetNum("gguid", "prm_task", "pguid=" & common.utils.SqlEncode(sPguid) & " and tasktp<>'' and (state='P') ")
             ' A task is overdue when its state is neither Y nor X and its finishdate is earlier
             ' than the server's current time.
-            nRepChecknum = GetNum("gguid", "prm_task", "pguid=" & common.utils.SSQLEnc(sPguid) & " and tasktp<>'' and (state<>'Y' and state<>'X') and finishdate<" & common.utils.SDateTimeEnc(Now) & " ")
-            nDailyCheckNum = GetNum("gguid", "daily_taskcontent", "pguid=" & common.utils.SSQLEnc(sPguid) & " and checkstate='N' ")
+            nRepChecknum = GetNum("gguid", "prm_task", "pguid=" & common.utils.SqlEncode(sPguid) & " and tasktp<>'' and (state<>'Y' and state<>'X') and finishdate<" & common.utils.SDateTimeEnc(Now) & " ")
+            nDailyCheckNum = GetNum("gguid", "daily_taskcontent", "pguid=" & common.utils.SqlEncode(sPguid) & " and checkstate='N' ")
             ' The names are crossed here: nAssignedWorktime2 counts work items in state P or X,
             ' and nAssignedWorktime1 counts those in state N. The row writes 2 before 1. The inner
             ' join skips work items with no matching task.
-            nAssignedWorktime2 = GetNum("prm_works.gguid", "prm_works join prm_task on prm_works.tguid=prm_task.gguid", "(prm_works.state='P' or prm_works.state='X') and prm_task.pguid=" & common.utils.SSQLEnc(sPguid))
-            nAssignedWorktime1 = GetNum("prm_works.gguid", "prm_works join prm_task on prm_works.tguid=prm_task.gguid", "prm_works.state='N' and prm_task.pguid=" & common.utils.SSQLEnc(sPguid))
+            nAssignedWorktime2 = GetNum("prm_works.gguid", "prm_works join prm_task on prm_works.tguid=prm_task.gguid", "(prm_works.state='P' or prm_works.state='X') and prm_task.pguid=" & common.utils.SqlEncode(sPguid))
+            nAssignedWorktime1 = GetNum("prm_works.gguid", "prm_works join prm_task on prm_works.tguid=prm_task.gguid", "prm_works.state='N' and prm_task.pguid=" & common.utils.SqlEncode(sPguid))
 
             Response.Write("<tr align=center height=20>")
             Response.Write("<td align=left><a href=../main2.aspx?u=" & common.utils.SUrlEnc("pman/proj_list.aspx?m=0&pguid=" & sPguid) & " target=_top>" & sPname & "</a></td>")
@@ -229,7 +229,7 @@ Public Class home_pmanager
         sstp7 = sstp7 & " FROM sys_pver INNER JOIN"
         sstp7 = sstp7 & " sys_project ON sys_pver.pguid = sys_project.gguid"
         sstp7 = sstp7 & " WHERE (pvstate = 'D' OR  pvstate = 'T' OR  pvstate = 'M')"
-        sstp7 = sstp7 & " AND (sys_pver.isvalid = 'Y') and sys_project.isvalid='Y' " & " AND (padmin=" & common.utils.SSQLEnc(sUGuid) & " or sadmin=" & common.utils.SSQLEnc(sUGuid) & ")"
+        sstp7 = sstp7 & " AND (sys_pver.isvalid = 'Y') and sys_project.isvalid='Y' " & " AND (padmin=" & common.utils.SqlEncode(sUGuid) & " or sadmin=" & common.utils.SqlEncode(sUGuid) & ")"
         sstp7 = sstp7 & " order by pname,sys_pver.sortid desc"
         Call common.db.OpenDbRst("", sstp7, sspa7, False) '运行语句获得最后一个版本
         Do While Not sspa7.eof
@@ -250,7 +250,7 @@ Public Class home_pmanager
             strSql = strSql & "old_estimate_worktime_warp,old_estimate_span_warp,finished_worktime_progress_warp,"
             strSql = strSql & "estimate_uguid,estimate_time,estimate_chance,used_span,assigned_worktime,"
             strSql = strSql & "used_worktime_warp,forcast_span_warp,forcast_worktime_warp,report_date,state from proj_state "
-            strSql = strSql & "where pguid=" & common.utils.SSQLEnc(pguid) & " and vguid=" & common.utils.SSQLEnc(vguid)
+            strSql = strSql & "where pguid=" & common.utils.SqlEncode(pguid) & " and vguid=" & common.utils.SqlEncode(vguid)
             strSql = strSql & "  and report_type='PROJ_STATE' "
             strSql = strSql & "order by report_date desc"
             ' Only the newest report by report_date is read.
@@ -313,7 +313,7 @@ Public Class home_pmanager
             strSql = "select TOP 1 estimate_finishdate,estimate_worktime,state,estimate_chance,estimate_size,estimate_worktime,"
             strSql = strSql & " new_worktime_warp,new_span_warp,estimate_time"
             strSql = strSql & " from proj_state "
-            strSql = strSql & "where pguid=" & common.utils.SSQLEnc(pguid) & " and vguid=" & common.utils.SSQLEnc(vguid)
+            strSql = strSql & "where pguid=" & common.utils.SqlEncode(pguid) & " and vguid=" & common.utils.SqlEncode(vguid)
             strSql = strSql & "  and (report_type='ESTIMATE' or  report_type='FROM_VER') "
             ' The newest record by estimate_time among the ESTIMATE and FROM_VER rows is used.
             strSql = strSql & "order by estimate_time desc"
@@ -741,7 +741,7 @@ Public Class home_pmanager
         ' This uses the page-level strSQL field, not a local, so each call overwrites it.
         ' getNumApply does the same.
         strSQL = "select count(*) from proj_state"
-        strSQL = strSQL & " where report_type='PROJ_STATE' and pguid=" & common.utils.SSQLEnc(pguid) & " and vguid=" & common.utils.SSQLEnc(vguid)
+        strSQL = strSQL & " where report_type='PROJ_STATE' and pguid=" & common.utils.SqlEncode(pguid) & " and vguid=" & common.utils.SqlEncode(vguid)
         GetReportNumber = common.db.getSQLCount2("", strSQL)
     End Function
 
@@ -763,8 +763,8 @@ Public Class home_pmanager
     Function getNumApply(ByVal pguid, ByVal vguid)
         ' Counts the PROJ_STATE reports of one version that are still in state N or W.
         strSQL = "select count(*) from proj_state where (pguid="
-        strSQL = strSQL & common.utils.SSQLEnc(pguid) & " and vguid=" & common.utils.SSQLEnc(vguid)
-        strSQL = strSQL & ") and (state='N' or state='W') and report_type= " & common.utils.SWSQLEnc("PROJ_STATE")
+        strSQL = strSQL & common.utils.SqlEncode(pguid) & " and vguid=" & common.utils.SqlEncode(vguid)
+        strSQL = strSQL & ") and (state='N' or state='W') and report_type= " & common.utils.SqlEncodeUnicode("PROJ_STATE")
         getNumApply = common.db.getSQLCount2("", strSQL)
 
     End Function

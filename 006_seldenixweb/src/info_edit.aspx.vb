@@ -43,7 +43,7 @@ Public Class info_edit
 
         ' Per-list settings: canvalid decides whether validity, notes and canedit may be changed
         ' on edit; each delchecksql value is a reference check run before delete.
-        strSql_cfg = "select canvalid,delchecksql1,delchecksql2,delchecksql3,delchecksql4,delchecksql5 from sys_infocfg where infocode=" & utils.SWSQLEnc(InfoCD) & ""
+        strSql_cfg = "select canvalid,delchecksql1,delchecksql2,delchecksql3,delchecksql4,delchecksql5 from sys_infocfg where infocode=" & utils.SqlEncodeUnicode(InfoCD) & ""
         Call db.OpenDbRst("", strSql_cfg, ORstCfg, True)
         sCanvalid = ORstCfg("canvalid").value & ""
         sDelchecksql1 = ORstCfg("delchecksql1").value & ""
@@ -68,7 +68,7 @@ Public Class info_edit
         ' PROJPHASE1 and PROJPHASE3 give PROJPHASE4. With no numeric suffix found it starts at
         ' code & "1".
         If Sact = "add" And aFlag = "1" Then
-            Sql_Query_code = "select infocode, infovalue from sys_infolist where infocode=" & utils.SWSQLEnc(InfoCD) & " "
+            Sql_Query_code = "select infocode, infovalue from sys_infolist where infocode=" & utils.SqlEncodeUnicode(InfoCD) & " "
             Call db.OpenDbRst("", Sql_Query_code, ORstCode, True)
             While Not ORstCode.eof
                 tmpCode = ORstCode("infocode").value.ToString()
@@ -98,7 +98,7 @@ Public Class info_edit
             For Each aCValue In utils.getCollList("LANGUAGE", "")
                 If aCValue(2) = "Y" Then
                     DBword = DBword & aCValue(0) & ","
-                    sValue = sValue & "" & utils.SWSQLEnc(Request.Form("new_" & aCValue(0))) & ","
+                    sValue = sValue & "" & utils.SqlEncodeUnicode(Request.Form("new_" & aCValue(0))) & ","
                     sMTime = sMTime & "md_" & aCValue(0) & ","
                     CuTime = CuTime & "" & utils.SDateTimeEnc(Now()) & ","
                 End If
@@ -111,7 +111,7 @@ Public Class info_edit
 
             Sql_Insert = Sql_Insert & "resgroup,rescode,"
             Sql_Insert = Sql_Insert & DBword & sMTime & ") values("
-            Sql_Insert = Sql_Insert & "'infolist_res'," & utils.SSQLEnc(InfoCD & "_" & AutoValue) & ","
+            Sql_Insert = Sql_Insert & "'infolist_res'," & utils.SqlEncode(InfoCD & "_" & AutoValue) & ","
             Sql_Insert = Sql_Insert & sValue & CuTime & ")"
 
             ' For PROJPHASE both numbers are stored times 100, e.g. 0.85 is saved as 85; the
@@ -123,12 +123,12 @@ Public Class info_edit
 
             Sql_Insert_infolist = "insert into sys_infolist(gguid,infocode,infovalue,infodesc,infosort,isvalid,btime,managedesc,canedit) "
             ' Val turns an empty or non-numeric sort value into 0.
-            Sql_Insert_infolist = Sql_Insert_infolist & "values('" & utils.GetGGUID() & "'," & utils.SWSQLEnc(InfoCD) & "," & utils.SWSQLEnc(AutoValue) & "," & utils.SWSQLEnc(sOrgStand_bugs_killrate) & "," & Val(sSort & "") & ",'" & isVL & "'," & utils.SDateTimeEnc(Now()) & "," & utils.SWSQLEnc(sMemo) & ",'" & sCanEdit & "')"
+            Sql_Insert_infolist = Sql_Insert_infolist & "values('" & utils.GetGGUID() & "'," & utils.SqlEncodeUnicode(InfoCD) & "," & utils.SqlEncodeUnicode(AutoValue) & "," & utils.SqlEncodeUnicode(sOrgStand_bugs_killrate) & "," & Val(sSort & "") & ",'" & isVL & "'," & utils.SDateTimeEnc(Now()) & "," & utils.SqlEncodeUnicode(sMemo) & ",'" & sCanEdit & "')"
 
             Response.Write(Sql_Insert_infolist)
 
-            Sql_Query = "select count(rescode) from sys_resource where resgroup='infolist_res' and rescode=" & utils.SSQLEnc(InfoCD & "_" & Request.Form("infovalue_code")) & " "
-            Sql_Query_infolist = "select count(infovalue) from sys_infolist where infocode=" & utils.SWSQLEnc(InfoCD) & " and infovalue=" & utils.SWSQLEnc(Request.Form("infovalue_code")) & " "
+            Sql_Query = "select count(rescode) from sys_resource where resgroup='infolist_res' and rescode=" & utils.SqlEncode(InfoCD & "_" & Request.Form("infovalue_code")) & " "
+            Sql_Query_infolist = "select count(infovalue) from sys_infolist where infocode=" & utils.SqlEncodeUnicode(InfoCD) & " and infovalue=" & utils.SqlEncodeUnicode(Request.Form("infovalue_code")) & " "
             ' If either table already holds the posted code, nothing is written and the database
             ' error text is shown.
             If db.getSQLCount2("", Sql_Query_infolist) > 0 Or db.getSQLCount2("", Sql_Query) > 0 Then
@@ -149,13 +149,13 @@ Public Class info_edit
             sUpdate = "UPDATE sys_resource set "
             For Each aCValue In utils.getCollList("LANGUAGE", "")
                 If aCValue(2) = "Y" Then
-                    DBword = DBword & aCValue(0) & "=" & utils.SWSQLEnc(Request.Form("new_" & aCValue(0))) & ","
+                    DBword = DBword & aCValue(0) & "=" & utils.SqlEncodeUnicode(Request.Form("new_" & aCValue(0))) & ","
                     sMTime = sMTime & "md_" & aCValue(0) & "=" & utils.SDateTimeEnc(Now()) & ","
                 End If
             Next
             sMTime = Replace(Microsoft.VisualBasic.Left(sMTime, Len(sMTime) - 1), "res_", "")
             sUpdate = sUpdate & DBword & sMTime
-            sUpdate = sUpdate & " where resgroup='infolist_res' and rescode=" & utils.SSQLEnc(InfoCD & "_" & InfoVL)
+            sUpdate = sUpdate & " where resgroup='infolist_res' and rescode=" & utils.SqlEncode(InfoCD & "_" & InfoVL)
 
             strSql3 = "UPDATE sys_infolist set infosort=" & Val(sSort & "") & ","
 
@@ -170,16 +170,16 @@ Public Class info_edit
                 End If
 
                 strSql3 = strSql3 & "canedit='" & sCanEdit & "',"
-                strSql3 = strSql3 & "managedesc=" & utils.SWSQLEnc(sMemo) & ","
+                strSql3 = strSql3 & "managedesc=" & utils.SqlEncodeUnicode(sMemo) & ","
 
                 If InfoCD = "PROJPHASE" Then
-                    strSql3 = strSql3 & "infodesc=" & utils.SWSQLEnc(sOrgStand_bugs_killrate) & ","
+                    strSql3 = strSql3 & "infodesc=" & utils.SqlEncodeUnicode(sOrgStand_bugs_killrate) & ","
                 End If
 
             End If
 
             strSql3 = strSql3 & "mtime=" & utils.SDateTimeEnc(Now()) & " "
-            strSql3 = strSql3 & "where infocode=" & utils.SWSQLEnc(InfoCD) & " and infovalue=" & utils.SWSQLEnc(InfoVL) & ""
+            strSql3 = strSql3 & "where infocode=" & utils.SqlEncodeUnicode(InfoCD) & " and infovalue=" & utils.SqlEncodeUnicode(InfoVL) & ""
 
             Call db.ExecuteSQL("", strSql3)
             Call db.ExecuteSQL("", sUpdate)
@@ -191,8 +191,8 @@ Public Class info_edit
 
         If Sact = "delete" Then
             Dim sDeleteres, sDeleteinfo, nCount, AParam, i, ObjTData, sTn, sFn
-            sDeleteres = "DELETE from sys_resource where resgroup='infolist_res' and rescode=" & utils.SSQLEnc(InfoCD & "_" & InfoVL)
-            sDeleteinfo = "DELETE from sys_infolist where infocode=" & utils.SWSQLEnc(InfoCD) & " and infovalue=" & utils.SWSQLEnc(InfoVL) & ""
+            sDeleteres = "DELETE from sys_resource where resgroup='infolist_res' and rescode=" & utils.SqlEncode(InfoCD & "_" & InfoVL)
+            sDeleteinfo = "DELETE from sys_infolist where infocode=" & utils.SqlEncodeUnicode(InfoCD) & " and infovalue=" & utils.SqlEncodeUnicode(InfoVL) & ""
 
             ' Checks run in order and stop at the first one that finds references.
             AParam = New Object() {sDelchecksql1, sDelchecksql2, sDelchecksql3, sDelchecksql4, sDelchecksql5}
@@ -204,7 +204,7 @@ Public Class info_edit
                     ObjTData = Split(AParam(i), "|")
                     sTn = ObjTData(1)
                     sFn = ObjTData(2)
-                    nCount = db.getSQLCount2("", utils.SFormat1(ObjTData(0), utils.SWSQLEnc(InfoVL)))
+                    nCount = db.getSQLCount2("", utils.SFormat1(ObjTData(0), utils.SqlEncodeUnicode(InfoVL)))
                     If nCount > 0 Then
                         ' Message shows the reference count, the referencing field's label and the
                         ' entry's current label.
@@ -241,7 +241,7 @@ Public Class info_edit
                 If Sact = "add" Then
                     spp = spp & "<input type=""text"" maxlength=""200"" class=""input"" name=""new_" & aCValue(0) & """ id=""new_" & aCValue(0) & """ style=""HEIGHT: 22px; WIDTH: 300px"">" & vbcrlf
                 ElseIf Sact = "edit" Then
-                    SqlStr = "select " & aCValue(0) & " as Memo from sys_resource where resgroup='infolist_res' and rescode=" & utils.SSQLEnc(InfoCD & "_" & InfoVL) & ""
+                    SqlStr = "select " & aCValue(0) & " as Memo from sys_resource where resgroup='infolist_res' and rescode=" & utils.SqlEncode(InfoCD & "_" & InfoVL) & ""
                     Call db.OpenDbRst("", SqlStr, ORst, True)
                     If Not ORst.Eof Then
                         spp = spp & "<input type=""text"" maxlength=""200"" class=""input"" value=""" & utils.SInputEnc(ORst("Memo").value.ToString()) & """ name=""new_" & aCValue(0) & """ id=""new_" & aCValue(0) & """ style=""HEIGHT: 22px; WIDTH: 300px"" onfocus=""select();"">" & vbcrlf

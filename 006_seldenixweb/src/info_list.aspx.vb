@@ -73,7 +73,7 @@ Public Class info_list
         End If
 
         'sCanadd sCandelete sCanupdate
-        strSql2 = "select canadd,candelete,canupdate from sys_infocfg where infocode=" & SWSQLEnc(InfoCD) & ""
+        strSql2 = "select canadd,candelete,canupdate from sys_infocfg where infocode=" & SqlEncodeUnicode(InfoCD) & ""
         OpenDbRst("", strSql2, ObjRst2, True)
         If Not ObjRst2.eof Then
             sCanadd = ObjRst2("canadd").value.ToString
@@ -151,10 +151,10 @@ Public Class info_list
         ' neighbour and both sort values were found.
         If nowsortid & "" <> "" And mysortid & "" <> "" And AdjValue & "" <> "" Then
             ' The two updates swap the sort values. For example, sorts 3 and 4 become 4 and 3.
-            strSql = "update sys_infolist set infosort = " & SSQLEnc(nowsortid) & " where infocode = " & SWSQLEnc(infoCD) & " and infovalue = " & SWSQLEnc(infoVL) & " "
+            strSql = "update sys_infolist set infosort = " & SqlEncode(nowsortid) & " where infocode = " & SqlEncodeUnicode(infoCD) & " and infovalue = " & SqlEncodeUnicode(infoVL) & " "
             ExecuteSQL("", strSql)
 
-            strSql = "update sys_infolist set infosort = " & SSQLEnc(mysortid) & " where infocode = " & SWSQLEnc(infoCD) & " and infovalue = " & SWSQLEnc(AdjValue) & " "
+            strSql = "update sys_infolist set infosort = " & SqlEncode(mysortid) & " where infocode = " & SqlEncodeUnicode(infoCD) & " and infovalue = " & SqlEncodeUnicode(AdjValue) & " "
             ExecuteSQL("", strSql)
             ' Runs only after both updates.
             resetCollInfo(infoCD)
@@ -169,7 +169,7 @@ Public Class info_list
             ' sys_resource column holding that language's text.
             If aCValue(2) = "Y" Then
                 strResource = strResource & "<td " & tdclass & " width=190 height=22 align=center><span style=font-size: 9pt>" & vbNewLine
-                strSql = "select list.infovalue,res.rescode,res." & aCValue(0) & " as SubCateName from sys_resource res, sys_infolist list  where res.rescode like '" & Replace("" & InfoCD, "'", "''") & "%' and res.resgroup='infolist_res' and list.infocode+'_'+list.infovalue=res.rescode and list.infovalue=" & SWSQLEnc(sInfoVL) & " order by list.infosort"
+                strSql = "select list.infovalue,res.rescode,res." & aCValue(0) & " as SubCateName from sys_resource res, sys_infolist list  where res.rescode like '" & Replace("" & InfoCD, "'", "''") & "%' and res.resgroup='infolist_res' and list.infocode+'_'+list.infovalue=res.rescode and list.infovalue=" & SqlEncodeUnicode(sInfoVL) & " order by list.infosort"
                 OpenDbRst("", strSql, tmpRs, True)
                 If Not tmpRs.Eof Then
                     ' An empty label becomes &nbsp; so the cell is not left blank. When no

@@ -10,7 +10,7 @@ Public Class log_search
     Protected strmsg,strop,stroptype,stropdate,strtemp
     Protected stropu,strflagB,strflagE,strBdate,strEdate
     Protected strWhere,strOrderBy,mlngTotalRds
-    Protected objList As New seldenix.common.list
+    Protected objList As New seldenix.common.GridPage
 	
 #Region " Web Form Designer Generated Code "
 

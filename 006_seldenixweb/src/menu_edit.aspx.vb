@@ -161,10 +161,10 @@ Public Class menu_edit
 			If Not IsNumeric(sSort) Then sSort = "0"
 
 			Sql_Insert_infolist = "insert into sys_menu(menucd,menuparent,treelevel,rescd,descrescd,isvisible,imgsrc,menuhref,targetname,btime,sortid,ifprojshow,issystem,isvalid) "
-			Sql_Insert_infolist = Sql_Insert_infolist & "values(" & utils.SSQLEnc(AutoValue2) & "," & utils.SSQLEnc(sMParent) & "," &  utils.SSQLEnc(lmlevel) & "," & utils.SSQLEnc(nameCD)  & "," & utils.SSQLEnc(descCD) & "," & utils.SSQLEnc(isVB) & "," & utils.SWSQLEnc(Request.Form("imgsrc"))  & "," & utils.SWSQLEnc(Request.Form("menuhref"))  & "," & utils.SWSQLEnc( utils.IIF(Request.Form("targetname")="on","Y","N") ) & "," & utils.SDateTimeEnc(Now())  & "," & sSort & "," & utils.SSQLEnc(bIfPShow)    & ",'N','Y')"
+			Sql_Insert_infolist = Sql_Insert_infolist & "values(" & utils.SqlEncode(AutoValue2) & "," & utils.SqlEncode(sMParent) & "," &  utils.SqlEncode(lmlevel) & "," & utils.SqlEncode(nameCD)  & "," & utils.SqlEncode(descCD) & "," & utils.SqlEncode(isVB) & "," & utils.SqlEncodeUnicode(Request.Form("imgsrc"))  & "," & utils.SqlEncodeUnicode(Request.Form("menuhref"))  & "," & utils.SqlEncodeUnicode( utils.IIF(Request.Form("targetname")="on","Y","N") ) & "," & utils.SDateTimeEnc(Now())  & "," & sSort & "," & utils.SqlEncode(bIfPShow)    & ",'N','Y')"
 			
-			Sql_Query = "select count(rescode) from sys_resource where resgroup='menu_res' and (rescode=" & utils.SSQLEnc(nameCD) & " or rescode=" & utils.SSQLEnc(descCD) & ") "
-			Sql_Query_infolist = "select count(rescd) from sys_menu where menucd=" & utils.SSQLEnc(AutoValue2) &" "
+			Sql_Query = "select count(rescode) from sys_resource where resgroup='menu_res' and (rescode=" & utils.SqlEncode(nameCD) & " or rescode=" & utils.SqlEncode(descCD) & ") "
+			Sql_Query_infolist = "select count(rescd) from sys_menu where menucd=" & utils.SqlEncode(AutoValue2) &" "
 			
 			'加入判断,如果菜单编码或菜单名称已相同,则不insert资料
 			''目前只能判断menu_id是主键,SQLSERVER可以判断表中的每一列.
@@ -198,33 +198,33 @@ Public Class menu_edit
 
 			Sql_Query = "UPDATE sys_menu set sortid=" & sSort & ","
 			If sAdmin = "Y" Then
-				Sql_Query = Sql_Query & "menucd="  & utils.SSQLEnc(sMcd) & ","
-				Sql_Query = Sql_Query & "rescd="  & utils.SSQLEnc(sRcd) & ","
-				Sql_Query = Sql_Query & "descrescd="  & utils.SSQLEnc(sDcd) & ","
+				Sql_Query = Sql_Query & "menucd="  & utils.SqlEncode(sMcd) & ","
+				Sql_Query = Sql_Query & "rescd="  & utils.SqlEncode(sRcd) & ","
+				Sql_Query = Sql_Query & "descrescd="  & utils.SqlEncode(sDcd) & ","
 			End If
 			Sql_Query = Sql_Query & "isvisible='" & isVB & "',"
 			Sql_Query = Sql_Query & "ifprojshow='" & bIfPShow & "',"
 			'不做更改了，因为我在网页后面加了一个隐藏的菜单parent项目，用于储存菜单的parent!!!!!
-			Sql_Query = Sql_Query & "menuparent="  & utils.SSQLEnc(Request.Form("mparent")) & ","
+			Sql_Query = Sql_Query & "menuparent="  & utils.SqlEncode(Request.Form("mparent")) & ","
 			' GetParentLevel returns "0" for an empty or unknown parent, so such items get
 			' level 1.
-			Sql_Query = Sql_Query & "treelevel="  & utils.SSQLEnc(GetParentLevel( Request.Form("mparent") )+1) & ","
-			Sql_Query = Sql_Query & "imgsrc="  & utils.SWSQLEnc(Request.Form("imgsrc")) & ","
-			Sql_Query = Sql_Query & "menuhref="  & utils.SWSQLEnc(Request.Form("menuhref")) & ","
-			Sql_Query = Sql_Query & "targetname="  & utils.SWSQLEnc( utils.IIF(Request.Form("targetname")="on","Y","N") ) & ","
+			Sql_Query = Sql_Query & "treelevel="  & utils.SqlEncode(GetParentLevel( Request.Form("mparent") )+1) & ","
+			Sql_Query = Sql_Query & "imgsrc="  & utils.SqlEncodeUnicode(Request.Form("imgsrc")) & ","
+			Sql_Query = Sql_Query & "menuhref="  & utils.SqlEncodeUnicode(Request.Form("menuhref")) & ","
+			Sql_Query = Sql_Query & "targetname="  & utils.SqlEncodeUnicode( utils.IIF(Request.Form("targetname")="on","Y","N") ) & ","
 			Sql_Query = Sql_Query & "mtime=" & utils.SDateTimeEnc(Now())& " "
-			Sql_Query = Sql_Query & "where menucd="  & utils.SSQLEnc(sMenucd) & " "
+			Sql_Query = Sql_Query & "where menucd="  & utils.SqlEncode(sMenucd) & " "
 			
 			' The item's own current resource codes are excluded, so saving with unchanged
 			' codes does not count as a clash.
 			Sql_Query2 = "select count(rescode) from sys_resource where resgroup='menu_res' and "
-			Sql_Query2 = Sql_Query2 & "(rescode<>" & utils.SSQLEnc(GetResCDByMenuCD(sMenucd,"name")) & " and "
-			Sql_Query2 = Sql_Query2 & "rescode<>" & utils.SSQLEnc(GetResCDByMenuCD(sMenucd,"desc")) & ") "
-			Sql_Query2 = Sql_Query2 & "and (rescode=" & utils.SSQLEnc(sRcd) & " or rescode=" & utils.SSQLEnc(sDcd) & ") "
+			Sql_Query2 = Sql_Query2 & "(rescode<>" & utils.SqlEncode(GetResCDByMenuCD(sMenucd,"name")) & " and "
+			Sql_Query2 = Sql_Query2 & "rescode<>" & utils.SqlEncode(GetResCDByMenuCD(sMenucd,"desc")) & ") "
+			Sql_Query2 = Sql_Query2 & "and (rescode=" & utils.SqlEncode(sRcd) & " or rescode=" & utils.SqlEncode(sDcd) & ") "
 
 			' Only another item using the new code is a clash; keeping the same code is
 			' allowed.
-			Sql_Query_edit2 = "select count(rescd) from sys_menu where menucd=" & utils.SSQLEnc(sMcd) & " and menucd<>" & utils.SSQLEnc(sMenucd) & " "
+			Sql_Query_edit2 = "select count(rescd) from sys_menu where menucd=" & utils.SqlEncode(sMcd) & " and menucd<>" & utils.SqlEncode(sMenucd) & " "
 
 			If db.getSQLCount2("",Sql_Query_edit2) > 0 Or db.getSQLCount2("",Sql_Query2) > 0 Then
 				insMsg = utils.getRes("pub_res","gsDataBaseError")
@@ -238,11 +238,11 @@ Public Class menu_edit
 				If sAdmin = "Y" Then
 					'需要做这个，是如果管理员想修改菜单的编码，那么他的所有子菜单的parent就要更改了！
 					'因为计数是要比较大小的,所以超级管理员不去做计数修改,才能保证大小的有效性
-					Sql_Edit_ChildRen = "UPDATE sys_menu set menuparent=" & utils.SSQLEnc(sMcd) & " where menuparent=" & utils.SSQLEnc(sMenucd) & ""
+					Sql_Edit_ChildRen = "UPDATE sys_menu set menuparent=" & utils.SqlEncode(sMcd) & " where menuparent=" & utils.SqlEncode(sMenucd) & ""
 					db.ExecuteSQL("",Sql_Edit_ChildRen)
 					
 					'再做所有子菜单的修改！！！
-					Sql_Querys = "select menucd from sys_menu where menuparent=" & utils.SSQLEnc(sMenucd) & ""
+					Sql_Querys = "select menucd from sys_menu where menuparent=" & utils.SqlEncode(sMenucd) & ""
 		
 					Call db.OpenDbRst("",Sql_Querys,ORstQuery,True)
 
@@ -267,14 +267,14 @@ Public Class menu_edit
 
 		If Sact = "delete" Then
 			Dim sSQLCD1, sSQLCD1a, sSQLCD2
-			Sql_Querys = "select count(*) from sys_menu where menuparent=" & utils.SSQLEnc(sMenucd) & " "
+			Sql_Querys = "select count(*) from sys_menu where menuparent=" & utils.SqlEncode(sMenucd) & " "
 			If db.getSQLCount2("", Sql_Querys)>0 Then
 				ssMsg = utils.getRes("pman_res","msModDel_Child")  '如果该菜单有子菜单，则不能删除！
 			End If
 			'删除sys_menu中的点.
-			sSQLCD1 = "DELETE from sys_resource where resgroup='menu_res' and rescode=" & utils.SSQLEnc(GetResCDByMenuCD(sMenucd,"name")) & " "
-			sSQLCD1a = "DELETE from sys_resource where resgroup='menu_res' and rescode=" & utils.SSQLEnc(GetResCDByMenuCD(sMenucd,"desc")) & " "
-			sSQLCD2 = "DELETE from sys_menu where menucd=" & utils.SSQLEnc(sMenucd) & " "
+			sSQLCD1 = "DELETE from sys_resource where resgroup='menu_res' and rescode=" & utils.SqlEncode(GetResCDByMenuCD(sMenucd,"name")) & " "
+			sSQLCD1a = "DELETE from sys_resource where resgroup='menu_res' and rescode=" & utils.SqlEncode(GetResCDByMenuCD(sMenucd,"desc")) & " "
+			sSQLCD2 = "DELETE from sys_menu where menucd=" & utils.SqlEncode(sMenucd) & " "
 
 			' The resource deletes were built while the menu row still existed, because
 			' GetResCDByMenuCD reads the codes from that row. An item with children is never
@@ -320,7 +320,7 @@ Public Class menu_edit
 				If Sact = "add" Then
 					tStr = tStr & "<input type=""text"" maxlength=""200"" class=""input"" name=""" & s & "_" & aCValue(0) & """ id=""" & s & "_" & aCValue(0) & """ style=""HEIGHT: 22px; WIDTH: " & len & "px"">" & vbcrlf
 				ElseIf Sact = "edit" Then
-					tSql = "select "&aCValue(0)&" as Memo from sys_resource where resgroup='menu_res' and rescode=" & utils.SSQLEnc(GetResCDByMenuCD(sMenucd,s)) &""
+					tSql = "select "&aCValue(0)&" as Memo from sys_resource where resgroup='menu_res' and rescode=" & utils.SqlEncode(GetResCDByMenuCD(sMenucd,s)) &""
 
 					Call db.OpenDbRst("",tSql,tORst,True)
 					If Not tORst.Eof Then
@@ -346,7 +346,7 @@ Public Class menu_edit
 	Function IfHasChild(strmguid)
 		Dim tORst,tSql
 
-		tSql = "select count(menucd) from sys_menu where menuparent=" & utils.SSQLEnc(strmguid)
+		tSql = "select count(menucd) from sys_menu where menuparent=" & utils.SqlEncode(strmguid)
 
 		IfHasChild = db.getSQLCount2("",tSql)>0
 
@@ -405,7 +405,7 @@ Public Class menu_edit
 		For Each aCValue In utils.getCollList("LANGUAGE","")
 			If aCValue(2)="Y" Then
 				separateSql = separateSql & aCValue(0) & ","
-				strValues = strValues & "" & utils.SWSQLEnc(Request.Form(s & "_" & aCValue(0))) & ","
+				strValues = strValues & "" & utils.SqlEncodeUnicode(Request.Form(s & "_" & aCValue(0))) & ","
 				strFields = strFields & "md_" & aCValue(0) & ","
 				tmpValue = tmpValue & "" & utils.SDateTimeEnc(Now()) & ","
 			End If
@@ -416,7 +416,7 @@ Public Class menu_edit
 		tmpValue = Left(tmpValue,Len(tmpValue)-1)
 		arrSql = arrSql & "resgroup,rescode,"
 		arrSql = arrSql & separateSql & strFields & ") values("
-		arrSql = arrSql & "'menu_res'," & utils.SSQLEnc(sCode) & ","
+		arrSql = arrSql & "'menu_res'," & utils.SqlEncode(sCode) & ","
 		arrSql = arrSql & strValues & tmpValue & ")"
 		GenSQL = arrSql
 
@@ -435,7 +435,7 @@ Public Class menu_edit
 			strCDName = "descrescd"
 		End If
 
-		strSql = "select " & strCDName & " from sys_menu where menucd = " & utils.SSQLEnc(sMenuCD) & " "
+		strSql = "select " & strCDName & " from sys_menu where menucd = " & utils.SqlEncode(sMenuCD) & " "
 		Call db.OpenDbRst("",strSql,tmpRst,True)
 		If Not tmpRst.Eof Then
 			GetResCDByMenuCD = tmpRst(strCDName).value.ToString
@@ -453,7 +453,7 @@ Public Class menu_edit
 		arrSql = "UPDATE sys_resource set "
 		For Each aCValue In utils.getCollList("LANGUAGE","")
 			If aCValue(2)="Y" Then
-				arrSql = arrSql & aCValue(0) & "=" & utils.SWSQLEnc(Request.Form(s & "_" & aCValue(0))) & ","
+				arrSql = arrSql & aCValue(0) & "=" & utils.SqlEncodeUnicode(Request.Form(s & "_" & aCValue(0))) & ","
 				tmpValue = tmpValue & "md_" & aCValue(0) & "=" & utils.SDateTimeEnc(Now()) & ","
 			End If
 		Next
@@ -462,15 +462,15 @@ Public Class menu_edit
 		tmpValue = Replace(Left(tmpValue,Len(tmpValue)-1),"res_","")
 		If sAdmin = "Y" Then
 			If s="name" Then
-				strRescd = ", rescode=" & utils.SWSQLEnc(sRcd) & ""
+				strRescd = ", rescode=" & utils.SqlEncodeUnicode(sRcd) & ""
 			ElseIf s="desc" Then
-				strRescd = ", rescode=" & utils.SWSQLEnc(sDcd) & ""
+				strRescd = ", rescode=" & utils.SqlEncodeUnicode(sDcd) & ""
 			End If
 			arrSql = arrSql & tmpValue & strRescd
 		Else
 			arrSql = arrSql & tmpValue
 		End If
-		arrSql = arrSql & " where resgroup='menu_res' and rescode=" & utils.SSQLEnc(GetResCDByMenuCD(sMenucd,"" & s & "")) & " "
+		arrSql = arrSql & " where resgroup='menu_res' and rescode=" & utils.SqlEncode(GetResCDByMenuCD(sMenucd,"" & s & "")) & " "
 		GenEditSQL = arrSql
 	End Function
 

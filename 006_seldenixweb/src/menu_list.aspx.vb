@@ -111,7 +111,7 @@ Public Class menu_list
 
     Function getMenuValue2(pguid, menucd, sID)
         Dim lSql, lrst
-        lSql = "select sortid from sys_menu where menucd=" & SSQLEnc(menucd) & " "
+        lSql = "select sortid from sys_menu where menucd=" & SqlEncode(menucd) & " "
         OpenDbRst("", lSql, lrst, False)
         if not lrst.eof then
             getMenuValue2 = lrst("sortid").value.tostring
@@ -128,9 +128,9 @@ Public Class menu_list
             ' An empty value means no row was found for that code. The request ends without
             ' changing anything.
             if  mval<>"" and  mval2<>"" then
-            sSql = "update sys_menu set sortid=" & mval2 & " where menucd=" & ssqlenc(menucd) & ""
+            sSql = "update sys_menu set sortid=" & mval2 & " where menucd=" & SqlEncode(menucd) & ""
             ExecuteSQL("", sSql)
-            sSql = "update sys_menu set sortid=" & mval & " where menucd=" & ssqlenc(mcd) & ""
+            sSql = "update sys_menu set sortid=" & mval & " where menucd=" & SqlEncode(mcd) & ""
             ExecuteSQL("", sSql)
             ' Both rows changed, so both menus have their info reset.
             resetMenuInfo("", menucd)
@@ -154,15 +154,15 @@ Public Class menu_list
         ' Deletion is blocked by sub-modules, then checklists, then issues, in that order. Only
         ' the first blocking reason is returned, and nothing is changed unless all three counts
         ' are zero.
-        lSql = "select count(*) from sys_pmodule where pguid=" & ssqlenc(pguid) & " and mparent=" & ssqlenc(mguid) & ""
+        lSql = "select count(*) from sys_pmodule where pguid=" & SqlEncode(pguid) & " and mparent=" & SqlEncode(mguid) & ""
         if GetSQLCount2("", lSql) > 0 Then
             sMsg = getRes("pman_res", "msModDel_Child")
         Else
-            lSql = "select count(*) from chkr where pguid=" & ssqlenc(pguid) & " and mguid=" & ssqlenc(mguid) & ""
+            lSql = "select count(*) from chkr where pguid=" & SqlEncode(pguid) & " and mguid=" & SqlEncode(mguid) & ""
             if GetSQLCount2("", lSql) > 0 then
                 sMsg = getRes("pman_res", "msModDel_Chkr")
             else
-                lSql = "select count(*) from bugr where pguid=" & ssqlenc(pguid) & " and mguid=" & ssqlenc(mguid) & ""
+                lSql = "select count(*) from bugr where pguid=" & SqlEncode(pguid) & " and mguid=" & SqlEncode(mguid) & ""
                 if GetSQLCount2("", lSql) > 0 then
                     sMsg = getRes("pman_res", "msModDel_Bugr")
                 else
@@ -173,11 +173,11 @@ Public Class menu_list
                     ' counter to lower.
                     pvalue = getProjModValue(pguid, mguid, "mparent")
                     If pvalue <> "" Then
-                        lSql = "update sys_pmodule set childnumber=childnumber-1 where gguid=" & ssqlenc(pvalue) & ""
+                        lSql = "update sys_pmodule set childnumber=childnumber-1 where gguid=" & SqlEncode(pvalue) & ""
                         ExecuteSql("", lSql)
                     End If
 
-                    lSql = "delete from sys_pmodule where gguid=" & ssqlenc(mguid) & ""
+                    lSql = "delete from sys_pmodule where gguid=" & SqlEncode(mguid) & ""
                     ExecuteSql("", lSql)
                     resetProjModInfo(pguid, mguid)
                     writeLog2("MODMANAGE", getRes("pman_res", "LOGTP_PMODDEL"), 3, pguid)

@@ -60,7 +60,7 @@ Public Class message_detail
 		Dim sSQL
 		sSQL = "delete from user_message where gguid='" & Replace(smguid & "", "'", "''") & "' and receiver='" & Replace(utils.getLoginInfo("guid") & "", "'", "''") & "'"
 		db.ExecuteSQL("", sSQL)
-		sSQL = "delete from prm_files where mainguid='" & Replace(smguid & "", "'", "''") & "' and rpttp=" & utils.SWSQLEnc("MESSAGE")
+		sSQL = "delete from prm_files where mainguid='" & Replace(smguid & "", "'", "''") & "' and rpttp=" & utils.SqlEncodeUnicode("MESSAGE")
 		db.ExecuteSQL("", sSQL)
 		DeleteMessage = ""
 	End Function

@@ -7,8 +7,8 @@ Public Class message_list
 
 #Region " Web Form Designer Generated Code "
 
-    Protected oEdit As New seldenix.common.edit
-    Protected oList As New seldenix.common.list
+    Protected oEdit As New seldenix.common.EditPage
+    Protected oList As New seldenix.common.GridPage
     '该方法调用是 Web Form 设计器所必需的
     '不要使用代码编辑器修改它。
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
@@ -257,19 +257,19 @@ Public Class message_list
         '初始化
         Dim osHTML
         osHTML = vbCrLf
-        If ocaption <> "" Then osHTML = osHTML & "<OPTION value=''>" & SHtmlEnc(ocaption) & "</OPTION>" & vbCrLf
+        If ocaption <> "" Then osHTML = osHTML & "<OPTION value=''>" & HtmlEncode(ocaption) & "</OPTION>" & vbCrLf
         osHTML = osHTML & "<OPTION value=''> -------- </OPTION>" & vbCrLf
 
         Select Case ovalue
             Case "SEND"
-                osHTML = osHTML & "<OPTION value='SEND' SELECTED>*" & SHtmlEnc(getRes("personal_res", "msP_MSG_SENDER")) & "*</OPTION>" & vbCrLf
-                osHTML = osHTML & "<OPTION value='RECV'>" & SHtmlEnc(getRes("personal_res", "msP_MSG_RECVER")) & "</OPTION>" & vbCrLf
+                osHTML = osHTML & "<OPTION value='SEND' SELECTED>*" & HtmlEncode(getRes("personal_res", "msP_MSG_SENDER")) & "*</OPTION>" & vbCrLf
+                osHTML = osHTML & "<OPTION value='RECV'>" & HtmlEncode(getRes("personal_res", "msP_MSG_RECVER")) & "</OPTION>" & vbCrLf
             Case "RECV"
-                osHTML = osHTML & "<OPTION value='SEND'> " & SHtmlEnc(getRes("personal_res", "msP_MSG_SENDER")) & "</OPTION>" & vbCrLf
-                osHTML = osHTML & "<OPTION value='RECV'SELECTED>*" & SHtmlEnc(getRes("personal_res", "msP_MSG_RECVER")) & "*</OPTION>" & vbCrLf
+                osHTML = osHTML & "<OPTION value='SEND'> " & HtmlEncode(getRes("personal_res", "msP_MSG_SENDER")) & "</OPTION>" & vbCrLf
+                osHTML = osHTML & "<OPTION value='RECV'SELECTED>*" & HtmlEncode(getRes("personal_res", "msP_MSG_RECVER")) & "*</OPTION>" & vbCrLf
             Case Else
-                osHTML = osHTML & "<OPTION value='SEND'> " & SHtmlEnc(getRes("personal_res", "msP_MSG_SENDER")) & "</OPTION>" & vbCrLf
-                osHTML = osHTML & "<OPTION value='RECV'>" & SHtmlEnc(getRes("personal_res", "msP_MSG_RECVER")) & "</OPTION>" & vbCrLf
+                osHTML = osHTML & "<OPTION value='SEND'> " & HtmlEncode(getRes("personal_res", "msP_MSG_SENDER")) & "</OPTION>" & vbCrLf
+                osHTML = osHTML & "<OPTION value='RECV'>" & HtmlEncode(getRes("personal_res", "msP_MSG_RECVER")) & "</OPTION>" & vbCrLf
         End Select
 
         '返回值
@@ -287,7 +287,7 @@ Public Class message_list
             strDelSql = "delete from user_message " & strDeleteSelect
             ExecuteSQL("", strDelSql)
             '2006-07-10 ----删除附件  begin  
-            strDelSql = "delete from prm_files where mainguid='" & smguid & "' and rpttp=" & SWSQLEnc("MESSAGE") & ""
+            strDelSql = "delete from prm_files where mainguid='" & smguid & "' and rpttp=" & SqlEncodeUnicode("MESSAGE") & ""
             ExecuteSQL("", strDelSql)
             '2006-07-10 ----删除附件  end
         End If

@@ -30,7 +30,7 @@ Public Class message_send
     Protected sNewTitle
     Protected bOnline
     Protected sNewGuid
-    Protected oEdit As New common.edit()
+    Protected oEdit As New common.EditPage()
     Protected sTemp as string
 
 #Region " Web 窗体设计器生成的代码 "
@@ -127,12 +127,12 @@ Public Class message_send
         dim oProj,aryProjs,sResult
         sResult=vbcrlf
         IF ocaption <> "" Then
-            sResult= sResult & "<OPTION value=''>" & utils.SHtmlEnc(ocaption) & "</OPTION>" & vbcrlf
+            sResult= sResult & "<OPTION value=''>" & utils.HtmlEncode(ocaption) & "</OPTION>" & vbcrlf
         End If
         aryProjs=utils.getProjList()
         For Each oProj in aryProjs
             IF Not bonlyvalid or (bonlyvalid And (Ucase(oproj(6) & "")="Y")) Then
-                sResult= sResult & "<OPTION value='<" & utils.SHtmlEnc(oproj(0)) & ">'>" & utils.SHtmlEnc("<" & oproj(2) & ">") & "</OPTION>" & vbcrlf
+                sResult= sResult & "<OPTION value='<" & utils.HtmlEncode(oproj(0)) & ">'>" & utils.HtmlEncode("<" & oproj(2) & ">") & "</OPTION>" & vbcrlf
             End If
         Next
         getProjListHtmlOptions2=sResult
@@ -149,12 +149,12 @@ Public Class message_send
         dim oDepartment,aryDepartments,sResult
         sResult=vbcrlf
         IF ocaption <> "" Then
-            sResult= sResult & "<OPTION value=''>" & utils.SHtmlEnc(ocaption) & "</OPTION>" & vbcrlf
+            sResult= sResult & "<OPTION value=''>" & utils.HtmlEncode(ocaption) & "</OPTION>" & vbcrlf
         End If
         sResult= sResult & "<OPTION value=''> -------- </OPTION>" & vbcrlf
         aryDepartments=utils.getCollList("user_department","")
         For Each oDepartment in aryDepartments
-            sResult= sResult & "<OPTION value='[" & utils.SHtmlEnc(oDepartment(0)) & "]'>" & utils.SHtmlEnc(    "[" & oDepartment(1) & "]"    ) & "</OPTION>" & vbcrlf
+            sResult= sResult & "<OPTION value='[" & utils.HtmlEncode(oDepartment(0)) & "]'>" & utils.HtmlEncode(    "[" & oDepartment(1) & "]"    ) & "</OPTION>" & vbcrlf
         Next
         getDepartmentListHtmlOptions=sResult
     End Function

@@ -60,7 +60,7 @@ Public Class module_research
                     ' Look up an existing row for this user and function so each pair keeps one
                     ' row and a revote replaces the old answer. This keeps the per-level counts
                     ' equal to the number of users.
-                    sql = "select gguid from _research where uguid=" & utils.SSQLEnc(sUguid) & " and menucd=" & utils.SWSQLEnc(i)
+                    sql = "select gguid from _research where uguid=" & utils.SqlEncode(sUguid) & " and menucd=" & utils.SqlEncodeUnicode(i)
                     findone = ""
                     ' On a database error the message is written and the response ends, so no vote
                     ' for later codes is saved.
@@ -72,10 +72,10 @@ Public Class module_research
                         uguid = rs("gguid").Value & ""
                         ' The same shared memo is written into every row of the user, so the
                         ' comment stays one per user.
-                        sql = "update _research set thelevel=" & utils.SWSQLEnc(Request.Form(i) & "") & ",satisfaction=" & utils.SWSQLEnc(Request.Form(i & "_satisfaction") & "") & ",memo=" & utils.SWSQLEnc(Request.Form("memo") & "") & " where gguid=" & utils.SSQLEnc(uguid)
+                        sql = "update _research set thelevel=" & utils.SqlEncodeUnicode(Request.Form(i) & "") & ",satisfaction=" & utils.SqlEncodeUnicode(Request.Form(i & "_satisfaction") & "") & ",memo=" & utils.SqlEncodeUnicode(Request.Form("memo") & "") & " where gguid=" & utils.SqlEncode(uguid)
                     Else
                         uguid = utils.GetGGUID()
-                        sql = "insert into _research(gguid,uguid,menucd,thelevel,satisfaction,memo) values (" & utils.SSQLEnc(uguid) & "," & utils.SSQLEnc(sUguid) & "," & utils.SWSQLEnc(i) & "," & utils.SWSQLEnc(Request.Form(i) & "") & "," & utils.SWSQLEnc(Request.Form(i & "_satisfaction") & "") & "," & utils.SWSQLEnc(Request.Form("memo") & "") & ")"
+                        sql = "insert into _research(gguid,uguid,menucd,thelevel,satisfaction,memo) values (" & utils.SqlEncode(uguid) & "," & utils.SqlEncode(sUguid) & "," & utils.SqlEncodeUnicode(i) & "," & utils.SqlEncodeUnicode(Request.Form(i) & "") & "," & utils.SqlEncodeUnicode(Request.Form(i & "_satisfaction") & "") & "," & utils.SqlEncodeUnicode(Request.Form("memo") & "") & ")"
                     End If
                     findone = ""
                     db.ExecuteSQL(findone, sql)
@@ -151,7 +151,7 @@ Public Class module_research
                             findone = ""
                             ' Counts rows for this function at level A across all users; with one
                             ' row per user and function this is the number of users who chose A.
-                            s = s & db.getSQLCount2(findone, "select count(*) from _research where menucd=" & utils.SWSQLEnc(j(3) & "") & " and thelevel=" & utils.SWSQLEnc("A")) & ")"
+                            s = s & db.getSQLCount2(findone, "select count(*) from _research where menucd=" & utils.SqlEncodeUnicode(j(3) & "") & " and thelevel=" & utils.SqlEncodeUnicode("A")) & ")"
                             s = s & "</td>" & vbCrLf
                             s = s & "<td nowrap align=""center""><input type=radio "
                             If Myvote = "B" Then
@@ -159,7 +159,7 @@ Public Class module_research
                             End If
                             s = s & "id='" & j(3) & "_B' name='" & j(3) & "' value='B'></input>" & Commonly & "("
                             findone = ""
-                            s = s & db.getSQLCount2(findone, "select count(*) from _research where menucd=" & utils.SWSQLEnc(j(3) & "") & " and thelevel=" & utils.SWSQLEnc("B")) & ")"
+                            s = s & db.getSQLCount2(findone, "select count(*) from _research where menucd=" & utils.SqlEncodeUnicode(j(3) & "") & " and thelevel=" & utils.SqlEncodeUnicode("B")) & ")"
                             s = s & "</td>" & vbCrLf
                             s = s & "<td nowrap align=""center""><input type=radio "
                             If Myvote = "C" Then
@@ -167,7 +167,7 @@ Public Class module_research
                             End If
                             s = s & "id='" & j(3) & "_C' name='" & j(3) & "' value='C'></input>" & Never & "("
                             findone = ""
-                            s = s & db.getSQLCount2(findone, "select count(*) from _research where menucd=" & utils.SWSQLEnc(j(3) & "") & " and thelevel=" & utils.SWSQLEnc("C")) & ")"
+                            s = s & db.getSQLCount2(findone, "select count(*) from _research where menucd=" & utils.SqlEncodeUnicode(j(3) & "") & " and thelevel=" & utils.SqlEncodeUnicode("C")) & ")"
                             s = s & "</td>" & vbCrLf
                             s = s & "<td nowrap align=""center""><input type=radio "
                             If Myvote = "D" Then
@@ -175,7 +175,7 @@ Public Class module_research
                             End If
                             s = s & "id='" & j(3) & "_D' name='" & j(3) & "' value='D'></input>" & Noperm & "("
                             findone = ""
-                            s = s & db.getSQLCount2(findone, "select count(*) from _research where menucd=" & utils.SWSQLEnc(j(3) & "") & " and thelevel=" & utils.SWSQLEnc("D")) & ")"
+                            s = s & db.getSQLCount2(findone, "select count(*) from _research where menucd=" & utils.SqlEncodeUnicode(j(3) & "") & " and thelevel=" & utils.SqlEncodeUnicode("D")) & ")"
                             s = s & "</td>" & vbCrLf
                             s = s & "<td nowrap align=""center""><select  "
                             s = s & "id='" & j(3) & "_1_5' name='" & j(3) & "_satisfaction'></input>"
@@ -237,16 +237,16 @@ Public Class module_research
         s = s & "<td nowrap align=""center""><b>" & Frequently & "("
         findone = ""
         ' The totals count rows at each level over all functions together.
-        s = s & db.getSQLCount2(findone, "select count(*) from _research where thelevel=" & utils.SWSQLEnc("A")) & ")</b></td>"
+        s = s & db.getSQLCount2(findone, "select count(*) from _research where thelevel=" & utils.SqlEncodeUnicode("A")) & ")</b></td>"
         s = s & "<td nowrap align=""center""><b>" & Commonly & "("
         findone = ""
-        s = s & db.getSQLCount2(findone, "select count(*) from _research where thelevel=" & utils.SWSQLEnc("B")) & ")</b></td>"
+        s = s & db.getSQLCount2(findone, "select count(*) from _research where thelevel=" & utils.SqlEncodeUnicode("B")) & ")</b></td>"
         s = s & "<td nowrap align=""center""><b>" & Never & "("
         findone = ""
-        s = s & db.getSQLCount2(findone, "select count(*) from _research where thelevel=" & utils.SWSQLEnc("C")) & ")</b></td>"
+        s = s & db.getSQLCount2(findone, "select count(*) from _research where thelevel=" & utils.SqlEncodeUnicode("C")) & ")</b></td>"
         s = s & "<td nowrap align=""center""><b>" & Noperm & "("
         findone = ""
-        s = s & db.getSQLCount2(findone, "select count(*) from _research where thelevel=" & utils.SWSQLEnc("D")) & ")</b></td>"
+        s = s & db.getSQLCount2(findone, "select count(*) from _research where thelevel=" & utils.SqlEncodeUnicode("D")) & ")</b></td>"
         s = s & vbTab & "<td nowrap align=""center"" >&nbsp;</td>" & vbCrLf
         s = s & "</tr> "
         Response.Write(s)
@@ -260,7 +260,7 @@ Public Class module_research
     Public Function getUserMenuLevel(ByVal uguid As String, ByVal menucd As String, ByRef satisfaction As String, ByRef thememo As String) As String
         Dim sql, rs, findone
         getUserMenuLevel = ""
-        sql = "select thelevel ,satisfaction,memo from _research where uguid=" & utils.SSQLEnc(uguid) & " and menucd=" & utils.SWSQLEnc(menucd)
+        sql = "select thelevel ,satisfaction,memo from _research where uguid=" & utils.SqlEncode(uguid) & " and menucd=" & utils.SqlEncodeUnicode(menucd)
         findone = ""
         If db.OpenDbRst(findone, sql, rs, False) <> 0 Then
             HttpContext.Current.Response.Write(utils.getRes("pub_res", "gsDataBaseError"))

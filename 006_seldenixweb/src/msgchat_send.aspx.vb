@@ -31,7 +31,7 @@ Public Class msgchat_send
 
         sResult = vbCrLf
         If ocaption <> "" Then
-            sResult &= "<OPTION value=''>" & common.utils.SHtmlEnc(ocaption) & "</OPTION>" & vbCrLf
+            sResult &= "<OPTION value=''>" & common.utils.HtmlEncode(ocaption) & "</OPTION>" & vbCrLf
         End If
 
         rst = common.utils.getProjList()
@@ -41,7 +41,7 @@ Public Class msgchat_send
             If Not bonlyvalid Or bonlyvalid And UCase(row(6) & "") = "Y" Then
                 ' Value and text both wrap the project in angle brackets, encoded so they stay
                 ' literal text.
-                sResult &= "<OPTION value='<" & common.utils.SHtmlEnc(row(0)) & ">'>" & common.utils.SHtmlEnc("<" & row(2) & ">") & "</OPTION>" & vbCrLf
+                sResult &= "<OPTION value='<" & common.utils.HtmlEncode(row(0)) & ">'>" & common.utils.HtmlEncode("<" & row(2) & ">") & "</OPTION>" & vbCrLf
             End If
         Next
 

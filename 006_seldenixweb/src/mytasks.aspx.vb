@@ -18,9 +18,9 @@ Public Class mytasks
 	Protected sPguid As String
 	Protected gUguid As String
 	Protected sdeflang As String
-	Protected objTask As business.task = New business.task
+	Protected objTask As business.TaskPage = New business.TaskPage
 	Public sFlag
-	Protected objList = New common.list
+	Protected objList = New common.GridPage
 	Protected tasktp
 	Protected checkuguid
 	Protected mstaskstates As String = "NP"

@@ -9,7 +9,7 @@ Inherits System.Web.UI.Page
 
 	Protected sUguid as string
 	Protected sPguid as string
-	Protected objTask as task = New task()
+	Protected objTask as TaskPage = New TaskPage()
 	Protected sAction as String
 	Protected t as object
 	Protected wFlag

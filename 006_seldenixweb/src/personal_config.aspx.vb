@@ -110,8 +110,8 @@ Public Class personal_config
                 srptstr = getConfigInfo2("person_proppopup")
                 s = getUserValue2(sguid, "proppopup") & ""
                 saValue = objPrescomm.msCFG_YESNO2_VALLIST
-                saCaption = Array("", getRes("sysconfig_res", "msCFG_PERSON_PROPPOPUP_CAPLIST1"), _
-                getRes("sysconfig_res", "msCFG_PERSON_PROPPOPUP_CAPLIST2"))
+                saCaption = New Object() {"", getRes("sysconfig_res", "msCFG_PERSON_PROPPOPUP_CAPLIST1"), _
+                getRes("sysconfig_res", "msCFG_PERSON_PROPPOPUP_CAPLIST2")}
             Case Ucase("person_drptdate")
                 srptstr = getConfigInfo2("person_drptdate")
                 s = getUserValue2(sguid, "drptdate") & ""

@@ -36,7 +36,7 @@ Public Class pfiles_edit
 	Protected bDeleteFlag
 	Protected sMsg
 	Protected sNoRecordMsg
-	Protected oedit As New seldenix.common.edit
+	Protected oedit As New seldenix.common.EditPage
 	Protected oupload As New seldenix.common.upload
 
 

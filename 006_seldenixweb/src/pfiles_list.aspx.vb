@@ -26,7 +26,7 @@ Public Class pfiles_list
     Protected sProject, strSQL, strWhere, strOrderBy, mlngTotalRds, objRst
     Protected sGuidListString
 #End Region
-    Protected olist As New seldenix.common.list
+    Protected olist As New seldenix.common.GridPage
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         utils.WriteAspHeader()
         utils.LoginCheck()

@@ -8,7 +8,7 @@ Imports seldenix.common.db
 
 Public Class plan_add
     Inherits System.Web.UI.Page
-    Protected objTask As New seldenix.business.task()
+    Protected objTask As New seldenix.business.TaskPage()
     Protected gPguid As String    '--Parent gguid
     Protected ifCanRechooseParent, ifCanRechooseType, addtime
     Protected sFlag, sAction, sTaskPhase, sCalType, sIniProgress, lmsortid, sNewGuid, sNodeType, iLevel
@@ -163,21 +163,21 @@ Public Class plan_add
             strSql = "insert into prm_task(gguid,gguidp,taskphase, tasktp,name,pguid,vguid,masteruguid,testuguid,checkuguid,caltype, startdate, finishdate,pstartdate,pfinishdate,state,taskmemo,uguid, progress, sortid,btime,mtime,tlevel,pduration,pdurationfmt,iftrace,priority,severity,pspandate,pspandatefmt,ptaskoverload,worktime,worktime2) values ('" & _
             sNewGuid & "','" & _
             Replace(sTiidp & "", "'", "''") & "'," & _
-            SWSQLEnc(sTaskPhase) & "," & _
-            SWSQLEnc(sTasktp) & "," & _
-            SWSQLEnc(sTaskname) & ",'" & _
+            SqlEncodeUnicode(sTaskPhase) & "," & _
+            SqlEncodeUnicode(sTasktp) & "," & _
+            SqlEncodeUnicode(sTaskname) & ",'" & _
             Replace(gPguid & "", "'", "''") & "','" & _
             Replace(sVguid & "", "'", "''") & "','" & _
             Replace(sUguid_ms & "", "'", "''") & "','" & _
             Replace(sUguid_wk & "", "'", "''") & "','" & _
             Replace(sUguid_cn & "", "'", "''") & "'," & _
-            SWSQLEnc(sCalType) & "," & _
+            SqlEncodeUnicode(sCalType) & "," & _
             SDateTimeEnc(sDtbegin_act) & "," & _
             SDateTimeEnc(sDtend_act) & "," & _
             SDateTimeEnc(sDtbegin) & "," & _
             SDateTimeEnc(sDtend) & ",'" & _
             Replace(sState & "", "'", "''") & "'," & _
-            SWSQLEnc(sMemo) & ",'" & _
+            SqlEncodeUnicode(sMemo) & ",'" & _
             gUguid & "'," & _
             sIniProgress & "," & _
             lmsortid & "," & _
@@ -186,8 +186,8 @@ Public Class plan_add
             iLevel & "," & _
             CDbl(sDur) & "*60,1,'" & _
             sTrace & "'," & _
-            SWSQLEnc(sPriority) & "," & _
-            SWSQLEnc(sSeverity) & "," & _
+            SqlEncodeUnicode(sPriority) & "," & _
+            SqlEncodeUnicode(sSeverity) & "," & _
             pspandate & ",3," & _
             ptaskoverload & ",0,0)"
 

@@ -29,7 +29,7 @@ Public Class plan_add_batch
     Protected bDifferent As Boolean = False
     Protected sExportScript As String = ""
 
-    Protected objTask As New seldenix.business.task
+    Protected objTask As New seldenix.business.TaskPage
     Protected sReturnURL As String
     Protected sOnLoadScritp As String = ""
 

@@ -129,7 +129,7 @@ Public Class plan_detail
 
     End Sub
     Function DeleteTask(pguid, tguid)
-        Dim t As New business.task
+        Dim t As New business.TaskPage
         Dim isExist = 0
         Dim strSql
         Dim delmsg

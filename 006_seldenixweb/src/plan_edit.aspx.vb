@@ -4,7 +4,7 @@ Imports seldenix.business
 
 Public Class plan_edit
     Inherits System.Web.UI.Page
-    Protected objTask As New seldenix.business.task
+    Protected objTask As New seldenix.business.TaskPage
     Protected addtime, sFlag, nFlag
     Protected sTaskPhase, sCalType, sIniProgress, sProgress, lscheduleprocess, snowdate, sProgressBarColor
     Protected sDur, sTrace, sPriority, sSeverity, sNodeType, iLevel, lmsortid
@@ -120,7 +120,7 @@ Public Class plan_edit
         tmp = ""
 
         ' Only direct children are counted here.
-        If db.getSQLCount2(tmp, "select count(*) from prm_task where gguidp=" & util.SSQLEnc(sTiid)) > 0 Then
+        If db.getSQLCount2(tmp, "select count(*) from prm_task where gguidp=" & util.SqlEncode(sTiid)) > 0 Then
             ifHasChild = True
         Else
             ifHasChild = False
@@ -219,7 +219,7 @@ Public Class plan_edit
 
             ' If the chosen parent is already a descendant of this task, moving under it would
             ' make a cycle, so the tree move is dropped and the old parent kept.
-            strSql = "select count(*) from prm_task_relation where pguid=" & util.SSQLEnc(gPguid) & " and parentguid=" & util.SSQLEnc(sTiid) & " and childguid=" & util.SSQLEnc(sTiidp) & " "
+            strSql = "select count(*) from prm_task_relation where pguid=" & util.SqlEncode(gPguid) & " and parentguid=" & util.SqlEncode(sTiid) & " and childguid=" & util.SqlEncode(sTiidp) & " "
 
             tmp = ""
             If db.getSQLCount2(tmp, strSql) > 0 Then
@@ -230,9 +230,9 @@ Public Class plan_edit
             If IfUpdateTree Then
                 ' This differs from the other update only by also writing tlevel and sortid, which
                 ' are needed only when the task moves.
-                strSql = "update prm_task set gguidp =" & util.SSQLEnc(sTiidp) & ",tasktp =" & util.SSQLEnc(sTasktp) & ",taskphase =" & util.SWSQLEnc(sTaskPhase) & ",name =" & util.SWSQLEnc(sTaskname) & ",vguid=" & util.SSQLEnc(sVguid) & ",masteruguid=" & util.SSQLEnc(sUguid_ms) & ",testuguid=" & util.SSQLEnc(sUguid_wk) & ",checkuguid=" & util.SSQLEnc(sUguid_cn) & ",caltype=" & util.SWSQLEnc(sCalType) & ",startdate=" & util.SDateTimeEnc(sDtbegin_act) & ",finishdate=" & util.SDateTimeEnc(sDtend_act) & ",pstartdate=" & util.SDateTimeEnc(sDtbegin) & ",pfinishdate=" & util.SDateTimeEnc(sDtend) & ",state=" & util.SSQLEnc(sState) & ",taskmemo=" & util.SWSQLEnc(sMemo) & ",progress=" & sProgress & ",mtime=" & util.SDateTimeEnc(util.GetNowTime) & ",pduration=" & Math.Round(CDbl(sDur), 1) & "*60,pdurationfmt=1,iftrace='" & sTrace & "',priority=" & util.SWSQLEnc(sPriority) & ",severity=" & util.SWSQLEnc(sSeverity) & ",tlevel=" & iLevel & ",sortid=" & lmsortid & ",pspandate=" & pspandate & ",ptaskoverload=" & ptaskoverload & sSql_worktime & " where gguid=" & util.SSQLEnc(sTiid)
+                strSql = "update prm_task set gguidp =" & util.SqlEncode(sTiidp) & ",tasktp =" & util.SqlEncode(sTasktp) & ",taskphase =" & util.SqlEncodeUnicode(sTaskPhase) & ",name =" & util.SqlEncodeUnicode(sTaskname) & ",vguid=" & util.SqlEncode(sVguid) & ",masteruguid=" & util.SqlEncode(sUguid_ms) & ",testuguid=" & util.SqlEncode(sUguid_wk) & ",checkuguid=" & util.SqlEncode(sUguid_cn) & ",caltype=" & util.SqlEncodeUnicode(sCalType) & ",startdate=" & util.SDateTimeEnc(sDtbegin_act) & ",finishdate=" & util.SDateTimeEnc(sDtend_act) & ",pstartdate=" & util.SDateTimeEnc(sDtbegin) & ",pfinishdate=" & util.SDateTimeEnc(sDtend) & ",state=" & util.SqlEncode(sState) & ",taskmemo=" & util.SqlEncodeUnicode(sMemo) & ",progress=" & sProgress & ",mtime=" & util.SDateTimeEnc(util.GetNowTime) & ",pduration=" & Math.Round(CDbl(sDur), 1) & "*60,pdurationfmt=1,iftrace='" & sTrace & "',priority=" & util.SqlEncodeUnicode(sPriority) & ",severity=" & util.SqlEncodeUnicode(sSeverity) & ",tlevel=" & iLevel & ",sortid=" & lmsortid & ",pspandate=" & pspandate & ",ptaskoverload=" & ptaskoverload & sSql_worktime & " where gguid=" & util.SqlEncode(sTiid)
             Else
-                strSql = "update prm_task set gguidp =" & util.SSQLEnc(sTiidp) & ",tasktp =" & util.SSQLEnc(sTasktp) & ",taskphase =" & util.SWSQLEnc(sTaskPhase) & ",name =" & util.SWSQLEnc(sTaskname) & ",vguid=" & util.SSQLEnc(sVguid) & ",masteruguid=" & util.SSQLEnc(sUguid_ms) & ",testuguid=" & util.SSQLEnc(sUguid_wk) & ",checkuguid=" & util.SSQLEnc(sUguid_cn) & ",caltype=" & util.SWSQLEnc(sCalType) & ",startdate=" & util.SDateTimeEnc(sDtbegin_act) & ",finishdate=" & util.SDateTimeEnc(sDtend_act) & ",pstartdate=" & util.SDateTimeEnc(sDtbegin) & ",pfinishdate=" & util.SDateTimeEnc(sDtend) & ",state=" & util.SSQLEnc(sState) & ",taskmemo=" & util.SWSQLEnc(sMemo) & ",progress=" & sProgress & ",mtime=" & util.SDateTimeEnc(util.GetNowTime) & ",pduration=" & Math.Round(CDbl(sDur), 1) & "*60,pdurationfmt=1,iftrace='" & sTrace & "',priority=" & util.SWSQLEnc(sPriority) & ",severity=" & util.SWSQLEnc(sSeverity) & ",pspandate=" & pspandate & ",ptaskoverload=" & ptaskoverload & sSql_worktime & " where gguid=" & util.SSQLEnc(sTiid)
+                strSql = "update prm_task set gguidp =" & util.SqlEncode(sTiidp) & ",tasktp =" & util.SqlEncode(sTasktp) & ",taskphase =" & util.SqlEncodeUnicode(sTaskPhase) & ",name =" & util.SqlEncodeUnicode(sTaskname) & ",vguid=" & util.SqlEncode(sVguid) & ",masteruguid=" & util.SqlEncode(sUguid_ms) & ",testuguid=" & util.SqlEncode(sUguid_wk) & ",checkuguid=" & util.SqlEncode(sUguid_cn) & ",caltype=" & util.SqlEncodeUnicode(sCalType) & ",startdate=" & util.SDateTimeEnc(sDtbegin_act) & ",finishdate=" & util.SDateTimeEnc(sDtend_act) & ",pstartdate=" & util.SDateTimeEnc(sDtbegin) & ",pfinishdate=" & util.SDateTimeEnc(sDtend) & ",state=" & util.SqlEncode(sState) & ",taskmemo=" & util.SqlEncodeUnicode(sMemo) & ",progress=" & sProgress & ",mtime=" & util.SDateTimeEnc(util.GetNowTime) & ",pduration=" & Math.Round(CDbl(sDur), 1) & "*60,pdurationfmt=1,iftrace='" & sTrace & "',priority=" & util.SqlEncodeUnicode(sPriority) & ",severity=" & util.SqlEncodeUnicode(sSeverity) & ",pspandate=" & pspandate & ",ptaskoverload=" & ptaskoverload & sSql_worktime & " where gguid=" & util.SqlEncode(sTiid)
             End If
 
 
@@ -253,7 +253,7 @@ Public Class plan_edit
 
                 ' If the task no longer sits under its old parent, that parent's schedule is
                 ' recomputed without it.
-                If db.getSQLCount2(tmp, "select count(*) from prm_task where gguidp=" & util.SSQLEnc(sOldTiidP) & " and gguid=" & util.SSQLEnc(sTiid)) = 0 Then
+                If db.getSQLCount2(tmp, "select count(*) from prm_task where gguidp=" & util.SqlEncode(sOldTiidP) & " and gguid=" & util.SqlEncode(sTiid)) = 0 Then
                     objTask.updateParentSchedule2(gPguid, sOldTiidP & "")
                 End If
             End If
@@ -273,7 +273,7 @@ Public Class plan_edit
         End If
 
         If Not sTiid = "" Then
-            strSql = "select * from prm_task where gguid=" & util.SSQLEnc(sTiid)
+            strSql = "select * from prm_task where gguid=" & util.SqlEncode(sTiid)
             tmp = ""
             If db.OpenDbRst(tmp, strSql, objRst, False) <> 0 Then
                 Response.Write(util.getRes("pub_res", "gsDataBaseError"))
@@ -358,7 +358,7 @@ Public Class plan_edit
 
                 ' The self pair in the relation table is excluded, so only descendants count
                 ' toward the child date range.
-                strSql = "select min(child.pstartdate) as minpstartdate,max(child.pfinishdate) as maxpfinishdate   from prm_task as parent,prm_task as child,prm_task_relation  where parent.pguid=prm_task_relation.pguid and child.pguid=prm_task_relation.pguid and   parent.gguid=" & util.SSQLEnc(sTiid) & " and prm_task_relation.parentguid=" & util.SSQLEnc(sTiid) & "  and prm_task_relation.childguid=child.gguid and parent.gguid<>child.gguid"
+                strSql = "select min(child.pstartdate) as minpstartdate,max(child.pfinishdate) as maxpfinishdate   from prm_task as parent,prm_task as child,prm_task_relation  where parent.pguid=prm_task_relation.pguid and child.pguid=prm_task_relation.pguid and   parent.gguid=" & util.SqlEncode(sTiid) & " and prm_task_relation.parentguid=" & util.SqlEncode(sTiid) & "  and prm_task_relation.childguid=child.gguid and parent.gguid<>child.gguid"
                 tmp = ""
                 If db.OpenDbRst(tmp, strSql, objRst, False) <> 0 Then
                     Response.Write(util.getRes("pub_res", "gsDataBaseError"))
@@ -404,14 +404,14 @@ Public Class plan_edit
         ' has children.
         If Not sTasktp = "" Then
             tmp = ""
-            If db.getSQLCount2(tmp, "select count(*) from prm_works where tguid=" & util.SSQLEnc(sTiid)) > 0 Then
+            If db.getSQLCount2(tmp, "select count(*) from prm_works where tguid=" & util.SqlEncode(sTiid)) > 0 Then
                 ifCanRechooseType = False
             Else
                 ifCanRechooseType = True
             End If
         Else
             tmp = ""
-            If db.getSQLCount2(tmp, "select count(*) from prm_task where gguidp=" & util.SSQLEnc(sTiid)) > 0 Then
+            If db.getSQLCount2(tmp, "select count(*) from prm_task where gguidp=" & util.SqlEncode(sTiid)) > 0 Then
                 ifCanRechooseType = False
             Else
                 ifCanRechooseType = True
@@ -425,7 +425,7 @@ Public Class plan_edit
         End If
 
         tmp = ""
-        allCounts = db.getSQLCount2(tmp, "select count(*) from prm_works where tguid=" & util.SSQLEnc(sTiid))
+        allCounts = db.getSQLCount2(tmp, "select count(*) from prm_works where tguid=" & util.SqlEncode(sTiid))
     End Sub
 
     ''' <summary>
@@ -472,8 +472,8 @@ Public Class plan_edit
         lNowSortid = iNewSortid
 
         strSQL = "select childguid,prm_task.tlevel from prm_task_relation,prm_task " & _
-                 " where prm_task_relation.childguid=prm_task.gguid and prm_task.pguid=" & util.SSQLEnc(gPguid) & " " & _
-                 " and prm_task_relation.parentguid=" & util.SSQLEnc(sTiid) & _
+                 " where prm_task_relation.childguid=prm_task.gguid and prm_task.pguid=" & util.SqlEncode(gPguid) & " " & _
+                 " and prm_task_relation.parentguid=" & util.SqlEncode(sTiid) & _
                  " and prm_task_relation.parentguid<>prm_task_relation.childguid " & _
                  " order by prm_task.sortid "
 
@@ -492,12 +492,12 @@ Public Class plan_edit
                 If sChildGuids <> "" Then
                     sChildGuids = sChildGuids & ","
                 End If
-                sChildGuids = sChildGuids & util.SSQLEnc(sChildGuid)
+                sChildGuids = sChildGuids & util.SqlEncode(sChildGuid)
                 oRst.MoveNext()
             End While
             strSQL = "select parentguid from prm_task_relation " & _
-                     " where pguid=" & util.SSQLEnc(sPguid) & _
-                     " and childguid=" & util.SSQLEnc(sTguid) & _
+                     " where pguid=" & util.SqlEncode(sPguid) & _
+                     " and childguid=" & util.SqlEncode(sTguid) & _
                      ""
             tmp = ""
             If db.OpenDbRst(tmp, strSQL, tRst, False) <> 0 Then
@@ -523,13 +523,13 @@ Public Class plan_edit
                 strSQL = "update prm_task set sortid=sortid + 1 where sortid>=" & lNowSortid
                 tmp = ""
                 db.ExecuteSQL(tmp, strSQL)
-                strSQL = "update prm_task set tlevel=" & iChildLevel & ", sortid=" & lNowSortid & " where gguid=" & util.SSQLEnc(sChildGuid)
+                strSQL = "update prm_task set tlevel=" & iChildLevel & ", sortid=" & lNowSortid & " where gguid=" & util.SqlEncode(sChildGuid)
                 tmp = ""
                 db.ExecuteSQL(tmp, strSQL)
                 'delete the prm_task_relation's parent (which is not the new parent)
                 strSQL = "delete from prm_task_relation" & _
-                         " where pguid=" & util.SSQLEnc(sPguid) & _
-                         " and childguid=" & util.SSQLEnc(sChildGuid) & _
+                         " where pguid=" & util.SqlEncode(sPguid) & _
+                         " and childguid=" & util.SqlEncode(sChildGuid) & _
                          " and parentguid not in (" & sChildGuids & ")" & _
                          " and parentguid<>childguid"
                 tmp = ""
@@ -538,18 +538,18 @@ Public Class plan_edit
                 tRst.MoveFirst()
                 While Not tRst.Eof
                     strSQL = "select count(*) from prm_task_relation" & _
-                             " where pguid=" & util.SSQLEnc(sPguid) & _
-                             " and parentguid=" & util.SSQLEnc(tRst("parentguid").Value.ToString) & _
-                             " and childguid=" & util.SSQLEnc(sChildGuid) & _
+                             " where pguid=" & util.SqlEncode(sPguid) & _
+                             " and parentguid=" & util.SqlEncode(tRst("parentguid").Value.ToString) & _
+                             " and childguid=" & util.SqlEncode(sChildGuid) & _
                              ""
                     tmp = ""
                     If db.getSQLCount2(tmp, strSQL) = 0 Then
                         'if parent and child is not exist,then insert it
                         strSQL = _
                                  "insert into prm_task_relation(pguid,parentguid,childguid)values(" & _
-                                 util.SSQLEnc(sPguid) & "," & _
-                                 util.SSQLEnc(tRst("parentguid").Value.ToString) & "," & _
-                                 util.SSQLEnc(sChildGuid) & ")"
+                                 util.SqlEncode(sPguid) & "," & _
+                                 util.SqlEncode(tRst("parentguid").Value.ToString) & "," & _
+                                 util.SqlEncode(sChildGuid) & ")"
                         tmp = ""
                         db.ExecuteSQL(tmp, strSQL)
                     End If

@@ -88,20 +88,20 @@ Public Class plan_edit_batch
                     '20101206 add 解决单引号存在数据库导入时出现的一些问题
                     t2(i) = Replace(t2(i), "anihcfocilbuperselpoep", ",")
                     mrst = "select count(*) from prm_task where gguid=" _
-                                    & utils.SSQLEnc(t1(i)) & " and name=" & utils.SWSQLEnc(t2(i)) _
-                                    & " and vguid=" & utils.SSQLEnc(t8(i)) _
-                                    & " and taskphase=" & utils.SWSQLEnc(t3(i)) _
-                                    & " and state=" & utils.SSQLEnc(t4(i)) _
-                                    & " and testuguid=" & utils.SSQLEnc(t9(i))
+                                    & utils.SqlEncode(t1(i)) & " and name=" & utils.SqlEncodeUnicode(t2(i)) _
+                                    & " and vguid=" & utils.SqlEncode(t8(i)) _
+                                    & " and taskphase=" & utils.SqlEncodeUnicode(t3(i)) _
+                                    & " and state=" & utils.SqlEncode(t4(i)) _
+                                    & " and testuguid=" & utils.SqlEncode(t9(i))
                     tWbsguid = ""
                     If db.getSQLCount2(tWbsguid, "select count(*) from prm_task where gguid=" _
-                                    & utils.SSQLEnc(t1(i))) > 0 Then
+                                    & utils.SqlEncode(t1(i))) > 0 Then
                         tRelationguid = ""
                         If db.getSQLCount2(tRelationguid, mrst) = 0 Then
-                            mrst = "update prm_task set name=" & utils.SWSQLEnc(t2(i)) & ",vguid=" & utils.SSQLEnc(t8(i)) _
-                                    & ",taskphase=" & utils.SWSQLEnc(t3(i)) & ",state=" & utils.SSQLEnc(t4(i)) _
-                                    & ",testuguid=" & utils.SSQLEnc(t9(i)) _
-                                    & " where gguid=" & utils.SSQLEnc(t1(i))
+                            mrst = "update prm_task set name=" & utils.SqlEncodeUnicode(t2(i)) & ",vguid=" & utils.SqlEncode(t8(i)) _
+                                    & ",taskphase=" & utils.SqlEncodeUnicode(t3(i)) & ",state=" & utils.SqlEncode(t4(i)) _
+                                    & ",testuguid=" & utils.SqlEncode(t9(i)) _
+                                    & " where gguid=" & utils.SqlEncode(t1(i))
                             tRelationguid = ""
                             db.ExecuteSQL(tRelationguid, mrst)
                             ix = ix + 1
@@ -127,21 +127,21 @@ Public Class plan_edit_batch
                 '20101206 add 解决单引号存在数据库导入时出现的一些问题
                 t2(m) = Replace(t2(m), "anihcfocilbuperselpoep", ",")
                 mrst = "select count(*) from prm_task where gguid=" _
-                                    & utils.SSQLEnc(j(m)) & " and name=" & utils.SWSQLEnc(t2(m)) _
-                                    & " and vguid=" & utils.SSQLEnc(t9(m)) _
-                                    & " and taskphase=" & utils.SWSQLEnc(t3(m)) _
-                                    & " and tasktp=" & utils.SWSQLEnc(t4(m)) _
+                                    & utils.SqlEncode(j(m)) & " and name=" & utils.SqlEncodeUnicode(t2(m)) _
+                                    & " and vguid=" & utils.SqlEncode(t9(m)) _
+                                    & " and taskphase=" & utils.SqlEncodeUnicode(t3(m)) _
+                                    & " and tasktp=" & utils.SqlEncodeUnicode(t4(m)) _
                                     & " and pstartdate=" & utils.SDateTimeEnc(t10(m)) _
                                     & " and pfinishdate=" & utils.SDateTimeEnc(t11(m)) _
                                     & " and progress=" & CLng(t5(m) * 100) _
                                     & " and pduration=" & CLng(t6(m) * 60) _
-                                    & " and state=" & utils.SSQLEnc(t7(m)) _
-                                    & " and testuguid=" & utils.SSQLEnc(t8(m)) _
+                                    & " and state=" & utils.SqlEncode(t7(m)) _
+                                    & " and testuguid=" & utils.SqlEncode(t8(m)) _
                                     & " and worktime=" & CLng(tmplevel(m) * 60)
                 If j(m) & "" <> "" Then
                     tRelationguid = ""
                     If db.getSQLCount2(tRelationguid, "select count(*) from prm_task where gguid=" _
-                                 & utils.SSQLEnc(j(m))) > 0 Then
+                                 & utils.SqlEncode(j(m))) > 0 Then
                         tWbsguid = ""
                         If db.getSQLCount2(tWbsguid, mrst) = 0 Then
                             taskoverload = utils.CalculateAverageWorkTime(t6(m) * 60, t10(m), t11(m), "", spandate)
@@ -168,21 +168,21 @@ Public Class plan_edit_batch
                                 , t7(m) _
                                 , "old", "old", "", "")
                             End If
-                            mrst = "update prm_task set tasktp =" & utils.SWSQLEnc(t4(m)) _
-                            & ",taskphase =" & utils.SWSQLEnc(t3(m)) _
-                            & ",name =" & utils.SWSQLEnc(t2(m)) _
-                            & ",vguid=" & utils.SSQLEnc(t9(m)) _
-                            & ",testuguid=" & utils.SSQLEnc(t8(m)) _
+                            mrst = "update prm_task set tasktp =" & utils.SqlEncodeUnicode(t4(m)) _
+                            & ",taskphase =" & utils.SqlEncodeUnicode(t3(m)) _
+                            & ",name =" & utils.SqlEncodeUnicode(t2(m)) _
+                            & ",vguid=" & utils.SqlEncode(t9(m)) _
+                            & ",testuguid=" & utils.SqlEncode(t8(m)) _
                             & ",startdate=" & utils.SDateTimeEnc(t10(m)) _
                             & ",finishdate=" & utils.SDateTimeEnc(t11(m)) _
                             & ",pstartdate=" & utils.SDateTimeEnc(t10(m)) _
                             & ",pfinishdate=" & utils.SDateTimeEnc(t11(m)) _
-                            & ",state=" & utils.SSQLEnc(t7(m)) _
+                            & ",state=" & utils.SqlEncode(t7(m)) _
                             & ",progress=" & CLng(t5(m) * 100) _
                             & ",mtime=" & utils.SDateTimeEnc(utils.GetNowTime) _
                             & ",pduration=" & CLng(t6(m) * 60) & ",pdurationfmt=1,pspandate=" & spandate _
                             & ",ptaskoverload=" & taskoverload _
-                            & jMsHOUR & " where gguid=" & utils.SSQLEnc(j(m)) & ""
+                            & jMsHOUR & " where gguid=" & utils.SqlEncode(j(m)) & ""
                             tRelationguid = ""
                             db.ExecuteSQL(tRelationguid, mrst)
                             '20101102 SR-20101101004 add 任务修改之后重新设置工程任务的父任务工期偏载的值 
@@ -220,12 +220,12 @@ Public Class plan_edit_batch
             sCriteria = sCriteria & "	and prm_task_relation.childguid = child.gguid "
             '20101123 Update-begin
             If sSelectedVGuid <> "" Then
-                sCriteria = sCriteria & " and child.vguid=" & utils.SSQLEnc(sSelectedVGuid)
+                sCriteria = sCriteria & " and child.vguid=" & utils.SqlEncode(sSelectedVGuid)
             End If
             '20101123 Update-end
             '20101216 Update-begin 未选择全部任务才有父子关系过滤
             If sParentTaskGuid & "" <> "all" Then
-                sCriteria = sCriteria & " and child.gguidp=" & utils.SSQLEnc(sParentTaskGuid)
+                sCriteria = sCriteria & " and child.gguidp=" & utils.SqlEncode(sParentTaskGuid)
             End If
             '20101216 Update-end
             If mstaskstates <> "" Then
@@ -352,7 +352,7 @@ Public Class plan_edit_batch
                     strtasktp = utils.getCollInfo("pTASKTP", tasktp, "")
                 End If
                 strtaskdesc = taskmemo
-                sOut = sOut & vbTab & "<td nowrap align=""left"" title=""" & utils.SHtmlEnc(strtaskdesc) & """>" & vbNewLine
+                sOut = sOut & vbTab & "<td nowrap align=""left"" title=""" & utils.HtmlEncode(strtaskdesc) & """>" & vbNewLine
                 If utils.CanMDataInput() Then
                     If tasktp = "" Then
                         sOut = sOut & vbTab & "<a " & sStyle & " href=""javascript:showdetailplan(" & iCnt + 1 _
@@ -506,7 +506,7 @@ Public Class plan_edit_batch
 
     Public Function DeleteTask(ByVal pguid As Object, ByVal tguid As Object) As Object
         Dim arrStr, sSQL, sMsg, ichildcnt, iTotalWork As Object
-        Dim objTask As New business.task
+        Dim objTask As New business.TaskPage
         ichildcnt = 0
         sSQL = "select count(*) from prm_task where gguid='" & Replace(tguid & "", "'", "''") & "' and pguid='" & Replace(pguid & "", "'", "''") & "'"
         If db.getSQLCount2("", sSQL) = 0 Then
@@ -552,14 +552,14 @@ Public Class plan_edit_batch
     End Function
 
 
-    Protected objList As Object = New common.list
+    Protected objList As Object = New common.GridPage
     '任务数组
     Protected sVersionList As String = ""
     Protected arrVersionList() As Object
     Protected arrVersion(4) As Object
     Protected bHasTask As Boolean = False
     Protected bHasDirTask As Boolean = False
-    Protected objTask As New business.task
+    Protected objTask As New business.TaskPage
     Protected sVersion, sMsg, msMsg As Object
     Private msHOUR As Object
     '20101123 Add-begin

@@ -15,7 +15,7 @@ Public Class plan_import
     Protected sSelectedPguid
     Protected strProjectOptions
 
-    Protected objTask As New seldenix.business.task
+    Protected objTask As New seldenix.business.TaskPage
 
 
 #Region " Web Form Designer Generated Code "
@@ -146,27 +146,27 @@ Public Class plan_import
                 & ", startdate, finishdate, pstartdate, pfinishdate, state, taskmemo, uguid, progress, sortid, task_uid_project, btime, mtime" _
                 & ",tlevel,pduration,pdurationfmt,pspandate,pspandatefmt,ptaskoverload,worktime,worktime2" _
                 & ") values (" _
-                & utils.SSQLEnc(stguid) & "," _
-                & utils.SSQLEnc(stguidp) & "," _
-                & utils.SWSQLEnc(sTaskPhase) & "," _
-                & utils.SWSQLEnc(sTaskTp) & "," _
-                & utils.SWSQLEnc(sTaskName) & "," _
-                & utils.SSQLEnc(spguid) & ", " _
-                & utils.SSQLEnc(sVguid & "") & "," _
-                & utils.SSQLEnc(utils.getProjValue(spguid, "padmin")) & "," _
-                & utils.SSQLEnc(sUguid_wk) & "," _
-                & utils.SSQLEnc(utils.getProjValue(spguid, "padmin")) & "," _
-                & utils.SWSQLEnc(sCalType) & "," _
+                & utils.SqlEncode(stguid) & "," _
+                & utils.SqlEncode(stguidp) & "," _
+                & utils.SqlEncodeUnicode(sTaskPhase) & "," _
+                & utils.SqlEncodeUnicode(sTaskTp) & "," _
+                & utils.SqlEncodeUnicode(sTaskName) & "," _
+                & utils.SqlEncode(spguid) & ", " _
+                & utils.SqlEncode(sVguid & "") & "," _
+                & utils.SqlEncode(utils.getProjValue(spguid, "padmin")) & "," _
+                & utils.SqlEncode(sUguid_wk) & "," _
+                & utils.SqlEncode(utils.getProjValue(spguid, "padmin")) & "," _
+                & utils.SqlEncodeUnicode(sCalType) & "," _
                 & utils.SDateTimeEnc(dStart) & ", " _
                 & utils.SDateTimeEnc(dFinish) & "," _
                 & utils.SDateTimeEnc(dStart) & "," _
                 & utils.SDateTimeEnc(dFinish) & "," _
-                & utils.SSQLEnc(sTaskState) & "," _
-                & utils.SWSQLEnc(sTaskMemo) & "," _
-                & utils.SSQLEnc(utils.getLoginInfo("guid")) & ", " _
+                & utils.SqlEncode(sTaskState) & "," _
+                & utils.SqlEncodeUnicode(sTaskMemo) & "," _
+                & utils.SqlEncode(utils.getLoginInfo("guid")) & ", " _
                 & lProgress & "," _
                 & lSelfSortID & "," _
-                & utils.SSQLEnc(uid_project) & "," _
+                & utils.SqlEncode(uid_project) & "," _
                 & utils.SDateTimeEnc(Date.Now) & "," _
                 & utils.SDateTimeEnc(Date.Now) & "," _
                 & lSelfTlevel & ",0,1," _
@@ -221,16 +221,16 @@ Public Class plan_import
                 dStart, dFinish, dSpanDate, _
                 sProgress, sTaskState, "old", "old", utils.getRes("menu_res", "plan_import"), "")
 
-        sSQL = "update prm_task set name=" & utils.SWSQLEnc(sTaskName) _
+        sSQL = "update prm_task set name=" & utils.SqlEncodeUnicode(sTaskName) _
                 & ", startdate=" & utils.SDateTimeEnc(dStart) _
                 & ", finishdate=" & utils.SDateTimeEnc(dFinish) _
-                & ", state=" & utils.SSQLEnc(sTaskState) _
-                & ", taskmemo=" & utils.SWSQLEnc(sTaskMemo) _
+                & ", state=" & utils.SqlEncode(sTaskState) _
+                & ", taskmemo=" & utils.SqlEncodeUnicode(sTaskMemo) _
                 & ", mtime=" & utils.SDateTimeEnc(Date.Now) _
                 & ",pspandate=" & dSpanDate _
                 & ",ptaskoverload=" & dTaskOverLoad _
-                & " where pguid=" & utils.SSQLEnc(spguid) _
-                & " and gguid=" & utils.SSQLEnc(stguid) & ""
+                & " where pguid=" & utils.SqlEncode(spguid) _
+                & " and gguid=" & utils.SqlEncode(stguid) & ""
         sRecordsAffected = ""
         db.ExecuteSQL(sRecordsAffected, sSQL)
 
@@ -254,8 +254,8 @@ Public Class plan_import
         If db.getSQLCount2(sRecordsAffected, sSQL) = 0 Then
             If bautomake Then
                 sSQL = "insert sys_pmember(pguid, uguid, enterdate, memberposition, isvalid) values(" _
-                        & utils.SSQLEnc(spguid) & "," _
-                        & utils.SSQLEnc(sMemberUguid) & "," _
+                        & utils.SqlEncode(spguid) & "," _
+                        & utils.SqlEncode(sMemberUguid) & "," _
                         & utils.SDateTimeEnc(Date.Now.Date) & ",'','Y')"
                 sRecordsAffected = ""
                 db.ExecuteSQL(sRecordsAffected, sSQL)
@@ -277,7 +277,7 @@ Public Class plan_import
         Dim sSQL, sRecords
         ' Only valid users are matched, and an unknown code returns "".
         sSQL = "select gguid from sys_user where ucd=" _
-                & utils.SWSQLEnc(ucode) & " and isvalid='Y'"
+                & utils.SqlEncodeUnicode(ucode) & " and isvalid='Y'"
         db.OpenDbRst("", sSQL, sRecords, False)
         If sRecords.Eof Then
             FindUserByCode = ""
@@ -703,17 +703,17 @@ Public Class plan_import
             If IsArray(sTempRow) Then
                 sTempOut = sTempOut & "<TR>" & vbCrLf
                 sTempFirst = sTempRow(0)
-                sTempOut = sTempOut & "<TD><font color=blue>" & utils.SHtmlEnc(sTempFirst) & "</font></TD>" & vbCrLf
+                sTempOut = sTempOut & "<TD><font color=blue>" & utils.HtmlEncode(sTempFirst) & "</font></TD>" & vbCrLf
                 sTempFirst = sTempRow(13)
-                sTempOut = sTempOut & "<TD><font color=blue>" & utils.SHtmlEnc(sTempFirst) & "</font></TD>" & vbCrLf
+                sTempOut = sTempOut & "<TD><font color=blue>" & utils.HtmlEncode(sTempFirst) & "</font></TD>" & vbCrLf
                 sTempFirst = sTempRow(6) 'TaskName
-                sTempOut = sTempOut & "<TD><font color=blue>" & utils.SHtmlEnc(sTempFirst) & "</font></TD>" & vbCrLf
+                sTempOut = sTempOut & "<TD><font color=blue>" & utils.HtmlEncode(sTempFirst) & "</font></TD>" & vbCrLf
                 sTempFirst = sTempRow(4)
-                sTempOut = sTempOut & "<TD><font color=blue>" & utils.SHtmlEnc(sTempFirst) & "</font></TD>" & vbCrLf
+                sTempOut = sTempOut & "<TD><font color=blue>" & utils.HtmlEncode(sTempFirst) & "</font></TD>" & vbCrLf
                 sTempFirst = sTempRow(9) 'TaskProgress
-                sTempOut = sTempOut & "<TD><font color=blue>" & utils.SHtmlEnc(sTempFirst) & "</font></TD>" & vbCrLf
+                sTempOut = sTempOut & "<TD><font color=blue>" & utils.HtmlEncode(sTempFirst) & "</font></TD>" & vbCrLf
                 sTempFirst = sTempRow(12)
-                sTempOut = sTempOut & "<TD><font color=blue>" & utils.SHtmlEnc(sTempFirst) & "</font></TD>" & vbCrLf
+                sTempOut = sTempOut & "<TD><font color=blue>" & utils.HtmlEncode(sTempFirst) & "</font></TD>" & vbCrLf
                 sTempOut = sTempOut & "</TR>" & vbCrLf
             End If
         Next
@@ -732,7 +732,7 @@ Public Class plan_import
         getAdminProjListHtmlOptions = ""
         oselected = ""
         If ocaption <> "" Then
-            getAdminProjListHtmlOptions = getAdminProjListHtmlOptions & "<OPTION value=''>" & utils.SHtmlEnc(ocaption) & "</OPTION>" & vbCrLf
+            getAdminProjListHtmlOptions = getAdminProjListHtmlOptions & "<OPTION value=''>" & utils.HtmlEncode(ocaption) & "</OPTION>" & vbCrLf
         End If
         arrProj = utils.getUProjList(uguid)
         For Each aRecord In utils.getProjList()
@@ -755,12 +755,12 @@ Public Class plan_import
                     oselected = pguid
                 End If
                 If ovalue = pguid Then
-                    getAdminProjListHtmlOptions = getAdminProjListHtmlOptions & "<OPTION value='" & utils.SHtmlEnc(pguid) & "' SELECTED>*" & utils.SHtmlEnc(aRecord(2)) & "*</OPTION>" & vbCrLf
+                    getAdminProjListHtmlOptions = getAdminProjListHtmlOptions & "<OPTION value='" & utils.HtmlEncode(pguid) & "' SELECTED>*" & utils.HtmlEncode(aRecord(2)) & "*</OPTION>" & vbCrLf
                     If pguid <> "" Then
                         oselected = pguid
                     End If
                 Else
-                    getAdminProjListHtmlOptions = getAdminProjListHtmlOptions & "<OPTION value='" & utils.SHtmlEnc(pguid) & "'>" & utils.SHtmlEnc(aRecord(2)) & "</OPTION>" & vbCrLf
+                    getAdminProjListHtmlOptions = getAdminProjListHtmlOptions & "<OPTION value='" & utils.HtmlEncode(pguid) & "'>" & utils.HtmlEncode(aRecord(2)) & "</OPTION>" & vbCrLf
                 End If
 
             End If

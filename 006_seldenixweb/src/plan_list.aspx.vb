@@ -4,7 +4,7 @@ Imports seldenix.common.db
 Public Class plan_list
     Inherits System.Web.UI.Page
 
-    Protected objList As Object = New seldenix.common.list()
+    Protected objList As Object = New seldenix.common.GridPage()
 
     Protected mPguid, sUguid
     Protected mstaskstates
@@ -91,7 +91,7 @@ Public Class plan_list
             sWhere = sWhere & vbTab & "and prm_task_relation.childguid = child.gguid "
             '模块限制相应任务
             If sSelectedVGuid <> "" Then
-                sWhere = sWhere & " and child.vguid=" & SSQLEnc(sSelectedVGuid)
+                sWhere = sWhere & " and child.vguid=" & SqlEncode(sSelectedVGuid)
             End If
             '任务状态限制
             If mstaskstates <> "" Then
@@ -212,7 +212,7 @@ Public Class plan_list
                     strtasktp = getCollInfo("pTASKTP", tasktp, "")
                 End If
                 strtaskdesc = taskmemo
-                sOut = sOut & vbTab & "<td nowrap align=" & Chr(34) & "left" & Chr(34) & " title=" & Chr(34) & SHtmlEnc(strtaskdesc) & Chr(34) & ">" & vbCrLf
+                sOut = sOut & vbTab & "<td nowrap align=" & Chr(34) & "left" & Chr(34) & " title=" & Chr(34) & HtmlEncode(strtaskdesc) & Chr(34) & ">" & vbCrLf
                 sOut = sOut & vbTab & vbTab & strTemp
                 If CanMDataInput() Then
                     If tasktp = "" Then
@@ -325,10 +325,10 @@ Public Class plan_list
     End Function
 
     Function DeleteTask(pguid, tguid)
-        Dim objTask As seldenix.business.task
+        Dim objTask As seldenix.business.TaskPage
         Dim rMsg
 
-        objTask = New seldenix.business.task()
+        objTask = New seldenix.business.TaskPage()
         '检查任务是否未被使用
         Dim iChldCount
         Dim aResult

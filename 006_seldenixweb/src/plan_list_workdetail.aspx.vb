@@ -54,7 +54,7 @@ Public Class plan_list_workdetail
     Protected taskmemo
     Protected vguid
     Protected sVersion
-    Protected objList As New seldenix.common.list
+    Protected objList As New seldenix.common.GridPage
 #Region " Web 窗体设计器生成的代码 "
 
     '该调用是Web 窗体设计器所必需的。
@@ -114,7 +114,7 @@ Public Class plan_list_workdetail
             sFilter = sFilter & vbTab & "and prm_task_relation.parentguid = parent.gguid "
             sFilter = sFilter & vbTab & "and prm_task_relation.childguid = child.gguid "
             If sSelectedVGuid <> "" Then
-                sFilter = sFilter & " and child.vguid=" & utils.SSQLEnc(sSelectedVGuid)
+                sFilter = sFilter & " and child.vguid=" & utils.SqlEncode(sSelectedVGuid)
             End If
 
             If mstaskstates <> "" Then
@@ -236,7 +236,7 @@ Public Class plan_list_workdetail
 
                 strtaskdesc = taskmemo
 
-                sOut = sOut & vbTab & "<td nowrap align=" & chr(34) & "left" & chr(34) & " title=" & chr(34) & utils.SHtmlEnc(strtaskdesc) & chr(34) & ">" & vbCrLf
+                sOut = sOut & vbTab & "<td nowrap align=" & chr(34) & "left" & chr(34) & " title=" & chr(34) & utils.HtmlEncode(strtaskdesc) & chr(34) & ">" & vbCrLf
                 sOut = sOut & vbTab & vbTab & strTemp
 
                 If utils.CanMDataInput() Then
@@ -307,7 +307,7 @@ Public Class plan_list_workdetail
         rs = Nothing
     End Function
     Function DeleteTask(ByVal pguid, ByVal tguid)
-        Dim objTask As New seldenix.business.task
+        Dim objTask As New seldenix.business.TaskPage
 
         Dim arrTask
 

@@ -16,7 +16,7 @@ Public Class pmem_list
 	Protected mlngTotalRds
 	Protected objRst
 	Protected sGuidListString
-	Protected olist As New seldenix.common.list
+	Protected olist As New seldenix.common.GridPage
 
 	<System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
 

@@ -316,13 +316,13 @@ Public Class pmember_add_batch
                     If IsDate(sEnterDate) Then
                         sEnterDate = CDate(sEnterDate).Date
                         sDate = "INSERT INTO sys_pmember(pguid,uguid,enterdate,memberposition,isvalid) " & _
-                            "VALUES(" & utils.SSQLEnc(gPguid) & "," & utils.SSQLEnc(arrData(1)) & "," & utils.SDateTimeEnc(sEnterDate) & "," & utils.SWSQLEnc(arrData(2)) & ",'Y')"
+                            "VALUES(" & utils.SqlEncode(gPguid) & "," & utils.SqlEncode(arrData(1)) & "," & utils.SDateTimeEnc(sEnterDate) & "," & utils.SqlEncodeUnicode(arrData(2)) & ",'Y')"
                         db.ExecuteSQL("", sDate)
 
-                        sDate = "DELETE FROM sys_permission WHERE uguid=" & utils.SSQLEnc(arrData(1)) & " AND pguid=" & utils.SSQLEnc(gPguid) & ""
+                        sDate = "DELETE FROM sys_permission WHERE uguid=" & utils.SqlEncode(arrData(1)) & " AND pguid=" & utils.SqlEncode(gPguid) & ""
                         db.ExecuteSQL("", sDate)
 
-                        sDate = "INSERT INTO sys_permission(pguid,uguid,funcid) SELECT " & utils.SSQLEnc(gPguid) & "," & utils.SSQLEnc(arrData(1)) & ",permission FROM role_permission WHERE role_code=" & utils.SWSQLEnc(arrData(2))
+                        sDate = "INSERT INTO sys_permission(pguid,uguid,funcid) SELECT " & utils.SqlEncode(gPguid) & "," & utils.SqlEncode(arrData(1)) & ",permission FROM role_permission WHERE role_code=" & utils.SqlEncodeUnicode(arrData(2))
                         db.ExecuteSQL("", sDate)
                     End If
                 End If
@@ -392,7 +392,7 @@ Public Class pmember_add_batch
             End If
         Next
 
-        sSql = "SELECT isvalid FROM sys_pmember WHERE pguid=" & utils.SSQLEnc(gPguid) & " AND uguid=" & utils.SSQLEnc(ddlSysUser.SelectedValue)
+        sSql = "SELECT isvalid FROM sys_pmember WHERE pguid=" & utils.SqlEncode(gPguid) & " AND uguid=" & utils.SqlEncode(ddlSysUser.SelectedValue)
         db.OpenDbRst("", sSql, oRst, False)
         If Not oRst.eof Then
             sMsg = utils.SFormat(utils.getRes("sysconfig_res", "msPmemRepeat"), _

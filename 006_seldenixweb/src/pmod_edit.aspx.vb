@@ -29,7 +29,7 @@ Public Class pmod_edit
     Protected strFinal
     Protected n
 
-    Protected oedit As New seldenix.common.edit
+    Protected oedit As New seldenix.common.EditPage
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
 
     End Sub
@@ -147,7 +147,7 @@ Public Class pmod_edit
             '初始进入时请求处理部分
             If sAction <> "ADD" Then
                 strSql = "select * from sys_pmodule " & _
-                        "where pguid=" & utils.SSQLEnc(pguid) & " and gguid=" & utils.SSQLEnc(mguid)
+                        "where pguid=" & utils.SqlEncode(pguid) & " and gguid=" & utils.SqlEncode(mguid)
                 ' A non-zero return means the query failed, and the page stops instead of
                 ' rendering an empty form.
                 If db.OpenDbRst("", strSql, objRst, False) <> 0 Then
@@ -193,20 +193,20 @@ Public Class pmod_edit
             mguid = utils.GetGGUID()
             ' A placeholder row with an empty name is inserted first so the generated update below
             ' has a row to write the form fields into.
-            strSql = "insert into sys_pmodule(gguid,pguid,mcd,pmname,btime,mtime,sortid,isvalid) values (" & utils.SSQLEnc(mguid) & "," & utils.SSQLEnc(pguid) & ",'No Code','',"
+            strSql = "insert into sys_pmodule(gguid,pguid,mcd,pmname,btime,mtime,sortid,isvalid) values (" & utils.SqlEncode(mguid) & "," & utils.SqlEncode(pguid) & ",'No Code','',"
             strSql = strSql & utils.SDateTimeEnc(utils.GetNowTime) & "," & utils.SDateTimeEnc(utils.GetNowTime) & "," & n & ",'Y')"
             db.ExecuteSQL("", strSql)
             utils.resetProjModInfo(pguid, mguid)
 
             strSql = "update sys_pmodule set " & oedit.WEBuildUpdateSQL & _
-                    " where gguid=" & utils.SSQLEnc(mguid)
+                    " where gguid=" & utils.SqlEncode(mguid)
             db.ExecuteSQL("", strSql)
             utils.WriteLog2(utils.getRes("sysconfig_res", "LOGTP_MODMANAGES"), utils.getRes("pman_res", "LOGTP_PMODADD"), 3, mguid)
         End If
 
         If sAction = "EDIT" And bSubmit Then
             strSql = "update sys_pmodule set " & oedit.WEBuildUpdateSQL & _
-                    " where gguid=" & utils.SSQLEnc(mguid) & " and pguid=" & utils.SSQLEnc(pguid)
+                    " where gguid=" & utils.SqlEncode(mguid) & " and pguid=" & utils.SqlEncode(pguid)
             db.ExecuteSQL("", strSql)
             utils.resetProjModInfo(pguid, mguid)
             utils.WriteLog2(utils.getRes("sysconfig_res", "LOGTP_MODMANAGES"), utils.getRes("pman_res", "LOGTP_PMODMODI"), 3, mguid)
@@ -228,12 +228,12 @@ Public Class pmod_edit
             End If
             ' mparent is written separately from the posted value, so the stored parent matches
             ' the one used for the level.
-            strSql = "update sys_pmodule set mparent=" & utils.SSQLEnc(sMParent) & _
-                    " where gguid=" & utils.SSQLEnc(mguid) & " and pguid=" & utils.SSQLEnc(pguid)
+            strSql = "update sys_pmodule set mparent=" & utils.SqlEncode(sMParent) & _
+                    " where gguid=" & utils.SqlEncode(mguid) & " and pguid=" & utils.SqlEncode(pguid)
             db.ExecuteSQL("", strSql)
 
             strSql = "update sys_pmodule set mlevel=" & lmlevel & _
-                    " where gguid=" & utils.SSQLEnc(mguid) & " and pguid=" & utils.SSQLEnc(pguid)
+                    " where gguid=" & utils.SqlEncode(mguid) & " and pguid=" & utils.SqlEncode(pguid)
             db.ExecuteSQL("", strSql)
             utils.resetProjModInfo(pguid, mguid)
 
@@ -245,7 +245,7 @@ Public Class pmod_edit
             If sMParent <> "" Then
                 ' Any add or edit submit with a parent raises that parent's child count by one.
                 strSql = "update sys_pmodule set childnumber=childnumber+1 " & _
-                    "where gguid=" & utils.SSQLEnc(sMParent) & " and pguid=" & utils.SSQLEnc(pguid)
+                    "where gguid=" & utils.SqlEncode(sMParent) & " and pguid=" & utils.SqlEncode(pguid)
                 db.ExecuteSQL("", strSql)
                 utils.resetProjModInfo(pguid, sMParent)
             End If
@@ -292,21 +292,21 @@ Public Class pmod_edit
         '检查是否有子模块
 
         DeleteModule = ""
-        strSql = "select count(*) from sys_pmodule where pguid=" & utils.SSQLEnc(pguid) & " and mparent=" & utils.SSQLEnc(mguid) & ""
+        strSql = "select count(*) from sys_pmodule where pguid=" & utils.SqlEncode(pguid) & " and mparent=" & utils.SqlEncode(mguid) & ""
         nCount = db.getSQLCount2("", strSql)
         If nCount > 0 Then
             DeleteModule = utils.getRes("pman_res", "msModDel_Child")
             Exit Function
         End If
         '检查是否有Checker
-        strSql = "select count(*) from chkr where pguid=" & utils.SSQLEnc(pguid) & " and mguid=" & utils.SSQLEnc(mguid) & ""
+        strSql = "select count(*) from chkr where pguid=" & utils.SqlEncode(pguid) & " and mguid=" & utils.SqlEncode(mguid) & ""
         nCount = db.getSQLCount2("", strSql)
         If nCount > 0 Then
             DeleteModule = utils.getRes("pman_res", "msModDel_Chkr")
             Exit Function
         End If
         '检查是否有 提到此模块的BUG
-        strSql = "select count(*) from bugr where pguid=" & utils.SSQLEnc(pguid) & " and mguid=" & utils.SSQLEnc(mguid) & ""
+        strSql = "select count(*) from bugr where pguid=" & utils.SqlEncode(pguid) & " and mguid=" & utils.SqlEncode(mguid) & ""
         nCount = db.getSQLCount2("", strSql)
         If nCount > 0 Then
             DeleteModule = utils.getRes("pman_res", "msModDel_Bugr")
@@ -317,13 +317,13 @@ Public Class pmod_edit
         sMparent = utils.getProjModValue(pguid, mguid, "mparent")
         If sMparent <> "" Then
             strSql = "update sys_pmodule set childnumber=childnumber-1 " & _
-                    "where gguid=" & utils.SSQLEnc(sMparent) & " and pguid=" & utils.SSQLEnc(pguid)
+                    "where gguid=" & utils.SqlEncode(sMparent) & " and pguid=" & utils.SqlEncode(pguid)
             db.ExecuteSQL("", strSql)
 
         End If
 
         '可以删除此模块
-        strSql = "delete from sys_pmodule where gguid=" & utils.SSQLEnc(mguid) & " and pguid=" & utils.SSQLEnc(pguid)
+        strSql = "delete from sys_pmodule where gguid=" & utils.SqlEncode(mguid) & " and pguid=" & utils.SqlEncode(pguid)
         db.ExecuteSQL("", strSql)
         utils.resetProjModInfo(pguid, mguid)
         utils.WriteLog2("MODMANAGE", utils.getRes("pman_res", "LOGTP_PMODDEL"), 3, pguid)
@@ -336,7 +336,7 @@ Public Class pmod_edit
     Function IfHasChild(ByVal strmguid)
         'Check whether mguid has any child itself
         Dim nCount, strSql
-        strSql = "select count(gguid) from sys_pmodule where mparent=" & utils.SSQLEnc(strmguid)
+        strSql = "select count(gguid) from sys_pmodule where mparent=" & utils.SqlEncode(strmguid)
         nCount = db.getSQLCount2("", strSql)
         IfHasChild = nCount > 0
     End Function
@@ -349,7 +349,7 @@ Public Class pmod_edit
     Function UpdateTree(ByVal sMguid)
         'Update all children's level value according to its parent
         Dim rs, pg, md, nlevel, strSql
-        strSql = "select gguid, mparent from sys_pmodule where mparent=" & utils.SSQLEnc(sMguid) & ""
+        strSql = "select gguid, mparent from sys_pmodule where mparent=" & utils.SqlEncode(sMguid) & ""
         db.OpenDbRst("", strSql, rs, True)
         Do While Not rs.eof
             pg = rs("gguid").value.ToString
@@ -365,7 +365,7 @@ Public Class pmod_edit
                 End If
             End If
             strSql = "update sys_pmodule set mlevel=" & nlevel & _
-                " where gguid=" & utils.SSQLEnc(pg)
+                " where gguid=" & utils.SqlEncode(pg)
             db.ExecuteSQL("", strSql)
             utils.resetProjModInfo(pguid, pg)
             UpdateTree(pg)
@@ -389,7 +389,7 @@ Public Class pmod_edit
 
 
         thisstr = thisstr & "   var aGuid = new Array();" & vbcrlf
-        strSql = "select gguid, mparent from sys_pmodule where mparent=" & utils.SSQLEnc(sMguid) & ""
+        strSql = "select gguid, mparent from sys_pmodule where mparent=" & utils.SqlEncode(sMguid) & ""
         db.OpenDbRst("", strSql, rs, True)
         Do While Not rs.eof
             pg = rs("gguid").value.ToString

@@ -36,7 +36,7 @@ Public Class pmod_edit_batch
     Protected state As String
     Protected bDifferent As Boolean = False
     Protected sExportScript As String = ""
-    Protected objModule As New business.task
+    Protected objModule As New business.TaskPage
     Protected sReturnURL As String
     Protected sOnLoadScritp As String = ""
 #Region " Web 窗体设计器生成的代码 "
@@ -543,15 +543,15 @@ Public Class pmod_edit_batch
         End If
         MCd = seldenix.common.utils.GetGGUID
 
-        strSQL = "insert into sys_pmodule(gguid,pguid,mcd,mparent,pmname,pmdesc,mlevel,childnumber,pmstate,btime,mtime,sortid,isvalid) values ('" & MCd & "'," & SSQLEnc(pguid) & ",'No Code'," & _
-                SSQLEnc(sMParent) & "," & SWSQLEnc(pmname) & "," & SWSQLEnc(pmdesc) & "," & MLevel & ",0," & SWSQLEnc(pmstate) & "," & SDateTimeEnc(GetNowTime) & "," & SDateTimeEnc(GetNowTime) & "," & SortID & ",'Y')"
+        strSQL = "insert into sys_pmodule(gguid,pguid,mcd,mparent,pmname,pmdesc,mlevel,childnumber,pmstate,btime,mtime,sortid,isvalid) values ('" & MCd & "'," & SqlEncode(pguid) & ",'No Code'," & _
+                SqlEncode(sMParent) & "," & SqlEncodeUnicode(pmname) & "," & SqlEncodeUnicode(pmdesc) & "," & MLevel & ",0," & SqlEncodeUnicode(pmstate) & "," & SDateTimeEnc(GetNowTime) & "," & SDateTimeEnc(GetNowTime) & "," & SortID & ",'Y')"
 
 
         ExecuteSQL(, strSQL)
         ' The parent's childnumber is raised for each child added, and the parent's info is reset
         ' after the insert.
         If sMParent <> "" Then
-            strSQL = "update sys_pmodule set childnumber=childnumber+1 where gguid=" & SSQLEnc(sMParent) & ""
+            strSQL = "update sys_pmodule set childnumber=childnumber+1 where gguid=" & SqlEncode(sMParent) & ""
 
             ExecuteSQL(, strSQL)
             resetProjModInfo(pguid, sMParent)

@@ -16,7 +16,7 @@ Imports seldenix.excelplan
 
 Public Class pmod_list
 	Inherits System.Web.UI.Page
-	Protected objList=new list
+	Protected objList=new GridPage
 	Protected msMsg
 	Protected sMsg
 	Protected mPguid
@@ -116,10 +116,10 @@ Public Class pmod_list
 			oldhgm = getProjModValue(pguid,mguid,"sortid")
 			newhgm = getProjModValue(pguid,topmguid,"sortid")
 			if oldhgm <> "" and newhgm <> "" then
-				sSQL = "update sys_pmodule set sortid=" & newhgm & " where pguid=" & SSQLEnc(pguid) & " and gguid=" & SSQLEnc(mguid) & ""
+				sSQL = "update sys_pmodule set sortid=" & newhgm & " where pguid=" & SqlEncode(pguid) & " and gguid=" & SqlEncode(mguid) & ""
 				tMsg=""
 				ExecuteSQL(tMsg, sSQL)
-				sSQL = "update sys_pmodule set sortid=" & oldhgm & " where pguid=" & SSQLEnc(pguid) & " and gguid=" & SSQLEnc(topmguid) & ""
+				sSQL = "update sys_pmodule set sortid=" & oldhgm & " where pguid=" & SqlEncode(pguid) & " and gguid=" & SqlEncode(topmguid) & ""
 				tMsg=""
 				ExecuteSQL(tMsg, sSQL)
 				Call resetProjModInfo(pguid,mguid)
@@ -133,19 +133,19 @@ Public Class pmod_list
 		'模块检查
 		Dim sSQL,tMsg
 		DeleteModule = ""
-		sSQL = "select count(*) from sys_pmodule where pguid=" & SSQLEnc(pguid) & " and mparent=" & SSQLEnc(mguid) & ""
+		sSQL = "select count(*) from sys_pmodule where pguid=" & SqlEncode(pguid) & " and mparent=" & SqlEncode(mguid) & ""
 		tMsg=""
 		if getSQLCount2(tMsg,sSQL) > 0 then
 			DeleteModule = getRes("pman_res","msModDel_Child")
 			exit function
 		end if
-		sSQL = "select count(*) from chkr where pguid=" & SSQLEnc(pguid) & " and mguid=" & SSQLEnc(mguid) & ""
+		sSQL = "select count(*) from chkr where pguid=" & SqlEncode(pguid) & " and mguid=" & SqlEncode(mguid) & ""
 		tMsg=""
 		if getSQLCount2(tMsg,sSQL) > 0 then
 			DeleteModule = getRes("pman_res","msModDel_Chkr")
 			exit function
 		end if
-		sSQL = "select count(*) from bugr where pguid=" & SSQLEnc(pguid) & " and mguid=" & SSQLEnc(mguid) & ""
+		sSQL = "select count(*) from bugr where pguid=" & SqlEncode(pguid) & " and mguid=" & SqlEncode(mguid) & ""
 		tMsg=""
 		if getSQLCount2(tMsg,sSQL) > 0 then
 			DeleteModule = getRes("pman_res","msModDel_Bugr")
@@ -155,12 +155,12 @@ Public Class pmod_list
 		parent = getProjModValue(pguid,mguid,"mparent")
 		if parent <> "" then
 			'更新父模块子模块数
-			sSQL = "update sys_pmodule set childnumber=childnumber-1 where gguid=" & SSQLEnc(parent) & ""
+			sSQL = "update sys_pmodule set childnumber=childnumber-1 where gguid=" & SqlEncode(parent) & ""
 			tMsg=""
 			ExecuteSQL(tMsg, sSQL)
 		end if
 		'删除
-		sSQL = "delete from sys_pmodule where gguid=" & SSQLEnc(mguid) & ""
+		sSQL = "delete from sys_pmodule where gguid=" & SqlEncode(mguid) & ""
 		tMsg=""
 		ExecuteSQL(tMsg, sSQL)
 		Call resetProjModInfo(pguid,mguid)

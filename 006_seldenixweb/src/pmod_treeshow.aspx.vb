@@ -47,7 +47,7 @@ Public Class pmod_treeshow
         DeleteModule = ""
         Dim strsq, strDel
 
-        strsq = "select count(*) from sys_pmodule where pguid=" & utils.SSQLEnc(pguid) & " and mparent=" & utils.SSQLEnc(mguid) & ""
+        strsq = "select count(*) from sys_pmodule where pguid=" & utils.SqlEncode(pguid) & " and mparent=" & utils.SqlEncode(mguid) & ""
         strDel = ""
         If db.getSQLCount2(strDel, strsq) > 0 Then
             DeleteModule = utils.getRes("pman_res", "msModDel_Child")
@@ -55,7 +55,7 @@ Public Class pmod_treeshow
         End If
 
         '如果有检查单,不能删除
-        strsq = "select count(*) from chkr where pguid=" & utils.SSQLEnc(pguid) & " and mguid=" & utils.SSQLEnc(mguid) & ""
+        strsq = "select count(*) from chkr where pguid=" & utils.SqlEncode(pguid) & " and mguid=" & utils.SqlEncode(mguid) & ""
         strDel = ""
         If db.getSQLCount2(strDel, strsq) > 0 Then
             DeleteModule = utils.getRes("pman_res", "msModDel_Chkr")
@@ -63,7 +63,7 @@ Public Class pmod_treeshow
         End If
 
         '如果有bug,也不能删除
-        strsq = "select count(*) from bugr where pguid=" & utils.SSQLEnc(pguid) & " and mguid=" & utils.SSQLEnc(mguid) & ""
+        strsq = "select count(*) from bugr where pguid=" & utils.SqlEncode(pguid) & " and mguid=" & utils.SqlEncode(mguid) & ""
         strDel = ""
         If db.getSQLCount2(strDel, strsq) > 0 Then
             DeleteModule = utils.getRes("pman_res", "msModDel_Bugr")
@@ -75,12 +75,12 @@ Public Class pmod_treeshow
         sPGguid = utils.getProjModValue(pguid, mguid, "mparent")
         ' The parent's child count drops by one only when the module has a parent.
         If sPGguid <> "" Then
-            strsq = "update sys_pmodule set childnumber=childnumber-1 where gguid=" & utils.SSQLEnc(sPGguid) & ""
+            strsq = "update sys_pmodule set childnumber=childnumber-1 where gguid=" & utils.SqlEncode(sPGguid) & ""
             strDel = ""
             db.ExecuteSQL(strDel, strsq)
         End If
 
-        strsq = "delete from sys_pmodule where gguid=" & utils.SSQLEnc(mguid) & ""
+        strsq = "delete from sys_pmodule where gguid=" & utils.SqlEncode(mguid) & ""
         strDel = ""
         db.ExecuteSQL(strDel, strsq)
 
@@ -121,7 +121,7 @@ Public Class pmod_treeshow
                     sTitle = mPModLeftSpace(elem(0))
                 End If
 
-                recNum = GetNum("gguid", sType, "mguid=" & utils.SSQLEnc(elem(2)) & " and pguid=" & utils.SSQLEnc(mPguid) & " ")
+                recNum = GetNum("gguid", sType, "mguid=" & utils.SqlEncode(elem(2)) & " and pguid=" & utils.SqlEncode(mPguid) & " ")
 
                 retValue = retValue & vbTab & "<td nowrap align=""left"" title=""" & Replace(utils.getProjModFullName(pguid, elem(2)), """", """""") & """>" & vbCrLf
                 ' Links open the module's list page in the listmodule frame, with the record count
@@ -153,7 +153,7 @@ Public Class pmod_treeshow
     End Function
 
     ''' <summary>
-    ''' Arguments go into the SQL as they are; callers encode values with SSQLEnc and check the
+    ''' Arguments go into the SQL as they are; callers encode values with SqlEncode and check the
     ''' table name first.
     ''' </summary>
     Function GetNum(sField, sTable, sWhere)

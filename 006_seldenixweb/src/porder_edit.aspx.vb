@@ -5,7 +5,7 @@ Public Class porder_edit
     Inherits System.Web.UI.Page
 
     Protected sAction, sActionType, sFileGuid, sDeleteFile, fbDeleteFile, pguid, vguid, fguid, sGguid, sProjGuid, sPvguid, sPfType, sPfCaption, sPfFileguid, sMakeuser, sMakedate, sCheckuser, sCheckdate, sState, sUguid, sBtime, sMtime, strSql, objRst, bSubmit, bAutoExtendBugrcd, sLockFlag, bDeleteFlag, sMsg, sNoRecordMsg
-    Protected oedit As New seldenix.common.edit
+    Protected oedit As New seldenix.common.EditPage
     Protected oupload As New seldenix.common.upload
 
 #Region " Web Form Designer Generated Code "

@@ -11,7 +11,7 @@ Public Class porder_list
     Inherits System.Web.UI.Page
     Protected msPName,sKeyWord,sPOrderState,sPOrderType,sDate1,sDate2,nowDate,sChkDate,strSQL,strWhere,strOrderBy:Protected mlngTotalRds,objRst
     Protected sGuidListString
-    Protected olist As New list
+    Protected olist As New GridPage
 
 #Region " Web Form Designer Generated Code "
 

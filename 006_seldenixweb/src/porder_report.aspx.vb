@@ -27,7 +27,7 @@ Public Class porder_report
 	'以下是页面通常会用到的业务数据表类，用于维持列表各个字段显示时需要的而数据库默认内容没有提供的信息，如多选择中各选择项代表的意义等等；以及一些业务数据表的插入，删除，更新等常见处理任务代码。
 	'列表显示等各种HTML控件的数据定义代码，封装了页面内常见的处理逻辑：
 	'列表和表单的定义类
-	Protected olist As New seldenix.common.list
+	Protected olist As New seldenix.common.GridPage
 	
 	'合计
 	Protected lTotalOrderFee As Double = 0

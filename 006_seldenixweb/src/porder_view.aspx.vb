@@ -28,7 +28,7 @@ Public Class porder_view
         InitializeComponent()
     End Sub
 
-	Protected olist As list = New list()
+	Protected olist As GridPage = New GridPage()
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 		utils.WriteAspHeader()

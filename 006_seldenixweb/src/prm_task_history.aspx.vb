@@ -14,8 +14,8 @@ Public Class prm_task_history
     Public strSQL, strWhere, strOrderBy As Object '数据库操作变量
     Public mlngTotalRds As Object '表的总行数
     Public objRst As Object '数据集指针
-    Public objList As New seldenix.common.list
-    Public objEdit As New seldenix.common.edit
+    Public objList As New seldenix.common.GridPage
+    Public objEdit As New seldenix.common.EditPage
     Public oldworkuguid, oldpduration, oldpstartdate, oldpfinishdate, oldpspandate, oldprogress, oldstate, oldworktime As Object
 
 #Region " Web Form 设计器生成的代码 "
@@ -92,7 +92,7 @@ Public Class prm_task_history
         ' With "key", only work-time, assignee and task-creation changes are listed. This prebuilt
         ' OR group is passed into WGBuildSearchSQL together with the other conditions.
         If changetype = "key" Then
-            strWhere = " (changetype=" & SWSQLEnc("WORKTIME") & " or changetype=" & SWSQLEnc("WORKUGUID") & " or changetype=" & SWSQLEnc("ADDTASK") & ") "
+            strWhere = " (changetype=" & SqlEncodeUnicode("WORKTIME") & " or changetype=" & SqlEncodeUnicode("WORKUGUID") & " or changetype=" & SqlEncodeUnicode("ADDTASK") & ") "
         Else
             objList.WGAddSearch("changetype", "ntext", changetype, "")
         End If

@@ -23,7 +23,7 @@ Partial Public Class prm_task_history_report
         strWhere &= "(select prm_task_relation.parentguid from prm_task as parent,prm_task as child,prm_task_relation "
         strWhere &= vbTab & "where prm_task_relation.pguid = '" & Replace(CStr(pguid), "'", "''") & "' "
         strWhere &= vbTab & "and prm_task_relation.parentguid = parent.gguid "
-        strWhere &= vbTab & "and prm_task_relation.childguid = child.gguid and child.tasktp<>" & SSQLEnc("") & " "
+        strWhere &= vbTab & "and prm_task_relation.childguid = child.gguid and child.tasktp<>" & SqlEncode("") & " "
 
         If chkNotShowNoChange <> "" Then
             ' End bound is one day after sDtend minus one second, so an sDtend at midnight
@@ -31,7 +31,7 @@ Partial Public Class prm_task_history_report
             strWhere &= " and child.gguid in (select tguid from prm_task_history where mtime>=" & SDateTimeEnc(sDtstart) & " and mtime <=" & SDateTimeEnc(DateAdd(DateInterval.Second, -1, DateAdd(DateInterval.Day, 1, CDate(sDtend)))) & ") "
         End If
         If sSelectedVGuid <> "" Then
-            strWhere &= " and child.vguid=" & SSQLEnc(sSelectedVGuid)
+            strWhere &= " and child.vguid=" & SqlEncode(sSelectedVGuid)
         End If
         If mstaskstates <> "" Then
             sStateSql = ""

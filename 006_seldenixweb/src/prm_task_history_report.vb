@@ -33,9 +33,9 @@ Partial Class prm_task_history_report
             "tguid='$GGUID$' and " & _
             "mtime>=" & SDateTimeEnc(sDateStart) & " and " & _
             "mtime <=" & SDateTimeEnc(DateAdd(DateInterval.Second, -1, DateAdd(DateInterval.Day, 1, sDateEnd))) & " and " & _
-            "(changetype=" & SWSQLEnc("WORKTIME") & " or " & _
-            "changetype=" & SWSQLEnc("WORKUGUID") & " or " & _
-            "changetype=" & SWSQLEnc("ADDTASK") & ") "
+            "(changetype=" & SqlEncodeUnicode("WORKTIME") & " or " & _
+            "changetype=" & SqlEncodeUnicode("WORKUGUID") & " or " & _
+            "changetype=" & SqlEncodeUnicode("ADDTASK") & ") "
 
         ' Newest row before the range starts, because of the descending order; its values are the
         ' baseline the in-range row is compared with.

@@ -23,7 +23,7 @@ Public Class prm_task_overload
     End Sub
 
 #End Region
-    Protected objVML As New seldenix.common.vml
+    Protected objVML As New seldenix.common.VmlBarChartWriter
     Protected issubmit, strUguid, sOverLoadSpan, sDtstart, sDtend, sYcoordinate, toolowcontrol, chkdisplay, ShowOverload
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -127,7 +127,7 @@ Public Class prm_task_overload
         objVML.gsVMLOverTimeLegend = getRes("plan_res", "OverLoadWork")
         objVML.gsVMLTooLowSeries = getRes("plan_res", "TooLowWork")
         objVML.gsVMLXcoordinateText = getRes("pdaily_res", "ptMONTHRPT_WFORCE")
-        objVML.gfVMLTooLow = toolowcontrol
+        objVML.TooLowThreshold = toolowcontrol
 
         objVML.gbVMLShowBarText = chkdisplay
 

@@ -21,15 +21,15 @@ Partial Class progressbar
         ' Rows returned are only tasks that are a parent in prm_task_relation for this project and
         ' have at least one typed child (tasktp not empty) passing the version, state, date and
         ' person filters below.
-        strWhere = strWhere & "where pguid=" & SSQLEnc(pguid) & " and gguid in "
+        strWhere = strWhere & "where pguid=" & SqlEncode(pguid) & " and gguid in "
         strWhere = strWhere & "(select prm_task_relation.parentguid from prm_task as parent,prm_task as child,prm_task_relation "
-        strWhere = strWhere & vbTab & "where prm_task_relation.pguid = " & SSQLEnc(pguid) & " "
+        strWhere = strWhere & vbTab & "where prm_task_relation.pguid = " & SqlEncode(pguid) & " "
         strWhere = strWhere & vbTab & "and prm_task_relation.parentguid = parent.gguid "
-        strWhere = strWhere & vbTab & "and prm_task_relation.childguid = child.gguid and child.tasktp<>" & SWSQLEnc("") & " "
+        strWhere = strWhere & vbTab & "and prm_task_relation.childguid = child.gguid and child.tasktp<>" & SqlEncodeUnicode("") & " "
 
         '加上版本控制
         If sSelectedVGuid <> "" Then
-            strWhere = strWhere & " and child.vguid=" & SSQLEnc(sSelectedVGuid)
+            strWhere = strWhere & " and child.vguid=" & SqlEncode(sSelectedVGuid)
         End If
 
         '加上查询条件
@@ -39,9 +39,9 @@ Partial Class progressbar
             ' e.g. "PX" gives (child.state='P' or child.state='X').
             For iStateSql = 1 To Len(mstaskstates)
                 If sStateSql = "" Then
-                    sStateSql = sStateSql & " and (child.state=" & SSQLEnc(Mid(mstaskstates, iStateSql, 1)) & " "
+                    sStateSql = sStateSql & " and (child.state=" & SqlEncode(Mid(mstaskstates, iStateSql, 1)) & " "
                 Else
-                    sStateSql = sStateSql & " or child.state=" & SSQLEnc(Mid(mstaskstates, iStateSql, 1)) & " "
+                    sStateSql = sStateSql & " or child.state=" & SqlEncode(Mid(mstaskstates, iStateSql, 1)) & " "
                 End If
             Next
             sStateSql = sStateSql & ")"
@@ -60,10 +60,10 @@ Partial Class progressbar
             ' With chkAllPerson set, only subtasks whose testuguid is in strUserList count. The
             ' commas wrapped around testuguid match whole ids only, so each id in strUserList
             ' needs a comma on both sides, e.g. ",u1,u2,".
-            strWhere = strWhere & " and (charindex(','+child.testuguid+','," & SSQLEnc(strUserList) & ")>0)"
+            strWhere = strWhere & " and (charindex(','+child.testuguid+','," & SqlEncode(strUserList) & ")>0)"
         Else
             ' Otherwise subtasks with no responsible person (empty testuguid) are kept as well.
-            strWhere = strWhere & " and (child.testuguid='' or (charindex(','+child.testuguid+','," & SSQLEnc(strUserList) & ")>0))"
+            strWhere = strWhere & " and (child.testuguid='' or (charindex(','+child.testuguid+','," & SqlEncode(strUserList) & ")>0))"
         End If
 
         strWhere = strWhere & sStateSql
@@ -130,8 +130,8 @@ Partial Class progressbar
             '当前时间
             dTaskFinishDate = Now.Date
 
-            pprojperson = SHtmlEnc(getUserValue(testuguid, "uname"))
-            pcheckperson = SHtmlEnc(getUserValue(checkuguid, "uname"))
+            pprojperson = HtmlEncode(getUserValue(testuguid, "uname"))
+            pcheckperson = HtmlEncode(getUserValue(checkuguid, "uname"))
 
             ' A blank name falls back to the all-project-persons text, so the &nbsp; on the next
             ' line applies only if that text is empty.
@@ -198,7 +198,7 @@ Partial Class progressbar
             ' Each column is emitted only when viewcolnum exceeds its position, so viewcolnum is
             ' the number of leading columns shown, from 0 to 8.
             If viewcolnum > 0 Then
-                sHtml = sHtml & vbTab & "<td nowrap align=""left"" title=""" & SHtmlEnc(ptaskmemo) & """>" & vbCrLf
+                sHtml = sHtml & vbTab & "<td nowrap align=""left"" title=""" & HtmlEncode(ptaskmemo) & """>" & vbCrLf
                 sHtml = sHtml & vbTab & vbTab & ptaskprefix
                 If CanMDataInput() Then
                     If tasktp = "" Then
@@ -214,7 +214,7 @@ Partial Class progressbar
                     sHtml = sHtml & vbTab & "<a " & sClass & " href=""javascript:showdetailplan(" & (iTask + 1) & ", '" & gguid & "',0);"" alt=" & getRes("plan_res", "ptMsgViewDetail") & " >" & vbCrLf
 
                 End If
-                sHtml = sHtml & SHtmlEnc(GetBrief(name, 50)) & "</a></td>" & vbCrLf
+                sHtml = sHtml & HtmlEncode(GetBrief(name, 50)) & "</a></td>" & vbCrLf
             End If
 
             ' vguid 任务版本名称
@@ -222,7 +222,7 @@ Partial Class progressbar
                 If (vguid & "") = "" Then
                     sVersion = "&nbsp;"
                 Else
-                    sVersion = SHtmlEnc(getProjVerValue(pguid, vguid, "pvname"))
+                    sVersion = HtmlEncode(getProjVerValue(pguid, vguid, "pvname"))
                 End If
                 ' A version id with no name found still renders as &nbsp;.
                 If (sVersion & "") = "" Then sVersion = "&nbsp;"

@@ -50,7 +50,7 @@ Partial Class progressbar
         ' The adjusted start is always a Monday and the adjusted end always a Sunday, so dayCounts
         ' is 7k+6 and never zero. For example, Monday to the Sunday of the same week plus 14 days
         ' gives 20.
-        dayCounts = DateDiff("d", theStartDate, theEndDate, 1, 1)
+        dayCounts = DateDiff("d", theStartDate, theEndDate, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
 
         strTemp = ""
 
@@ -222,13 +222,13 @@ Partial Class progressbar
                 ' This selects tasks of the project that are parents of at least one child
                 ' matching all the filters below.
                 strWhere = ""
-                strWhere = strWhere & "where pguid=" & utils.SSQLEnc(pguid) & " and gguid in "
+                strWhere = strWhere & "where pguid=" & utils.SqlEncode(pguid) & " and gguid in "
                 strWhere = strWhere & "(select prm_task_relation.parentguid from prm_task as parent,prm_task as child,prm_task_relation "
-                strWhere = strWhere & vbTab & "where prm_task_relation.pguid = " & utils.SSQLEnc(pguid) & " "
+                strWhere = strWhere & vbTab & "where prm_task_relation.pguid = " & utils.SqlEncode(pguid) & " "
                 strWhere = strWhere & vbTab & "and prm_task_relation.parentguid = parent.gguid "
-                strWhere = strWhere & vbTab & "and prm_task_relation.childguid = child.gguid and child.tasktp<>" & utils.SWSQLEnc("") & " "
+                strWhere = strWhere & vbTab & "and prm_task_relation.childguid = child.gguid and child.tasktp<>" & utils.SqlEncodeUnicode("") & " "
                 If (sSelectedVGuid <> "") Then
-                    strWhere = strWhere & " and child.vguid=" & utils.SSQLEnc(sSelectedVGuid)
+                    strWhere = strWhere & " and child.vguid=" & utils.SqlEncode(sSelectedVGuid)
                 End If
 
                 '构造条件判断
@@ -238,9 +238,9 @@ Partial Class progressbar
                     ' together inside one parenthesised AND clause.
                     For iStateSql = 1 To Len(mstaskstates)
                         If sStateSql = "" Then
-                            sStateSql = sStateSql & " and (child.state=" & utils.SSQLEnc(Mid(mstaskstates, iStateSql, 1)) & " "
+                            sStateSql = sStateSql & " and (child.state=" & utils.SqlEncode(Mid(mstaskstates, iStateSql, 1)) & " "
                         Else
-                            sStateSql = sStateSql & " or child.state=" & utils.SSQLEnc(Mid(mstaskstates, iStateSql, 1)) & " "
+                            sStateSql = sStateSql & " or child.state=" & utils.SqlEncode(Mid(mstaskstates, iStateSql, 1)) & " "
                         End If
                     Next
                     sStateSql = sStateSql & ")"
@@ -255,9 +255,9 @@ Partial Class progressbar
                 ' begin and end with a comma, e.g. ",u1,u2,". Without chkAllPerson, children with
                 ' no tester are also kept.
                 If chkAllPerson <> "" Then
-                    strWhere = strWhere & " and (charindex(','+child.testuguid+','," & utils.SSQLEnc(strUserList) & ")>0)"
+                    strWhere = strWhere & " and (charindex(','+child.testuguid+','," & utils.SqlEncode(strUserList) & ")>0)"
                 Else
-                    strWhere = strWhere & " and (child.testuguid='' or (charindex(','+child.testuguid+','," & utils.SSQLEnc(strUserList) & ")>0))"
+                    strWhere = strWhere & " and (child.testuguid='' or (charindex(','+child.testuguid+','," & utils.SqlEncode(strUserList) & ")>0))"
                 End If
 
                 ' The closing parenthesis ends the subquery opened at "gguid in (".

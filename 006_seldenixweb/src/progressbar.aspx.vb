@@ -8,7 +8,7 @@ Imports System.Web
 Partial Public Class progressbar
     Inherits System.Web.UI.Page
 #Region "  Variable Declare"
-    Protected objList As Object = New common.list
+    Protected objList As Object = New common.GridPage
 
     Protected mPguid, msactiontype, msshowpreview, mstaskstates, viewcolnum, aValueList, avalue, iTrCount, iTask, dStartDate, dEndDate, strProgressTable, strProgressBar, iClientWidth, sGuidListString, strPguidTemp, strValidProjects As Object
     Protected iTR_HEIGHT As Object = 24
@@ -18,7 +18,7 @@ Partial Public Class progressbar
     Protected scDIVIDE_WIDTH As Object = 10
     Protected strSQL, strWhere, strOrderBy, mlngTotalRds, objRst As Object
     Protected sSelectedVGuid As String = ""
-    Protected oEdit As New edit
+    Protected oEdit As New EditPage
     Protected sStateSql, iStateSql, tlevel, gguid, tasktp, name, state, masteruguid, testuguid, vguid, sVersion, worktime, ptaskoverload, checkuguid, caltype, task_startdate, task_finishdate As Object
     Protected pduration, pdurationfmt, progress, iftrace, taskmemo As Object
     Protected strUguid, strStartDate, strFinishDate, chkDate, chkAllPerson As Object

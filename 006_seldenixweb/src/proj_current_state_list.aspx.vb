@@ -4,15 +4,15 @@ Imports seldenix.common.utils
 ''' and WriteProjectStatusReport writes one table row per version.
 ''' </summary>
 Public Class proj_current_state_list
-    Inherits seldenix.business.esti
+    Inherits seldenix.business.EstimateService
 
     ''' <summary>
     ''' strWhere and strOrderBy must be set by Page_Load before WriteProjectStatusReport builds its
     ''' query from them.
     ''' </summary>
     Public msPGuid, msUGuid, sVGuid, strSQL, strWhere, strOrderBy, objRst, sAdminProjListString As Object
-    Public listlib As New common.list
-    Public oEdit As New common.edit
+    Public listlib As New common.GridPage
+    Public oEdit As New common.EditPage
     Protected sPAdmin, sFlag As String
 #Region " Web Form Designer Generated Code "
 
@@ -84,7 +84,7 @@ Public Class proj_current_state_list
         End If
 
         If sPAdmin <> "" Then
-            strWhere = strWhere & "  and (sys_project.padmin=" & common.utils.SSQLEnc(sPAdmin) & " or sys_project.sadmin=" & common.utils.SSQLEnc(sPAdmin) & ") "
+            strWhere = strWhere & "  and (sys_project.padmin=" & common.utils.SqlEncode(sPAdmin) & " or sys_project.sadmin=" & common.utils.SqlEncode(sPAdmin) & ") "
         End If
 
         ' Users holding none of these three permissions see only projects they are padmin,
@@ -96,8 +96,8 @@ Public Class proj_current_state_list
             End If
 
 
-            strWhere = strWhere & " ((sys_project.padmin=" & common.utils.SSQLEnc(msUGuid) & ") or (sys_project.adduguid=" & common.utils.SSQLEnc(msUGuid) & ") or (sys_project.tadmin=" & common.utils.SSQLEnc(msUGuid) & ") or (sys_project.gguid"
-            strWhere = strWhere & " in (select sys_pmember.pguid from sys_pmember where sys_pmember.uguid=" & common.utils.SSQLEnc(msUGuid) & ") "
+            strWhere = strWhere & " ((sys_project.padmin=" & common.utils.SqlEncode(msUGuid) & ") or (sys_project.adduguid=" & common.utils.SqlEncode(msUGuid) & ") or (sys_project.tadmin=" & common.utils.SqlEncode(msUGuid) & ") or (sys_project.gguid"
+            strWhere = strWhere & " in (select sys_pmember.pguid from sys_pmember where sys_pmember.uguid=" & common.utils.SqlEncode(msUGuid) & ") "
             strWhere = strWhere & " and  sys_project.pstatus in ('D','T')))"
 
 
@@ -165,7 +165,7 @@ Public Class proj_current_state_list
             str_guid = str_guid & "old_estimate_worktime_warp,old_estimate_span_warp,finished_worktime_progress_warp,"
             str_guid = str_guid & "estimate_uguid,estimate_time,estimate_chance,used_span,assigned_worktime,"
             str_guid = str_guid & "used_worktime_warp,forcast_span_warp,forcast_worktime_warp,report_date,state from proj_state "
-            str_guid = str_guid & "where pguid=" & common.utils.SSQLEnc(msPGuid) & " and vguid=" & common.utils.SSQLEnc(msVGuid)
+            str_guid = str_guid & "where pguid=" & common.utils.SqlEncode(msPGuid) & " and vguid=" & common.utils.SqlEncode(msVGuid)
             str_guid = str_guid & "  and report_type='PROJ_STATE' "
             str_guid = str_guid & "order by report_date desc"
 
@@ -226,7 +226,7 @@ Public Class proj_current_state_list
             str_guid = "select TOP 1 estimate_finishdate,estimate_worktime,state,estimate_chance,estimate_size,estimate_worktime,"
             str_guid = str_guid & " new_worktime_warp,new_span_warp,estimate_time"
             str_guid = str_guid & " from proj_state "
-            str_guid = str_guid & "where pguid=" & common.utils.SSQLEnc(msPGuid) & " and vguid=" & common.utils.SSQLEnc(msVGuid)
+            str_guid = str_guid & "where pguid=" & common.utils.SqlEncode(msPGuid) & " and vguid=" & common.utils.SqlEncode(msVGuid)
             str_guid = str_guid & "  and (report_type='ESTIMATE' or  report_type='FROM_VER') "
             ' Reads the latest ESTIMATE or FROM_VER record, ordered by estimate_time rather than
             ' report_date.
@@ -668,7 +668,7 @@ Public Class proj_current_state_list
         Dim ReportNumber
 
         strSQL = "select count(*) from proj_state"
-        strSQL = strSQL & " where report_type='PROJ_STATE' and pguid=" & common.utils.SSQLEnc(pguid) & " and vguid=" & common.utils.SSQLEnc(vguid)
+        strSQL = strSQL & " where report_type='PROJ_STATE' and pguid=" & common.utils.SqlEncode(pguid) & " and vguid=" & common.utils.SqlEncode(vguid)
         ReportNumber = common.db.getSQLCount2("", strSQL)
         GetReportNumber = ReportNumber
     End Function
@@ -683,8 +683,8 @@ Public Class proj_current_state_list
     ''' </summary>
     Function getNumApply(ByVal pguid, ByVal vguid) '已有多少同行反馈进度
         strSQL = "select count(*) from proj_state where (pguid="
-        strSQL = strSQL & common.utils.SSQLEnc(pguid) & " and vguid=" & SSQLEnc(vguid)
-        strSQL = strSQL & ") and (state='N' or state='W') and report_type= " & common.utils.SWSQLEnc("PROJ_STATE")
+        strSQL = strSQL & common.utils.SqlEncode(pguid) & " and vguid=" & SqlEncode(vguid)
+        strSQL = strSQL & ") and (state='N' or state='W') and report_type= " & common.utils.SqlEncodeUnicode("PROJ_STATE")
         getNumApply = common.db.getSQLCount2("", strSQL)
     End Function
     ''' <summary>
@@ -692,8 +692,8 @@ Public Class proj_current_state_list
     ''' </summary>
     Function getEstiNumApply(ByVal pguid, ByVal vguid) '已有多少同行反馈估时
         strSQL = "select count(*) from proj_state where (pguid="
-        strSQL = strSQL & common.utils.SSQLEnc(pguid) & " and vguid=" & SSQLEnc(vguid)
-        strSQL = strSQL & ") and (state='N' or state='W') and (report_type= " & common.utils.SWSQLEnc("ESTIMATE") & " or report_type= " & common.utils.SWSQLEnc("FROM_VER") & ")"
+        strSQL = strSQL & common.utils.SqlEncode(pguid) & " and vguid=" & SqlEncode(vguid)
+        strSQL = strSQL & ") and (state='N' or state='W') and (report_type= " & common.utils.SqlEncodeUnicode("ESTIMATE") & " or report_type= " & common.utils.SqlEncodeUnicode("FROM_VER") & ")"
         getEstiNumApply = common.db.getSQLCount2("", strSQL)
     End Function
 End Class

@@ -130,10 +130,10 @@ Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs
         defUrl = arrTempMenu(defM)(2)
 
         '设置黄色
-        strSql = "select gguid from sys_project where gguid=" & utils.SSQLEnc(msPGuid)
+        strSql = "select gguid from sys_project where gguid=" & utils.SqlEncode(msPGuid)
         ' The comment count decides both the yellow discussion tab in DspMenu and defbYellow
         ' below.
-        commCount=seldenix.common.db.getSQLCount2("",	"select count(*) from prm_comments where objguid=" & utils.SSQLEnc(msPGuid) & " and objtp='PROJ'" ) 
+        commCount=seldenix.common.db.getSQLCount2("",	"select count(*) from prm_comments where objguid=" & utils.SqlEncode(msPGuid) & " and objtp='PROJ'" ) 
         ' A nonzero result means the query failed; Response.End stops the page before any menu is
         ' written.
         If seldenix.common.db.OpenDbRst("", strSql, objRst, True) <> 0 Then

@@ -6,7 +6,7 @@ Public Class proj_edit
 
     Protected sAction, sActionType, pguid, sProjGuid, sProjPcd, sProjName, sProjAdmin, sProjTestAdmin, sProjStatus, sProjDesc, sSortId, sProjStartTime, sProjEndTime, sPlanContractFee, sPlanWorkTimeFee, sPlanProjWorkTime, sPlanEventFee, sAllowPowerEdit, sAllowStateEdit, sReqrNotify, sChkrNotify, sBugrNotify, sBtime, sMtime, sIsValid, strSql, objRst, bSubmit, bAutoExtendBugrcd, sLockFlag, bDeleteFlag As Object
     Protected sMsg, msMsg, msLicenseError, sPadminGuid, sUguid, bAddSuccess, sNoRecordMsg, bProjExsit As Object
-    Protected oedit As New seldenix.common.edit
+    Protected oedit As New seldenix.common.EditPage
 
     Private Sub Page_Init(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Init
         '-- CODEGEN: This method call is required by the Web Form Designer
@@ -104,7 +104,7 @@ Public Class proj_edit
         If Not bSubmit Then
             If sAction <> "ADD" Then
                 '-- 载入记录
-                strSql = "select * from sys_project where gguid=" & common.utils.SSQLEnc(pguid)
+                strSql = "select * from sys_project where gguid=" & common.utils.SqlEncode(pguid)
                 If common.db.OpenDbRst("", strSql, objRst, False) <> 0 Then
                     Response.Write("DataBase Error!")
                     Response.End()
@@ -181,7 +181,7 @@ Public Class proj_edit
 
             '-- 修改记录
             If sAction = "EDIT" And bSubmit Then
-                strSql = "update sys_project set " & oedit.WEBuildUpdateSQL() & " where gguid=" & common.utils.SSQLEnc(pguid)
+                strSql = "update sys_project set " & oedit.WEBuildUpdateSQL() & " where gguid=" & common.utils.SqlEncode(pguid)
                 common.db.ExecuteSQL("", strSql)
 
                 common.utils.resetProjInfo(pguid)
@@ -230,35 +230,35 @@ Public Class proj_edit
         Dim strSql, pname
 
         '-- 检测模块中是否存在版本，存在时不允许删除
-        strSql = "select count(*) from sys_pmodule where pguid=" & common.utils.SSQLEnc(pguid) & ""
+        strSql = "select count(*) from sys_pmodule where pguid=" & common.utils.SqlEncode(pguid) & ""
         If common.db.getSQLCount2("", strSql) > 0 Then
             DeleteData = common.utils.getRes("sysconfig_res", "strProj_DErr_Module")
             Return DeleteData
         End If
 
         '-- 检测是否存在记录，存在时不允许删除项目
-        strSql = "select count(*) from sys_pver where pguid=" & common.utils.SSQLEnc(pguid) & ""
+        strSql = "select count(*) from sys_pver where pguid=" & common.utils.SqlEncode(pguid) & ""
         If common.db.getSQLCount2("", strSql) > 0 Then
             DeleteData = common.utils.getRes("sysconfig_res", "strProj_DErr_Version")
             Return DeleteData
         End If
 
         '-- 检测是否存在组员，存在时不允许删除项目
-        strSql = "select count(*) from sys_pmember where pguid=" & common.utils.SSQLEnc(pguid) & ""
+        strSql = "select count(*) from sys_pmember where pguid=" & common.utils.SqlEncode(pguid) & ""
         If common.db.getSQLCount2("", strSql) > 0 Then
             DeleteData = common.utils.getRes("sysconfig_res", "strProj_DErr_Member")
             Return DeleteData
         End If
 
         '-- 检测是否存在其他记录，存在时不允许删除项目
-        strSql = "select count(*) from chkr where pguid=" & common.utils.SSQLEnc(pguid) & ""
+        strSql = "select count(*) from chkr where pguid=" & common.utils.SqlEncode(pguid) & ""
         If common.db.getSQLCount2("", strSql) > 0 Then
             DeleteData = common.utils.getRes("sysconfig_res", "strProj_DErr_Chkr")
             Return DeleteData
         End If
 
         '-- 检测是否存在记录，存在时不允许删除项目
-        strSql = "select count(*) from bugr where pguid=" & common.utils.SSQLEnc(pguid) & ""
+        strSql = "select count(*) from bugr where pguid=" & common.utils.SqlEncode(pguid) & ""
         If common.db.getSQLCount2("", strSql) > 0 Then
             DeleteData = common.utils.getRes("sysconfig_res", "strProj_DErr_Bugr")
             Return DeleteData
@@ -267,7 +267,7 @@ Public Class proj_edit
 
         pname = common.utils.getProjValue(pguid, "pname")
 
-        strSql = "delete from sys_project where gguid=" & common.utils.SSQLEnc(pguid) & ""
+        strSql = "delete from sys_project where gguid=" & common.utils.SqlEncode(pguid) & ""
         common.db.ExecuteSQL("", strSql)
 
         DeleteData = ""
@@ -284,7 +284,7 @@ Public Class proj_edit
     Function UserInProj(ByVal uguid, ByVal pguid) As Object
         Dim strSql As Object
 
-        strSql = "select count(*) from sys_pmember where uguid=" & common.utils.SSQLEnc(uguid) & " and pguid=" & common.utils.SSQLEnc(pguid)
+        strSql = "select count(*) from sys_pmember where uguid=" & common.utils.SqlEncode(uguid) & " and pguid=" & common.utils.SqlEncode(pguid)
         If common.db.getSQLCount2("", strSql) > 0 Then
             UserInProj = True
         Else
@@ -298,7 +298,7 @@ Public Class proj_edit
         Dim strSql As Object
         ret = False
         If action = "ADD" Then
-            strSql = "select count(*) from sys_project where pname=" & common.utils.SWSQLEnc(pname) & ""
+            strSql = "select count(*) from sys_project where pname=" & common.utils.SqlEncodeUnicode(pname) & ""
             If common.db.getSQLCount2("", strSql) >= 1 Then
                 ret = True
             Else
@@ -306,7 +306,7 @@ Public Class proj_edit
             End If
         ElseIf action = "EDIT" Then
             '-- 检测记录是否存在
-            strSql = "select pname from sys_project where gguid<>" & common.utils.SSQLEnc(pguid)
+            strSql = "select pname from sys_project where gguid<>" & common.utils.SqlEncode(pguid)
             If common.db.OpenDbRst("", strSql, objRst, False) <> 0 Then
                 Response.Write("DataBase Error!")
                 Response.End()

@@ -25,7 +25,7 @@ Public Class proj_list
     '功能：    查询、排序、统计
     '==========================
 
-    Protected olist As New common.list
+    Protected olist As New common.GridPage
 
     Private Sub Page_Init(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Init
         'CODEGEN: 该呼叫是 ASP.NET Web Form 设计器所必需的。
@@ -65,8 +65,8 @@ Public Class proj_list
             ' The administrator filter matches either the main or the second administrator. It
             ' is passed into WGBuildSearchSQL as the starting condition, so the keyword and
             ' status filters are added to it.
-            strWhere = strWhere & " (sys_project.padmin=" & SSQLEnc(sPAdmin)
-            strWhere = strWhere & " or sys_project.sadmin=" & SSQLEnc(sPAdmin) & ") "
+            strWhere = strWhere & " (sys_project.padmin=" & SqlEncode(sPAdmin)
+            strWhere = strWhere & " or sys_project.sadmin=" & SqlEncode(sPAdmin) & ") "
         End If
         strWhere = olist.WGBuildSearchSQL(strWhere)
         '共享

@@ -6,7 +6,7 @@ Imports seldenix.common
 
 
 Public Class proj_monitor
-    Inherits seldenix.business.esti
+    Inherits seldenix.business.EstimateService
 #Region " Web Form Designer Generated Code "
 
     'This call is required by the Web Form Designer.
@@ -27,7 +27,7 @@ Public Class proj_monitor
     Protected sIp
     Protected sTime
     Protected strWelcome
-    Public oEdit As New edit()
+    Public oEdit As New EditPage()
     ''' <summary>
     ''' Project guid, taken from lastpcd and limited to the user's admin projects in Page_Load.
     ''' </summary>
@@ -143,7 +143,7 @@ Public Class proj_monitor
         oselected = False
         ' The caption option has an empty value and is always listed first.
         If ocaption <> "" Then
-            getProjectList = getProjectList & "<OPTION value=''>" & SHtmlEnc(ocaption) & "</OPTION>" & vbCrLf
+            getProjectList = getProjectList & "<OPTION value=''>" & HtmlEncode(ocaption) & "</OPTION>" & vbCrLf
         End If
         dptlist = getUProjList(uguid)
         vv = getProjList()
@@ -159,10 +159,10 @@ Public Class proj_monitor
             If bwrite Then
                 If ovalue = op Then
                     ' The selected entry is wrapped in asterisks so it stands out in the list.
-                    getProjectList = getProjectList & "<OPTION value='" & SHtmlEnc(op) & "' SELECTED>*" & SHtmlEnc(s(2)) & "(" & SHtmlEnc(getUserValue(s(4), "uname")) & ") [" & SHtmlEnc(oobvalid) & "]*</OPTION>" & vbCrLf
+                    getProjectList = getProjectList & "<OPTION value='" & HtmlEncode(op) & "' SELECTED>*" & HtmlEncode(s(2)) & "(" & HtmlEncode(getUserValue(s(4), "uname")) & ") [" & HtmlEncode(oobvalid) & "]*</OPTION>" & vbCrLf
                     oselected = True
                 Else
-                    getProjectList = getProjectList & "<OPTION value='" & SHtmlEnc(op) & "'>" & SHtmlEnc(s(2)) & " (" & SHtmlEnc(getUserValue(s(4), "uname")) & ") [" & SHtmlEnc(oobvalid) & "]</OPTION>" & vbCrLf
+                    getProjectList = getProjectList & "<OPTION value='" & HtmlEncode(op) & "'>" & HtmlEncode(s(2)) & " (" & HtmlEncode(getUserValue(s(4), "uname")) & ") [" & HtmlEncode(oobvalid) & "]</OPTION>" & vbCrLf
                 End If
 
             End If
@@ -215,7 +215,7 @@ Public Class proj_monitor
             strSql = strSql & " from proj_state "
             ' Only the newest open baseline record of these report types counts. One day is added
             ' so that the "<" test still includes records made during the whole finishDate day.
-            strSql = strSql & " where vguid=" & SSQLEnc(vguid) & " and state='O' and (report_type=" & SWSQLEnc("ESTIMATE") & " or report_type=" & SWSQLEnc("FROM_VER") & " or report_type=" & SWSQLEnc("FROM_VER_ADD") & ") and estimate_time<" & SDateTimeEnc(DateAdd("d", 1, CDate(finishDate).Date)) & " order by estimate_time desc"
+            strSql = strSql & " where vguid=" & SqlEncode(vguid) & " and state='O' and (report_type=" & SqlEncodeUnicode("ESTIMATE") & " or report_type=" & SqlEncodeUnicode("FROM_VER") & " or report_type=" & SqlEncodeUnicode("FROM_VER_ADD") & ") and estimate_time<" & SDateTimeEnc(DateAdd("d", 1, CDate(finishDate).Date)) & " order by estimate_time desc"
             Dim sErr
             sErr = ""
             ' On a database error the message is written and Response.End stops the request, so no

@@ -254,8 +254,8 @@ Public Class proj_report_back
                 strSQL = strSQL & "plancontractfee,planworktimefee,planprojworktime,planeventfee,"
                 strSQL = strSQL & "realcontractfee,realworktimefee,realeventfee,planbegindate,planfinishdate,"
                 strSQL = strSQL & "planduration,curdate,realduration,finishschedule,planworktime,realworktime,realworktime2) "
-                strSQL = strSQL & " values(" & SSQLEnc(sRGuid) & "," & SSQLEnc(sPGuid) & "," & SSQLEnc(sVer) & "," & SSQLEnc(sPUguid)
-                strSQL = strSQL & "," & SSQLEnc(sPGGuid) & "," & SWSQLEnc(sPVerCd) & "," & SWSQLEnc(aryPRptType(i) & "")
+                strSQL = strSQL & " values(" & SqlEncode(sRGuid) & "," & SqlEncode(sPGuid) & "," & SqlEncode(sVer) & "," & SqlEncode(sPUguid)
+                strSQL = strSQL & "," & SqlEncode(sPGGuid) & "," & SqlEncodeUnicode(sPVerCd) & "," & SqlEncodeUnicode(aryPRptType(i) & "")
                 strSQL = strSQL & "," & sPContractFee & "," & sPWorkTimeFee & "," & sPWorkTime2 & "," & sPEventFee
                 strSQL = strSQL & "," & sContractFee & "," & sWorkTimeFee & "," & sEventFee & "," & SDateTimeEnc(dBDate)
                 strSQL = strSQL & "," & SDateTimeEnc(dEDate) & "," & sPWorkTime1 & "," & SDateTimeEnc(DateTime.Now)
@@ -265,7 +265,7 @@ Public Class proj_report_back
             Loop
         Next
         strSQL = "insert proj_report(gguid,pguid,prptcd,prptdesc,uguid,btime) " & _
-            " values(" & SSQLEnc(sRGuid) & "," & SSQLEnc(sPGuid) & "," & SWSQLEnc(sPVerCd) & "," & SWSQLEnc(sRptDesc) & "," & SSQLEnc(sPUguid) & "," & SDateTimeEnc(DateTime.Now) & ")"
+            " values(" & SqlEncode(sRGuid) & "," & SqlEncode(sPGuid) & "," & SqlEncodeUnicode(sPVerCd) & "," & SqlEncodeUnicode(sRptDesc) & "," & SqlEncode(sPUguid) & "," & SDateTimeEnc(DateTime.Now) & ")"
         Call ExecuteSQL("", strSQL)
         rstV = Nothing
         Call SubTotalTask(conn, sRGuid, sPGuid)

@@ -7,7 +7,7 @@ Imports seldenix.common
 ''' weeks of hours that come before it.
 ''' </summary>
 Public Class proj_state_date
-    Inherits esti
+    Inherits EstimateService
 
 #Region " Web Form Designer Generated Code "
 

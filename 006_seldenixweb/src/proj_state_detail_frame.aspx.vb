@@ -7,7 +7,7 @@ Imports seldenix.common
 ''' lines.
 ''' </summary>
 Public Class proj_state_detail_frame
-    Inherits esti
+    Inherits EstimateService
 
     Public sPguid, defM, sRecNum, sGuidArray, sRecGuid, lRecGuid, strSql, objRst, sProjsGuid As Object
     Public sAction, sActionType, sWAction, sWActionType, sWguid, sTguid, sWtype As String
@@ -35,7 +35,7 @@ Public Class proj_state_detail_frame
         WriteAspHeader()
         LoginCheck()
         sProjsGuid = Request.QueryString("eguid")
-        strSql = "select pguid from proj_state where gguid=" & SSQLEnc(sProjsGuid)
+        strSql = "select pguid from proj_state where gguid=" & SqlEncode(sProjsGuid)
         ' A nonzero result means the query failed, so the page writes the error and stops.
         If OpenDbRst("", strSql, objRst, False) <> 0 Then
             Response.Write(getRes("pub_res", "gsDataBaseError"))

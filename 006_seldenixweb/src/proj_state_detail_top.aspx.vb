@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 Imports seldenix.common
 
 Public Class proj_state_detail_top
-    Inherits seldenix.business.esti
+    Inherits seldenix.business.EstimateService
 
 #Region " Web Form Designer Generated Code "
 
@@ -79,17 +79,17 @@ Public Class proj_state_detail_top
         sProjsGuid = Request.QueryString("eguid") & ""
 
         '细化菜单
-        arrTempMenu(0) = Array("0", utils.getRes("bugr_res", "ptBUGR_DETAIL"), "proj_state_edit.aspx?" & utils.getLastPCdUrl() & "&") '信息修改
-        arrTempMenu(1) = Array("1", utils.getRes("bugr_res", "ptBTN_HISTORY"), "../pprm/pprm_his_list.aspx?" & utils.getLastPCdUrl() & "&objtp=PROJ_STATE&")
-        arrTempMenu(2) = Array("2", utils.getRes("ptest_res", "ptDiscuss"), "../lib/comment_detail.aspx?" & utils.getLastPCdUrl() & "&objTp=PROJ_STATE&") '记录讨论与评说
+        arrTempMenu(0) = New Object() {"0", utils.getRes("bugr_res", "ptBUGR_DETAIL"), "proj_state_edit.aspx?" & utils.getLastPCdUrl() & "&"} '信息修改
+        arrTempMenu(1) = New Object() {"1", utils.getRes("bugr_res", "ptBTN_HISTORY"), "../pprm/pprm_his_list.aspx?" & utils.getLastPCdUrl() & "&objtp=PROJ_STATE&"}
+        arrTempMenu(2) = New Object() {"2", utils.getRes("ptest_res", "ptDiscuss"), "../lib/comment_detail.aspx?" & utils.getLastPCdUrl() & "&objTp=PROJ_STATE&"} '记录讨论与评说
 
         ' m indexes the three tabs, so only 0, 1 or 2 are accepted; any other value fails here.
         defUrl = arrTempMenu(defM)(2)
 
 
-        strSql = "select pguid,vguid,estimate_chance,state from proj_state where gguid=" & utils.SSQLEnc(sProjsGuid)
+        strSql = "select pguid,vguid,estimate_chance,state from proj_state where gguid=" & utils.SqlEncode(sProjsGuid)
 
-        commCount = db.getSQLCount2("", "select count(*) from prm_comments where objguid=" & utils.SSQLEnc(sProjsGuid) & " and objtp='" & "PROJ_STATE" & "'") '关联讨论话题数
+        commCount = db.getSQLCount2("", "select count(*) from prm_comments where objguid=" & utils.SqlEncode(sProjsGuid) & " and objtp='" & "PROJ_STATE" & "'") '关联讨论话题数
 
         ' A nonzero return means the query failed, and the response ends before any markup is
         ' written.

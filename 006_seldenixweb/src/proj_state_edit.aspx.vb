@@ -2,7 +2,7 @@ Imports System.Collections.Specialized
 Imports seldenix.common
 
 Public Class proj_state_edit
-    Inherits seldenix.business.esti
+    Inherits seldenix.business.EstimateService
 
 
     ''' <summary>
@@ -19,7 +19,7 @@ Public Class proj_state_edit
     'worktime  
     Protected arrDate(), arrTaskValue()
     Private designerPlaceholderDeclaration As Object
-    Public tasklib As New business.task
+    Public tasklib As New business.TaskPage
 
 #Region " Web Form Designer Generated Code "
 
@@ -64,8 +64,8 @@ Public Class proj_state_edit
 
         ' Counts this project's status reports for the requested version that are in state N or W.
         strSql = "select count(*) from proj_state where (pguid="
-        strSql = strSql & SSQLEnc(gPguid) & " and vguid=" & SSQLEnc(sVguid)
-        strSql = strSql & ") and (state='N' or state='W') and report_type= " & SWSQLEnc("PROJ_STATE")
+        strSql = strSql & SqlEncode(gPguid) & " and vguid=" & SqlEncode(sVguid)
+        strSql = strSql & ") and (state='N' or state='W') and report_type= " & SqlEncodeUnicode("PROJ_STATE")
         mlngTotalRds1 = getSQLCount2("", strSql)
 
         ' This must run before any editlib call, since it prepares the editor for this form.
@@ -77,7 +77,7 @@ Public Class proj_state_edit
 
         If sActionType <> "SUBMIT" Then
             Call setWarpValue()
-            strSql = "select * from proj_state where gguid=" & SSQLEnc(sProjsGuid)
+            strSql = "select * from proj_state where gguid=" & SqlEncode(sProjsGuid)
             ' A nonzero return means the query failed, and the response is ended at once.
             If OpenDbRst("", strSql, objRst, False) <> 0 Then
 
@@ -169,7 +169,7 @@ Public Class proj_state_edit
         strSql = strSql & "used_span_warp, assigned_worktime, old_estimate_worktime,assigned_worktime_warp,old_estimate_worktime_warp, assigned_span, assigned_span_warp, old_estimate_span_warp,"
         strSql = strSql & "forcast_worktime, forcast_worktime_warp, forcast_span, forcast_span_warp,todo_reqr, doing_reqr, done_reqr, cancel_reqr,total_reqr,"
         strSql = strSql & "todo_bugr, doing_bugr, done_bugr, cancel_bugr, total_bugr"
-        strSql = strSql & " from proj_state where gguid=" & SSQLEnc(sProjsGuid)
+        strSql = strSql & " from proj_state where gguid=" & SqlEncode(sProjsGuid)
         ' Every figure is reset first, so a missing row or a read error leaves zeros rather than
         ' values from an earlier call.
         used_worktime = 0

@@ -4,7 +4,7 @@ Imports seldenix.common
 Imports seldenix.license
 Imports seldenix.business
 Public Class proj_state_edit_back
-    Inherits seldenix.business.esti
+    Inherits seldenix.business.EstimateService
     Public sActionType, sAction, sContinueAdd, sIfContinue, gPguid, gUguid
     Public sProjsGuid, sState, sNewState, newTaskGuid, sTiidp, sNodeType, sVguid '---增加VGUID，用来判定ONE_PROJ（多个计划）模式下对应的版本
     Public strSql, objRst, sLockFlag, sStateChanged, bDeleteFlag, sNoRecordMsg, sFromLink
@@ -12,7 +12,7 @@ Public Class proj_state_edit_back
     '取任务总数
     Public mlngTotalRds
     Public uploadlib As New upload
-    Public tasklib As New task
+    Public tasklib As New TaskPage
 
 #Region " Web Form Designer Generated Code "
 
@@ -76,7 +76,7 @@ Public Class proj_state_edit_back
 
 
         sState = editlib.WEGetControlValue("state", 12)
-        sNewState = wkslib.WKSGetState("proj_state", sProjsGuid)
+        sNewState = Workflow.WKSGetState("proj_state", sProjsGuid)
         If (InStr(sActionType, "CHANGESTATE") = 0) And (sState <> sNewState) Then
             '标识状态已经被改变了
             sStateChanged = utils.SFormat1(utils.getRes("pub_res", "gs_State_Changed"), utils.getCollInfo("PROJECTSTATE", sNewState, ""))
@@ -85,9 +85,9 @@ Public Class proj_state_edit_back
         sVguid = uploadlib.getForm("vguid")
 
         strSql = "select count(*) from proj_state where pguid="
-        strSql = strSql & utils.SSQLEnc(gPguid) & " and vguid="
-        strSql = strSql & utils.SSQLEnc(sVguid)
-        strSql = strSql & " and state='N' and report_type= " & utils.SWSQLEnc("PROJ_STATE")
+        strSql = strSql & utils.SqlEncode(gPguid) & " and vguid="
+        strSql = strSql & utils.SqlEncode(sVguid)
+        strSql = strSql & " and state='N' and report_type= " & utils.SqlEncodeUnicode("PROJ_STATE")
 
         mlngTotalRds = db.getSQLCount2("", strSql)
 
@@ -100,45 +100,45 @@ Public Class proj_state_edit_back
             Select Case sActionType
                 Case ""
                     ' 是状态间的转换
-                    wkslib.WKSChangeState("proj_state", gPguid, sProjsGuid, sState, sActionType, sAction, sIfContinue, "", "")
+                    Workflow.WKSChangeState("proj_state", gPguid, sProjsGuid, sState, sActionType, sAction, sIfContinue, "", "")
                 Case "SUBMIT"
                     sProjsGuid = utils.GetGGUID()
                     editlib.WESetControlValue("fileguid", 16, sProjsGuid)
 
-                    strSql = "insert into proj_state(gguid,report_type) values('" & sProjsGuid & "'," & utils.SWSQLEnc("PROJ_STATE") & ")"
+                    strSql = "insert into proj_state(gguid,report_type) values('" & sProjsGuid & "'," & utils.SqlEncodeUnicode("PROJ_STATE") & ")"
 
                     db.ExecuteSQL("", strSql)
 
                     uploadlib.saveAllFile("PROJ", sProjsGuid)
                     strSql = "update proj_state set " & editlib.WEBuildUpdateSQL() & " where gguid='" & sProjsGuid & "'"
                     db.ExecuteSQL("", strSql)
-                    wkslib.WKSChangeState("proj_state", gPguid, sProjsGuid, sState, sActionType, sAction, sIfContinue, "", "")
+                    Workflow.WKSChangeState("proj_state", gPguid, sProjsGuid, sState, sActionType, sAction, sIfContinue, "", "")
 
                 Case "MODIFY"
                     uploadlib.saveAllFile("PROJ", sProjsGuid)
                     Response.Write(Server.HtmlEncode(sProjsGuid & ""))
                     Dim sChangeData
                     sChangeData = getChangeData()
-                    strSql = "update proj_state set " & editlib.WEBuildUpdateSQL() & " where gguid=" & utils.SSQLEnc(sProjsGuid)
+                    strSql = "update proj_state set " & editlib.WEBuildUpdateSQL() & " where gguid=" & utils.SqlEncode(sProjsGuid)
 
                     db.ExecuteSQL("", strSql)
-                    wkslib.WKSChangeState("proj_state", gPguid, sProjsGuid, sState, sActionType, sAction, sIfContinue, sChangeData, "")
+                    Workflow.WKSChangeState("proj_state", gPguid, sProjsGuid, sState, sActionType, sAction, sIfContinue, sChangeData, "")
 
                 Case "CHANGESTATE"
-                    wkslib.WKSChangeState("proj_state", gPguid, sProjsGuid, sState, sActionType, sAction, sIfContinue, editlib.WEGetControlValue("state", 16), "")
+                    Workflow.WKSChangeState("proj_state", gPguid, sProjsGuid, sState, sActionType, sAction, sIfContinue, editlib.WEGetControlValue("state", 16), "")
 
                 Case "EDITP"
                     uploadlib.saveAllFile("PROJ", sProjsGuid)
-                    strSql = "update proj_state set " & editlib.WEBuildUpdateSQL() & " where gguid=" & utils.SSQLEnc(sProjsGuid)
+                    strSql = "update proj_state set " & editlib.WEBuildUpdateSQL() & " where gguid=" & utils.SqlEncode(sProjsGuid)
                     db.ExecuteSQL("", strSql)
-                    wkslib.WKSChangeState("proj_state", gPguid, sProjsGuid, sState, sActionType, sAction, sIfContinue, "", "")
+                    Workflow.WKSChangeState("proj_state", gPguid, sProjsGuid, sState, sActionType, sAction, sIfContinue, "", "")
 
                 Case "DELETE"
                     EstiDel(sProjsGuid)
-                    wkslib.WKSChangeState("proj_state", gPguid, sProjsGuid, sState, sActionType, sAction, sIfContinue, "", "")
+                    Workflow.WKSChangeState("proj_state", gPguid, sProjsGuid, sState, sActionType, sAction, sIfContinue, "", "")
 
                 Case "UNLOCK"
-                    wkslib.WKSChangeState("proj_state", gPguid, sProjsGuid, sState, sActionType, sAction, sIfContinue, "", "")
+                    Workflow.WKSChangeState("proj_state", gPguid, sProjsGuid, sState, sActionType, sAction, sIfContinue, "", "")
             End Select
         End If  '如果状态没有改变
     End Sub
@@ -151,22 +151,22 @@ Public Class proj_state_edit_back
         If strEguid <> "" Then
             MyBase.DelPtestFile("COMMENT", strEguid)
 
-            strSql = "delete from prm_comments where objguid= " & utils.SSQLEnc(strEguid)
+            strSql = "delete from prm_comments where objguid= " & utils.SqlEncode(strEguid)
             db.ExecuteSQL("", strSql)
 
-            strSql = "delete from prm_state_his where mainguid= " & utils.SSQLEnc(strEguid)
+            strSql = "delete from prm_state_his where mainguid= " & utils.SqlEncode(strEguid)
             db.ExecuteSQL("", strSql)
 
             uploadlib.delAllFile("PROJ", strEguid)
 
-            strSql = "delete from proj_state where gguid = " & utils.SSQLEnc(strEguid)
+            strSql = "delete from proj_state where gguid = " & utils.SqlEncode(strEguid)
             db.ExecuteSQL("", strSql)
         End If
 
     End Function
 
     Function getChangeData()
-        strSql = "select * from proj_state where gguid=" & utils.SSQLEnc(sProjsGuid)
+        strSql = "select * from proj_state where gguid=" & utils.SqlEncode(sProjsGuid)
         Dim sChange
         sChange = ""
         If db.OpenDbRst("", strSql, objRst, False) <> 0 Then
@@ -197,7 +197,7 @@ Public Class proj_state_edit_back
     End Function
     '高层领导修改
     Function getSadminChange()
-        strSql = "select confirm_memo from proj_state where gguid=" & utils.SSQLEnc(sProjsGuid)
+        strSql = "select confirm_memo from proj_state where gguid=" & utils.SqlEncode(sProjsGuid)
         Dim sChange
         sChange = ""
         If db.OpenDbRst("", strSql, objRst, False) <> 0 Then
@@ -216,7 +216,7 @@ Public Class proj_state_edit_back
     Function getPadminChange()
         strSql = "select estimate_chance,report_date,production,problem,impact_promise,key_action,resource_state,"
         strSql = strSql & "review_memo,backup_memo,config_manage_memo,risk_memo,comm_memo, cooperate_memo,"
-        strSql = strSql & "team_memo,need_support,correct_step from proj_state where gguid=" & utils.SSQLEnc(sProjsGuid)
+        strSql = strSql & "team_memo,need_support,correct_step from proj_state where gguid=" & utils.SqlEncode(sProjsGuid)
         Dim sChange
         sChange = ""
         If db.OpenDbRst("", strSql, objRst, False) <> 0 Then

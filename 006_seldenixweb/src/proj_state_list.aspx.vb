@@ -8,13 +8,13 @@ Imports seldenix.business
 ''' This page lists project status reports with progress, hours and forecast columns.
 ''' </summary>
 Public Class proj_state_list
-    Inherits esti '项目状况报告综合统计
+    Inherits EstimateService '项目状况报告综合统计
     ''' <summary>
     ''' These are untyped Object fields shared between Page_Load and the per-cell callbacks.
     ''' </summary>
     Public msPGuid, msUGuid, sKeyWord, sState, sVGuid, sUGuid, sAct, strSQL, strWhere, strOrderBy, mlngTotalRds, objRst, sGuidListString, sAdminProjListString
-    Public listlib As New list()
-    Public oEdit As New edit
+    Public listlib As New GridPage()
+    Public oEdit As New EditPage
     Protected sProcessTable, sFactWorkTable, sFinishDateTable, sForcastWorkTable, i
 
 #Region " Web Form Designer Generated Code "
@@ -88,7 +88,7 @@ Public Class proj_state_list
         If sAct = "UNCONFIRM" Then ' 一般管理的元素过滤
             strSQL = "select count(proj_state.gguid) from proj_state"
             strSQL = strSQL & " LEFT JOIN sys_project on proj_state.pguid=sys_project.gguid "
-            strSQL = strSQL & "where  report_type='PROJ_STATE' and state ='N' and sadmin= " & SSQLEnc(msUGuid)
+            strSQL = strSQL & "where  report_type='PROJ_STATE' and state ='N' and sadmin= " & SqlEncode(msUGuid)
         Else
             ' This count has no joins, so every search condition must name only proj_state
             ' columns.
@@ -107,7 +107,7 @@ Public Class proj_state_list
         strSQL = strSQL & "  LEFT JOIN sys_pver on proj_state.vguid=sys_pver.gguid"
 
         If sAct = "UNCONFIRM" Then ' 一般管理的元素过滤
-            strSQL = strSQL & " where report_type='PROJ_STATE' and state ='N' and sadmin= " & SSQLEnc(msUGuid)
+            strSQL = strSQL & " where report_type='PROJ_STATE' and state ='N' and sadmin= " & SqlEncode(msUGuid)
         Else
             If strWhere <> "" Then
                 strSQL = strSQL & " where " & strWhere
@@ -214,7 +214,7 @@ Public Class proj_state_list
                     strTemp = "<img src='../images/state_" & _
                                 LCase(listlib.goWGRecordSet(sFieldName).Value.ToString()) & _
                                 ".gif' title=""" & _
-                                SHtmlEnc(getCollInfo("PROJECTSTATE", listlib.goWGRecordSet(sFieldName).Value.ToString(), "")) & """>"
+                                HtmlEncode(getCollInfo("PROJECTSTATE", listlib.goWGRecordSet(sFieldName).Value.ToString(), "")) & """>"
                     ' The state icon also carries the row's lock and pause fields.
                     strTemp = getStateImgHtml("PROJECTSTATE", listlib.goWGRecordSet(sFieldName).Value.ToString(), listlib.goWGRecordSet("lockuguid").Value.ToString(), listlib.goWGRecordSet("locktime").Value.ToString(), listlib.goWGRecordSet("pausestate").Value.ToString(), listlib.goWGRecordSet("pauseuguid").Value.ToString(), listlib.goWGRecordSet("pausetime").Value.ToString())
                 End If
@@ -441,8 +441,8 @@ leap:           strTemp = strTemp & "<tr><td align=center width=100% style='bord
     ''' </summary>
     Function getNumApply(ByVal pguid, ByVal vguid)
         strSQL = "select count(*) from proj_state where (pguid="
-        strSQL = strSQL & SSQLEnc(pguid) & " and vguid=" & SSQLEnc(vguid)
-        strSQL = strSQL & ") and (state='N' or state='W') and report_type= " & SWSQLEnc("PROJ_STATE")
+        strSQL = strSQL & SqlEncode(pguid) & " and vguid=" & SqlEncode(vguid)
+        strSQL = strSQL & ") and (state='N' or state='W') and report_type= " & SqlEncodeUnicode("PROJ_STATE")
         mlngTotalRds = getSQLCount2("", strSQL)
         Return mlngTotalRds
     End Function

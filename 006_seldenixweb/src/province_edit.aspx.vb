@@ -57,7 +57,7 @@ Public Class province_edit
                 ' directly as the column name.
                 If aCValue(2) = "Y" Then
                     DBword = DBword & aCValue(0) & ","
-                    sValue = sValue & "" & SWSQLEnc(Request.Form("new_" & aCValue(0))) & ","
+                    sValue = sValue & "" & SqlEncodeUnicode(Request.Form("new_" & aCValue(0))) & ","
                     sMTime = sMTime & "md_" & aCValue(0) & ","
                     CuTime = CuTime & "" & SDateTimeEnc(Now) & ","
                 End If
@@ -72,16 +72,16 @@ Public Class province_edit
             ' The resource key is gp_catecode_code, e.g. gp "sys", catecode "province", code "GD"
             ' gives "sys_province_GD". The catetree insert, both count queries, the edit and the
             ' delete must build it the same way.
-            Sql_Insert = Sql_Insert & "'catetree_res'," & SSQLEnc(sGP & "_" & InfoCD & "_" & Request.Form("catecode")) & ","
+            Sql_Insert = Sql_Insert & "'catetree_res'," & SqlEncode(sGP & "_" & InfoCD & "_" & Request.Form("catecode")) & ","
             Sql_Insert = Sql_Insert & sValue & CuTime & ")"
 
             Sql_Insert_catetree = "insert into sys_catetree(cgroup,cateparent,catecode,rescode,sortid,isvalid,btime,mtime) "
             ' Val reads only the leading digits: an empty or non-numeric sort gives 0, and "12abc"
             ' gives 12. A value beyond the Long range raises an error in CLng.
-            Sql_Insert_catetree = Sql_Insert_catetree & "values(" & SWSQLEnc(sGP) & "," & SWSQLEnc(InfoCD) & "," & SWSQLEnc(Request.Form("catecode")) & "," & SWSQLEnc(sGP & "_" & InfoCD & "_" & Request.Form("catecode")) & "," & CLng(Val(sSort & "")) & ",'" & isVL & "'," & SDateTimeEnc(Now) & "," & SDateTimeEnc(Now) & ")"
+            Sql_Insert_catetree = Sql_Insert_catetree & "values(" & SqlEncodeUnicode(sGP) & "," & SqlEncodeUnicode(InfoCD) & "," & SqlEncodeUnicode(Request.Form("catecode")) & "," & SqlEncodeUnicode(sGP & "_" & InfoCD & "_" & Request.Form("catecode")) & "," & CLng(Val(sSort & "")) & ",'" & isVL & "'," & SDateTimeEnc(Now) & "," & SDateTimeEnc(Now) & ")"
 
-            Sql_Query = "select count(rescode) from sys_resource where resgroup='catetree_res' and rescode=" & SSQLEnc(sGP & "_" & InfoCD & "_" & Request.Form("catecode")) & " "
-            Sql_Query_catetree = "select count(catecode) from sys_catetree where rescode=" & SWSQLEnc(sGP & "_" & InfoCD & "_" & Request.Form("catecode")) & ""
+            Sql_Query = "select count(rescode) from sys_resource where resgroup='catetree_res' and rescode=" & SqlEncode(sGP & "_" & InfoCD & "_" & Request.Form("catecode")) & " "
+            Sql_Query_catetree = "select count(catecode) from sys_catetree where rescode=" & SqlEncodeUnicode(sGP & "_" & InfoCD & "_" & Request.Form("catecode")) & ""
 
             ' A key already present in either table leaves both tables untouched and shows the
             ' database error message on this page.
@@ -100,7 +100,7 @@ Public Class province_edit
             sUpdRes = "UPDATE sys_resource set "
             For Each aCValue In utils.getCollList("LANGUAGE", "")
                 If aCValue(2) = "Y" Then
-                    sUpdSet = sUpdSet & aCValue(0) & "=" & SWSQLEnc(Request.Form("new_" & aCValue(0))) & ","
+                    sUpdSet = sUpdSet & aCValue(0) & "=" & SqlEncodeUnicode(Request.Form("new_" & aCValue(0))) & ","
                     sUpdTime = sUpdTime & "md_" & aCValue(0) & "=" & SDateTimeEnc(Now) & ","
                 End If
             Next
@@ -110,12 +110,12 @@ Public Class province_edit
             sUpdRes = sUpdRes & sUpdSet & sUpdTime
             ' The key is rebuilt from the posted code so a renamed code keeps both tables aligned.
             ' Rows are still matched by the old rescode.
-            sUpdRes = sUpdRes & ", rescode=" & SSQLEnc(sGP & "_" & InfoCD & "_" & Request.Form("catecode")) & ""
-            sUpdRes = sUpdRes & " where resgroup='catetree_res' and rescode=" & SSQLEnc(rsCode) & ""
+            sUpdRes = sUpdRes & ", rescode=" & SqlEncode(sGP & "_" & InfoCD & "_" & Request.Form("catecode")) & ""
+            sUpdRes = sUpdRes & " where resgroup='catetree_res' and rescode=" & SqlEncode(rsCode) & ""
             sUpdCate = "UPDATE sys_catetree set sortid=" & CLng(Val(sSort & "")) & ","
-            sUpdCate = sUpdCate & "isvalid='" & isVL & "', catecode=" & SWSQLEnc(Request.Form("catecode")) & ", "
-            sUpdCate = sUpdCate & " rescode=" & SWSQLEnc(sGP & "_" & InfoCD & "_" & Request.Form("catecode")) & ", mtime=" & SDateTimeEnc(Now) & " "
-            sUpdCate = sUpdCate & "where rescode=" & SWSQLEnc(rsCode) & ""
+            sUpdCate = sUpdCate & "isvalid='" & isVL & "', catecode=" & SqlEncodeUnicode(Request.Form("catecode")) & ", "
+            sUpdCate = sUpdCate & " rescode=" & SqlEncodeUnicode(sGP & "_" & InfoCD & "_" & Request.Form("catecode")) & ", mtime=" & SDateTimeEnc(Now) & " "
+            sUpdCate = sUpdCate & "where rescode=" & SqlEncodeUnicode(rsCode) & ""
             ' Both updates match on the old rsCode, so each must run before anything else changes
             ' that key.
             db.ExecuteSQL("", sUpdCate)
@@ -125,8 +125,8 @@ Public Class province_edit
         End If
 
         If Sact = "delete" Then
-            sDelRes = "DELETE from sys_resource where resgroup='catetree_res' and rescode=" & SSQLEnc(rsCode) & ""
-            sDelCate = "DELETE from sys_catetree where rescode=" & SWSQLEnc(rsCode) & ""
+            sDelRes = "DELETE from sys_resource where resgroup='catetree_res' and rescode=" & SqlEncode(rsCode) & ""
+            sDelCate = "DELETE from sys_catetree where rescode=" & SqlEncodeUnicode(rsCode) & ""
             If ssMsg & "" = "" Then
                 db.ExecuteSQL("", sDelCate)
                 db.ExecuteSQL("", sDelRes)
@@ -156,7 +156,7 @@ Public Class province_edit
                     sHtml = sHtml & "<input type=""text"" maxlength=""400"" class=""input"" name=""new_" & aCValue(0) & """ id=""new_" & aCValue(0) & """ style=""HEIGHT: 22px; WIDTH: 300px"">" & vbCrLf
                 ElseIf Sact = "edit" Then
                     ' This runs one query per active language.
-                    sSql = "select " & aCValue(0) & " as Memo from sys_resource where resgroup='catetree_res' and rescode=" & SSQLEnc(rsCode) & ""
+                    sSql = "select " & aCValue(0) & " as Memo from sys_resource where resgroup='catetree_res' and rescode=" & SqlEncode(rsCode) & ""
                     db.OpenDbRst("", sSql, dbrs_eidt, True)
                     If Not dbrs_eidt.Eof Then
                         sHtml = sHtml & "<input type=""text"" maxlength=""400"" class=""input"" value=""" & utils.SInputEnc(dbrs_eidt("Memo").value.ToString) & """ name=""new_" & aCValue(0) & """ id=""new_" & aCValue(0) & """ style=""HEIGHT: 22px; WIDTH: 300px"" onfocus=""select();"">" & vbCrLf

@@ -5,7 +5,7 @@ Public Class pudf_edit
 
     Protected sAction, sActionType
     Protected pguid, udfguid, objtp, strSql, objRst, bSubmit, sMsg, sMsgImportSuccess
-    Protected oedit As New seldenix.common.edit
+    Protected oedit As New seldenix.common.EditPage
     Protected oupload As New seldenix.common.upload
 
 #Region " Web Form Designer Generated Code "
@@ -81,7 +81,7 @@ Public Class pudf_edit
         oedit.WELoadAction(sActionType, sAction)
         If Not bSubmit Then
             If sAction <> "IMPORT" Then
-                strSql = "select * from proj_udf where gguid=" & SSQLEnc(udfguid) & " and pguid=" & SSQLEnc(pguid)
+                strSql = "select * from proj_udf where gguid=" & SqlEncode(udfguid) & " and pguid=" & SqlEncode(pguid)
                 If DB.OpenDbRst("", strSql, objRst, False) <> 0 Then
                     Response.Write("DataBase Error!") : Response.End()
                 End If
@@ -99,13 +99,13 @@ Public Class pudf_edit
         End If
 
         If sAction = "EDIT" And bSubmit Then
-            strSql = "update proj_udf set " & oedit.WEBuildUpdateSQL() & " where gguid=" & SSQLEnc(udfguid) & " and pguid=" & SSQLEnc(pguid)
+            strSql = "update proj_udf set " & oedit.WEBuildUpdateSQL() & " where gguid=" & SqlEncode(udfguid) & " and pguid=" & SqlEncode(pguid)
             DB.ExecuteSQL("", strSql)
             resetProjUdfInfo(pguid, objtp)
         End If
 
         If sAction = "IMPORT" Then
-            strSql = "select * from proj_udf where pguid='' and objtp=" & SWSQLEnc(objtp) & " order by udfsort"
+            strSql = "select * from proj_udf where pguid='' and objtp=" & SqlEncodeUnicode(objtp) & " order by udfsort"
             If DB.OpenDbRst("", strSql, objRst, False) <> 0 Then
                 Response.Write("DataBase Error!") : Response.End()
             End If
@@ -130,32 +130,32 @@ Public Class pudf_edit
         If Not udfFieldExsit(defaultRst("udfsort").value.ToString()) Then
             strSql = " INSERT INTO proj_udf(gguid, pguid, objtp,udfsort, fldname, shortdesc, "
             strSql += "longdesc, udftype, udfdefault, udfnull, isvalid,udflength)"
-            strSql += "VALUES(" & SSQLEnc(pguid) & "," & SSQLEnc(Me.pguid) & ", " & SWSQLEnc(objtp) & ", "
+            strSql += "VALUES(" & SqlEncode(pguid) & "," & SqlEncode(Me.pguid) & ", " & SqlEncodeUnicode(objtp) & ", "
             strSql += defaultRst("udfsort").value.ToString() & ", "
-            strSql += SWSQLEnc(defaultRst("fldname").value.ToString()) & ", "
-            strSql += SWSQLEnc(defaultRst("shortdesc").value.ToString()) & ","
-            strSql += " " & SWSQLEnc(defaultRst("longdesc").value.ToString()) & ", "
-            strSql += SWSQLEnc(defaultRst("udftype").value.ToString()) & ", "
-            strSql += SWSQLEnc(defaultRst("udfdefault").value.ToString()) & ","
-            strSql += " " & SSQLEnc(defaultRst("udfnull").value.ToString()) & ", "
-            strSql += SSQLEnc(defaultRst("isvalid").value.ToString()) & ","
+            strSql += SqlEncodeUnicode(defaultRst("fldname").value.ToString()) & ", "
+            strSql += SqlEncodeUnicode(defaultRst("shortdesc").value.ToString()) & ","
+            strSql += " " & SqlEncodeUnicode(defaultRst("longdesc").value.ToString()) & ", "
+            strSql += SqlEncodeUnicode(defaultRst("udftype").value.ToString()) & ", "
+            strSql += SqlEncodeUnicode(defaultRst("udfdefault").value.ToString()) & ","
+            strSql += " " & SqlEncode(defaultRst("udfnull").value.ToString()) & ", "
+            strSql += SqlEncode(defaultRst("isvalid").value.ToString()) & ","
             strSql += defaultRst("udflength").value.ToString() & ")"
             DB.ExecuteSQL("", strSql)
         Else
-            strSql = "UPDATE proj_udf SET gguid=" & SSQLEnc(pguid) & ", pguid=" & SSQLEnc(Me.pguid) _
-             & ", objtp=" & SWSQLEnc(objtp) & ", udfsort=" & defaultRst("udfsort").value.ToString() & _
-             ",fldname=" & SWSQLEnc(defaultRst("fldname").value.ToString()) & ", shortdesc=" & SWSQLEnc(defaultRst("shortdesc").value.ToString()) & ", longdesc=" & SWSQLEnc(defaultRst("longdesc").value.ToString()) & "," & _
-             " udftype=" & SWSQLEnc(defaultRst("udftype").value.ToString()) & ", udfdefault=" & SWSQLEnc(defaultRst("udfdefault").value.ToString()) & ", " & _
-             "udfnull=" & SSQLEnc(defaultRst("udfnull").value.ToString()) & ", isvalid=" & SSQLEnc(defaultRst("isvalid").value.ToString()) & "," & _
+            strSql = "UPDATE proj_udf SET gguid=" & SqlEncode(pguid) & ", pguid=" & SqlEncode(Me.pguid) _
+             & ", objtp=" & SqlEncodeUnicode(objtp) & ", udfsort=" & defaultRst("udfsort").value.ToString() & _
+             ",fldname=" & SqlEncodeUnicode(defaultRst("fldname").value.ToString()) & ", shortdesc=" & SqlEncodeUnicode(defaultRst("shortdesc").value.ToString()) & ", longdesc=" & SqlEncodeUnicode(defaultRst("longdesc").value.ToString()) & "," & _
+             " udftype=" & SqlEncodeUnicode(defaultRst("udftype").value.ToString()) & ", udfdefault=" & SqlEncodeUnicode(defaultRst("udfdefault").value.ToString()) & ", " & _
+             "udfnull=" & SqlEncode(defaultRst("udfnull").value.ToString()) & ", isvalid=" & SqlEncode(defaultRst("isvalid").value.ToString()) & "," & _
              "udflength=" & defaultRst("udflength").value.ToString() & " "
-            strSql += "where pguid=" & SSQLEnc(Me.pguid) & " and objtp=" & SWSQLEnc(objtp) & " and udfsort=" & defaultRst("udfsort").value.ToString()
+            strSql += "where pguid=" & SqlEncode(Me.pguid) & " and objtp=" & SqlEncodeUnicode(objtp) & " and udfsort=" & defaultRst("udfsort").value.ToString()
             DB.ExecuteSQL("", strSql)
         End If
         resetProjUdfInfo(Me.pguid, objtp)
     End Function
 
     Function udfFieldExsit(ByVal udfsort) As Object
-        strSql = "select * from proj_udf where pguid=" & SSQLEnc(pguid) & " and objtp=" & SWSQLEnc(objtp) & " and udfsort=" & udfsort
+        strSql = "select * from proj_udf where pguid=" & SqlEncode(pguid) & " and objtp=" & SqlEncodeUnicode(objtp) & " and udfsort=" & udfsort
         Dim rst
         If DB.OpenDbRst("", strSql, rst, False) <> 0 Then
             Response.Write("DataBase Error!") : Response.End()
@@ -172,7 +172,7 @@ Public Class pudf_edit
         Dim rstPro
         sSQL = "select list.infocode,list.infosort,list.infovalue,list.isvalid,res.rescode,res." & gLang() & " as SubCateName from sys_resource res, sys_infolist list " _
     & " where res.rescode like 'pudf_objtp%' and res.resgroup='infolist_res'" _
-    & " and list.infocode+'_'+list.infovalue=res.rescode and list.infovalue=" & SSQLEnc(sObjTp)
+    & " and list.infocode+'_'+list.infovalue=res.rescode and list.infovalue=" & SqlEncode(sObjTp)
         If DB.OpenDbRst("", sSQL, rstPro, False) <> 0 Then
             System.Web.HttpContext.Current.Response.Write(utils.getRes("pub_res", "gsDataBaseError"))
             System.Web.HttpContext.Current.Response.End()

@@ -35,7 +35,7 @@ Public Class pupdate_pwd
 		If Action = "update" Then
 			' The current password sits in the WHERE clause, so a wrong one matches no row and
 			' nothing changes.
-			sSql = "update sys_user set pwd = " & SWSQLEnc(DordatraEncode(sPwd)) & " where gguid = " & SWSQLEnc(getLoginInfo("guid")) & " and pwd = " & SWSQLEnc(DordatraEncode(sCurpwd)) & ""
+			sSql = "update sys_user set pwd = " & SqlEncodeUnicode(DordatraEncode(sPwd)) & " where gguid = " & SqlEncodeUnicode(getLoginInfo("guid")) & " and pwd = " & SqlEncodeUnicode(DordatraEncode(sCurpwd)) & ""
             objConn = Server.CreateObject("Adodb.Connection")
             objConn.Open(db.getDbDsn())
             objConn.Execute(sSql, nAffected)

@@ -40,7 +40,7 @@ Public Class pver_edit
     Protected bPrevguidEqual
     Protected sNoRecordMsg
 
-    Protected oedit As New common.edit
+    Protected oedit As New common.EditPage
     Protected oupload As New common.upload
 
     ' new varables
@@ -193,7 +193,7 @@ Public Class pver_edit
             If (sAction <> "ADD") Then
                 ' The query filters on both pguid and gguid, so a version id from another project
                 ' finds no row and shows the not-found message.
-                strSql = "select * from sys_pver where pguid=" & utils.SSQLEnc(pguid) & " and gguid=" & utils.SSQLEnc(vguid)
+                strSql = "select * from sys_pver where pguid=" & utils.SqlEncode(pguid) & " and gguid=" & utils.SqlEncode(vguid)
                 If db.OpenDbRst("", strSql, objRst, False) <> 0 Then
                     Response.Write("DataBase Error!")
                     Response.End()
@@ -219,7 +219,7 @@ Public Class pver_edit
 
             ' The stored row is loaded before WEParseData runs, so the controls hold the saved
             ' values until the parse step.
-            strSql = "select * from sys_pver where pguid=" & utils.SSQLEnc(pguid) & " and gguid=" & utils.SSQLEnc(vguid)
+            strSql = "select * from sys_pver where pguid=" & utils.SqlEncode(pguid) & " and gguid=" & utils.SqlEncode(vguid)
             If db.OpenDbRst("", strSql, objRst, False) <> 0 Then
                 Response.Write("DataBase Error!")
                 Response.End()
@@ -268,7 +268,7 @@ Public Class pver_edit
         ' Edit and delete must still find the row inside this project; delete runs even without
         ' the submit flag.
         If sMsg = "" And ((sAction = "EDIT" And bSubmit) Or sAction = "DELETE") Then
-            strSql = "select count(*) from sys_pver where pguid=" & utils.SSQLEnc(pguid) & " and gguid=" & utils.SSQLEnc(vguid)
+            strSql = "select count(*) from sys_pver where pguid=" & utils.SqlEncode(pguid) & " and gguid=" & utils.SqlEncode(vguid)
             If db.getSQLCount2("", strSql) < 1 Then
                 sMsg = utils.getRes("pub_res", "gsMSG_ComNoRecord")
             End If
@@ -287,7 +287,7 @@ Public Class pver_edit
                 ' A placeholder row ("No Code", empty name) is inserted first. Three later steps
                 ' need it to exist: the attachment save, CheckAndAddEstimate (which reads sys_pver
                 ' by this gguid), and the update that writes the real field values.
-                strSql = "insert into sys_pver(gguid,pguid,vcd,pvname,btime,sortid,isvalid) values (" & utils.SSQLEnc(vguid) & "," & utils.SSQLEnc(pguid) & ",'No Code','',"
+                strSql = "insert into sys_pver(gguid,pguid,vcd,pvname,btime,sortid,isvalid) values (" & utils.SqlEncode(vguid) & "," & utils.SqlEncode(pguid) & ",'No Code','',"
                 strSql = strSql & utils.SDateTimeEnc(utils.GetNowTime()) & "," & (sortid) & ",'Y')"
                 db.ExecuteSQL("", strSql)
                 ' Files must be bound to the newly generated id, not to the empty vguid set above.
@@ -297,7 +297,7 @@ Public Class pver_edit
                 ' values with the posted ones, and after the update they would be equal.
                 CheckAndAddEstimate(pguid, vguid, sAction)
 
-                strSql = "update sys_pver set " & oedit.WEBuildUpdateSQL & " where gguid=" & utils.SSQLEnc(vguid)
+                strSql = "update sys_pver set " & oedit.WEBuildUpdateSQL & " where gguid=" & utils.SqlEncode(vguid)
                 db.ExecuteSQL("", strSql)
                 utils.resetProjVerInfo(pguid, vguid)
 
@@ -309,7 +309,7 @@ Public Class pver_edit
                 ' Called before the update for the same reason: the stored values are still the
                 ' old ones when they are compared.
                 CheckAndAddEstimate(pguid, vguid, sAction)
-                strSql = "update sys_pver set " & oedit.WEBuildUpdateSQL & " where gguid=" & utils.SSQLEnc(vguid) & " and pguid=" & utils.SSQLEnc(pguid)
+                strSql = "update sys_pver set " & oedit.WEBuildUpdateSQL & " where gguid=" & utils.SqlEncode(vguid) & " and pguid=" & utils.SqlEncode(pguid)
                 db.ExecuteSQL("", strSql)
                 utils.resetProjVerInfo(pguid, vguid)
 
@@ -349,11 +349,11 @@ Public Class pver_edit
         checkPverNameExsit = False
 
         If (action = "ADD") Then
-            strCheckpvnameSql = "select count(*) from sys_pver where pvname=" & utils.SWSQLEnc(vname) _
-                & " and pguid=" & utils.SSQLEnc(pguid)
+            strCheckpvnameSql = "select count(*) from sys_pver where pvname=" & utils.SqlEncodeUnicode(vname) _
+                & " and pguid=" & utils.SqlEncode(pguid)
         ElseIf (action = "EDIT") Then
-            strCheckpvnameSql = "select count(*) from sys_pver where gguid<>" & utils.SSQLEnc(vguid) & " and pguid=" & utils.SSQLEnc(pguid) _
-                & " and  pvname=" & utils.SWSQLEnc(vname)
+            strCheckpvnameSql = "select count(*) from sys_pver where gguid<>" & utils.SqlEncode(vguid) & " and pguid=" & utils.SqlEncode(pguid) _
+                & " and  pvname=" & utils.SqlEncodeUnicode(vname)
         End If
 
         If db.getSQLCount2("", strCheckpvnameSql) >= 1 Then
@@ -374,28 +374,28 @@ Public Class pver_edit
         Dim strSql, sFlag
 
         DeleteVersion = ""
-        strSql = "select count(*) from prm_task where pguid=" & utils.SSQLEnc(pguid) & " and vguid=" & utils.SSQLEnc(vguid) & ""
+        strSql = "select count(*) from prm_task where pguid=" & utils.SqlEncode(pguid) & " and vguid=" & utils.SqlEncode(vguid) & ""
         If db.getSQLCount2("", strSql) > 0 Then
             DeleteVersion = utils.getRes("pman_res", "msVerDel_Task")
             Exit Function
         End If
 
         'check if has any reqr?
-        strSql = "select count(*) from reqr where pguid=" & utils.SSQLEnc(pguid) & " and vguid=" & utils.SSQLEnc(vguid) & ""
+        strSql = "select count(*) from reqr where pguid=" & utils.SqlEncode(pguid) & " and vguid=" & utils.SqlEncode(vguid) & ""
         If db.getSQLCount2("", strSql) > 0 Then
             DeleteVersion = utils.getRes("pman_res", "msVerDel_Reqr")
             Exit Function
         End If
 
         'check if has any chkr?
-        strSql = "select count(*) from chkr where pguid=" & utils.SSQLEnc(pguid) & " and vguid=" & utils.SSQLEnc(vguid) & ""
+        strSql = "select count(*) from chkr where pguid=" & utils.SqlEncode(pguid) & " and vguid=" & utils.SqlEncode(vguid) & ""
         If db.getSQLCount2("", strSql) > 0 Then
             DeleteVersion = utils.getRes("pman_res", "msVerDel_Chkr")
             Exit Function
         End If
 
         'check if has any bugr?
-        strSql = "select count(*) from bugr where pguid=" & utils.SSQLEnc(pguid) & " and vguid=" & utils.SSQLEnc(vguid) & ""
+        strSql = "select count(*) from bugr where pguid=" & utils.SqlEncode(pguid) & " and vguid=" & utils.SqlEncode(vguid) & ""
         If db.getSQLCount2("", strSql) > 0 Then
             DeleteVersion = utils.getRes("pman_res", "msVerDel_Bugr")
             Exit Function
@@ -405,9 +405,9 @@ Public Class pver_edit
         ' does not block deletion; any other snapshot does.
         sFlag = utils.getProjValue(pguid, "iscontrol_esti") & ""
         If sFlag = "Y" Then
-            strSql = "select count(*) from proj_state where pguid=" & utils.SSQLEnc(pguid) & " and vguid=" & utils.SSQLEnc(vguid) & " and  report_type <> " & utils.SSQLEnc("FROM_VER_ADD") & ""
+            strSql = "select count(*) from proj_state where pguid=" & utils.SqlEncode(pguid) & " and vguid=" & utils.SqlEncode(vguid) & " and  report_type <> " & utils.SqlEncode("FROM_VER_ADD") & ""
         Else
-            strSql = "select count(*) from proj_state where pguid=" & utils.SSQLEnc(pguid) & " and vguid=" & utils.SSQLEnc(vguid) & ""
+            strSql = "select count(*) from proj_state where pguid=" & utils.SqlEncode(pguid) & " and vguid=" & utils.SqlEncode(vguid) & ""
         End If
         If db.getSQLCount2("", strSql) > 0 Then
             DeleteVersion = utils.getRes("pman_res", "msVerDel_Proj_state")
@@ -416,11 +416,11 @@ Public Class pver_edit
             If utils.getProjValue(pguid, "iscontrol_esti") = "Y" Then
                 ' That add-time snapshot is removed first, so no proj_state row is left pointing
                 ' at the deleted version.
-                strSql = "delete from proj_state where  pguid=" & utils.SSQLEnc(pguid) & " and vguid=" & utils.SSQLEnc(vguid) & " and  report_type = " & utils.SSQLEnc("FROM_VER_ADD") & ""
+                strSql = "delete from proj_state where  pguid=" & utils.SqlEncode(pguid) & " and vguid=" & utils.SqlEncode(vguid) & " and  report_type = " & utils.SqlEncode("FROM_VER_ADD") & ""
                 db.ExecuteSQL("", strSql)
             End If
 
-            strSql = "delete from sys_pver where gguid=" & utils.SSQLEnc(vguid) & " and pguid=" & utils.SSQLEnc(pguid)
+            strSql = "delete from sys_pver where gguid=" & utils.SqlEncode(vguid) & " and pguid=" & utils.SqlEncode(pguid)
             db.ExecuteSQL("", strSql)
 
             'change行lastestver flag
@@ -522,7 +522,7 @@ Public Class pver_edit
         Dim sLoginUguid As String = CStr(utils.getLoginInfo("gguid"))
 
         strSql = "select planfinishdate,planprojworktime,pver_estimate_chance,pver_estimate_size,pver_new_worktime_warp,pver_new_span_warp, pver_new_max_worktime,pver_iscontrol,pguid " _
-            & " from sys_pver where gguid=" & utils.SSQLEnc(sVguid)
+            & " from sys_pver where gguid=" & utils.SqlEncode(sVguid)
         If db.OpenDbRst("", strSql, oRst1, False) <> 0 Then
             Response.Write("DataBase Error!")
             Response.End()
@@ -776,10 +776,10 @@ Public Class pver_edit
                 ' Values are appended in the same order as the column list above, so a new column
                 ' needs its value at the same position. Numeric values are appended without
                 ' quotes, so each must be a number and never empty.
-                strSql = strSql & utils.SSQLEnc(stsGguid) & ","
-                strSql = strSql & utils.SWSQLEnc(sReportType) & ","
-                strSql = strSql & utils.SSQLEnc(sPguid) & ","
-                strSql = strSql & utils.SSQLEnc(sVguid) & ","
+                strSql = strSql & utils.SqlEncode(stsGguid) & ","
+                strSql = strSql & utils.SqlEncodeUnicode(sReportType) & ","
+                strSql = strSql & utils.SqlEncode(sPguid) & ","
+                strSql = strSql & utils.SqlEncode(sVguid) & ","
                 strSql = strSql & plan_use_worktime & ","
                 strSql = strSql & plan_use_worktime_progress & ","
                 strSql = strSql & finished_worktime & ","
@@ -799,7 +799,7 @@ Public Class pver_edit
                 Else
                     strSql = strSql & utils.SDateTimeEnc(pver_new_stateat) & ","
                 End If
-                strSql = strSql & utils.SSQLEnc(old_confirm_uguid) & ","
+                strSql = strSql & utils.SqlEncode(old_confirm_uguid) & ","
                 If old_confirm_time & "" = "" Then
                     strSql = strSql & "NULL,"
                 Else
@@ -831,8 +831,8 @@ Public Class pver_edit
                 strSql = strSql & doing_bugr & ","
                 strSql = strSql & done_bugr & ","
                 strSql = strSql & cancel_bugr & ","
-                strSql = strSql & utils.SWSQLEnc(new_estimate_chance) & ","
-                strSql = strSql & utils.SSQLEnc(estimate_uguid) & ","
+                strSql = strSql & utils.SqlEncodeUnicode(new_estimate_chance) & ","
+                strSql = strSql & utils.SqlEncode(estimate_uguid) & ","
                 strSql = strSql & utils.SDateTimeEnc(estimate_time) & ","
                 strSql = strSql & pver_estimate_size & ","
                 strSql = strSql & new_estimate_worktime & ","
@@ -844,14 +844,14 @@ Public Class pver_edit
                 strSql = strSql & new_worktime_warp & ","
                 strSql = strSql & new_span_warp & ","
                 strSql = strSql & new_max_worktime & ","
-                strSql = strSql & utils.SWSQLEnc(estimate_evidence) & ","
-                strSql = strSql & utils.SWSQLEnc(apply_memo) & ","
+                strSql = strSql & utils.SqlEncodeUnicode(estimate_evidence) & ","
+                strSql = strSql & utils.SqlEncodeUnicode(apply_memo) & ","
                 strSql = strSql & attachfiles0 & ","
-                strSql = strSql & utils.SSQLEnc(pver_iscontrol) & ","
-                strSql = strSql & utils.SWSQLEnc(confirm_memo) & ","
-                strSql = strSql & utils.SSQLEnc(confirm_uguid) & ","
+                strSql = strSql & utils.SqlEncode(pver_iscontrol) & ","
+                strSql = strSql & utils.SqlEncodeUnicode(confirm_memo) & ","
+                strSql = strSql & utils.SqlEncode(confirm_uguid) & ","
                 strSql = strSql & utils.SDateTimeEnc(confirm_time) & ","
-                strSql = strSql & utils.SSQLEnc(state) & ","
+                strSql = strSql & utils.SqlEncode(state) & ","
                 strSql = strSql & utils.SDateTimeEnc(btime) & ","
                 strSql = strSql & utils.SDateTimeEnc(mtime) & ")"
 

@@ -12,7 +12,7 @@ Public Class pver_list
 
 
     Protected msPGuid, sKeyWord, strSQL, strWhere, strOrderBy, mlngTotalRds, objRst, sGuidListString
-     Protected olist As new list
+     Protected olist As new GridPage
         
     Private Sub Page_Init(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Init
         '
@@ -223,11 +223,11 @@ Public Class pver_list
             gsorder=utils.getProjVerValue(pguid,vguid,"sortid")
             swapsort=utils.getProjVerValue(pguid,swapvguid,"sortid")
             if gsorder <> "" and swapsort <> "" then
-                sSQL = "update sys_pver set sortid=" & utils.SSQLEnc( swapsort) & _
-                        " where pguid=" & utils.SSQLEnc( pguid) & " and gguid=" & utils.SSQLEnc( vguid) & ""
+                sSQL = "update sys_pver set sortid=" & utils.SqlEncode( swapsort) & _
+                        " where pguid=" & utils.SqlEncode( pguid) & " and gguid=" & utils.SqlEncode( vguid) & ""
                 db.ExecuteSQL("", sSQL)
-                sSQL = "update sys_pver set sortid=" & utils.SSQLEnc( gsorder) & _
-                        " where pguid=" & utils.SSQLEnc( pguid) & " and gguid=" & utils.SSQLEnc( swapvguid) & ""
+                sSQL = "update sys_pver set sortid=" & utils.SqlEncode( gsorder) & _
+                        " where pguid=" & utils.SqlEncode( pguid) & " and gguid=" & utils.SqlEncode( swapvguid) & ""
                 db.ExecuteSQL("", sSQL)
                 utils.resetProjVerInfo(pguid,vguid)
                 utils.resetProjVerInfo(pguid,swapvguid)

@@ -48,11 +48,11 @@ Public Class quality_report
     ''' </summary>
     Public dTotalWorktime As Double
     Public objRst
-    Public oProjList As New seldenix.business.esti
-    Public oEdit As New seldenix.common.edit
-    Public listlib As New seldenix.common.list
-    Protected objVML As New seldenix.common.vml
-    Protected objVML2 As New seldenix.common.vml
+    Public oProjList As New seldenix.business.EstimateService
+    Public oEdit As New seldenix.common.EditPage
+    Public listlib As New seldenix.common.GridPage
+    Protected objVML As New seldenix.common.VmlBarChartWriter
+    Protected objVML2 As New seldenix.common.VmlBarChartWriter
     Public oPie3 As New seldenix.common.vml3dpie
 
 #Region " Web Form Designer Generated Code "
@@ -117,7 +117,7 @@ Public Class quality_report
         If sVGuid <> "" Then
             If strWhere <> "" Then strWhere = strWhere & " and "
             ' The version filter is added only when a version was posted.
-            strWhere = strWhere & " vguid=" & utils.SSQLEnc(sVGuid) & " "
+            strWhere = strWhere & " vguid=" & utils.SqlEncode(sVGuid) & " "
         End If
 
         ' An empty administered list means no rights, which ends in NoPermEnd at the bottom.
@@ -149,9 +149,9 @@ Public Class quality_report
                     strSql = "SELECT SUM(CAST(weight AS bigint)) FROM bugr WHERE "
                     strSql &= strWhere
                     If strWhere = "" Then
-                        strSql = strSql & " projphase=" & utils.SSQLEnc(arrPhase(0)) & " AND  bugroccurphase=" & utils.SSQLEnc(arrInPhase(0))
+                        strSql = strSql & " projphase=" & utils.SqlEncode(arrPhase(0)) & " AND  bugroccurphase=" & utils.SqlEncode(arrInPhase(0))
                     Else
-                        strSql = strSql & " AND  projphase=" & utils.SSQLEnc(arrPhase(0)) & " AND  bugroccurphase=" & utils.SSQLEnc(arrInPhase(0))
+                        strSql = strSql & " AND  projphase=" & utils.SqlEncode(arrPhase(0)) & " AND  bugroccurphase=" & utils.SqlEncode(arrInPhase(0))
                     End If
                     ' 0 means the query opened. On failure an error text is written and the
                     ' response ends, so no partial report is shown.
@@ -168,11 +168,11 @@ Public Class quality_report
                     End If
                 Next
                 If strWhere <> "" Then
-                    ' Work time is filtered by taskphase on prm_task, using SWSQLEnc rather than
-                    ' SSQLEnc.
-                    strSql = " SELECT SUM(CAST(worktime AS bigint)) FROM prm_task WHERE " & strWhere & " AND taskphase=" & utils.SWSQLEnc(arrPhase(0))
+                    ' Work time is filtered by taskphase on prm_task, using SqlEncodeUnicode rather than
+                    ' SqlEncode.
+                    strSql = " SELECT SUM(CAST(worktime AS bigint)) FROM prm_task WHERE " & strWhere & " AND taskphase=" & utils.SqlEncodeUnicode(arrPhase(0))
                 Else
-                    strSql = " SELECT SUM(CAST(worktime AS bigint)) FROM prm_task WHERE taskphase=" & utils.SWSQLEnc(arrPhase(0))
+                    strSql = " SELECT SUM(CAST(worktime AS bigint)) FROM prm_task WHERE taskphase=" & utils.SqlEncodeUnicode(arrPhase(0))
                 End If
                 ' Divided by 60 so the density in the second table is per hour. For example, 150
                 ' becomes 2.5.
@@ -367,9 +367,9 @@ Public Class quality_report
                     ' This and the next two tables filter only on bugroccurphase, so each phase
                     ' column counts defects introduced in that phase.
                     If strWhere = "" Then
-                        strSql = "SELECT SUM(CAST(weight AS bigint)) FROM bugr WHERE " & " severity=" & utils.SSQLEnc(arrSeverity(iTemp)) & " AND  bugroccurphase=" & utils.SSQLEnc(arrPhase(0))
+                        strSql = "SELECT SUM(CAST(weight AS bigint)) FROM bugr WHERE " & " severity=" & utils.SqlEncode(arrSeverity(iTemp)) & " AND  bugroccurphase=" & utils.SqlEncode(arrPhase(0))
                     Else
-                        strSql = "SELECT SUM(CAST(weight AS bigint)) FROM bugr WHERE " & strWhere & " AND  severity=" & utils.SSQLEnc(arrSeverity(iTemp)) & " AND  bugroccurphase=" & utils.SSQLEnc(arrPhase(0))
+                        strSql = "SELECT SUM(CAST(weight AS bigint)) FROM bugr WHERE " & strWhere & " AND  severity=" & utils.SqlEncode(arrSeverity(iTemp)) & " AND  bugroccurphase=" & utils.SqlEncode(arrPhase(0))
                     End If
                     If db.OpenDbRst("", strSql, objRst, False) = 0 Then
                         While Not objRst.eof
@@ -497,10 +497,10 @@ Public Class quality_report
                     lTemp2 = 0
                     arrPhase = arrProjPhase(iLoop - 1)
                     If strWhere = "" Then
-                        strSql = "SELECT SUM(CAST(weight AS bigint)) FROM bugr WHERE " & " bugrtp=" & utils.SSQLEnc(arrErrType(itemp4)) & " AND  bugroccurphase=" & utils.SSQLEnc(arrPhase(0))
+                        strSql = "SELECT SUM(CAST(weight AS bigint)) FROM bugr WHERE " & " bugrtp=" & utils.SqlEncode(arrErrType(itemp4)) & " AND  bugroccurphase=" & utils.SqlEncode(arrPhase(0))
                     Else
                         ' The error type is matched on bugrtp.
-                        strSql = "SELECT SUM(CAST(weight AS bigint)) FROM bugr WHERE " & strWhere & " AND  bugrtp=" & utils.SSQLEnc(arrErrType(itemp4)) & " AND  bugroccurphase=" & utils.SSQLEnc(arrPhase(0))
+                        strSql = "SELECT SUM(CAST(weight AS bigint)) FROM bugr WHERE " & strWhere & " AND  bugrtp=" & utils.SqlEncode(arrErrType(itemp4)) & " AND  bugroccurphase=" & utils.SqlEncode(arrPhase(0))
                     End If
                     If db.OpenDbRst("", strSql, objRst, False) = 0 Then
                         While Not objRst.eof
@@ -581,10 +581,10 @@ Public Class quality_report
                     lTemp2 = 0
                     arrPhase = arrProjPhase(iLoop - 1)
                     If strWhere = "" Then
-                        strSql = "SELECT SUM(CAST(weight AS bigint)) FROM bugr WHERE " & " bugrcausestyle=" & utils.SSQLEnc(arrErrStyle(itemp5)) & " AND  bugroccurphase=" & utils.SSQLEnc(arrPhase(0))
+                        strSql = "SELECT SUM(CAST(weight AS bigint)) FROM bugr WHERE " & " bugrcausestyle=" & utils.SqlEncode(arrErrStyle(itemp5)) & " AND  bugroccurphase=" & utils.SqlEncode(arrPhase(0))
                     Else
                         ' The cause is matched on bugrcausestyle.
-                        strSql = "SELECT SUM(CAST(weight AS bigint)) FROM bugr WHERE " & strWhere & " AND  bugrcausestyle=" & utils.SSQLEnc(arrErrStyle(itemp5)) & " AND  bugroccurphase=" & utils.SSQLEnc(arrPhase(0))
+                        strSql = "SELECT SUM(CAST(weight AS bigint)) FROM bugr WHERE " & strWhere & " AND  bugrcausestyle=" & utils.SqlEncode(arrErrStyle(itemp5)) & " AND  bugroccurphase=" & utils.SqlEncode(arrPhase(0))
                     End If
                     If db.OpenDbRst("", strSql, objRst, False) = 0 Then
                         While Not objRst.eof

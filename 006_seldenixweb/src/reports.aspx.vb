@@ -51,7 +51,7 @@ Public Class proj_reports
         oselected = False
         ' With an empty caption there is no blank leading option.
         If ocaption <> "" Then
-            list = list & "<OPTION value=''>" & SHtmlEnc(ocaption) & "</OPTION>" & vbCrLf
+            list = list & "<OPTION value=''>" & HtmlEncode(ocaption) & "</OPTION>" & vbCrLf
         End If
         Dim puguidlist = getUProjList(uguid)
 
@@ -66,10 +66,10 @@ Public Class proj_reports
                 ' The selected row is shown as "*Name(owner) [label]*", and other rows as "Name
                 ' (owner) [label]".
                 If ovalue = pguid Then
-                    list = list & "<OPTION value='" & SHtmlEnc(pguid) & "' SELECTED>*" & SHtmlEnc(prow(2)) & "(" & SHtmlEnc(getUserValue(prow(4), "uname")) & ") [" & SHtmlEnc(svalid) & "]*</OPTION>" & vbCrLf
+                    list = list & "<OPTION value='" & HtmlEncode(pguid) & "' SELECTED>*" & HtmlEncode(prow(2)) & "(" & HtmlEncode(getUserValue(prow(4), "uname")) & ") [" & HtmlEncode(svalid) & "]*</OPTION>" & vbCrLf
                     oselected = True
                 Else
-                    list = list & "<OPTION value='" & SHtmlEnc(pguid) & "'>" & SHtmlEnc(prow(2)) & " (" & SHtmlEnc(getUserValue(prow(4), "uname")) & ") [" & SHtmlEnc(svalid) & "]</OPTION>" & vbCrLf
+                    list = list & "<OPTION value='" & HtmlEncode(pguid) & "'>" & HtmlEncode(prow(2)) & " (" & HtmlEncode(getUserValue(prow(4), "uname")) & ") [" & HtmlEncode(svalid) & "]</OPTION>" & vbCrLf
                 End If
 
             End If

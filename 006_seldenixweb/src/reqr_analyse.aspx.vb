@@ -2,11 +2,11 @@ Imports seldenix.business
 Imports seldenix.common
 
 Public Class reqr_analyse
-    Inherits reqr
+    Inherits RequirementForm
 
     Public sActionType, sAction, sAddUguid, sStateChanged, sLockFlag, sLockUguid, sLockTime, sPauseState, sPauseUguid, sPauseTime, gPguid, gUguid, sReqrGuid, sWorkGuid, sTaskGuid As Object
     Public sResultGuid, sState, strSql, objRst, bDeleteFlag, sNoRecordMsg As Object
-    Public listlib As New list
+    Public listlib As New GridPage
 #Region " Web Form Designer Generated Code "
 
     '该调用是 Web Form 设计器所必需的。

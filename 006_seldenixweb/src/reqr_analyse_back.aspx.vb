@@ -6,7 +6,7 @@ Imports System.Data.OleDb
 Imports excelplan.pro.pl
 
 Public Class reqr_analyse_back
-    Inherits reqr
+    Inherits RequirementForm
     Public sActionType
     Public sAction
     Public sContinueAdd
@@ -78,7 +78,7 @@ Public Class reqr_analyse_back
             editlib.WESaveDataToSession()
         End If
 
-        sNewState = wkslib.WKSGetState("prm_works", sWorkGuid)
+        sNewState = WorkspaceLibrary.WKSGetState("prm_works", sWorkGuid)
         ' If the stored state differs from the state the form was posted with, sStateChanged holds
         ' a message and the whole block below is skipped, so no files, rows or logs are written.
         If sState <> sNewState Then
@@ -95,7 +95,7 @@ Public Class reqr_analyse_back
                 ' An empty or missing action type changes the state without writing any fields.
                 Case ""
 
-                    wkslib.WKSChangeReportState("reqr", "reqr_result", _
+                    WorkspaceLibrary.WKSChangeReportState("reqr", "reqr_result", _
                                     gPguid, sReqrGuid, _
                                     sWorkGuid, sState, sActionType, sAction, sIfContinue, "", "")
                 Case "REPORT_SUBMIT"
@@ -104,7 +104,7 @@ Public Class reqr_analyse_back
                     strSql = "update reqr set vguidchange='" & Replace(editlib.WEGetControlValue("vguidchange", 12) & "", "'", "''") & "' where gguid='" & Replace(sReqrGuid & "", "'", "''") & "'"
                     db.ExecuteSQL("", strSql)
                     WriteLog2("REQR", ptLOG_C4, 3, sWorkGuid)
-                    wkslib.WKSChangeReportState("reqr", "reqr_result", _
+                    WorkspaceLibrary.WKSChangeReportState("reqr", "reqr_result", _
                                     gPguid, sReqrGuid, _
                                     sWorkGuid, sState, sActionType, sAction, sIfContinue, _
                                     editlib.WEGetControlValue("changesource", 12), "")
@@ -116,7 +116,7 @@ Public Class reqr_analyse_back
                     ' change, whereas submit updates vguidchange before it.
                     Select Case sAction
                         Case "W_N_Y"
-                            wkslib.WKSChangeReportState("reqr", "reqr_result", _
+                            WorkspaceLibrary.WKSChangeReportState("reqr", "reqr_result", _
                                     gPguid, sReqrGuid, _
                                     sWorkGuid, sState, sActionType, sAction, sIfContinue, _
                                     editlib.WEGetControlValue("checkresult", 12), "")
@@ -127,12 +127,12 @@ Public Class reqr_analyse_back
                         ' value.
                         Case Else
                             If sAction = "W_N_W" Then
-                                wkslib.WKSChangeReportState("reqr", "reqr_result", _
+                                WorkspaceLibrary.WKSChangeReportState("reqr", "reqr_result", _
                                         gPguid, sReqrGuid, _
                                         sWorkGuid, sState, sActionType, sAction, sIfContinue, _
                                         editlib.WEGetControlValue("checkresult", 12), "")
                             Else
-                                wkslib.WKSChangeReportState("reqr", "reqr_result", _
+                                WorkspaceLibrary.WKSChangeReportState("reqr", "reqr_result", _
                                         gPguid, sReqrGuid, _
                                         sWorkGuid, sState, sActionType, sAction, sIfContinue, "", "")
                             End If
@@ -146,19 +146,19 @@ Public Class reqr_analyse_back
 
                 Case "REPORT_DELETE"
                     ' The work is unassigned before the state change.
-                    wkslib.WKSUnassignWork("reqr_result", sWorkGuid)
-                    wkslib.WKSChangeReportState("reqr", "reqr_result", _
+                    WorkspaceLibrary.WKSUnassignWork("reqr_result", sWorkGuid)
+                    WorkspaceLibrary.WKSChangeReportState("reqr", "reqr_result", _
                                     gPguid, sReqrGuid, _
                                     sWorkGuid, sState, sActionType, sAction, sIfContinue, "", "")
                 ' An edit saves the fields and changes the state but writes no log.
                 Case "REPORT_EDITP"
                     strSql = "update reqr_result set " & editlib.WEBuildUpdateSQL & " where gguid='" & Replace(sResultGuid & "", "'", "''") & "'"
                     db.ExecuteSQL("", strSql)
-                    wkslib.WKSChangeReportState("reqr", "reqr_result", _
+                    WorkspaceLibrary.WKSChangeReportState("reqr", "reqr_result", _
                                     gPguid, sReqrGuid, _
                                     sWorkGuid, sState, sActionType, sAction, sIfContinue, "", "")
                 Case "REPORT_UNLOCK"
-                    wkslib.WKSChangeReportState("reqr", "reqr_result", _
+                    WorkspaceLibrary.WKSChangeReportState("reqr", "reqr_result", _
                                     gPguid, sReqrGuid, _
                                     sWorkGuid, sState, sActionType, sAction, sIfContinue, "", "")
 

@@ -3,7 +3,7 @@ Imports seldenix.common
 Imports System.Web
 
 Public Class reqr_detail_frame
-    Inherits reqr
+    Inherits RequirementForm
 
 #Region " Web Form Designer Generated Code "
 

@@ -6,7 +6,7 @@ Imports System.Math
 Imports seldenix.common
 
 Public Class reqr_detail_top
-    Inherits business.reqr
+    Inherits business.RequirementForm
 
     Public defM, defUrl
     Public strSql, objRst
@@ -84,7 +84,7 @@ Public Class reqr_detail_top
         '-----------------------------------------
         'wf begin
 
-        strSql = "select reqrcd,vguid,state,assignto from reqr where gguid=" & SSQLEnc(sReqrGuid)
+        strSql = "select reqrcd,vguid,state,assignto from reqr where gguid=" & SqlEncode(sReqrGuid)
         ' On a database error the response is ended, so nothing below runs.
         If OpenDbRst("", strSql, objRst, True) <> 0 Then
 
@@ -105,9 +105,9 @@ Public Class reqr_detail_top
             'transfer flow end
         End If
 
-        chkrCount = getSQLCount2("", "select count(*) from chkr where reqrguid=" & SSQLEnc(sReqrGuid) & "")
-        reqrCount = getSQLCount2("", "select count(*) from reqr where reqrguid=" & SSQLEnc(sReqrGuid) & "")
-        commentCount = getSQLCount2("", "select count(*) from prm_comments where objguid=" & SSQLEnc(sReqrGuid) & "")
+        chkrCount = getSQLCount2("", "select count(*) from chkr where reqrguid=" & SqlEncode(sReqrGuid) & "")
+        reqrCount = getSQLCount2("", "select count(*) from reqr where reqrguid=" & SqlEncode(sReqrGuid) & "")
+        commentCount = getSQLCount2("", "select count(*) from prm_comments where objguid=" & SqlEncode(sReqrGuid) & "")
         'wf end
         If ("" & defM = "2" And chkrCount > 0) Or ("" & defM = "3" And reqrCount > 0) Or ("" & defM = "5" And commentCount > 0) Then
 

@@ -7,11 +7,11 @@ Imports seldenix.common.utils
 Imports seldenix.common.db
 
 Public Class reqr_edit
-	Inherits reqr
+	Inherits RequirementForm
 	Public sActionType, sAction, sAddUguid, sStateChanged, sLockFlag, sLockUguid, sLockTime, sPauseState, sPauseUguid, sPauseTime, gPguid, gUguid, sReqrGuid, sState, newTaskGuid, sTiidp, sNodeType As Object
 	Public sTaskname, sTaskphase, sTasktp, sUguid_ms, sUguid_wk, sUguid_cn, sCalType, sDur, sTrace, sTaskMemo, sVguid, sDtbegin_act, sDtend_act As Object
 	Public strSql, objRst, sNoRecordMsg As Object
-	Public tasklib As New task
+	Public tasklib As New TaskPage
 	Public sFrom, sUguid_ds As Object
 	Protected outIsControl, outMax_Worktime, outWarning_FinishDate, outError_FinishDate, outWarning_Pduration, outError_Pduration As Object
 

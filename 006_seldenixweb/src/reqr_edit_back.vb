@@ -10,7 +10,11 @@ Imports seldenix.common
 Imports seldenix.business
 
 Public Class reqr_edit_back
-	Inherits seldenix.business.reqr
+	Inherits seldenix.business.RequirementForm
+	' Column indexes of editlib's controls: the value and the tag (the attached files' guid).
+	Private Const ENC_String As Integer = EditPage.giWEValue
+	Private Const CTL_VALUE As Integer = EditPage.giWEValue
+	Private Const ENC_INPUTFILE As Integer = EditPage.giWETag
 
 	Public sActionType, sAction, sContinueAdd, sIfContinue, gPguid, gUguid, sReqrGuid, sWorkGuid
 	Public sState, sNewState, sBugrGuid
@@ -21,7 +25,7 @@ Public Class reqr_edit_back
 	Public bDeleteFlag, sNoRecordMsg
 
 	Public uploadlib As New seldenix.common.upload
-	Public tasklib As New seldenix.business.task
+	Public tasklib As New seldenix.business.TaskPage
 
 	Public sFromLink, sTasktype
 
@@ -76,7 +80,7 @@ Public Class reqr_edit_back
 		Call editlib.WEAnalyseData()
 
 		sState = editlib.WEGetControlValue("state", ENC_String)
-		sNewState = wkslib.WKSGetState("reqr", sReqrGuid)
+		sNewState = WorkspaceLibrary.WKSGetState("reqr", sReqrGuid)
 		If InStr(sActionType, "CHANGESTATE") = 0 And sState <> sNewState Then
 			sStateChanged = SFormat1(getRes("pub_res", "gs_State_Changed"), getCollInfo("pREQRSTATE", sNewState, ""))
 		End If
@@ -85,7 +89,7 @@ Public Class reqr_edit_back
 			Select Case sActionType
 
 				Case ""
-					Call wkslib.WKSChangeState("reqr", gPguid, sReqrGuid, sState, sActionType, sAction, sIfContinue, "", "")
+					Call WorkspaceLibrary.WKSChangeState("reqr", gPguid, sReqrGuid, sState, sActionType, sAction, sIfContinue, "", "")
 
 				Case "SUBMIT"
 					sReqrGuid = GetGGUID()
@@ -96,7 +100,7 @@ Public Class reqr_edit_back
 					strSql = "update reqr set " & editlib.WEBuildUpdateSQL() & " where gguid='" & sReqrGuid & "'"
 					Call db.ExecuteSQL("", strSql)
 					Call utils.WriteLog2("REQR", ptLOG_CADD, 3, sReqrGuid)
-					Call wkslib.WKSChangeState("reqr", gPguid, sReqrGuid, sState, sActionType, sAction, sIfContinue, editlib.WEGetControlValue("reqroutline", ENC_String), "")
+					Call WorkspaceLibrary.WKSChangeState("reqr", gPguid, sReqrGuid, sState, sActionType, sAction, sIfContinue, editlib.WEGetControlValue("reqroutline", ENC_String), "")
 
 				Case "MODIFY"
 					sChangeData = getChangeData(sReqrGuid)
@@ -108,7 +112,7 @@ Public Class reqr_edit_back
 					Call utils.WriteLog2("REQR", ptLOG_CEDIT, 3, sReqrGuid)
 					Select Case sAction
 						Case "R_N_Y"
-							Call wkslib.WKSChangeState("reqr", gPguid, sReqrGuid, sState, sActionType, sAction, sIfContinue, sChangeData, "")
+							Call WorkspaceLibrary.WKSChangeState("reqr", gPguid, sReqrGuid, sState, sActionType, sAction, sIfContinue, sChangeData, "")
 							Call utils.WriteLog2("REQR", ptLOG_C3, 3, sReqrGuid)
 							If sIfContinue = "Y" And (uploadlib.getForm("addnewtask") & "" = "Y" Or uploadlib.getForm("sel_task") <> "") Then
 								If uploadlib.getForm("addnewtask") & "" = "Y" Then
@@ -154,14 +158,14 @@ Public Class reqr_edit_back
 								Else
 									newTaskGuid = uploadlib.getForm("sel_task") & ""
 								End If
-								sWorkGuid = wkslib.WKSAssignWork("REQR", newTaskGuid, sReqrGuid)
-								Call wkslib.WKSChangeReportState("reqr", "reqr_result", gPguid, sReqrGuid, sWorkGuid, "P", "REPORT_SUBMIT", "W__P", sIfContinue, "", "")
+								sWorkGuid = WorkspaceLibrary.WKSAssignWork("REQR", newTaskGuid, sReqrGuid)
+								Call WorkspaceLibrary.WKSChangeReportState("reqr", "reqr_result", gPguid, sReqrGuid, sWorkGuid, "P", "REPORT_SUBMIT", "W__P", sIfContinue, "", "")
 							End If
 						Case Else
 							If sAction = "R_N_W" Or sAction = "R_N_Z" Then
-								Call wkslib.WKSChangeState("reqr", gPguid, sReqrGuid, sState, sActionType, sAction, sIfContinue, sChangeData, "")
+								Call WorkspaceLibrary.WKSChangeState("reqr", gPguid, sReqrGuid, sState, sActionType, sAction, sIfContinue, sChangeData, "")
 							Else
-								Call wkslib.WKSChangeState("reqr", gPguid, sReqrGuid, sState, sActionType, sAction, sIfContinue, sChangeData, "")
+								Call WorkspaceLibrary.WKSChangeState("reqr", gPguid, sReqrGuid, sState, sActionType, sAction, sIfContinue, sChangeData, "")
 							End If
 							Select Case sAction
 								Case "R_N_W"
@@ -170,7 +174,7 @@ Public Class reqr_edit_back
 					End Select
 
 				Case "CHANGESTATE"
-					Call wkslib.WKSChangeState("reqr", gPguid, sReqrGuid, sState, sActionType, sAction, sIfContinue, editlib.WEGetControlValue("state", ENC_INPUTFILE), "")
+					Call WorkspaceLibrary.WKSChangeState("reqr", gPguid, sReqrGuid, sState, sActionType, sAction, sIfContinue, editlib.WEGetControlValue("state", ENC_INPUTFILE), "")
 
 				Case "CONVERT"
 					strSql = "update reqr set " & editlib.WEBuildUpdateSQL() & " where gguid='" & Replace(sReqrGuid & "", "'", "''") & "'"
@@ -182,49 +186,49 @@ Public Class reqr_edit_back
 					strSql = strSql & "finduser,finddate,softenv, custguid, bugroutline,bugrdesc, state,"
 					strSql = strSql & "uguid,btime,attachfiles0,weight,assignto,udf1,udf2,udf3,udf4,udf5,udf6,udf7,udf8) "
 					strSql = strSql & "values('" & sBugrGuid & "',"
-					strSql = strSql & SWSQLEnc(editlib.WEGetControlValue("reqrcd", ENC_String))
+					strSql = strSql & SqlEncodeUnicode(editlib.WEGetControlValue("reqrcd", ENC_String))
 					strSql = strSql & ",'" & Replace(gPguid & "", "'", "''") & "','" & Replace(editlib.WEGetControlValue("vguid", ENC_String) & "", "'", "''") & "','" & Replace(editlib.WEGetControlValue("vguidchange", ENC_String) & "", "'", "''") & "','" & Replace(editlib.WEGetControlValue("mguid", ENC_String) & "", "'", "''")
-					strSql = strSql & "', " & SWSQLEnc(editlib.WEGetControlValue("projphase", ENC_String))
-					strSql = strSql & "," & SWSQLEnc(editlib.WEGetControlValue("priority", ENC_String))
-					strSql = strSql & "," & SWSQLEnc(editlib.WEGetControlValue("severity", ENC_String))
+					strSql = strSql & "', " & SqlEncodeUnicode(editlib.WEGetControlValue("projphase", ENC_String))
+					strSql = strSql & "," & SqlEncodeUnicode(editlib.WEGetControlValue("priority", ENC_String))
+					strSql = strSql & "," & SqlEncodeUnicode(editlib.WEGetControlValue("severity", ENC_String))
 
-					strSql = strSql & "," & SWSQLEnc(editlib.WEGetControlValue("requestuser", ENC_String))
+					strSql = strSql & "," & SqlEncodeUnicode(editlib.WEGetControlValue("requestuser", ENC_String))
 					strSql = strSql & "," & SDateTimeEnc(editlib.WEGetControlValue("requestdate", ENC_String))
-					strSql = strSql & ", " & SWSQLEnc(editlib.WEGetControlValue("reqrenv", ENC_String))
+					strSql = strSql & ", " & SqlEncodeUnicode(editlib.WEGetControlValue("reqrenv", ENC_String))
 					strSql = strSql & ",'" & Replace(editlib.WEGetControlValue("txt_custid", ENC_String) & "", "'", "''") & "', "
-					strSql = strSql & SWSQLEnc(editlib.WEGetControlValue("reqroutline", ENC_String)) & "," & SWSQLEnc(DordatraEncode(editlib.WEGetControlValue("reqrdesigndesc", ENC_String)))
+					strSql = strSql & SqlEncodeUnicode(editlib.WEGetControlValue("reqroutline", ENC_String)) & "," & SqlEncodeUnicode(DordatraEncode(editlib.WEGetControlValue("reqrdesigndesc", ENC_String)))
 					strSql = strSql & " ,'N','" & Replace(editlib.WEGetControlValue("uguid", ENC_String) & "", "'", "''") & "', " & SDateTimeEnc(GetNowTime()) & ","
 					strSql = strSql & uploadlib.getFileListCount("REQR", sReqrGuid) & "," & SqlNumber(editlib.WEGetControlValue("weight", ENC_String) & "") & ", "
-					strSql = strSql & SSQLEnc(getProjValue(gPguid, "padmin"))
-					strSql = strSql & "," & SSQLEnc(Request.Form("sodickudf1"))
-					strSql = strSql & "," & SSQLEnc(Request.Form("sodickudf2"))
-					strSql = strSql & "," & SSQLEnc(Request.Form("sodickudf3"))
-					strSql = strSql & "," & SSQLEnc(Request.Form("sodickudf4"))
-					strSql = strSql & "," & SSQLEnc(Request.Form("sodickudf5"))
-					strSql = strSql & "," & SSQLEnc(Request.Form("sodickudf6"))
-					strSql = strSql & "," & SSQLEnc(Request.Form("sodickudf7"))
-					strSql = strSql & "," & SSQLEnc(Request.Form("sodickudf8")) & ")"
+					strSql = strSql & SqlEncode(getProjValue(gPguid, "padmin"))
+					strSql = strSql & "," & SqlEncode(Request.Form("sodickudf1"))
+					strSql = strSql & "," & SqlEncode(Request.Form("sodickudf2"))
+					strSql = strSql & "," & SqlEncode(Request.Form("sodickudf3"))
+					strSql = strSql & "," & SqlEncode(Request.Form("sodickudf4"))
+					strSql = strSql & "," & SqlEncode(Request.Form("sodickudf5"))
+					strSql = strSql & "," & SqlEncode(Request.Form("sodickudf6"))
+					strSql = strSql & "," & SqlEncode(Request.Form("sodickudf7"))
+					strSql = strSql & "," & SqlEncode(Request.Form("sodickudf8")) & ")"
 
 					Call db.ExecuteSQL("", strSql)
 
 					Call copyAllFiles(sReqrGuid, sBugrGuid, "REQR")
 
 					sChangeData = getChangeData(sReqrGuid)
-					Call wkslib.WKSChangeState("reqr", gPguid, sReqrGuid, sState, sActionType, sAction, sIfContinue, sChangeData, "")
+					Call WorkspaceLibrary.WKSChangeState("reqr", gPguid, sReqrGuid, sState, sActionType, sAction, sIfContinue, sChangeData, "")
 					Call utils.WriteLog2("REQR", ptLOG_CADD, 3, sReqrGuid)
 				Case "EDITP"
 					sChangeData = getChangeData(sReqrGuid)
 					Call uploadlib.saveAllFile("REQR", sReqrGuid)
 					strSql = "update reqr set " & editlib.WEBuildUpdateSQL() & " where gguid='" & Replace(sReqrGuid & "", "'", "''") & "'"
 					Call db.ExecuteSQL("", strSql)
-					Call wkslib.WKSChangeState("reqr", gPguid, sReqrGuid, sState, sActionType, sAction, sIfContinue, sChangeData, "")
+					Call WorkspaceLibrary.WKSChangeState("reqr", gPguid, sReqrGuid, sState, sActionType, sAction, sIfContinue, sChangeData, "")
 
 				Case "DELETE"
 					Call ReqrDel(sReqrGuid)
-					Call wkslib.WKSChangeState("reqr", gPguid, sReqrGuid, sState, sActionType, sAction, sIfContinue, "", "")
+					Call WorkspaceLibrary.WKSChangeState("reqr", gPguid, sReqrGuid, sState, sActionType, sAction, sIfContinue, "", "")
 					Call utils.WriteLog2("REQR", ptLOG_CDEL, 3, sReqrGuid)
 				Case "UNLOCK"
-					Call wkslib.WKSChangeState("reqr", gPguid, sReqrGuid, sState, sActionType, sAction, sIfContinue, "", "")
+					Call WorkspaceLibrary.WKSChangeState("reqr", gPguid, sReqrGuid, sState, sActionType, sAction, sIfContinue, "", "")
 			End Select
 		End If
 	End Sub
@@ -270,8 +274,8 @@ Public Class reqr_edit_back
 	Sub copyAllFiles(ByVal oldmguid, ByVal newmguid, ByVal rpttp)
 		Dim fileguid, nguid, nsql, sNewRpttp
 		strSql = "select gguid from prm_files "
-		strSql = strSql & " where rpttp=" & SWSQLEnc(rpttp)
-		strSql = strSql & " and  mainguid=" & SSQLEnc(oldmguid)
+		strSql = strSql & " where rpttp=" & SqlEncodeUnicode(rpttp)
+		strSql = strSql & " and  mainguid=" & SqlEncode(oldmguid)
 		If db.OpenDbRst("", strSql, objRst, False) <> 0 Then
 			Response.Write(getRes("pub_res", "gsDataBaseError"))
 			Response.End()
@@ -281,8 +285,8 @@ Public Class reqr_edit_back
 			fileguid = (objRst("gguid").Value).ToString
 			nguid = GetGGUID()
 			nsql = "insert into prm_files(gguid,rpttp,mainguid, filecaption,oriname,filename,filetp,filesize,filecontent,btime,mtime)"
-			nsql = nsql & "select " & SSQLEnc(nguid) & "," & SWSQLEnc(sNewRpttp) & "," & SSQLEnc(newmguid) & ",filecaption,oriname,filename,filetp,filesize,filecontent,btime,mtime"
-			nsql = nsql & " from prm_files " & " where gguid=" & SSQLEnc(fileguid)
+			nsql = nsql & "select " & SqlEncode(nguid) & "," & SqlEncodeUnicode(sNewRpttp) & "," & SqlEncode(newmguid) & ",filecaption,oriname,filename,filetp,filesize,filecontent,btime,mtime"
+			nsql = nsql & " from prm_files " & " where gguid=" & SqlEncode(fileguid)
 			Call db.ExecuteSQL("", nsql)
 			objRst.movenext()
 		End While
@@ -294,7 +298,7 @@ Public Class reqr_edit_back
 		strSql = strSql & " reqrexpectation,reqrtp,udf1, udf2, udf3, udf4, udf5, udf6, udf7, udf8 ,requestuser,"
 		strSql = strSql & " requestdate,custguid,reqrguid,bugrguid,resolvetype,vguidchange,checkresult,checkuguid,"
 		strSql = strSql & " checktime,resolvedesc,analydesc,analyuguid,analytime,approvaluguid,approvaltime,Designuguid,"
-		strSql = strSql & " Designtime,Closeuguid,Closetime,attachfiles0 from reqr where gguid=" & SSQLEnc(gguid)
+		strSql = strSql & " Designtime,Closeuguid,Closetime,attachfiles0 from reqr where gguid=" & SqlEncode(gguid)
 		If db.OpenDbRst("", strSql, objRst, False) <> 0 Then
 			Response.Write(getRes("pub_res", "gsDataBaseError"))
 			Response.End()
@@ -501,7 +505,7 @@ Public Class reqr_edit_back
 		Dim objRst
 
 		L_LastUdf0 = 0
-		strSql = "select udftype,fldname,shortdesc from proj_udf where objtp=" & SSQLEnc("REQR") & " and isvalid='Y' and pguid=" & SSQLEnc(pguid)
+		strSql = "select udftype,fldname,shortdesc from proj_udf where objtp=" & SqlEncode("REQR") & " and isvalid='Y' and pguid=" & SqlEncode(pguid)
 		If db.OpenDbRst("", strSql, objRst, False) <> 0 Then
 			Response.Write(getRes("pub_res", "gsDataBaseError"))
 			Response.End()
@@ -547,7 +551,7 @@ Public Class reqr_edit_back
 	Function getCustcd(ByVal cguid)
 		Dim strSql As String, objRst
 		If cguid <> "" Then
-			strSql = "select custcd from cust where gguid=" & SSQLEnc(cguid)
+			strSql = "select custcd from cust where gguid=" & SqlEncode(cguid)
 			If db.OpenDbRst("", strSql, objRst, False) <> 0 Then
 				Response.Write(getRes("pub_res", "gsDataBaseError"))
 				Response.End()
@@ -560,7 +564,7 @@ Public Class reqr_edit_back
 	Function getReqrcd(ByVal rguid)
 		Dim strSql As String, objRst
 		If rguid <> "" Then
-			strSql = "select reqrcd from reqr where gguid=" & SSQLEnc(rguid)
+			strSql = "select reqrcd from reqr where gguid=" & SqlEncode(rguid)
 			If db.OpenDbRst("", strSql, objRst, False) <> 0 Then
 				Response.Write(getRes("pub_res", "gsDataBaseError"))
 				Response.End()
@@ -573,7 +577,7 @@ Public Class reqr_edit_back
 	Function getBugrcd(ByVal bguid)
 		Dim strSql As String, objRst
 		If bguid <> "" Then
-			strSql = "select bugrcd from bugr where gguid=" & SSQLEnc(bguid)
+			strSql = "select bugrcd from bugr where gguid=" & SqlEncode(bguid)
 			If db.OpenDbRst("", strSql, objRst, False) <> 0 Then
 				Response.Write(getRes("pub_res", "gsDataBaseError"))
 				Response.End()
@@ -586,7 +590,7 @@ Public Class reqr_edit_back
 	Function getChkrcd(ByVal cguid)
 		Dim strSql As String, objRst
 		If cguid <> "" Then
-			strSql = "select chkrcd from chkr where gguid=" & SSQLEnc(cguid)
+			strSql = "select chkrcd from chkr where gguid=" & SqlEncode(cguid)
 			If db.OpenDbRst("", strSql, objRst, False) <> 0 Then
 				Response.Write(getRes("pub_res", "gsDataBaseError"))
 				Response.End()

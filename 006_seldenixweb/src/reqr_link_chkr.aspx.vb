@@ -10,7 +10,7 @@ Imports seldenix.business
 Imports seldenix.common.utils
 Imports seldenix.common.db
 Public Class reqr_link_chkr
-   Inherits seldenix.business.chkr
+   Inherits seldenix.business.CheckFormSetup
 
 
    Public sRguid
@@ -23,7 +23,7 @@ Public Class reqr_link_chkr
    Public strSQL, strWhere, strOrderBy
    Public mlngTotalRds, objRst
    Public sGuidListString
-   Public listlib As New seldenix.common.list
+   Public listlib As New seldenix.common.GridPage
 
 #Region " Web 窗体设计器生成的代码 "
 
@@ -177,7 +177,7 @@ Public Class reqr_link_chkr
                getTdFieldValue = listlib.goWGRecordSet(lngCol).Value.ToString
             Else
                field = "<a href=""javascript:showdetailchkr(" & listlib.giWGTRCount & ", '" & listlib.goWGRecordSet("gguid").Value.ToString & "');"" alt=" & ptMsgViewDetail & ">"
-               getTdFieldValue = field & SHtmlEnc(listlib.goWGRecordSet(lngCol).Value.ToString & "") & "</a>"
+               getTdFieldValue = field & HtmlEncode(listlib.goWGRecordSet(lngCol).Value.ToString & "") & "</a>"
                ' A clip icon marks a check with at least one attachment.
                If listlib.goWGRecordSet("attachfiles0").Value > 0 Then
                   getTdFieldValue = getTdFieldValue & "<img src=../images/clip.gif>"
@@ -193,7 +193,7 @@ Public Class reqr_link_chkr
             Else
                ' The full outline goes in the tooltip, and the cell shows it cut down by GetBrief
                ' to 50.
-               getTdFieldValue = "<font title=""" & SHtmlEnc(listlib.goWGRecordSet(lngCol).Value.ToString()) & """>" & GetBrief(SHtmlEnc(listlib.goWGRecordSet(lngCol).Value.ToString() & ""), 50) & "</font>"
+               getTdFieldValue = "<font title=""" & HtmlEncode(listlib.goWGRecordSet(lngCol).Value.ToString()) & """>" & GetBrief(HtmlEncode(listlib.goWGRecordSet(lngCol).Value.ToString() & ""), 50) & "</font>"
             End If
 
          Case "bugrcount"

@@ -1,7 +1,7 @@
 Imports seldenix.common
 
 Public Class reqr_link_reqr
-    Inherits seldenix.business.reqr
+    Inherits seldenix.business.RequirementForm
 
 #Region " Web Form Designer Generated Code "
 
@@ -22,7 +22,7 @@ Public Class reqr_link_reqr
     Public strSQL, strWhere, strOrderBy, mlngTotalRds, objRst
     Public sGuidListString
     
-    Public listlib As New seldenix.common.list
+    Public listlib As New seldenix.common.GridPage
     
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         utils.WriteAspHeader()
@@ -154,8 +154,8 @@ Public Class reqr_link_reqr
         Call listlib.WGAddColumn("state", "callb", "reqr.state", Me.ptREQR_CURSTATE, "5%", "center", "noWrap")
         Call listlib.WGAddColumn("reqrcd", "callb", "reqr.reqrcd", Me.ptREQR_CODE, "10%", "center", "noWrap")
         Call listlib.WGAddColumn("reqroutline", "callb", "reqr.reqroutline", Me.ptREQR_FUN_DESC, "30%", "left", "")
-        Call listlib.WGAddColumn("pvname", "", "sys_pver.pvname", DirectCast(Me, seldenix.business.pprm).ptVER_VALID(), "10%", "center", "noWrap")
-        Call listlib.WGAddColumn("pmname", "", "sys_pmodule.pmname", DirectCast(Me, seldenix.business.pprm).ptMD_NAME(), "10%", "center", "noWrap")
+        Call listlib.WGAddColumn("pvname", "", "sys_pver.pvname", DirectCast(Me, seldenix.business.ProjectParamsPage).ptVER_VALID(), "10%", "center", "noWrap")
+        Call listlib.WGAddColumn("pmname", "", "sys_pmodule.pmname", DirectCast(Me, seldenix.business.ProjectParamsPage).ptMD_NAME(), "10%", "center", "noWrap")
         Call listlib.WGAddColumn("priority", "info:PRIORITY", "reqr.priority", utils.getRes("ptest_res", "ptALL_PRIORITY"), "10%", "center", "noWrap")
         Call listlib.WGAddColumn("severity", "info:SEVERITY", "reqr.severity", utils.getRes("ptest_res", "ptALL_SEVERITY"), "10%", "center", "noWrap")
         Call listlib.WGAddColumn("chkrcount", "callb", "chkrcount", utils.getRes("reqr_res", "RELATECHKR"), "5%", "center", "noWrap")
@@ -205,7 +205,7 @@ Public Class reqr_link_reqr
                     sRtnStr = "<a href=""javascript:showdetailreqr(" & listlib.giWGTRCount & ", '"
                     sRtnStr = sRtnStr & listlib.goWGRecordSet("gguid").Value.ToString()
                     sRtnStr = sRtnStr & "');"" alt=" & ptMsgViewDetail() & ">"
-                    sRtnStr = sRtnStr & utils.SHtmlEnc(listlib.goWGRecordSet(sField).Value.ToString() & "")
+                    sRtnStr = sRtnStr & utils.HtmlEncode(listlib.goWGRecordSet(sField).Value.ToString() & "")
                     sRtnStr = sRtnStr & "</a>"
                     ' A positive attachfiles0 adds a paperclip icon after the code.
                     If (listlib.goWGRecordSet("attachfiles0").Value > 0) Then
@@ -226,8 +226,8 @@ Public Class reqr_link_reqr
                 Else
                     ' The full encoded outline goes in the tooltip, and the cell shows a brief of
                     ' 50 from GetBrief. The text is encoded before it is shortened.
-                    sRtnStr = "<font title=""" & utils.SHtmlEnc(listlib.goWGRecordSet(sField).Value.ToString()) & """>"
-                    sRtnStr = sRtnStr & utils.GetBrief(utils.SHtmlEnc(listlib.goWGRecordSet(sField).Value.ToString() & ""), 50)
+                    sRtnStr = "<font title=""" & utils.HtmlEncode(listlib.goWGRecordSet(sField).Value.ToString()) & """>"
+                    sRtnStr = sRtnStr & utils.GetBrief(utils.HtmlEncode(listlib.goWGRecordSet(sField).Value.ToString() & ""), 50)
                     sRtnStr = sRtnStr & "</font>"
                 End If
             Case "chkrcount"'引用检点表

@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 Imports seldenix.common
 
 Public Class reqr_list_analy_ny
-    Inherits business.reqr
+    Inherits business.RequirementForm
 
     Public msPGuid '系统GUID，根据请求参数不同而不同，先取参数，为空则根据路径取，再为空则取最后计划
     Public msUGuid '登录用户GUID，从session(去掉缓存部分)中取
@@ -21,7 +21,7 @@ Public Class reqr_list_analy_ny
     Public sGuidListString
     Public sPlanGuidListString
 
-    Public listlib As New seldenix.common.list()
+    Public listlib As New seldenix.common.GridPage()
 #Region " Web Form 设计器生成的代码 "
 
     '该调用是 Web 窗体设计器所必需的。
@@ -204,7 +204,7 @@ Public Class reqr_list_analy_ny
                 Else
                     getTdFieldValue = "<a href=""javascript:showdetailplan(" & listlib.giWGTRCount & ", '" & _
                     listlib.goWGRecordSet("tiid").Value.ToString & "');"" alt=" & ptMsgViewDetail() & ">" & _
-                    SHtmlEnc(listlib.goWGRecordSet("tname").Value.ToString) & _
+                    HtmlEncode(listlib.goWGRecordSet("tname").Value.ToString) & _
                     "</a>"
 
                     '记录所有的计划g列表
@@ -230,7 +230,7 @@ Public Class reqr_list_analy_ny
                 If listlib.gsWGShowType <> "" Then
                     getTdFieldValue = listlib.goWGRecordSet(sResult).Value.ToString
                 Else
-                    sWorkFlowPath = wkslib.WKSGetActionList(getLastPCd, "", listlib.goWGRecordSet("gguid").Value.ToString, _
+                    sWorkFlowPath = WorkspaceLibrary.WKSGetActionList(getLastPCd, "", listlib.goWGRecordSet("gguid").Value.ToString, _
                     listlib.goWGRecordSet("state").Value.ToString, _
                     listlib.goWGRecordSet("pausestate").Value.ToString, _
                     listlib.goWGRecordSet("pauseuguid").Value.ToString, _
@@ -241,7 +241,7 @@ Public Class reqr_list_analy_ny
                     listlib.goWGRecordSet("state").Value.ToString, sCleanBefore, sWorkFlowPath) & _
                     "alt=""" & ptMsgViewDetail() & """>"
 
-                    getTdFieldValue = getTdFieldValue & SHtmlEnc(listlib.goWGRecordSet(sResult).Value.ToString) & "</a>"
+                    getTdFieldValue = getTdFieldValue & HtmlEncode(listlib.goWGRecordSet(sResult).Value.ToString) & "</a>"
 
                     If listlib.goWGRecordSet("attachfiles0").Value > 0 Then
                         getTdFieldValue = getTdFieldValue & "<img src=../images/clip.gif>"
@@ -257,7 +257,7 @@ Public Class reqr_list_analy_ny
                     getTdFieldValue = listlib.goWGRecordSet(sResult).Value.ToString
                 Else
                     '截取50个字符
-                    getTdFieldValue = "<font title=""" & SHtmlEnc(listlib.goWGRecordSet(sResult).Value.ToString) & """>" & GetBrief(SHtmlEnc(listlib.goWGRecordSet(sResult).Value.ToString & ""), 50) & "</font>"
+                    getTdFieldValue = "<font title=""" & HtmlEncode(listlib.goWGRecordSet(sResult).Value.ToString) & """>" & GetBrief(HtmlEncode(listlib.goWGRecordSet(sResult).Value.ToString & ""), 50) & "</font>"
                 End If
             Case "chkrcount"
                 getTdFieldValue = "<a href=""javascript:showdetailreqr2(" & listlib.giWGTRCount & ",'" & _

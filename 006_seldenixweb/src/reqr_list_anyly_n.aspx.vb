@@ -1,11 +1,11 @@
 Imports seldenix.common
 
 Public Class reqr_list_anyly_n
-	Inherits business.reqr
+	Inherits business.RequirementForm
 
 	public msPGuid, msUGuid, msPName, sKeyWord, sVGuid, sTiid, scnuguid
 	public strSQL, strWhere, strOrderBy, mlngTotalRds, objRst, sGuidListString, sPlanGuidListString
-	Public listlib as new seldenix.common.list '列表处理类库
+	Public listlib as new seldenix.common.GridPage '列表处理类库
 
 #Region " WebForm 设计器生成的代码 "
 
@@ -174,7 +174,7 @@ Public Class reqr_list_anyly_n
 			if listlib.gsWGShowType <> "" then   
 				s = s & listlib.goWGRecordSet("tname").Value.ToString
 			else                                 
-				s = s & "<a href=""javascript:showdetailplan(" & listlib.giWGTRCount & ", '" & listlib.goWGRecordSet("tiid").Value.ToString & "');"" alt=" & ptMsgViewDetail() & ">" & utils.SHtmlEnc(listlib.goWGRecordSet("tname").Value.ToString & "") & "</a>"
+				s = s & "<a href=""javascript:showdetailplan(" & listlib.giWGTRCount & ", '" & listlib.goWGRecordSet("tiid").Value.ToString & "');"" alt=" & ptMsgViewDetail() & ">" & utils.HtmlEncode(listlib.goWGRecordSet("tname").Value.ToString & "") & "</a>"
 				if sPlanGuidListString <> "" then
 					sPlanGuidListString = sPlanGuidListString & ","
 				end if
@@ -191,11 +191,11 @@ Public Class reqr_list_anyly_n
 				s = listlib.goWGRecordSet(sFieldName).Value.ToString    
 			else 
 				Dim sTmpButtons As String
-				sTmpButtons = wkslib.WKSGetActionList(utils.getLastPCd(), "", listlib.goWGRecordSet("gguid").Value.ToString, listlib.goWGRecordSet("state").Value.ToString, listlib.goWGRecordSet("pausestate").Value.ToString, listlib.goWGRecordSet("pauseuguid").Value.ToString, listlib.goWGRecordSet("lockuguid").Value.ToString, False)
+				sTmpButtons = WorkspaceLibrary.WKSGetActionList(utils.getLastPCd(), "", listlib.goWGRecordSet("gguid").Value.ToString, listlib.goWGRecordSet("state").Value.ToString, listlib.goWGRecordSet("pausestate").Value.ToString, listlib.goWGRecordSet("pauseuguid").Value.ToString, listlib.goWGRecordSet("lockuguid").Value.ToString, False)
 				
 				s = s & "<a href=""javascript:showdetailreqr(" & listlib.giWGTRCount & ", '" & listlib.goWGRecordSet("gguid").Value.ToString & "');"""
 				s = s & writeOnContextEvent(listlib.giWGTRCount,"reqr",listlib.goWGRecordSet("gguid").Value.ToString, listlib.goWGRecordSet("state").Value.ToString,iColNum,sTmpButtons) & "alt=""" & ptMsgViewDetail() & """>"
-				s = s & utils.SHtmlEnc(listlib.goWGRecordSet(sFieldName).Value.ToString & "") & "</a>"
+				s = s & utils.HtmlEncode(listlib.goWGRecordSet(sFieldName).Value.ToString & "") & "</a>"
         
 				'附件标记
 				if listlib.goWGRecordSet("attachfiles0").Value>0 then
@@ -212,7 +212,7 @@ Public Class reqr_list_anyly_n
 			if listlib.gsWGShowType <> "" then   
 				s = listlib.goWGRecordSet(sFieldName).Value.ToString
 			else 
-				s = "<font title=""" & utils.SHtmlEnc(listlib.goWGRecordSet(sFieldName).Value.ToString) & """>" & utils.GetBrief(utils.SHtmlEnc(listlib.goWGRecordSet(sFieldName).Value.ToString & ""),50) & "</font>"
+				s = "<font title=""" & utils.HtmlEncode(listlib.goWGRecordSet(sFieldName).Value.ToString) & """>" & utils.GetBrief(utils.HtmlEncode(listlib.goWGRecordSet(sFieldName).Value.ToString & ""),50) & "</font>"
 			end if
 		case "chkrcount"
 			s = "<a href=""javascript:showdetailreqr2(" & listlib.giWGTRCount & ",'" & listlib.goWGRecordSet("gguid").value.ToString & "');"" "

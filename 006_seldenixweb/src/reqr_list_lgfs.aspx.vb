@@ -12,7 +12,7 @@ Imports seldenix.business
 ''' or on all users.
 ''' </summary>
 Public Class reqr_list_lgfs
-    Inherits seldenix.business.reqr
+    Inherits seldenix.business.RequirementForm
 
 
     Public msPGuid,msUGuid,msPName,sKeyWord,sState, sVGuid, sMGuid, sUGuid
@@ -21,7 +21,7 @@ Public Class reqr_list_lgfs
     Public sGuidListString
     Public curUGuid
 
-    Public listlib As New seldenix.common.list
+    Public listlib As New seldenix.common.GridPage
 
 #Region " Web Form 设计器生成的代码 "
 
@@ -268,7 +268,7 @@ Public Class reqr_list_lgfs
                 Else
 
                     Dim actionList As String
-                    actionList = wkslib.WKSGetActionList(getLastPCd(), "",listlib.goWGRecordSet("gguid").Value.ToString(),listlib.goWGRecordSet("state").Value.ToString(), _
+                    actionList = WorkspaceLibrary.WKSGetActionList(getLastPCd(), "",listlib.goWGRecordSet("gguid").Value.ToString(),listlib.goWGRecordSet("state").Value.ToString(), _
                                    listlib.goWGRecordSet("pausestate").Value.ToString(),listlib.goWGRecordSet("pauseuguid").Value.ToString(), _
                                    listlib.goWGRecordSet("lockuguid").Value.ToString(),False)
                     ' giWGTRCount ties the detail link and the context menu to the current row.
@@ -276,7 +276,7 @@ Public Class reqr_list_lgfs
                                     & listlib.goWGRecordSet("gguid").Value.ToString() & "');""" & writeOnContextEvent(listlib.giWGTRCount, "reqr", _
                                     listlib.goWGRecordSet("gguid").Value.ToString(), listlib.goWGRecordSet("state").Value.ToString(), topen, actionList) & "alt=""" _
                                     & ptMsgViewDetail & """>" & _
-                                    SHtmlEnc(listlib.goWGRecordSet(tvalue1).Value.ToString()) & "</a>"
+                                    HtmlEncode(listlib.goWGRecordSet(tvalue1).Value.ToString()) & "</a>"
                     ' The clip icon is shown only when attachfiles0 is greater than zero.
                     if listlib.goWGRecordSet("attachfiles0").Value>0 then getTdFieldValue = getTdFieldValue & "<img src=../images/clip.gif>"
                     ' sGuidListString collects the gguid of each rendered row, comma-separated
@@ -294,8 +294,8 @@ Public Class reqr_list_lgfs
                     ' The title keeps the full encoded outline, while the cell shows only the
                     ' 50-character brief.
                     getTdFieldValue = "<font title=""" & _
-                        SHtmlEnc(listlib.goWGRecordSet(tvalue1).Value.ToString()) & _
-                        """>" & GetBrief(SHtmlEnc(listlib.goWGRecordSet(tvalue1).Value.ToString() & ""), 50) & _
+                        HtmlEncode(listlib.goWGRecordSet(tvalue1).Value.ToString()) & _
+                        """>" & GetBrief(HtmlEncode(listlib.goWGRecordSet(tvalue1).Value.ToString() & ""), 50) & _
                         "</font>"
                 End If
             case "chkrcount"

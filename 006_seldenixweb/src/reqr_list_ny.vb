@@ -6,7 +6,7 @@ Imports seldenix.common.db
 ''' through getTdFieldValue and the message link through WGGetMessageContent.
 ''' </summary>
 Public Class reqr_list_ny
-    Inherits seldenix.business.reqr
+    Inherits seldenix.business.RequirementForm
     Public msPGuid As Object
     Public msUGuid As Object
     Public msPName As Object
@@ -30,7 +30,7 @@ Public Class reqr_list_ny
     ''' filled only in the normal view.
     ''' </summary>
     Public sGuidListString As Object
-    Public listlib As New seldenix.common.list
+    Public listlib As New seldenix.common.GridPage
 
 #Region " Web Form Designer Generated Code "
 
@@ -316,7 +316,7 @@ Public Class reqr_list_ny
                     Dim sActionList As String
 
                     ' The action menu depends on the row's state, pause and lock values.
-                    sActionList = wkslib.WKSGetActionList(getLastPCd(), "", listlib.goWGRecordSet("gguid").Value.ToString, listlib.goWGRecordSet("state").Value.ToString, listlib.goWGRecordSet("pausestate").Value.ToString, listlib.goWGRecordSet("pauseuguid").Value.ToString, listlib.goWGRecordSet("lockuguid").Value.ToString, False)
+                    sActionList = WorkspaceLibrary.WKSGetActionList(getLastPCd(), "", listlib.goWGRecordSet("gguid").Value.ToString, listlib.goWGRecordSet("state").Value.ToString, listlib.goWGRecordSet("pausestate").Value.ToString, listlib.goWGRecordSet("pauseuguid").Value.ToString, listlib.goWGRecordSet("lockuguid").Value.ToString, False)
                     ' giWGTRCount ties the detail link and the context menu to the current
                     ' grid row.
                     sHTMLReturn = "<a href=""javascript:showdetailreqr(" & listlib.giWGTRCount & ", '" & _
@@ -324,7 +324,7 @@ Public Class reqr_list_ny
                     retValue = sHTMLReturn & _
                     writeOnContextEvent(listlib.giWGTRCount, "reqr", listlib.goWGRecordSet("gguid").Value.ToString, listlib.goWGRecordSet("state").Value.ToString, sReturn, sActionList) & _
                     "alt=""" & ptMsgViewDetail & """>" & _
-                    SHtmlEnc(listlib.goWGRecordSet(sField).Value.ToString) & "</a>"
+                    HtmlEncode(listlib.goWGRecordSet(sField).Value.ToString) & "</a>"
 
                     ' The clip icon marks rows whose attachfiles0 is greater than zero.
                     If listlib.goWGRecordSet("attachfiles0").Value > 0 Then
@@ -348,8 +348,8 @@ Public Class reqr_list_ny
                 Else
                     ' The title holds the full encoded outline, while the cell shows GetBrief
                     ' of it with a length of 50.
-                    retValue = "<font title=""" & SHtmlEnc(listlib.goWGRecordSet(sField).Value.ToString) & _
-                    """>" & GetBrief(SHtmlEnc(listlib.goWGRecordSet(sField).Value.ToString & ""), 50) & "</font>"
+                    retValue = "<font title=""" & HtmlEncode(listlib.goWGRecordSet(sField).Value.ToString) & _
+                    """>" & GetBrief(HtmlEncode(listlib.goWGRecordSet(sField).Value.ToString & ""), 50) & "</font>"
                 End If
 
             Case "weight" '权重

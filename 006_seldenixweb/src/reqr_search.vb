@@ -6,7 +6,7 @@ Imports seldenix.common
 ''' are counted and listed for the current project.
 ''' </summary>
 Public Class reqr_search
-    Inherits reqr
+    Inherits RequirementForm
 
 	Public msPGuid, msUGuid, msPName
     Public sKeyWord , sState 
@@ -19,7 +19,7 @@ Public Class reqr_search
 	Public sGuidListString
     Public tform, ttitle, tvalue
 	
-	Public listlib As New seldenix.common.list()
+	Public listlib As New seldenix.common.GridPage()
 
 #Region " Web Form Designer Generated Code "
 
@@ -374,11 +374,11 @@ Public Function getTdFieldValue( aField )
              Else
                  ' The operations allowed for this row depend on its state, pause and lock values.
                  ' The result is fed to the context menu built below.
-                 sIfAllowOper = wkslib.WKSGetActionList(getLastPCd(), "", listlib.goWGRecordSet("gguid").Value.tostring, listlib.goWGRecordSet("state").Value.tostring, listlib.goWGRecordSet("pausestate").Value.tostring, listlib.goWGRecordSet("pauseuguid").Value.tostring, listlib.goWGRecordSet("lockuguid").Value.tostring, False)
+                 sIfAllowOper = WorkspaceLibrary.WKSGetActionList(getLastPCd(), "", listlib.goWGRecordSet("gguid").Value.tostring, listlib.goWGRecordSet("state").Value.tostring, listlib.goWGRecordSet("pausestate").Value.tostring, listlib.goWGRecordSet("pauseuguid").Value.tostring, listlib.goWGRecordSet("lockuguid").Value.tostring, False)
 
                  getTdFieldValue = "<a href=""javascript:showdetailreqr(" & listlib.giWGTRCount & ", '" & listlib.goWGRecordSet("gguid").Value.tostring & "');"""
                  getTdFieldValue = getTdFieldValue & writeOnContextEvent(listlib.giWGTRCount, "reqr", listlib.goWGRecordSet("gguid").Value.tostring, listlib.goWGRecordSet("state").Value.tostring, iFieldCount, sIfAllowOper) & " alt=""" & ptMsgViewDetail() & """>"
-                 getTdFieldValue = getTdFieldValue & SHtmlEnc(listlib.goWGRecordSet(sFieldValue).Value.tostring) & "</a>"
+                 getTdFieldValue = getTdFieldValue & HtmlEncode(listlib.goWGRecordSet(sFieldValue).Value.tostring) & "</a>"
 				 ' A count above zero in attachfiles0 adds the attachment icon after the code
 				 ' link.
 				 if listlib.goWGRecordSet("attachfiles0").Value > 0 then getTdFieldValue = getTdFieldValue &"<img src=../images/clip.gif>"
@@ -394,7 +394,7 @@ Public Function getTdFieldValue( aField )
              Else
                ' The title attribute carries the full encoded text. The visible text is GetBrief's
                ' 50-length cut of that same encoded text.
-               getTdFieldValue = "<font title=""" & SHtmlEnc(listlib.goWGRecordSet(sFieldValue).Value.tostring) & """>" & GetBrief(SHtmlEnc(Cstr(listlib.goWGRecordSet(sFieldValue).Value.tostring) & ""), 50) & "</font>"
+               getTdFieldValue = "<font title=""" & HtmlEncode(listlib.goWGRecordSet(sFieldValue).Value.tostring) & """>" & GetBrief(HtmlEncode(Cstr(listlib.goWGRecordSet(sFieldValue).Value.tostring) & ""), 50) & "</font>"
              End If
 
 
@@ -445,7 +445,7 @@ Function DspSysInfoRadio(infocode, ifAll, formAction)
 				' When no submit parameter is present, every box starts checked.
 				if InStr(sSetVal, "," & r(0) & ",") > 0 or Request.QueryString("submit") = "" then sRtnString = sRtnString & " checked"
 				sRtnString = sRtnString & " >"
-				sRtnString = sRtnString & "<LABEL for=" & formAction & "_" & cnt & ">" & SHtmlEnc(r(1)) & "</LABEL>" & vbCrLf & "&nbsp;&nbsp;"
+				sRtnString = sRtnString & "<LABEL for=" & formAction & "_" & cnt & ">" & HtmlEncode(r(1)) & "</LABEL>" & vbCrLf & "&nbsp;&nbsp;"
 			end if
 		End if
 	Next

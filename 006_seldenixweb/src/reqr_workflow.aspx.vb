@@ -1,7 +1,7 @@
 Imports seldenix.business
 Imports seldenix.common
 Public Class reqr_workflow
-    Inherits seldenix.business.reqr
+    Inherits seldenix.business.RequirementForm
     Public sGuidListString, gPguid, gUguid, sActionType, strSql, objRst, sPriority, sSeverity, sAction, sReqrGuid, sState, sTasktype, strNoResult, sVname, sPname, Uname, Uname2, btime, sMname, cState, checkresult, checktime As Object
     Public sWorkGuid, sTiidp, sNodeType, sVguid, sTaskname, sTaskphase, sTasktp, sUguid_ms, sUguid_wk, sUguid_cn, sCalType, sDur, sTrace, sMemoTask As Object
     Public sDtbegin, sDtend, sDtbegin_act, sDtend_act, newTaskGuid, sFrom As Object
@@ -9,7 +9,7 @@ Public Class reqr_workflow
     Public sWAction, sWActionType, sWguid, sTguid As String
     Public sQuickTitleLink As String
     Protected outIsControl, outMax_Worktime, outWarning_FinishDate, outError_FinishDate, outWarning_Pduration, outError_Pduration
-    Public tasklib As New seldenix.business.task
+    Public tasklib As New seldenix.business.TaskPage
 
 
 #Region " Web 窗体设计器生成的代码 "
@@ -98,8 +98,8 @@ Public Class reqr_workflow
                 Else
                     newTaskGuid = Request.Form("sel_task") & ""
                 End If
-                sWorkGuid = wkslib.WKSAssignWork("REQR", newTaskGuid, sReqrGuid)
-                Call wkslib.WKSChangeReportState("reqr", "reqr_result", gPguid, sReqrGuid, sWorkGuid, "P", "REPORT_SUBMIT", "W__P", "Y", "", "")
+                sWorkGuid = WorkspaceLibrary.WKSAssignWork("REQR", newTaskGuid, sReqrGuid)
+                Call WorkspaceLibrary.WKSChangeReportState("reqr", "reqr_result", gPguid, sReqrGuid, sWorkGuid, "P", "REPORT_SUBMIT", "W__P", "Y", "", "")
             End If
             Response.Redirect("reqr_workflow.aspx?" & utils.getLastPCdUrl() & "&rguid=" & sReqrGuid)
             Response.End()
@@ -107,7 +107,7 @@ Public Class reqr_workflow
 
 
         strSql = "select mguid,reqrcd,reqroutline,uguid,btime,checkuguid,checkresult,checktime,state,vguid,resolvedesc,analydesc,reqrdesigndesc "
-        strSql = strSql & " from reqr where reqr.gguid=" & utils.SWSQLEnc(sReqrGuid)
+        strSql = strSql & " from reqr where reqr.gguid=" & utils.SqlEncodeUnicode(sReqrGuid)
         If db.OpenDbRst("", strSql, objRst, False) <> 0 Then
             Response.Write(utils.getRes("pub_res", "gsDataBaseError"))
             Response.End()
@@ -160,7 +160,7 @@ Public Class reqr_workflow
         strSql = strSql & " prm_task.state as tstate, reqr_result.btime as finishdate,prm_task.pfinishdate, "
         strSql = strSql & " reqr_result.lockuguid,reqr_result.locktime,reqr_result.pausestate,reqr_result.changesource, reqr_result.pauseuguid,reqr_result.pausetime "
         strSql = strSql & " from ((prm_works c left join prm_task on c.tguid = prm_task.gguid) inner join reqr_result on c.gguid=reqr_result.wguid) "
-        strSql = strSql & " where c.mainguid = " & utils.SWSQLEnc(sReqrGuid) & " and c.tasktp=" & utils.SWSQLEnc("REQR") & ""
+        strSql = strSql & " where c.mainguid = " & utils.SqlEncodeUnicode(sReqrGuid) & " and c.tasktp=" & utils.SqlEncodeUnicode("REQR") & ""
 
         If db.OpenDbRst("", strSql, rstTemp, False) <> 0 Then
             Response.Write(utils.getRes("pub_res", "gsDataBaseError"))
@@ -198,7 +198,7 @@ Public Class reqr_workflow
                 strHTML = strHTML & "<td align=center><a href='#' onclick=" & """javascript:SendMsg('" & rstTemp("checkuguid").Value.ToString & "','" & sTitleMsg & "','" & sURL & "');"">" & utils.getUserValue(rstTemp("checkuguid").Value.ToString, "uname") & "</a></td>" & vbCrLf
 
                 strHTML = strHTML & "<td align=center>" & utils.FmtTime2(rstTemp("pfinishdate").Value.ToString) & "</td>" & vbCrLf
-                strHTML = strHTML & "<td title='" & utils.SHtmlEnc(rstTemp("changesource").Value.ToString) & "'>" & utils.GetBrief(utils.SHtmlEnc(rstTemp("changesource").Value.ToString), 20) & "&nbsp;"
+                strHTML = strHTML & "<td title='" & utils.HtmlEncode(rstTemp("changesource").Value.ToString) & "'>" & utils.GetBrief(utils.HtmlEncode(rstTemp("changesource").Value.ToString), 20) & "&nbsp;"
                 strHTML = strHTML & "</td>" & vbCrLf
 
                 strHTML = strHTML & "<td align=center>"

@@ -15,7 +15,7 @@ Partial Public Class resbuild
 
         adoRecordSet = Server.CreateObject("ADODB.RecordSet")
 
-        sSQLText = "select * from sys_resource where resgroup=" & utils.SSQLEnc(sGroup) & " and rescode=" & utils.SSQLEnc(sCode) & ""
+        sSQLText = "select * from sys_resource where resgroup=" & utils.SqlEncode(sGroup) & " and rescode=" & utils.SqlEncode(sCode) & ""
 
         ' A keyset cursor with optimistic locking lets this record set add and update rows.
         adoRecordSet.Open(sSQLText, db.getDbDsn(), 1, 3)

@@ -12,7 +12,7 @@ Partial Public Class resbuild
         Dim i
         Dim Cmd = Server.CreateObject("ADODB.Command")
         Dim R = Server.CreateObject("ADODB.RecordSet")
-        Dim sSQL = "select * from sys_resource where resgroup=" & utils.SSQLEnc(sGroup) & " and rescode=" & utils.SSQLEnc(sCode) & ""
+        Dim sSQL = "select * from sys_resource where resgroup=" & utils.SqlEncode(sGroup) & " and rescode=" & utils.SqlEncode(sCode) & ""
         ' The recordset is only checked for EOF to pick insert or update.
         R.Open(sSQL, db.getDbDsn(), 1, 3)
         If R.EOF Then

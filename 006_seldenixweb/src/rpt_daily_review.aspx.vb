@@ -336,7 +336,7 @@ Public Class rpt_daily_review
                     strSql = strSql & " and ("
                     For j = 0 To UBound(arrProjList)
                         If j <> 0 Then strSql = strSql & " or "
-                        strSql = strSql & " dt.pguid=" & utils.SSQLEnc(arrProjList(j))
+                        strSql = strSql & " dt.pguid=" & utils.SqlEncode(arrProjList(j))
                     Next j
                     strSql = strSql & " )"
                 End If
@@ -366,7 +366,7 @@ Public Class rpt_daily_review
 
         Next i
 
-        strQuery = "select dt.inputdate,sum(dw.worktime) as totaltime " & "from (daily_workcontent dw inner join daily_taskcontent dt " & "on dw.tcguid = dt.gguid) left join sys_catetree dc " & "on dw.wcate = dc.rescode " & "where dt.inputdate>=" & utils.SDateTimeEnc(datebegin) & " and dt.inputdate<=" & utils.SDateTimeEnc(dateend) & " and dt.checkstate='Y'" & "and (dc.isworktime = '1' or dc.isworktime is null) " & "and dt.datestyle = " & utils.SWSQLEnc("DSNORMAL") & " and dw.isovertime = 'N'" & strSql & " group by dt.inputdate order by dt.inputdate"
+        strQuery = "select dt.inputdate,sum(dw.worktime) as totaltime " & "from (daily_workcontent dw inner join daily_taskcontent dt " & "on dw.tcguid = dt.gguid) left join sys_catetree dc " & "on dw.wcate = dc.rescode " & "where dt.inputdate>=" & utils.SDateTimeEnc(datebegin) & " and dt.inputdate<=" & utils.SDateTimeEnc(dateend) & " and dt.checkstate='Y'" & "and (dc.isworktime = '1' or dc.isworktime is null) " & "and dt.datestyle = " & utils.SqlEncodeUnicode("DSNORMAL") & " and dw.isovertime = 'N'" & strSql & " group by dt.inputdate order by dt.inputdate"
         If db.OpenDbRst("", strQuery, rst, False) <> 0 Then
             Response.Write(utils.getRes("pub_res", "gsDataBaseError"))
             Response.End()
@@ -384,7 +384,7 @@ Public Class rpt_daily_review
             rst.MoveNext()
         Loop
         rst = Nothing
-        strQuery = "select dt.inputdate,sum(dw.worktime) as totaltime " & "from (daily_workcontent dw inner join daily_taskcontent dt " & "on dw.tcguid = dt.gguid) left join sys_catetree dc " & "on dw.wcate = dc.rescode " & "where dt.inputdate>=" & utils.SDateTimeEnc(datebegin) & " and dt.inputdate<=" & utils.SDateTimeEnc(dateend) & " and dt.checkstate='Y'" & "and (dc.isworktime = '1' or dc.isworktime is null) " & "and dt.datestyle = " & utils.SWSQLEnc("DSNORMAL") & " and dw.isovertime = 'Y'" & strSql & " group by dt.inputdate order by dt.inputdate"
+        strQuery = "select dt.inputdate,sum(dw.worktime) as totaltime " & "from (daily_workcontent dw inner join daily_taskcontent dt " & "on dw.tcguid = dt.gguid) left join sys_catetree dc " & "on dw.wcate = dc.rescode " & "where dt.inputdate>=" & utils.SDateTimeEnc(datebegin) & " and dt.inputdate<=" & utils.SDateTimeEnc(dateend) & " and dt.checkstate='Y'" & "and (dc.isworktime = '1' or dc.isworktime is null) " & "and dt.datestyle = " & utils.SqlEncodeUnicode("DSNORMAL") & " and dw.isovertime = 'Y'" & strSql & " group by dt.inputdate order by dt.inputdate"
         If db.OpenDbRst("", strQuery, rst, False) <> 0 Then
             Response.Write(utils.getRes("pub_res", "gsDataBaseError"))
             Response.End()
@@ -402,7 +402,7 @@ Public Class rpt_daily_review
             rst.MoveNext()
         Loop
         rst = Nothing
-        strQuery = "select dt.inputdate,sum(dw.worktime) as totaltime " & "from (daily_workcontent dw inner join daily_taskcontent dt " & "on dw.tcguid = dt.gguid) left join sys_catetree dc " & "on dw.wcate = dc.rescode " & "where dt.inputdate>=" & utils.SDateTimeEnc(datebegin) & " and dt.inputdate<=" & utils.SDateTimeEnc(dateend) & " and dt.checkstate='Y'" & "and (dc.isworktime = '1' or dc.isworktime is null) " & "and dt.datestyle = " & utils.SWSQLEnc("DSWEEKEND") & strSql & " group by dt.inputdate order by dt.inputdate"
+        strQuery = "select dt.inputdate,sum(dw.worktime) as totaltime " & "from (daily_workcontent dw inner join daily_taskcontent dt " & "on dw.tcguid = dt.gguid) left join sys_catetree dc " & "on dw.wcate = dc.rescode " & "where dt.inputdate>=" & utils.SDateTimeEnc(datebegin) & " and dt.inputdate<=" & utils.SDateTimeEnc(dateend) & " and dt.checkstate='Y'" & "and (dc.isworktime = '1' or dc.isworktime is null) " & "and dt.datestyle = " & utils.SqlEncodeUnicode("DSWEEKEND") & strSql & " group by dt.inputdate order by dt.inputdate"
         If db.OpenDbRst("", strQuery, rst, False) <> 0 Then
             Response.Write(utils.getRes("pub_res", "gsDataBaseError"))
             Response.End()
@@ -421,7 +421,7 @@ Public Class rpt_daily_review
         Loop
         rst = Nothing
 
-        strQuery = "select dt.inputdate,sum(dw.worktime) as totaltime " & "from (daily_workcontent dw inner join daily_taskcontent dt " & "on dw.tcguid = dt.gguid) left join sys_catetree dc " & "on dw.wcate = dc.rescode " & "where dt.inputdate>=" & utils.SDateTimeEnc(datebegin) & " and dt.inputdate<=" & utils.SDateTimeEnc(dateend) & " and dt.checkstate='Y'" & "and (dc.isworktime = '1' or dc.isworktime is null) " & "and dt.datestyle = " & utils.SWSQLEnc("DSSPECIAL") & strSql & " group by dt.inputdate order by dt.inputdate"
+        strQuery = "select dt.inputdate,sum(dw.worktime) as totaltime " & "from (daily_workcontent dw inner join daily_taskcontent dt " & "on dw.tcguid = dt.gguid) left join sys_catetree dc " & "on dw.wcate = dc.rescode " & "where dt.inputdate>=" & utils.SDateTimeEnc(datebegin) & " and dt.inputdate<=" & utils.SDateTimeEnc(dateend) & " and dt.checkstate='Y'" & "and (dc.isworktime = '1' or dc.isworktime is null) " & "and dt.datestyle = " & utils.SqlEncodeUnicode("DSSPECIAL") & strSql & " group by dt.inputdate order by dt.inputdate"
         If db.OpenDbRst("", strQuery, rst, False) <> 0 Then
             Response.Write(utils.getRes("pub_res", "gsDataBaseError"))
             Response.End()

@@ -185,8 +185,8 @@ Public Class rpt_mreview_person
 			& "SUM(a.hlallowance) AS hlallowance,SUM(a.quotiety) AS quotiety,SUM(a.telephonefee) AS telephonefee,SUM(a.trafficfee) AS trafficfee," _
 			& "SUM(a.factpay) AS factpay " _
 			& "FROM sys_user AS c LEFT JOIN month_score AS a ON a.uguid=c.gguid " _
-			& "WHERE " & sWhere & " c.isvalid='Y' AND a.yearmonth>=" & seldenix.common.utils.SWSQLEnc(sstartyearmonth) _
-			& "  AND a.yearmonth<=" & seldenix.common.utils.SWSQLEnc(sendyearmonth) _
+			& "WHERE " & sWhere & " c.isvalid='Y' AND a.yearmonth>=" & seldenix.common.utils.SqlEncodeUnicode(sstartyearmonth) _
+			& "  AND a.yearmonth<=" & seldenix.common.utils.SqlEncodeUnicode(sendyearmonth) _
 			& " AND a.checked='Y' AND (c.status<>'N' or a.yearmonth<>'') " _
 			& " GROUP BY c.gguid,c.ucd,c.uname,c.worknumber,c.teclevel,c.headshiplevel,c.status ,a.ucheck,a.inputtime " _
 			& " ORDER BY c.worknumber,c.ucd"
@@ -199,8 +199,8 @@ Public Class rpt_mreview_person
 			& "SUM(a.hlallowance) AS hlallowance,SUM(a.quotiety) AS quotiety,SUM(a.telephonefee) AS telephonefee,SUM(a.trafficfee) AS trafficfee," _
 			& "SUM(a.factpay) AS factpay " _
 			& "FROM sys_user AS c LEFT JOIN month_score AS a ON a.uguid=c.gguid " _
-			& "WHERE " & sWhere & " c.isvalid='Y' AND a.yearmonth>=" & seldenix.common.utils.SWSQLEnc(sstartyearmonth) _
-			& "  AND a.yearmonth<=" & seldenix.common.utils.SWSQLEnc(sendyearmonth) _
+			& "WHERE " & sWhere & " c.isvalid='Y' AND a.yearmonth>=" & seldenix.common.utils.SqlEncodeUnicode(sstartyearmonth) _
+			& "  AND a.yearmonth<=" & seldenix.common.utils.SqlEncodeUnicode(sendyearmonth) _
 			& " AND a.checked='Y' AND (c.status<>'N' or a.yearmonth<>'') " _
 			& " GROUP BY c.gguid,c.ucd,c.uname,c.worknumber,c.teclevel,c.headshiplevel,c.status " _
 			& " ORDER BY c.worknumber,c.ucd"

@@ -8,7 +8,7 @@ Imports seldenix.common.db
 ''' query; getTdFieldValue renders the custom cells.
 ''' </summary>
 Public Class chkr_search
-    Inherits seldenix.business.chkr
+    Inherits seldenix.business.CheckFormSetup
     Public msPGuid, msUGuid, msPName
     Public sKeyWord, sState
     Public sVGuid, sMGuid, sUGuid
@@ -24,7 +24,7 @@ Public Class chkr_search
     'This call is required by the Web Form Designer.
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
     End Sub
-    Public listlib As New common.list
+    Public listlib As New common.GridPage
     Private Sub Page_Init(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Init
         'CODEGEN: This method call is required by the Web Form Designer
         'Do not modify it using the code editor.
@@ -360,7 +360,7 @@ Public Class chkr_search
                 End If
             Case "chkrcd"
                 Dim msActionList As String
-                msActionList = wkslib.WKSGetActionList(getLastPCd(), "", listlib.goWGRecordSet("gguid").Value.ToString(), listlib.goWGRecordSet("state").Value.ToString(), listlib.goWGRecordSet("pausestate").Value.ToString(), listlib.goWGRecordSet("pauseuguid").Value.ToString(), listlib.goWGRecordSet("lockuguid").Value.ToString(), False)
+                msActionList = WorkflowLibrary.WKSGetActionList(getLastPCd(), "", listlib.goWGRecordSet("gguid").Value.ToString(), listlib.goWGRecordSet("state").Value.ToString(), listlib.goWGRecordSet("pausestate").Value.ToString(), listlib.goWGRecordSet("pauseuguid").Value.ToString(), listlib.goWGRecordSet("lockuguid").Value.ToString(), False)
 
                 If listlib.gsWGShowType <> "" Then    '显示的特殊处理
                     ' In export mode the bare code is written, with no link or icon.
@@ -371,7 +371,7 @@ Public Class chkr_search
                                                         listlib.goWGRecordSet("gguid").Value.ToString() & "');""" & _
                                                         writeOnContextEvent(listlib.giWGTRCount, "chkr", listlib.goWGRecordSet("gguid").Value.ToString(), listlib.goWGRecordSet("state").Value.ToString(), tBaseFuncType, msActionList) & _
                                                         " alt=""" & ptMsgViewDetail() & """>"
-                    getTdFieldValue = getTdFieldValue & SHtmlEnc(listlib.goWGRecordSet(aFieldValue).Value.ToString()) & "</a>"
+                    getTdFieldValue = getTdFieldValue & HtmlEncode(listlib.goWGRecordSet(aFieldValue).Value.ToString()) & "</a>"
                     ' The clip icon marks records whose attachfiles0 count is above zero.
                     If listlib.goWGRecordSet("attachfiles0").Value > 0 Then
                         getTdFieldValue = getTdFieldValue & ("<img src=../images/clip.gif>")
@@ -391,7 +391,7 @@ Public Class chkr_search
                 Else
                     ' The full text goes in the title and the cell shows a brief cut to 50. The
                     ' limit applies to the already encoded text.
-                    getTdFieldValue = "<font title=""" & SHtmlEnc(listlib.goWGRecordSet(aFieldValue).Value.ToString()) & """>" & GetBrief(SHtmlEnc(listlib.goWGRecordSet(aFieldValue).Value.ToString() & ""), 50) & "</font>"
+                    getTdFieldValue = "<font title=""" & HtmlEncode(listlib.goWGRecordSet(aFieldValue).Value.ToString()) & """>" & GetBrief(HtmlEncode(listlib.goWGRecordSet(aFieldValue).Value.ToString() & ""), 50) & "</font>"
                 End If
 
             Case "bugrcount"
@@ -460,7 +460,7 @@ Public Class chkr_search
                     If InStr("," & sVFVLst & ",", "," & objInfo(0) & ",") > 0 Or Request.QueryString("submit") = "" Then
                         strTmp = strTmp & " checked"
                     End If
-                    strTmp = strTmp & " >" & "<LABEL for=" & formAction & "_" & iAllCount & ">" & SHtmlEnc(objInfo(1)) & "</LABEL>" & vbCrLf & "&nbsp;&nbsp;"
+                    strTmp = strTmp & " >" & "<LABEL for=" & formAction & "_" & iAllCount & ">" & HtmlEncode(objInfo(1)) & "</LABEL>" & vbCrLf & "&nbsp;&nbsp;"
                 End If
 
             End If

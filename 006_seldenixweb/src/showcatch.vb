@@ -45,7 +45,7 @@ Public Class showcatch
 
 	''' <summary>
 	''' Dumps the form, server variables, query string and cookies as name and value tables, passing
-	''' each name and value through SHtmlEnc before writing.
+	''' each name and value through HtmlEncode before writing.
 	''' </summary>
 	Function debugOutPut()
 		Dim item
@@ -53,28 +53,28 @@ Public Class showcatch
 		Response.Write("Form<BR>" & vbCrLf)
 		Response.Write("<TABLE bgcolor=blank>")
 		For Each item In Request.Form
-			Response.Write("<TR><TD>" & SHtmlEnc(item) & "</TD><TD>" & SHtmlEnc(Request.Form.Item(item)) & "</TD></TR>" & vbCr & vbLf)
+			Response.Write("<TR><TD>" & HtmlEncode(item) & "</TD><TD>" & HtmlEncode(Request.Form.Item(item)) & "</TD></TR>" & vbCr & vbLf)
 		Next
 		Response.Write("</TABLE>" & vbCrLf)
 
 		Response.Write("ServerVariables<BR>" & vbCrLf)
 		Response.Write("<TABLE bgcolor=blank>")
 		For Each item In Request.ServerVariables
-			Response.Write("<TR><TD>" & SHtmlEnc(item) & "</TD><TD>" & SHtmlEnc(Request.ServerVariables.Item(item)) & "</TD></TR>" & vbCr & vbLf)
+			Response.Write("<TR><TD>" & HtmlEncode(item) & "</TD><TD>" & HtmlEncode(Request.ServerVariables.Item(item)) & "</TD></TR>" & vbCr & vbLf)
 		Next
 		Response.Write("</TABLE>" & vbCrLf)
 
 		Response.Write("QueryString<BR>" & vbCrLf)
 		Response.Write("<TABLE bgcolor=blank>")
 		For Each item In Request.QueryString
-			Response.Write("<TR><TD>" & SHtmlEnc(item) & "</TD><TD>" & SHtmlEnc(Request.QueryString.Item(item)) & "</TD></TR>" & vbCr & vbLf)
+			Response.Write("<TR><TD>" & HtmlEncode(item) & "</TD><TD>" & HtmlEncode(Request.QueryString.Item(item)) & "</TD></TR>" & vbCr & vbLf)
 		Next
 		Response.Write("</TABLE>" & vbCrLf)
 
 		Response.Write("Cookies<BR>" & vbCrLf)
 		Response.Write("<TABLE bgcolor=blank>")
 		For Each item In Request.Cookies
-			Response.Write("<TR><TD>" & SHtmlEnc(item) & "</TD><TD>" & SHtmlEnc(Request.Cookies.Item(item)) & "</TD></TR>" & vbCr & vbLf)
+			Response.Write("<TR><TD>" & HtmlEncode(item) & "</TD><TD>" & HtmlEncode(Request.Cookies.Item(item)) & "</TD></TR>" & vbCr & vbLf)
 		Next
 		Response.Write("</TABLE>" & vbCrLf)
 	End Function

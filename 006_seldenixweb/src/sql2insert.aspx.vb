@@ -73,7 +73,7 @@ Public Class sql2insert
                             sVal = rs.Fields(i).GetChunk
                         Else
                             If sType = 130 Or sType = 202 Or sType = 203 Then 'adWChar, adVarWChar, adLongVarWChar
-                                sVal = common.utils.SWSQLEnc(sVal)
+                                sVal = common.utils.SqlEncodeUnicode(sVal)
                             Else
                                 If (rs.fields(i).name = "gguid") And (sChkGGUID <> "") Then
                                     sVal = "'" & common.utils.GetGGUID() & "'"
@@ -111,9 +111,9 @@ Public Class sql2insert
             End If
 
             If UBound(arrFields) > 1 Then
-                Response.Write(common.utils.SHtmlEnc(sDel) & vbCrLf)
+                Response.Write(common.utils.HtmlEncode(sDel) & vbCrLf)
             End If
-            Response.Write(common.utils.SHtmlEnc(sIns) & vbCrLf)
+            Response.Write(common.utils.HtmlEncode(sIns) & vbCrLf)
             If sChkGO <> "" Then
                 Response.Write("GO" & vbCrLf)
             End If

@@ -59,7 +59,7 @@ Public Class sys_config
     Function SetConfigValue(scode, svalue)
         ' Updates only an existing row; a code with no matching cfgcd changes nothing and raises
         ' no error.
-        strSql = "update sys_config set cfgvalue=" & utils.SWSQLEnc(svalue) & " where cfgcd=" & utils.SWSQLEnc(scode) & ""
+        strSql = "update sys_config set cfgvalue=" & utils.SqlEncodeUnicode(svalue) & " where cfgcd=" & utils.SqlEncodeUnicode(scode) & ""
         Dim ssql As String = ""
         db.ExecuteSQL(ssql, strSql)
     End Function

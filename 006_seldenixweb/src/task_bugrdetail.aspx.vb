@@ -12,8 +12,8 @@ Public Class task_bugrdetail
     Protected sBugrGuid
     Protected bCanDelete, sAction, sKeyWord, sState, sVGuid, sMGuid, sUGuid
     Protected strWhere, strOrderBy, strSql, objRst, mlngTotalRds, sGuidListString
-    Protected objList As New seldenix.common.list
-    Protected objWks As New seldenix.common.wks
+    Protected objList As New seldenix.common.GridPage
+    Protected objWks As New seldenix.common.WorkflowPage
 
 #Region " Web 窗体设计器生成的代码 "
 
@@ -249,8 +249,8 @@ Public Class task_bugrdetail
                 If objList.gsWGShowType <> "" Then
                     getTdFieldValue = objList.goWGRecordSet(aField(0)).Value.ToString
                 Else
-                    getTdFieldValue = "<font title=""" & SHtmlEnc(objList.goWGRecordSet(aField(0)).Value.ToString()) & """>"
-                    getTdFieldValue = getTdFieldValue & GetBrief(SHtmlEnc(objList.goWGRecordSet(aField(0)).Value.ToString() & ""), 30) & "</font>"
+                    getTdFieldValue = "<font title=""" & HtmlEncode(objList.goWGRecordSet(aField(0)).Value.ToString()) & """>"
+                    getTdFieldValue = getTdFieldValue & GetBrief(HtmlEncode(objList.goWGRecordSet(aField(0)).Value.ToString() & ""), 30) & "</font>"
                 End If
 
             Case Else

@@ -27,8 +27,8 @@ Partial Public Class task_bugrlist
     Protected objRst
     Protected mlngTotalRds
     Protected sGuidListString
-    Protected objList As New seldenix.common.list()
-    Protected objWks As New seldenix.common.wks()
+    Protected objList As New seldenix.common.GridPage()
+    Protected objWks As New seldenix.common.WorkflowPage()
 
 #Region " Web 窗体设计器生成的代码 "
 
@@ -217,12 +217,12 @@ Partial Public Class task_bugrlist
                 ' then in other tasks of the same type.
                 strSql = "select count(gguid) as counts from prm_works where"
                 strSql &= " mainguid='" & objList.goWGRecordSet("gguid").Value.ToString & "' and state<>''"
-                strSql &= " and tasktp=" & Utils.SWSQLEnc(sTaskType) & " and tguid='" & Replace(sTaskGuid, "'", "''") & "' "
+                strSql &= " and tasktp=" & Utils.SqlEncodeUnicode(sTaskType) & " and tguid='" & Replace(sTaskGuid, "'", "''") & "' "
                 iCurUsedCount = db.getSQLCount2("", strSql)
 
                 strSql = "select count(gguid) as counts from prm_works where"
                 strSql &= " mainguid='" & objList.goWGRecordSet("gguid").Value.ToString & "' and state<>''"
-                strSql &= " and tasktp=" & Utils.SWSQLEnc(sTaskType) & " and tguid<>'" & Replace(sTaskGuid, "'", "''") & "' "
+                strSql &= " and tasktp=" & Utils.SqlEncodeUnicode(sTaskType) & " and tguid<>'" & Replace(sTaskGuid, "'", "''") & "' "
                 iOtherUsedCount = db.getSQLCount2("", strSql)
                 '说明是候选作业的时候才写多选的作业框'
                 If objList.gsWGShowType <> "" Then
@@ -260,7 +260,7 @@ Partial Public Class task_bugrlist
                     getTdFieldValue = objList.goWGRecordSet(aField(0)).Value.ToString
                 Else
                     getTdFieldValue &= "<a href=""javascript:showdetailbugr(" & objList.giWGTRCount & ", '" & objList.goWGRecordSet("gguid").Value.ToString & "');"" alt=" & Utils.getRes("bugr_res", "ptMsgViewDetail") & ">"
-                    getTdFieldValue &= Utils.SHtmlEnc(objList.goWGRecordSet(aField(0)).Value.ToString) & "</a>"
+                    getTdFieldValue &= Utils.HtmlEncode(objList.goWGRecordSet(aField(0)).Value.ToString) & "</a>"
 
                     ' This collects the ids of the shown rows as a comma-separated list, and only
                     ' in page mode.
@@ -275,9 +275,9 @@ Partial Public Class task_bugrlist
                     ' The full encoded outline goes in the tooltip, while the visible text is cut
                     ' to 30 by GetBrief.
                     getTdFieldValue = "<font title=""" & _
-                                      Utils.SHtmlEnc(objList.goWGRecordSet(aField(0)).Value.ToString) & _
+                                      Utils.HtmlEncode(objList.goWGRecordSet(aField(0)).Value.ToString) & _
                                       """>" & _
-                                      Utils.GetBrief(Utils.SHtmlEnc(objList.goWGRecordSet(aField(0)).Value.ToString & ""), 30) & "</font>"
+                                      Utils.GetBrief(Utils.HtmlEncode(objList.goWGRecordSet(aField(0)).Value.ToString & ""), 30) & "</font>"
                 End If
 
             Case Else

@@ -17,8 +17,8 @@ Public Class task_chkrdetail
     Protected sKeyWord, sState, sVGuid, sMGuid, sUGuid
     Protected strWhere, strOrderBy, strSql, objRst, mlngTotalRds
     Protected sGuidListString
-    Protected objList As New common.list
-    Protected objWks As New common.wks
+    Protected objList As New common.GridPage
+    Protected objWks As New common.WorkflowPage
 #Region "Web Form Designer Generated Code"
 
     'This call is required by the Web Form Designer.
@@ -197,7 +197,7 @@ Public Class task_chkrdetail
                 If objList.gsWGShowType <> "" Then
                     getTdFieldValue = objList.goWGRecordSet(aField(0)).Value.ToString
                 Else
-                    getTdFieldValue = "<a href=""javascript:showdetailchkr(" & objList.giWGTRCount & ", '" & objList.goWGRecordSet("gguid").Value.ToString & "');"" alt=" & getRes("chkr_res", "ptMsgViewDetail") & ">" & SHtmlEnc(objList.goWGRecordSet(aField(0)).Value.ToString & "") & "</a>"
+                    getTdFieldValue = "<a href=""javascript:showdetailchkr(" & objList.giWGTRCount & ", '" & objList.goWGRecordSet("gguid").Value.ToString & "');"" alt=" & getRes("chkr_res", "ptMsgViewDetail") & ">" & HtmlEncode(objList.goWGRecordSet(aField(0)).Value.ToString & "") & "</a>"
                     If sGuidListString <> "" Then sGuidListString = sGuidListString & ","
                     sGuidListString = sGuidListString & objList.goWGRecordSet("gguid").Value.ToString & ""
                 End If
@@ -206,7 +206,7 @@ Public Class task_chkrdetail
                 If objList.gsWGShowType <> "" Then
                     getTdFieldValue = objList.goWGRecordSet(aField(0)).Value.ToString
                 Else
-                    getTdFieldValue = "<font title=""" & SHtmlEnc(objList.goWGRecordSet(aField(0)).Value.ToString) & """>" & GetBrief(SHtmlEnc(objList.goWGRecordSet(aField(0)).Value.ToString & ""), 30) & "</font>"
+                    getTdFieldValue = "<font title=""" & HtmlEncode(objList.goWGRecordSet(aField(0)).Value.ToString) & """>" & GetBrief(HtmlEncode(objList.goWGRecordSet(aField(0)).Value.ToString & ""), 30) & "</font>"
                 End If
             Case Else
                 getTdFieldValue = ""

@@ -25,8 +25,8 @@ Public Class task_chkrlist
     Protected objRst
     Protected mlngTotalRds
     Protected sGuidListString
-    Protected objList As New list
-    Protected objWks As New wks
+    Protected objList As New GridPage
+    Protected objWks As New WorkflowPage
 
 #Region " Web 窗体设计器生成的代码 "
 
@@ -191,13 +191,13 @@ Public Class task_chkrlist
                 ' Works with a blank state are not counted as uses. Counts are split between this
                 ' task and all other tasks.
                 strSql = "select count(gguid) as counts from prm_works where"
-                strSql = strSql & " mainguid=" & SWSQLEnc(objList.goWGRecordSet("gguid").Value.ToString()) & " and state<>''"
-                strSql = strSql & " and tasktp=" & SWSQLEnc("CHKR") & " and tguid=" & SWSQLEnc(sTaskGuid) & " "
+                strSql = strSql & " mainguid=" & SqlEncodeUnicode(objList.goWGRecordSet("gguid").Value.ToString()) & " and state<>''"
+                strSql = strSql & " and tasktp=" & SqlEncodeUnicode("CHKR") & " and tguid=" & SqlEncodeUnicode(sTaskGuid) & " "
                 iCurUsedCount = getSQLCount2("", strSql)
 
                 strSql = "select count(gguid) as counts from prm_works where"
-                strSql = strSql & " mainguid=" & SWSQLEnc(objList.goWGRecordSet("gguid").Value.ToString()) & " and state<>''"
-                strSql = strSql & " and tasktp=" & SWSQLEnc("CHKR") & " and tguid<>" & SWSQLEnc(sTaskGuid) & " "
+                strSql = strSql & " mainguid=" & SqlEncodeUnicode(objList.goWGRecordSet("gguid").Value.ToString()) & " and state<>''"
+                strSql = strSql & " and tasktp=" & SqlEncodeUnicode("CHKR") & " and tguid<>" & SqlEncodeUnicode(sTaskGuid) & " "
                 iOtherUsedCount = getSQLCount2("", strSql)
 
                 ' When gsWGShowType is set, cells return plain values without HTML controls.
@@ -238,7 +238,7 @@ Public Class task_chkrlist
                 Else
 
                     s = s & "<a href=""javascript:showdetailchkr(" & objList.giWGTRCount & ", '" & objList.goWGRecordSet("gguid").Value.ToString() & "');"" alt=" & getRes("chkr_res", "ptMsgViewDetail") & ">"
-                    s = s & SHtmlEnc(objList.goWGRecordSet(sType).Value.ToString & "")
+                    s = s & HtmlEncode(objList.goWGRecordSet(sType).Value.ToString & "")
                     s = s & "</a>"
                     ' Row guids are gathered in display order, comma-separated, only when the grid
                     ' is shown on screen.
@@ -249,10 +249,10 @@ Public Class task_chkrlist
                 If objList.gsWGShowType <> "" Then
                     s = objList.goWGRecordSet(sType).Value.ToString
                 Else
-                    s = s & "<font title=""" & SHtmlEnc(objList.goWGRecordSet(sType).Value.ToString) & """>"
+                    s = s & "<font title=""" & HtmlEncode(objList.goWGRecordSet(sType).Value.ToString) & """>"
                     ' The text is encoded before GetBrief, so the 30-character cut counts encoded
                     ' characters, and an entity such as &amp; counts as five.
-                    s = s & GetBrief(SHtmlEnc(objList.goWGRecordSet(sType).Value.ToString & ""), 30)
+                    s = s & GetBrief(HtmlEncode(objList.goWGRecordSet(sType).Value.ToString & ""), 30)
                     s = s & "</font>"
                 End If
             Case Else

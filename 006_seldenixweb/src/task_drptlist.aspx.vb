@@ -136,7 +136,7 @@ Public Class task_drptlist
         Else
             ' Keeps only reports that have at least one work item of the chosen type. The item
             ' list at GetWorkcontentList2 is filtered by the same type.
-            strWhere = strWhere & " and daily_taskcontent.gguid in (select tcguid from daily_workcontent where  wcate = " & SWSQLEnc(strWT) & ")" 
+            strWhere = strWhere & " and daily_taskcontent.gguid in (select tcguid from daily_workcontent where  wcate = " & SqlEncodeUnicode(strWT) & ")" 
             strSql = "select count(daily_taskcontent.gguid) from daily_taskcontent  where " & strWhere
         End If
 

@@ -134,7 +134,7 @@ Partial Class prm_task_history_report
         ' Counts only WORKTIME, WORKUGUID and ADDTASK changes. The upper bound is one second
         ' before the day after sDtend, so every time on the end day is included. $GGUID$ is a
         ' placeholder for the task guid and must be replaced before the query is run.
-        sSqlTemplateCount = "select count(*) from prm_task_history where tguid='$GGUID$' and mtime>=" & utils.SDateTimeEnc(sDtstart) & " and mtime <=" & utils.SDateTimeEnc(DateAdd(DateInterval.Second, -1, DateAdd(DateInterval.Day, 1, sDtend))) & " and (changetype=" & utils.SWSQLEnc("WORKTIME") & " or changetype=" & utils.SWSQLEnc("WORKUGUID") & " or changetype=" & utils.SWSQLEnc("ADDTASK") & ") "
+        sSqlTemplateCount = "select count(*) from prm_task_history where tguid='$GGUID$' and mtime>=" & utils.SDateTimeEnc(sDtstart) & " and mtime <=" & utils.SDateTimeEnc(DateAdd(DateInterval.Second, -1, DateAdd(DateInterval.Day, 1, sDtend))) & " and (changetype=" & utils.SqlEncodeUnicode("WORKTIME") & " or changetype=" & utils.SqlEncodeUnicode("WORKUGUID") & " or changetype=" & utils.SqlEncodeUnicode("ADDTASK") & ") "
 
         ' Newest history row before the range starts, giving the task's values as they stood when
         ' the range opened.
@@ -321,13 +321,13 @@ Partial Class prm_task_history_report
     Protected arrProject
     Protected showmethod
 
-    Protected objList As New seldenix.common.list
-    Protected objVML1 As New seldenix.common.vml
-    Protected objVML2 As New seldenix.common.vml
-    Protected objVML3 As New seldenix.common.vml
-    Protected objVML4 As New seldenix.common.vml
-    Protected objVML5 As New seldenix.common.vml
+    Protected objList As New seldenix.common.GridPage
+    Protected objVML1 As New seldenix.common.VmlBarChartWriter
+    Protected objVML2 As New seldenix.common.VmlBarChartWriter
+    Protected objVML3 As New seldenix.common.VmlBarChartWriter
+    Protected objVML4 As New seldenix.common.VmlBarChartWriter
+    Protected objVML5 As New seldenix.common.VmlBarChartWriter
     Protected sSelectedVGuid As String = ""
-    Protected oEdit As New seldenix.common.edit
+    Protected oEdit As New seldenix.common.EditPage
 #End Region
 End Class

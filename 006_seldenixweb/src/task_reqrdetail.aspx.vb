@@ -14,8 +14,8 @@ Public Class task_reqrdetail
     Protected sAction, sKeyWord, sState, sVGuid, sMGuid, sUGuid
 
     Protected strWhere, strOrderBy, strSql, objRst, mlngTotalRds, sGuidListString
-    Protected objList As New list
-    Protected objWks As New wks
+    Protected objList As New GridPage
+    Protected objWks As New WorkflowPage
 
     Private Sub Page_Init(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Init
         'CODEGEN: This method call is required by the Web Form Designer
@@ -220,7 +220,7 @@ Public Class task_reqrdetail
                 If objList.gsWGShowType <> "" Then
                     getTdFieldValue = objList.goWGRecordSet(aField(0)).Value.ToString()
                 Else
-                    getTdFieldValue = "<font title=""" & utils.SHtmlEnc(objList.goWGRecordSet(aField(0)).Value.ToString()) & """>" & utils.GetBrief(utils.SHtmlEnc(objList.goWGRecordSet(aField(0)).Value.ToString() & ""), 30) & "</font>"
+                    getTdFieldValue = "<font title=""" & utils.HtmlEncode(objList.goWGRecordSet(aField(0)).Value.ToString()) & """>" & utils.GetBrief(utils.HtmlEncode(objList.goWGRecordSet(aField(0)).Value.ToString() & ""), 30) & "</font>"
                 End If
             Case Else
                 getTdFieldValue = ""

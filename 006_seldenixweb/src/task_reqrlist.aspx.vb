@@ -26,8 +26,8 @@ Public Class task_reqrlist
     '-----------------------------------------------------------------------------
     '用户页面信息
     '-----------------------------------------------------------------------------
-    Protected objList As New seldenix.common.list
-    Protected objWks As New seldenix.common.wks
+    Protected objList As New seldenix.common.GridPage
+    Protected objWks As New seldenix.common.WorkflowPage
     Protected msUguid, msPguid As Object
 
     '-----------------------------------------------------------------------------
@@ -251,12 +251,12 @@ Public Class task_reqrlist
                 ' both counts.
                 strSql = "select count(gguid) as counts from prm_works where"
                 strSql = strSql & " mainguid='" & objList.goWGRecordSet("gguid").Value.ToString & "' and state<>''"
-                strSql = strSql & " and tasktp=" & utils.SWSQLEnc("REQR") & " and tguid=" & utils.SWSQLEnc(sTaskGuid) & " "
+                strSql = strSql & " and tasktp=" & utils.SqlEncodeUnicode("REQR") & " and tguid=" & utils.SqlEncodeUnicode(sTaskGuid) & " "
                 iCurUsedCount = db.getSQLCount2("", strSql)
 
                 strSql = "select count(gguid) as counts from prm_works where"
                 strSql = strSql & " mainguid='" & objList.goWGRecordSet("gguid").Value.ToString & "' and state<>''"
-                strSql = strSql & " and tasktp=" & utils.SWSQLEnc("REQR") & " and tguid<>" & utils.SWSQLEnc(sTaskGuid) & " "
+                strSql = strSql & " and tasktp=" & utils.SqlEncodeUnicode("REQR") & " and tguid<>" & utils.SqlEncodeUnicode(sTaskGuid) & " "
                 iOtherUsedCount = db.getSQLCount2("", strSql)
 
                 ' A non-empty gsWGShowType means plain output. The select cell is then blank, but
@@ -295,7 +295,7 @@ Public Class task_reqrlist
                 If objList.gsWGShowType <> "" Then
                     sTmp = objList.goWGRecordSet(sFldNm).Value.ToString
                 Else
-                    sTmp = "<a href=""javascript:showdetailreqr(" & objList.giWGTRCount & ", '" & objList.goWGRecordSet("gguid").Value.ToString & "');"" alt=" & utils.getRes("reqr_res", "ptMsgViewDetail") & ">" & utils.SHtmlEnc(objList.goWGRecordSet(sFldNm).Value.ToString) & "</a>"
+                    sTmp = "<a href=""javascript:showdetailreqr(" & objList.giWGTRCount & ", '" & objList.goWGRecordSet("gguid").Value.ToString & "');"" alt=" & utils.getRes("reqr_res", "ptMsgViewDetail") & ">" & utils.HtmlEncode(objList.goWGRecordSet(sFldNm).Value.ToString) & "</a>"
                     ' Builds a comma-separated list of the gguids shown, with no leading comma
                     ' before the first.
                     If sGuidListString <> "" Then sGuidListString = sGuidListString & ","
@@ -308,7 +308,7 @@ Public Class task_reqrlist
                 Else
                     ' The text is cut to 30 characters for display. The full encoded text stays in
                     ' the tooltip.
-                    sTmp = "<font title=""" & utils.SHtmlEnc(objList.goWGRecordSet(sFldNm).Value.ToString) & """>" & utils.GetBrief(utils.SHtmlEnc(objList.goWGRecordSet(sFldNm).Value.ToString & ""), 30) & "</font>"
+                    sTmp = "<font title=""" & utils.HtmlEncode(objList.goWGRecordSet(sFldNm).Value.ToString) & """>" & utils.GetBrief(utils.HtmlEncode(objList.goWGRecordSet(sFldNm).Value.ToString & ""), 30) & "</font>"
                 End If
             Case Else
                 sTmp = ""

@@ -20,10 +20,10 @@ Public Class task_view_work
     Protected sGuidListString3
     Protected sGuidListString4
 
-    Protected objList1 As New list
-    Protected objList2 As New list
-    Protected objList3 As New list
-    Protected objList4 As New list
+    Protected objList1 As New GridPage
+    Protected objList2 As New GridPage
+    Protected objList3 As New GridPage
+    Protected objList4 As New GridPage
     
 #Region " Web 窗体设计器生成的代码 "
 
@@ -158,7 +158,7 @@ Public Class task_view_work
         dim sQuery,rs,istask_gguid,tasktp       
         istask_gguid=istiid
     
-        sQuery = "select gguid,tasktp from prm_task where gguidp = " & SWSQLEnc(istask_gguid)
+        sQuery = "select gguid,tasktp from prm_task where gguidp = " & SqlEncodeUnicode(istask_gguid)
         if OpenDbRst("" , sQuery, rs, true) <> 0 Then
             Response.Write(getRes("pub_res", "gsDataBaseError"))
             Response.End()
@@ -186,11 +186,11 @@ Public Class task_view_work
     Public function GetEachValue(stiid, stasktp, byref allCounts, byref workedCounts, byref workingCounts)
         dim sQuery
         'Works Worked
-        sQuery = "select COUNT(MAINGUID) as counts from prm_works where tasktp=" & SWSQLEnc(stasktp) & " and tguid=" & SWSQLEnc(stiid) & " and state='Y'"
+        sQuery = "select COUNT(MAINGUID) as counts from prm_works where tasktp=" & SqlEncodeUnicode(stasktp) & " and tguid=" & SqlEncodeUnicode(stiid) & " and state='Y'"
         workedCounts = workedCounts + getSQLCount2("", sQuery)
 
         'Works Working
-        sQuery = "select COUNT(MAINGUID) as counts from prm_works where tasktp=" & SWSQLEnc(stasktp) & " and tguid=" & SWSQLEnc(stiid) & " and state<>'Y'"
+        sQuery = "select COUNT(MAINGUID) as counts from prm_works where tasktp=" & SqlEncodeUnicode(stasktp) & " and tguid=" & SqlEncodeUnicode(stiid) & " and state<>'Y'"
         workingCounts = workingCounts + getSQLCount2("", sQuery)
 
         allCounts = workedCounts + workingCounts
@@ -228,7 +228,7 @@ Public Class task_view_work
                 If objList1.gsWGShowType <> "" Then
                     tdValue = objList1.goWGRecordSet(Value).Value.tostring
                 Else
-                    tdValue = "<font title=""" & SHtmlEnc(objList1.goWGRecordSet(Value).Value.tostring) & """>" & getBrief(SHtmlEnc(objList1.goWGRecordSet(Value).Value.tostring & ""), 30) & "</font>"
+                    tdValue = "<font title=""" & HtmlEncode(objList1.goWGRecordSet(Value).Value.tostring) & """>" & getBrief(HtmlEncode(objList1.goWGRecordSet(Value).Value.tostring & ""), 30) & "</font>"
                 End If
             Case "btime2"
                 If objList2.gsWGShowType <> "" Then
@@ -256,7 +256,7 @@ Public Class task_view_work
                 If objList2.gsWGShowType <> "" Then
                     tdValue = objList2.goWGRecordSet(Value).Value.tostring
                 Else
-                    tdValue = "<font title=""" & SHtmlEnc(objList2.goWGRecordSet(Value).Value.tostring) & """>" & getBrief(SHtmlEnc(objList2.goWGRecordSet(Value).Value.tostring & ""), 30) & "</font>"
+                    tdValue = "<font title=""" & HtmlEncode(objList2.goWGRecordSet(Value).Value.tostring) & """>" & getBrief(HtmlEncode(objList2.goWGRecordSet(Value).Value.tostring & ""), 30) & "</font>"
                 End If
             Case "btime3"
                 If objList3.gsWGShowType <> "" Then
@@ -284,7 +284,7 @@ Public Class task_view_work
                 If objList3.gsWGShowType <> "" Then
                     tdValue = objList3.goWGRecordSet(Value).Value.tostring
                 Else
-                    tdValue = "<font title=""" & SHtmlEnc(objList3.goWGRecordSet(Value).Value.tostring) & """>" & getBrief(SHtmlEnc(objList3.goWGRecordSet(Value).Value.tostring & ""), 30) & "</font>"
+                    tdValue = "<font title=""" & HtmlEncode(objList3.goWGRecordSet(Value).Value.tostring) & """>" & getBrief(HtmlEncode(objList3.goWGRecordSet(Value).Value.tostring & ""), 30) & "</font>"
                 End If
             Case "btime4"
                 If objList4.gsWGShowType <> "" Then
@@ -312,7 +312,7 @@ Public Class task_view_work
                 If objList4.gsWGShowType <> "" Then
                     tdValue = objList4.goWGRecordSet(Value).Value.tostring
                 Else
-                    tdValue = "<font title=""" & SHtmlEnc(objList4.goWGRecordSet(Value).Value.tostring) & """>" & getBrief(SHtmlEnc(objList4.goWGRecordSet(Value).Value.tostring & ""), 30) & "</font>"
+                    tdValue = "<font title=""" & HtmlEncode(objList4.goWGRecordSet(Value).Value.tostring) & """>" & getBrief(HtmlEncode(objList4.goWGRecordSet(Value).Value.tostring & ""), 30) & "</font>"
                 End If
             Case Else
                 tdValue = ""

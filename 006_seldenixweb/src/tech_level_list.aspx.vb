@@ -169,7 +169,7 @@ Public Class techlevel_list
         Dim sql, cnt
         Cols(0)(3) = tech_datagrid.DataKeys(E.Item.ItemIndex)
         ' A level is only deleted when no user with isvalid='Y' holds it.
-        sql = "select gguid from sys_user where teclevel = " & SWSQLEnc(Cols(0)(3)) & " and isvalid='Y'"
+        sql = "select gguid from sys_user where teclevel = " & SqlEncodeUnicode(Cols(0)(3)) & " and isvalid='Y'"
         cnt = 0
         cnt = getSQLCount("", sql)
         If cnt = 0 Then

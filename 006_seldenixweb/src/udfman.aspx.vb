@@ -9,7 +9,7 @@ Partial Class pudf_list
     Protected mlngTotalRds, objRst
     Protected sGuidListString
 
-    Protected olist As New seldenix.common.list
+    Protected olist As New seldenix.common.GridPage
 
 #Region " Windows Form Designer generated code "
 
@@ -191,7 +191,7 @@ Partial Class pudfobjtp_list
     Protected strSQL, strWhere, strOrderBy
     Protected mlngTotalRds, objRst
 
-    Protected olist As New seldenix.common.list
+    Protected olist As New seldenix.common.GridPage
 
 #Region " Windows Form Designer generated code "
 

@@ -224,13 +224,13 @@ Public Class uproj_edit
     Function SavePermission(ByVal sType)
         Dim strSql
         Dim strTmp
-        strSql = "delete from sys_permission where uguid=" & utils.SSQLEnc(muguid) & _
-                 " and pguid=" & utils.SSQLEnc(fpguid) & ""
+        strSql = "delete from sys_permission where uguid=" & utils.SqlEncode(muguid) & _
+                 " and pguid=" & utils.SqlEncode(fpguid) & ""
         db.ExecuteSQL("", strSql)
         If Not sType = "DELETE" Then
             For Each strTmp In Request.Form
                 If Left(strTmp, 4) = "chk_" Then
-                    strSql = "insert into sys_permission(uguid,pguid,funcid) values(" & utils.SSQLEnc(muguid) & "," & utils.SSQLEnc(fpguid) & "," & utils.SWSQLEnc(Mid(strTmp, 5)) & ")"
+                    strSql = "insert into sys_permission(uguid,pguid,funcid) values(" & utils.SqlEncode(muguid) & "," & utils.SqlEncode(fpguid) & "," & utils.SqlEncodeUnicode(Mid(strTmp, 5)) & ")"
                     db.ExecuteSQL("", strSql)
                 End If
             Next

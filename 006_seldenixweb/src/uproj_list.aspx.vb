@@ -18,7 +18,7 @@ Inherits Page
     ''' One list object holds the search fields, columns, paging and export state for this page, and
     ''' getTdFieldValue reads its current row.
     ''' </summary>
-    Protected olist as new list
+    Protected olist as new GridPage
 
     #Region " Web Form Designer Generated Code " 
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()

@@ -19,7 +19,7 @@ Public Class user_addtext
     ''' </summary>
     Protected msucd, msuname, mspassword, msnt, msdepartment, mslevel, msstate, msicq, msoicq, msemail, mshomepage
     Protected sHTML
-    Protected oUser As New seldenix.business.user
+    Protected oUser As New seldenix.business.UserPage
 
 #Region " Web Form 设计器生成的代码 "
 
@@ -123,7 +123,7 @@ Public Class user_addtext
             sFlag = False
 
             ' Prior to add new user check if registered user count exceeds policy during registration
-            msSQL = "select count(*) from sys_user where isvalid='Y' and ucd<>" & SWSQLEnc("admin") & ""
+            msSQL = "select count(*) from sys_user where isvalid='Y' and ucd<>" & SqlEncodeUnicode("admin") & ""
             ' A MaxUser of "0" means no limit. Once the limit is reached, every later row is
             ' reported as an error.
             If getRegInfo("MaxUser") & "" <> "0" Then

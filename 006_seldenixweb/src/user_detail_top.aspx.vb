@@ -49,7 +49,7 @@ Public Class user_detail_top
         arrTempMenu(5) = New Object() {"5", utils.getRes("menu_res", "drpt_search"), "../pdaily/drpt_search.aspx?"}
         arrTempMenu(6) = New Object() {"6", utils.getRes("menu_res", "drpt_monthrpt"), "../pdaily/drpt_monthrpt.aspx?"}
         defUrl = arrTempMenu(defM)(2)
-        strSql = "select worknumber,ucd,uname,department from sys_user where gguid=" & utils.SWSQLEnc(sUguid & "")
+        strSql = "select worknumber,ucd,uname,department from sys_user where gguid=" & utils.SqlEncodeUnicode(sUguid & "")
         If db.OpenDbRst(utils.dsn, strSql, objRst, True) <> 0 Then
             Response.Write(utils.getRes("pub_res", "gsDataBaseError"))
             Response.End()

@@ -21,7 +21,7 @@ Public Class user_edit
     Protected sPhotoGuid, sDeletePhoto, strSql, objRst
     Protected bSubmit, bAutoExtendBugrcd, sLockFlag, bDeleteFlag, sNoRecordMsg, strDelete
     
-    Protected oUser As New seldenix.business.user
+    Protected oUser As New seldenix.business.UserPage
 
 #Region " Web Form Designer Generated Code "
 
@@ -50,7 +50,7 @@ Public Class user_edit
             utils.NoPermEnd("", "sys_ubrow")
         End If
         If sAction = "ADD" Then
-            strSql = "select count(*) from sys_user where isvalid='Y' and ucd<>" & utils.SWSQLEnc("admin") & ""
+            strSql = "select count(*) from sys_user where isvalid='Y' and ucd<>" & utils.SqlEncodeUnicode("admin") & ""
             If utils.getRegInfo("MaxUser") & "" <> "0" Then
                 If db.getSQLCount2(utils.dsn, strSql) >= CLng(utils.getRegInfo("MaxUser")) Then
                     msLicenseError = utils.getRes("sysconfig_res", "msg_userfull")
@@ -60,21 +60,21 @@ Public Class user_edit
         oUser.user_edit_init("", "frmbgadd", "../")
 
 
-        oUser.owe.WELoadAction(sActionType, sAction)
+        oUser.Editor.WELoadAction(sActionType, sAction)
 
         If sActionType = "SUBMIT" Then
-            oUser.owe.WESetAddModel(True)
+            oUser.Editor.WESetAddModel(True)
         End If
 
         If sActionType <> "SUBMIT" Then
             If sAction <> "ADD" Then
-                strSql = "select * from sys_user where gguid=" & utils.SWSQLEnc(sUguid)
+                strSql = "select * from sys_user where gguid=" & utils.SqlEncodeUnicode(sUguid)
                 If db.OpenDbRst(utils.dsn, strSql, objRst, False) <> 0 Then
                     Response.Write("DataBase Error!")
                     Response.End()
                 End If
                 If Not objRst.eof Then
-                    oUser.owe.WELoadDataFromRst(objRst)
+                    oUser.Editor.WELoadDataFromRst(objRst)
                     sPhotoGuid = objRst("uphotolink").value.ToString
                 Else
                     sNoRecordMsg = utils.getRes("pub_res", "gsMSG_ComNoRecord")
@@ -82,14 +82,14 @@ Public Class user_edit
                 objRst.close()
                 objRst = Nothing
             Else
-                oUser.owe.WELoadDataFromSession()
+                oUser.Editor.WELoadDataFromSession()
             End If
         End If
-        oUser.owe.WELoadDefaultValue()
+        oUser.Editor.WELoadDefaultValue()
 
-        If LCase(oUser.owe.WEGetControlValue("ucd", 12)) = "admin" Then
-            oUser.owe.WESetControlValue("ucd", 10, False)
-            oUser.owe.WESetControlValue("isvalid", 10, False)
+        If LCase(oUser.Editor.WEGetControlValue("ucd", 12)) = "admin" Then
+            oUser.Editor.WESetControlValue("ucd", 10, False)
+            oUser.Editor.WESetControlValue("isvalid", 10, False)
         End If
 
     End Sub

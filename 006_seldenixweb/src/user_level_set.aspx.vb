@@ -25,7 +25,7 @@ Public Class user_level_set
 #End Region
 
     Protected msUGuid, sKeyWord, sStatus, sValid, sAction, sPerform, strSQL, strWhere, strOrderBy, mlngTotalRds, objRst, sGuidListString
-    Protected olist As New seldenix.common.list, oUser As New seldenix.business.user
+    Protected olist As New seldenix.common.GridPage, oUser As New seldenix.business.UserPage
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         'Put user code to initialize the page here
@@ -199,10 +199,10 @@ Public Class user_level_set
                     '更新基本信息
                     strSQL = strSQL & " set worktimeprice=" & Str(Val(sWorktimeprice))
                     strSQL = strSQL & ", contractprice=" & Str(Val(sContractprice))
-                    strSQL = strSQL & ", headshiplevel=" & SWSQLEnc(sHeadshiplevel)
-                    strSQL = strSQL & ", teclevel=" & SWSQLEnc(sTeclevel)
-                    strSQL = strSQL & ", seniormember=" & SSQLEnc(sSeniormember)
-                    strSQL = strSQL & " where gguid=" & SSQLEnc(sGguid)
+                    strSQL = strSQL & ", headshiplevel=" & SqlEncodeUnicode(sHeadshiplevel)
+                    strSQL = strSQL & ", teclevel=" & SqlEncodeUnicode(sTeclevel)
+                    strSQL = strSQL & ", seniormember=" & SqlEncode(sSeniormember)
+                    strSQL = strSQL & " where gguid=" & SqlEncode(sGguid)
 
                     Call ExecuteSQL("", strSQL)
                 End If

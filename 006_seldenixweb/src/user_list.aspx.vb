@@ -13,8 +13,8 @@ Public Class user_list
     Protected mlngTotalRds
     Protected objRst
     Protected sGuidListString
-    Protected olist As New seldenix.Common.list
-    Protected oUser As New seldenix.business.user
+    Protected olist As New seldenix.Common.GridPage
+    Protected oUser As New seldenix.business.UserPage
 
 
 #Region " Web Form Designer Generated Code "

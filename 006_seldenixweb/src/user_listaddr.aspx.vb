@@ -11,7 +11,7 @@ Public Class user_listaddr : Inherits System.Web.UI.Page
     Protected strSQL, strWhere, strOrderBy, mlngTotalRds, objRst
 
     Protected sGuidListString
-    Protected oList As New common.list
+    Protected oList As New common.GridPage
 
 #Region " Web 窗体设计器生成的代码 "
 

@@ -52,7 +52,7 @@ Public Class proj_wizard
         ' oselected becomes True only if some project id equals ovalue.
         oselected = False
         If ocaption <> "" Then
-            list = list & "<OPTION value=''>" & SHtmlEnc(ocaption) & "</OPTION>" & vbCrLf
+            list = list & "<OPTION value=''>" & HtmlEncode(ocaption) & "</OPTION>" & vbCrLf
         End If
         Dim puguidlist = getUProjList(uguid)
 
@@ -67,10 +67,10 @@ Public Class proj_wizard
                 ' The selected row is wrapped in asterisks and has no space before the owner's
                 ' parentheses.
                 If ovalue = pguid Then
-                    list = list & "<OPTION value='" & SHtmlEnc(pguid) & "' SELECTED>*" & SHtmlEnc(prow(2)) & "(" & SHtmlEnc(getUserValue(prow(4), "uname")) & ") [" & SHtmlEnc(svalid) & "]*</OPTION>" & vbCrLf
+                    list = list & "<OPTION value='" & HtmlEncode(pguid) & "' SELECTED>*" & HtmlEncode(prow(2)) & "(" & HtmlEncode(getUserValue(prow(4), "uname")) & ") [" & HtmlEncode(svalid) & "]*</OPTION>" & vbCrLf
                     oselected = True
                 Else
-                    list = list & "<OPTION value='" & SHtmlEnc(pguid) & "'>" & SHtmlEnc(prow(2)) & " (" & SHtmlEnc(getUserValue(prow(4), "uname")) & ") [" & SHtmlEnc(svalid) & "]</OPTION>" & vbCrLf
+                    list = list & "<OPTION value='" & HtmlEncode(pguid) & "'>" & HtmlEncode(prow(2)) & " (" & HtmlEncode(getUserValue(prow(4), "uname")) & ") [" & HtmlEncode(svalid) & "]</OPTION>" & vbCrLf
                 End If
 
             End If
