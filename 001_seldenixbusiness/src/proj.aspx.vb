@@ -11,7 +11,7 @@ Public Class ProjectManagementPage
     ''' position.
     ''' </summary>
     Function SearchData(ByVal oRst, ByVal sPName, ByVal sPAdmin, ByVal sPStatus, ByVal sPIsValid, ByVal sOrderBy)
-        Dim oCmd = Server.CreateObject("ADODB.COMMAND")
+        Dim oCmd = CreateObject("ADODB.COMMAND")
         Dim sSQL, sWhere
         Dim oConn
         sWhere = ""
@@ -156,7 +156,7 @@ Public Class ProjectManagementPage
         Else
             strSQL = "update sys_project set pname=?,padmin=?,pstatus=?,pdesc=?,isvalid=?,mtime=? where gguid=?"
         End If
-        oCmd = Server.CreateObject("ADODB.Command")
+        oCmd = CreateObject("ADODB.Command")
         oCmd.CommandText = strSQL
 
         ' Parameter order must match the placeholders: insert is gguid, fields, btime, mtime;
@@ -191,7 +191,7 @@ Public Class ProjectManagementPage
         UpdateData = ""
     End Function
     Function SearchProjMember(ByVal oRst, ByVal sPGuid, ByVal sOrderBy)
-        Dim oCmd = Server.CreateObject("ADODB.COMMAND")
+        Dim oCmd = CreateObject("ADODB.COMMAND")
         Dim sSQL, sWhere
         Dim oConn
         sWhere = ""
@@ -241,7 +241,7 @@ Public Class ProjectManagementPage
             End If
         Next
         bNewOne = True
-        oCmd = Server.CreateObject("ADODB.COMMAND")
+        oCmd = CreateObject("ADODB.COMMAND")
         ' A member found here is re-activated in place: isvalid goes back to 'Y' and exitdate is
         ' cleared. No second row is inserted.
         If sType = "enter" Then

@@ -15,7 +15,7 @@ Partial Public Class WorkflowPage
 
         Dim cmd
         Dim s
-        cmd = Server.CreateObject("ADODB.Command")
+        cmd = CreateObject("ADODB.Command")
         ' The ? placeholders are positional, so parameters must be appended in this column
         ' order. The time comes from the database server's getDate().
         s = "insert into prm_state_his(gguid,pguid,objtp,mainguid,mainguid2,btime,uguid,actiontype,stateold,statenew,actionmemo) values(?,?,?,?,?,getDate(),?,?,?,?,?)"

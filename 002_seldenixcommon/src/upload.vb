@@ -18,7 +18,7 @@ Public Class upload
            ReDim biContent(oFile.ContentLength - 1)
            '打开记录集,添加文件
            sSQL = "select * from prm_files where rpttp = " & SqlEncodeUnicode(sRptTp) & ""
-           rcdTemp = HttpContext.Current.Server.CreateObject("ADODB.RECORDSET")
+           rcdTemp = CreateObject("ADODB.RECORDSET")
            rcdTemp.Open(sSQL, getDbDsn(), 3, 3)
            sGguid = GetGGUID()
            rcdTemp.AddNew()

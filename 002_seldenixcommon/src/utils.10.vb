@@ -24,7 +24,7 @@ Partial Public Module utils
         On Error Resume Next
         siteNm = getSiteNm()
         '取站点所在的服务器信息
-        objSvr = HttpContext.Current.Server.CreateObject("PRM.ServerConfig")
+        objSvr = CreateObject("PRM.ServerConfig")
         objSvr.XMLPath = HttpContext.Current.Server.MapPath("/" & siteNm) & gcConfigPath
         strSvr = objSvr.siteConnection(CStr(siteNm))
         estTime = objSvr.establishTime(CStr(siteNm))

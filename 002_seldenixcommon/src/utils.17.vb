@@ -72,7 +72,7 @@ End Function
 Public Function getLicense(ByVal sVersion)
     Dim oServerConfig
     Dim sLicense
-    oServerConfig = HttpContext.Current.Server.CreateObject("PRM.ServerConfig")
+    oServerConfig = CreateObject("PRM.ServerConfig")
     ' The config file sits one folder above the site root: MapPath("/site") followed by
     ' "\..\promise.xml".
     oServerConfig.XMLPath = HttpContext.Current.Server.MapPath("/" & getSiteNm()) + gcConfigPath
@@ -84,7 +84,7 @@ End Function
 Public Function AnalysisLicense(ByVal sVersion, ByRef lMaxProj, ByRef lMaxUser)
     Dim oServerConfig
     Dim sLicense, sFeatures
-    oServerConfig = HttpContext.Current.Server.CreateObject("PRM.ServerConfig")
+    oServerConfig = CreateObject("PRM.ServerConfig")
     oServerConfig.XMLPath = HttpContext.Current.Server.MapPath("/" & getSiteNm()) + gcConfigPath
     sLicense = getLicense(sVersion)
     ' lMaxUser is passed before lMaxProj here, the reverse of this function's parameter order; the

@@ -150,7 +150,7 @@ Partial Public Module utils
         Dim moMail As Object
 
 
-        moMail = HttpContext.Current.Server.CreateObject("JMail.Message")
+        moMail = CreateObject("JMail.Message")
         moMail.Logging = True
         moMail.silent = True
         moMail.Priority = 1
@@ -177,7 +177,7 @@ Partial Public Module utils
         On Error Resume Next
         Dim moMail As Object
 
-        moMail = HttpContext.Current.Server.CreateObject("CDONTS.NEWMAIL")
+        moMail = CreateObject("CDONTS.NEWMAIL")
 
         moMail.To = sReceiver & "<" & sTo & ">"
 

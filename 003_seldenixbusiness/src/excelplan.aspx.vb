@@ -157,7 +157,7 @@ Public Class excelplan
                             + " prm_task_relation.childguid = child.gguid and " _
                             + " (child.state='" + SQLStrEnc(UCase(state)) + "')) order by sortid "
                     End Select
-                    Dim rst As Object = Server.CreateObject("ADODB.RecordSet")
+                    Dim rst As Object = CreateObject("ADODB.RecordSet")
                     rst.CursorLocation = 3
                     rst.Open(sql, db.getDbDsn(), 1, 1)
                     For i = 0 To CInt(rst.RecordCount - 1)
@@ -419,7 +419,7 @@ old1:
     ''' <remarks></remarks>
     Private Sub GenerateXmlFromSQL(ByVal xDoc As XmlDocument, ByVal xElm As XmlElement, ByVal sSQL As String, ByVal eName As String)
         Dim iCount, iField As Integer
-        Dim rst As Object = Server.CreateObject("ADODB.RecordSet")
+        Dim rst As Object = CreateObject("ADODB.RecordSet")
         rst.CursorLocation = 3
         rst.Open(sSQL, db.getDbDsn(), 1, 1)
         For iCount = 0 To CInt(rst.RecordCount - 1)

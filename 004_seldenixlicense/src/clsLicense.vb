@@ -1,6 +1,7 @@
 Imports System.Xml
 Imports System.IO
 Imports System.Management
+<System.Runtime.InteropServices.ProgId("PRM.ServerConfig")> _
 Public Class clsLicense
     Private sCompanyCode As String = ""
     Private sCompanyName As String = ""
@@ -23,7 +24,17 @@ Public Class clsLicense
         End Set
     End Property
     Public mstrCName As String
-    Public XMLPath As String
+    Private msXMLPath As String
+
+    '设置路径即读取该站点配置文件
+    Public Property XMLPath() As String
+        Get
+            Return msXMLPath
+        End Get
+        Set(ByVal Value As String)
+            setXmlPath(Value)
+        End Set
+    End Property
 
     Private msMAC As String = ""
     Private msSiteName As Integer
@@ -40,7 +51,7 @@ Public Class clsLicense
     Public objXML As New XmlDocument
 
     Public Sub New(ByVal strFilePath As String)
-        XMLPath = strFilePath
+        msXMLPath = strFilePath
         If File.Exists(strFilePath) Then
             objXML.LoadXml(readXML(strFilePath))
         Else
@@ -98,7 +109,7 @@ Public Class clsLicense
 
 
     Public Function setXmlPath(ByVal strXmlPath As String)
-        XMLPath = strXmlPath
+        msXMLPath = strXmlPath
         If File.Exists(strXmlPath) Then
             objXML.LoadXml(readXML(strXmlPath))
         Else
@@ -399,6 +410,36 @@ Public Class clsLicense
         End If
     End Function
 
+    Public Function siteConnection(ByVal sWebName As String) As String
+        Return getSiteConnection(sWebName)
+    End Function
+
+    Public Function establishTime(ByVal sWebName As String) As String
+        Return getEstablishTime(sWebName)
+    End Function
+
+    Public ReadOnly Property License() As String
+        Get
+            GetLicense(License)
+        End Get
+    End Property
+
+    Public ReadOnly Property licenseTime() As String
+        Get
+            GetAppDate(licenseTime)
+        End Get
+    End Property
+
+    '字段混入码编码（旧）
+    Public Function DordatraEncode2(ByVal sInput As String, ByVal sKey As String) As String
+        Return New encrypt(encrypt.SymmProvEnum.DES).Encrypting(sInput, sKey)
+    End Function
+
+    '字段混入码解码（旧）
+    Public Function DordatraDecode2(ByVal sOutput As String, ByVal sKey As String) As String
+        Return New encrypt(encrypt.SymmProvEnum.DES).Decrypting(sOutput, sKey)
+    End Function
+
     Public Function getEstablishTime(ByVal sWebName As String) As String
         getEstablishTime = ""
         If objXML Is Nothing Then Exit Function
@@ -417,15 +458,20 @@ Public Class clsLicense
     Public ReadOnly Property MacUSN() As String
         Get
             If msMAC = "" Then
-                Dim MncMC As ManagementClass = New ManagementClass("Win32_NetworkAdapterConfiguration")
-                Dim MocMC As ManagementObjectCollection = MncMC.GetInstances
-                Dim MocItem As ManagementObject
                 Dim strMAC As String
-                For Each MocItem In MocMC
-                    If CBool(MocItem.Item("IPEnabled")) Then
-                        strMAC = UCase(Replace(MocItem.Item("MacAddress").ToString, ":", ""))
-                    End If
-                Next
+                ' Without WMI there is no machine id, as in clsAnalyse.CheckUSN.
+                Try
+                    Dim MncMC As ManagementClass = New ManagementClass("Win32_NetworkAdapterConfiguration")
+                    Dim MocMC As ManagementObjectCollection = MncMC.GetInstances
+                    Dim MocItem As ManagementObject
+                    For Each MocItem In MocMC
+                        If CBool(MocItem.Item("IPEnabled")) Then
+                            strMAC = UCase(Replace(MocItem.Item("MacAddress").ToString, ":", ""))
+                        End If
+                    Next
+                Catch ex As Exception
+                    strMAC = ""
+                End Try
                 Dim i As Long
                 Dim s As String
 

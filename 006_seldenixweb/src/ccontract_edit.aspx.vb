@@ -161,7 +161,7 @@ Public Class ccontract_edit
     End Sub
 
     Public Function getCustValue(ByVal cguid, ByVal ccode)
-        Dim objRst = Server.CreateObject("ADODB.Recordset")
+        Dim objRst = CreateObject("ADODB.Recordset")
         Dim strSql
         strSql = "select gguid,custcd,custname,crelation,ctraceuser,ctype from cust where gguid='" & Replace(cguid, "'", "''") & "'"
         OpenDbRst("", strSql, objRst, True)

@@ -110,7 +110,7 @@ Public Class ccontract_list
         Dim strResult
 
         Dim objCustRst, sSQL
-        objCustRst = Server.CreateObject("ADODB.Recordset")
+        objCustRst = CreateObject("ADODB.Recordset")
         sSQL = "select gguid,custname,crelation,ctraceuser,ctype from cust where gguid='" & Replace(cguid & "", "'", "''") & "'"
         OpenDbRst("", sSQL, objCustRst, True)
         strResult = objCustRst(ccode).value

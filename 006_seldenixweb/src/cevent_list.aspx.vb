@@ -113,7 +113,7 @@ Public Class cevent_list
 	Function getCustValue(cguid, ccode)
         Dim objRstTemp
         Dim sSQL
-        objRstTemp = Server.CreateObject("ADODB.Recordset")
+        objRstTemp = CreateObject("ADODB.Recordset")
         '这里不要设置过滤，判断权限
         sSQL = "select gguid,custname,crelation,ctraceuser,ctype from cust where gguid='" & Replace(cguid & "", "'", "''") & "'"
         '取数据

@@ -46,7 +46,7 @@ Public Class dbreport
 			";uid=" & Session("sUser") & _
 			";pwd=" & Session("sPwd") & _
 			";"
-		conn= Server.CreateObject("ADODB.Connection")
+		conn= CreateObject("ADODB.Connection")
 		On Error Resume Next
 		conn.Open(sConn)
 		If Err.number<>0 Then
@@ -56,8 +56,8 @@ Public Class dbreport
 			Exit Function
 		End If
 		On Error GoTo 0
-		rsc= Server.CreateObject("ADODB.Recordset")
-		rs= Server.CreateObject("ADODB.Recordset")
+		rsc= CreateObject("ADODB.Recordset")
+		rs= CreateObject("ADODB.Recordset")
 		rs.Open("select * from INFORMATION_SCHEMA.TABLES where table_type='BASE TABLE' and not (table_name like '%*' or table_name like 'dt%') order by TABLE_NAME",conn, 3)
 		Dim sDbDesc, sRet, sRet1,idx
 		sDbDesc=""
@@ -104,7 +104,7 @@ Public Class dbreport
 		Session("Report")=sRet1
 	End Function
 	Public Function GetDbDesc(ByRef conn, sTable, sColumn) As String
-		Dim rs : rs= Server.CreateObject("ADODB.Recordset")
+		Dim rs : rs= CreateObject("ADODB.Recordset")
 		Dim sSql
 		If sColumn <> "" Then
 			sSql="select * from ::FN_LISTEXTENDEDPROPERTY(default, 'user','dbo','table', '" & Replace(sTable, "'", "''") & _
@@ -257,7 +257,7 @@ Public Class dbreport
 			";uid=" & Session("sUser") & _
 			";pwd=" & Session("sPwd") & _
 			";"
-		conn= Server.CreateObject("ADODB.Connection")
+		conn= CreateObject("ADODB.Connection")
 		On Error Resume Next
 		conn.Open(sConn)
 		If Err.number<>0 Then
@@ -267,8 +267,8 @@ Public Class dbreport
 			Exit Function
 		End If
 		On Error GoTo 0
-		rsc= Server.CreateObject("ADODB.Recordset")
-		rs= Server.CreateObject("ADODB.Recordset")
+		rsc= CreateObject("ADODB.Recordset")
+		rs= CreateObject("ADODB.Recordset")
 		rs.Open("select * from INFORMATION_SCHEMA.TABLES where table_type='BASE TABLE' and not (table_name like '%*' or table_name like 'dt%') order by TABLE_NAME",conn, 3)
 		Dim sDbDesc, sRet, sRet1, idx
 		sDbDesc=""
@@ -307,7 +307,7 @@ Public Class dbreport
 			";uid=" & Session("sUser") & _
 			";pwd=" & Session("sPwd") & _
 			";"
-		conn = Server.CreateObject("ADODB.Connection")
+		conn = CreateObject("ADODB.Connection")
 		On Error Resume Next
 		conn.Open(sConn)
 		If Err.number<>0 Then
@@ -318,7 +318,7 @@ Public Class dbreport
 		End If
 		On Error GoTo 0
 
-		rs = Server.CreateObject("ADODB.Recordset")
+		rs = CreateObject("ADODB.Recordset")
 		Dim sDbDesc, sRet, sRet1, idx
 		sDbDesc=""
 		sRet="<A name='top'></A><TABLE border=1 cellpadding=0 cellspacing=0>" & vbcrlf

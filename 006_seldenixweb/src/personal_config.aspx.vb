@@ -47,7 +47,7 @@ Public Class personal_config
         Dim strSql = "update sys_user set pagereccount=?, template=?, msgshowform=?, msgautomail=?, proppopup=?, drptdate=?, deflang=?, mailsiteurl=?, home_files=? where gguid=?"
         '--创建命令对象
         Dim objCmd
-        objCmd = Server.CreateObject("ADODB.COMMAND")
+        objCmd = CreateObject("ADODB.COMMAND")
         objCmd.CommandText = strSql
         ' ADO binds these by position, so the order must match the ? placeholders in strSql. 3 is
         ' an integer type, 200 a varchar, and 1 an input parameter.

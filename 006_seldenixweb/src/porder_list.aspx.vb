@@ -174,7 +174,7 @@ Public Class porder_list
 
     '返回指定客户的指定字段的值
     Function getCustValue(cguid, ccode)
-        Dim rsC : rsC = Server.CreateObject("ADODB.Recordset")
+        Dim rsC : rsC = CreateObject("ADODB.Recordset")
         Dim strSQL : strSQL = "select gguid,custname,crelation,ctraceuser,ctype from cust where gguid='" & Replace(cguid & "", "'", "''") & "'"
         db.OpenDbRst("", strSQL, rsC, True)
         ' BOF and EOF both true means no customer row, so "" is returned.

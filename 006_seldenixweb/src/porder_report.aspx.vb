@@ -235,7 +235,7 @@ Public Class porder_report
 	'   return []     返回客户的部分信息。
 	Function getCustValue(ByVal cguid, ByVal ccode)
 		Dim Rst As Object
-		Rst = Server.CreateObject("ADODB.Recordset")
+		Rst = CreateObject("ADODB.Recordset")
 		Dim lsSql As Object = "select gguid,custname,crelation,ctraceuser,ctype from cust where gguid='" & Replace(cguid & "", "'", "''") & "'"
 		
 		OpenDbRst("", lsSql, Rst, True)

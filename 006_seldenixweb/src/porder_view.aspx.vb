@@ -140,7 +140,7 @@ Public Class porder_view
     '   ªÒ»°ø Õ∑Ω◊÷∂Œ÷µ
     Function getCustValue(ByVal cguid, ByVal ccode)
         Dim objRst1, strSQL, tmpValue
-		objRst1 = Server.CreateObject("ADODB.Recordset")
+		objRst1 = CreateObject("ADODB.Recordset")
 		strSQL = "select gguid,custname,crelation,ctraceuser,ctype from cust where gguid='" & Replace(cguid & "", "'", "''") & "'"
 		Call db.OpenDbRst("", strSQL, objRst1, True)
         If Not (objRst1.bof And objRst1.eof) Then

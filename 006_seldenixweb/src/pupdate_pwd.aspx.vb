@@ -36,7 +36,7 @@ Public Class pupdate_pwd
 			' The current password sits in the WHERE clause, so a wrong one matches no row and
 			' nothing changes.
 			sSql = "update sys_user set pwd = " & SqlEncodeUnicode(DordatraEncode(sPwd)) & " where gguid = " & SqlEncodeUnicode(getLoginInfo("guid")) & " and pwd = " & SqlEncodeUnicode(DordatraEncode(sCurpwd)) & ""
-            objConn = Server.CreateObject("Adodb.Connection")
+            objConn = CreateObject("Adodb.Connection")
             objConn.Open(db.getDbDsn())
             objConn.Execute(sSql, nAffected)
 			' Zero affected rows is the only wrong-password signal.

@@ -13,7 +13,7 @@ Partial Public Class resbuild
         Dim adoRecordSet, i
         Dim sSQLText
 
-        adoRecordSet = Server.CreateObject("ADODB.RecordSet")
+        adoRecordSet = CreateObject("ADODB.RecordSet")
 
         sSQLText = "select * from sys_resource where resgroup=" & utils.SqlEncode(sGroup) & " and rescode=" & utils.SqlEncode(sCode) & ""
 

@@ -7,7 +7,7 @@ Partial Public Class resbuild
 	Inherits System.Web.UI.Page
 
     Function DeleteRes(ByVal sGroup, ByVal sCode)
-        Dim objCmd = Server.CreateObject("ADODB.Command")
+        Dim objCmd = CreateObject("ADODB.Command")
 		objCmd.CommandText = "delete sys_resource where resgroup=? and rescode=?"
 		' Placeholders bind by position, so group must come before code; each is a varchar input
 		' of up to 200 characters.
@@ -21,7 +21,7 @@ Partial Public Class resbuild
     '简单转换成RecordSet格式
 	Function searchData(ByRef objRecordSet, ByVal sSQL)
         objRecordSet = Nothing
-		objRecordSet = Server.CreateObject("ADODB.RecordSet")
+		objRecordSet = CreateObject("ADODB.RecordSet")
 		' Static cursor, optimistic locking.
 		objRecordSet.Open(sSQL, db.getDbDsn(), 3, 3)
     End Function

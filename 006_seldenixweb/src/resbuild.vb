@@ -10,8 +10,8 @@ Partial Public Class resbuild
     ''' </summary>
     Function AddRes2(ByVal sGroup, ByVal sCode, ByVal sFieldName, ByVal arrAdd)
         Dim i
-        Dim Cmd = Server.CreateObject("ADODB.Command")
-        Dim R = Server.CreateObject("ADODB.RecordSet")
+        Dim Cmd = CreateObject("ADODB.Command")
+        Dim R = CreateObject("ADODB.RecordSet")
         Dim sSQL = "select * from sys_resource where resgroup=" & utils.SqlEncode(sGroup) & " and rescode=" & utils.SqlEncode(sCode) & ""
         ' The recordset is only checked for EOF to pick insert or update.
         R.Open(sSQL, db.getDbDsn(), 1, 3)

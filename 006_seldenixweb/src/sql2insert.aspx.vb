@@ -35,7 +35,7 @@ Public Class sql2insert
         If sSQL = "" Or sTableName = "" Then Exit Function
         sSQL = sSQL & ""
 
-        rs = Server.CreateObject("ADODB.RECORDSET")
+        rs = CreateObject("ADODB.RECORDSET")
         rs.Open(sSQL, common.db.getDbDsn(), 0, 1)
 
         Do While Not rs.EOF

@@ -346,7 +346,7 @@ Public Class uproj_edit
 
         UpdateProjMember = True
         '保存项目人员
-        command = Server.CreateObject("ADODB.COMMAND")
+        command = CreateObject("ADODB.COMMAND")
         If sType = "ENTER" Or sType = "EDIT" Then
             If sType = "EDIT" And bCheck Then
                 strSql = "update sys_pmember set enterdate=?,memberposition=?" & _

@@ -1,0 +1,1 @@
+<%@ Application Language="vb" Inherits="seldenix.web.Global" %>
