@@ -16,8 +16,12 @@ SITE=$PWD/006_seldenixweb/src
 DB=${PRM_DB:-$PWD/006_seldenixweb/prm.db}
 [ -f "$DB" ] || cat 006_seldenixweb/sql/schema.sql 006_seldenixweb/sql/system.sql | sqlite3 "$DB"
 mono stubs/install/bin/Debug/net48/install.exe 006_seldenixweb/promise.xml prm "$DB"
-export PATH=$PWD/stubs/vbnc:$PATH MONO_IOMAP=all
 RUN=$(mktemp -d)
+# Mono shadow-copies the bin assemblies of an application below the site root, so VB's CreateObject
+# would not find the stand-ins beside them: the host's configuration turns that off.
+cp -r /etc/mono "$RUN/"
+sed -i 's|<system.web>|<system.web><hostingEnvironment shadowCopyBinAssemblies="false" />|' "$RUN/mono/4.5/web.config"
+export PATH=$PWD/stubs/vbnc:$PATH MONO_IOMAP=all MONO_CFG_DIR=$RUN
 ln -s "$SITE" "$RUN/prm"
 cat > "$RUN/nginx.conf" <<CONF
 worker_processes 1;

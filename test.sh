@@ -2,7 +2,11 @@
 # Builds the solution and runs the tests under Mono; the last line reads "N passed, N failed".
 cd "$(dirname "$0")"
 dotnet build seldenix.slnx -nologo -v q -clp:ErrorsOnly || exit 1
-export MONO_IOMAP=all PATH=$PWD/stubs/vbnc:$PATH
+CFG=$(mktemp -d)
+# As in start.sh: no shadow copies of the site's bin assemblies, so CreateObject finds the stand-ins.
+cp -r /etc/mono "$CFG/"
+sed -i 's|<system.web>|<system.web><hostingEnvironment shadowCopyBinAssemblies="false" />|' "$CFG/mono/4.5/web.config"
+export MONO_IOMAP=all PATH=$PWD/stubs/vbnc:$PATH MONO_CFG_DIR=$CFG
 RUNNER=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe
 RESULT=$(mktemp)
 mono "$RUNNER" tests/bin/Debug/net48/tests.dll -noappdomain -parallel none -xml "$RESULT"

@@ -5,7 +5,7 @@ Imports System.Web.Hosting
 ' Drives the site's pages in-process, with ASP.NET's own hosting, on a copy of the site folder
 ' and a fresh database made from the SQL files that ship with the program.
 Public Class Site
-    Public Shared ReadOnly Root As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../.."))
+    Public Shared ReadOnly Root As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(Site).Assembly.Location), "../../../.."))
     Private Shared mHost As SiteHost
     Public Shared DbFile As String
     Public Cookie As String = ""
@@ -158,6 +158,11 @@ Public Class TestRequest
 
     Public Overrides Sub SendUnknownResponseHeader(ByVal name As String, ByVal value As String)
         Headers.Append(name & ": " & value & ControlChars.Lf)
+    End Sub
+
+    Public Overrides Sub SendResponseFromFile(ByVal filename As String, ByVal offset As Long, ByVal length As Long)
+        Dim b As Byte() = File.ReadAllBytes(filename)
+        SendResponseFromMemory(b, b.Length)
     End Sub
 
     Public Overrides Sub EndOfRequest()

@@ -115,12 +115,21 @@ Partial Public Module utils
     End Function
 
     Public Function OpenDbDst(ByVal sDsn As String, ByRef oDst As DataSet, ByVal sSql As String, ByVal bServer As Boolean, ByVal sTable As String)
-        Dim oDa As OleDb.OleDbDataAdapter, oDr As Object
-        oDa = New OleDb.OleDbDataAdapter
+        Dim oTbl As DataTable, oDr As Object, oField As Object, aRow As ArrayList
         Database.OpenDbRst("", sSql, oDr, bServer)
-        ' This Fill overload reads from an ADO Recordset or Record object.
-        oDa.Fill(oDst, oDr, sTable)
-        oDa = Nothing
+        ' The rows are copied field by field: OleDbDataAdapter.Fill can't read the recordset here.
+        oTbl = oDst.Tables.Add(sTable)
+        For Each oField In oDr.Fields
+            oTbl.Columns.Add(oField.Name)
+        Next
+        While Not oDr.EOF
+            aRow = New ArrayList
+            For Each oField In oDr.Fields
+                aRow.Add(oField.Value)
+            Next
+            oTbl.Rows.Add(aRow.ToArray())
+            oDr.MoveNext()
+        End While
         oDr = Nothing
     End Function
 

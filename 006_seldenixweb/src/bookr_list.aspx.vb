@@ -179,7 +179,7 @@ Public Class bookr_list
                 Case "borrower"
                     sUguid = .goWGRecordSet("borrower").Value.ToString
                     sTitle = getRes("resource_res", "MSGBOOK") & .goWGRecordSet("bkname").Value.ToString
-                    sURL = "pother/bookr_detail_frame.aspx?gguid=" & .goWGRecordSet("gguid").Value
+                    sURL = "pother/bookr_detail_frame.aspx?bguid=" & .goWGRecordSet("gguid").Value
 
             End Select
         End With

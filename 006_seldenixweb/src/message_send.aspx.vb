@@ -112,8 +112,8 @@ Public Class message_send
             sContent=utils.DealNull(Request.QueryString("c"))
             sOriginSender=utils.DealNull(Request.QueryString("r"))
             IF sOriginSender="" Then sOriginSender=Request.QueryString("uguid")
-            oEdit.WESetControlValue("txtTitle",1,sTitle)
-            oEdit.WESetControlValue("txtContent",1,sContent)
+            oEdit.WESetControlValue("txtTitle",12,sTitle)
+            oEdit.WESetControlValue("txtContent",12,sContent)
         End If
         IF sURL <> "" Then
             oEDit.WESetControlValue("Url",12,sURL )

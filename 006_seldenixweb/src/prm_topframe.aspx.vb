@@ -1,5 +1,5 @@
 Imports seldenix.common.utils
-Partial Class prm_topframe
+Partial Public Class prm_topframe
     Inherits System.Web.UI.Page
 
     Protected strUProjList

@@ -44,7 +44,7 @@ Public Class proj_report_back
         strSQL = "delete proj_report_data  where prptcd='DEFAULT' and pguid='" & sPGuid & "'"
         Call ExecuteSQL("", strSQL)
     End Function
-    Function CalcProjData(ByVal conn, ByVal sPGuid, ByVal sPUGuid, ByVal sRType, ByVal sRGuid)
+    Function CalcProjData(ByVal conn, ByVal sPGuid, ByVal sPUGuid, ByVal sRType, ByRef sRGuid)
         Dim strSQL, rstP, rstV, rst, rstDtl, rstUsr, rstT
         Dim sContractP, sWorkTimeP
         Dim sPContractFee, sPWorkTimeFee, sPEventFee, sRealWorkTime2, sRptDesc

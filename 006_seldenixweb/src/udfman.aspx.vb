@@ -1,7 +1,7 @@
 Imports seldenix.common.utils
 Imports seldenix.common.db
 
-Partial Class pudf_list
+Partial Public Class pudf_list
     Inherits System.Web.UI.Page
 
     Protected msPGuid, objtp
@@ -184,7 +184,7 @@ Partial Class pudf_list
 
 End Class
 
-Partial Class pudfobjtp_list
+Partial Public Class pudfobjtp_list
     Inherits System.Web.UI.Page
 
     Protected msPGuid, InfoCD

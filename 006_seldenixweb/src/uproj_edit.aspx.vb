@@ -335,7 +335,7 @@ Public Class uproj_edit
 
     Function UpdateProjMember(ByVal sType, ByVal pguid, ByVal uguid, ByVal enterDate, _
                               ByVal memberPosition, ByVal exitDate, ByVal contractprice, _
-                              ByVal worktimeprice, ByVal isvalid, ByVal bErr)
+                              ByVal worktimeprice, ByVal isvalid, ByRef bErr)
         Dim strSql, bCheck, command
 
         Dim isvalid1

@@ -1,0 +1,41 @@
+<%@ Page Language="vb" AutoEventWireup="false" Inherits="seldenix.web.bugr_list_test_n" %>
+<%@ Import Namespace="seldenix.common" %>
+<html>
+<head>
+<title><%= Server.HtmlEncode(msPName & "") %></title>
+<link rel="stylesheet" href="../main.css">
+<script language="javascript">
+function Hightlight_bg(id) { var e = document.getElementById(id); if (e) e.className = 'tdover'; }
+function Restore_bg(id, c) { var e = document.getElementById(id); if (e) e.className = c; }
+function openwin(u, n, w, h) { return window.open(u, n, 'width=' + w + ',height=' + h + ',resizable=yes,scrollbars=yes'); }
+function showdetailbugr2(n, g) { location = 'bugr_detail_frame.aspx?bguid=' + g + '&m=2'; }
+function showdetailbugr3(n, g) { location = 'bugr_detail_frame.aspx?bguid=' + g + '&m=3'; }
+function changechksel() {
+    var a = document.getElementById('chkselall'), c = document.getElementsByName('chkSel');
+    for (var i = 0; i < c.length; i++) c[i].checked = a.checked;
+}
+</script>
+<%= writeContextClientFunction("bugr_list") %>
+</head>
+<body>
+<p class="title"><%= Server.HtmlEncode(msPName & "") %></p>
+<form name="frmBatchReport" method="post" action="bugr_list_test_n.aspx?IfBatch=Y&amp;pguid=<%= Server.UrlEncode(msPGuid & "") %>&amp;uguid=<%= Server.UrlEncode(Request.QueryString("uguid") & "") %>">
+<input type="hidden" name="tiid" value="<%= Server.HtmlEncode(sTiid & "") %>">
+<table>
+<tr><td class="tdcap">Keyword</td><td><input type="text" name="kwd" class="input" value="<%= Server.HtmlEncode(sKeyWord & "") %>"></td></tr>
+<tr><td class="tdcap"><%= utils.getRes("ptest_res", "ptVER_VALID") %></td><td><select name="vguid" class="input"><%= utils.getPVerListHtmlOptions(msPGuid, sVGuid & "", "", True) %></select></td></tr>
+<tr><td class="tdcap"><%= utils.getRes("bugr_res", "ptBUGR_CONF_MAN") %></td><td><select name="cnuguid" class="input"><%= utils.getPMemListHTMLOptions(msPGuid, scnuguid & "", "", True) %></select></td></tr>
+<tr><td></td><td><input type="submit" value="Search" class="btn" onclick="this.form.issubmit.value='';"></td></tr>
+</table>
+<table width="100%"><tr><%= listlib.WGDisplayGridTopHeader() %></tr></table>
+<% listlib.WGDisplayGrid("100%", "list") %>
+<input type="hidden" name="issubmit" value="">
+<table><tr><td class="tdcap"><%= utils.getRes("ptest_res", "pt_MEMO_VALIDATION") %></td><td><textarea name="checkresult" rows="3" cols="60" class="input"></textarea></td></tr>
+<tr><td></td><td><input type="button" class="btn" value="OK" onclick="document.frmBatchReport.issubmit.value='Y';document.frmBatchReport.submit();"></td></tr></table>
+</form>
+<input type="hidden" id="hidGuid" name="hidGuid"><input type="hidden" id="hidState" name="hidState"><input type="hidden" id="iNum" name="iNum">
+<% wkslib.WKSWriteActionContext("bugr", False) %>
+<%= listlib.WGWriteShowDetail("bugr", sGuidListString & "", "bugr_detail_frame.aspx") %>
+<%= listlib.WGWriteShowDetail("plan", sPlanGuidListString & "", "plan_detail_frame.aspx") %>
+</body>
+</html>

@@ -1,0 +1,1 @@
+<%@ Page Language="vb" AutoEventWireup="false" Inherits="seldenix.business.excelplan" %><% OutPut(Request) %>

@@ -1,0 +1,24 @@
+Imports Xunit
+
+' Job 2: sign in and out through login.aspx and login.vb; the licence stays refused.
+Public Class LoginTests
+    <Fact>
+    Public Sub AdminSignsInAndTheRefusedLicenceSendsPagesToRegister()
+        Dim b As New Site
+        Assert.Contains("name=""usercode""", b.GetPage("login.aspx"))
+        b.PostPage("login.aspx", "usercode=ADMIN&userpwd=admin", "action=login&u=")
+        Assert.Equal(302, b.Status)
+        Assert.Contains("Location: /prm/main.aspx", b.Headers)
+        Assert.Contains("register", b.GetPage("main.aspx").ToLower())
+    End Sub
+
+    <Fact>
+    Public Sub WrongPasswordAndUnknownUserGetTheLoginMessages()
+        Dim b As New Site
+        b.GetPage("login.aspx")
+        Assert.Contains("alert('Wrong password.')", b.PostPage("login.aspx", "usercode=ADMIN&userpwd=nope", "action=login&u="))
+        Assert.Equal(200, b.Status)
+        Assert.Contains("alert('", b.PostPage("login.aspx", "usercode=&userpwd=admin", "action=login&u="))
+        Assert.Equal(200, b.Status)
+    End Sub
+End Class
