@@ -4,7 +4,8 @@ Imports Xunit
 Public Class LoginTests
     <Fact>
     Public Sub AdminSignsInAndTheRefusedLicenceSendsPagesToRegister()
-        Dim b As New Site
+        Dim b As Site = Site.Admin()
+        b.GetPage("login.aspx", "action=logout")
         Assert.Contains("name=""usercode""", b.GetPage("login.aspx"))
         b.PostPage("login.aspx", "usercode=ADMIN&userpwd=admin", "action=login&u=")
         Assert.Equal(302, b.Status)
@@ -13,12 +14,15 @@ Public Class LoginTests
     End Sub
 
     <Fact>
-    Public Sub WrongPasswordAndUnknownUserGetTheLoginMessages()
+    Public Sub WrongPasswordUnknownUserAndSecondSessionGetTheLoginMessages()
+        Site.Admin()
         Dim b As New Site
         b.GetPage("login.aspx")
         Assert.Contains("alert('Wrong password.')", b.PostPage("login.aspx", "usercode=ADMIN&userpwd=nope", "action=login&u="))
+        Assert.Contains("alert('No such user:')", b.PostPage("login.aspx", "usercode=&userpwd=admin", "action=login&u="))
+        Assert.DoesNotContain("Location:", b.Headers)
+        Dim sMsg As String = b.PostPage("login.aspx", "usercode=ADMIN&userpwd=admin", "action=login&u=")
         Assert.Equal(200, b.Status)
-        Assert.Contains("alert('", b.PostPage("login.aspx", "usercode=&userpwd=admin", "action=login&u="))
-        Assert.Equal(200, b.Status)
+        Assert.Contains("This user is already logged in.", sMsg)
     End Sub
 End Class

@@ -5,7 +5,7 @@ Imports System.Web.Hosting
 ' Drives the site's pages in-process, with ASP.NET's own hosting, on a copy of the site folder
 ' and a fresh database made from the SQL files that ship with the program.
 Public Class Site
-    Public Shared ReadOnly Root As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(Site).Assembly.Location), "../../../.."))
+    Public Shared ReadOnly Root As String = Environment.GetEnvironmentVariable("PRM_ROOT")
     Private Shared mHost As SiteHost
     Public Shared DbFile As String
     Public Cookie As String = ""
@@ -15,9 +15,9 @@ Public Class Site
     ' One site for the whole run; each Site object is one browser with its own cookies.
     Public Shared Function Host() As SiteHost
         If mHost Is Nothing Then
-            Dim sRun As String = Path.Combine(Path.GetTempPath(), "prmtest" & Guid.NewGuid().ToString("N"))
+            Dim sRun As String = Path.Combine(Path.GetDirectoryName(Environment.GetEnvironmentVariable("PRM_SITE")), "run")
             Dim sSite As String = Path.Combine(sRun, "prm")
-            CopyFolder(Path.Combine(Root, "006_seldenixweb/src"), sSite)
+            CopyFolder(Environment.GetEnvironmentVariable("PRM_SITE"), sSite)
             File.Copy(GetType(SiteHost).Assembly.Location, Path.Combine(sSite, "bin", Path.GetFileName(GetType(SiteHost).Assembly.Location)), True)
             DbFile = Path.Combine(sRun, "prm.db")
             Dim oPsi As New ProcessStartInfo("sh", "-c ""cat sql/schema.sql sql/system.sql | sqlite3 '" & DbFile & "'""")
@@ -45,6 +45,7 @@ Public Class Site
 
     ' What a valid licence leaves in the application state (the program's own start never does).
     Public Shared Sub PassLicence()
+        Host()
         Dim oEnc As New seldenix.license.encrypt()
         Dim oValues As New Hashtable
         For Each kv As String() In New String()() {New String() {"MacUSN", ""}, New String() {"License", "test"}, _
@@ -57,6 +58,18 @@ Public Class Site
         Next
         Host().SetRegister(oValues)
     End Sub
+
+    ' Behind the licence check, signed in as ADMIN (one session: the program lets a user in once).
+    Private Shared mAdmin As Site
+    Public Shared Function Admin() As Site
+        If mAdmin Is Nothing Then mAdmin = New Site
+        If Not mAdmin.Cookie.Contains("USERLOGIN=guid=%7b") Then
+            mAdmin.GetPage("login.aspx")
+            mAdmin.PostPage("login.aspx", "usercode=ADMIN&userpwd=admin", "action=login&u=")
+        End If
+        PassLicence()
+        Return mAdmin
+    End Function
 
     Public Function GetPage(ByVal sPage As String, Optional ByVal sQuery As String = "") As String
         Return Send(sPage, sQuery, "GET", "")
@@ -100,6 +113,12 @@ Public Class SiteHost
         HttpRuntime.ProcessRequest(oRequest)
         oRequest.Done.WaitOne(60000)
         Return New String() {CStr(oRequest.Status), oRequest.Headers.ToString(), oOut.ToString()}
+    End Function
+
+    ' Makes a test's own object in the site's domain, with a request context around it.
+    Public Function InSite(ByVal oType As Type) As Object
+        HttpContext.Current = New HttpContext(New SimpleWorkerRequest("login.aspx", "", New StringWriter))
+        Return Activator.CreateInstance(oType)
     End Function
 
     Public Sub SetRegister(ByVal oValues As Hashtable)

@@ -437,6 +437,7 @@ Public Class clsLicense
 
     '字段混入码解码（旧）
     Public Function DordatraDecode2(ByVal sOutput As String, ByVal sKey As String) As String
+        If sOutput = "" Then Return ""
         Return New encrypt(encrypt.SymmProvEnum.DES).Decrypting(sOutput, sKey)
     End Function
 
