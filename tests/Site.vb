@@ -133,7 +133,7 @@ End Class
 
 Public Class TestRequest
     Inherits SimpleWorkerRequest
-    Private msVerb, msCookie As String
+    Private msVerb, msCookie, msPath As String
     Private mBody As Byte()
     Public Status As Integer = 200
     Public Headers As New System.Text.StringBuilder
@@ -141,10 +141,24 @@ Public Class TestRequest
 
     Public Sub New(ByVal sPage As String, ByVal sQuery As String, ByVal oOut As TextWriter, ByVal sVerb As String, ByVal sBody As String, ByVal sCookie As String)
         MyBase.New(sPage, sQuery, oOut)
+        msPath = HttpRuntime.AppDomainAppVirtualPath & "/" & sPage
         msVerb = sVerb
         msCookie = sCookie
         mBody = System.Text.Encoding.UTF8.GetBytes(sBody)
     End Sub
+
+    ' The whole page path is the file path: pages sit in folders below the site.
+    Public Overrides Function GetUriPath() As String
+        Return msPath
+    End Function
+
+    Public Overrides Function GetFilePath() As String
+        Return msPath
+    End Function
+
+    Public Overrides Function GetPathInfo() As String
+        Return ""
+    End Function
 
     Public Overrides Function GetHttpVerbName() As String
         Return msVerb

@@ -37,9 +37,7 @@ Public Class bugr_copy
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim version
         Response.Write(common.utils.WriteAspHeader())
-        If common.utils.LoginCheck() <> True Then
-            Exit Sub
-        End If
+        common.utils.LoginCheck()
         ' The project guid falls back from the pguid query value to the last used project, then to
         ' curpguid.
         msPGuid = Request.QueryString("pguid") & ""

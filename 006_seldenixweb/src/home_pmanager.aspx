@@ -10,7 +10,9 @@
 <html>
 <head>
 <title><%= utils.getWindowTitle() %></title>
-<link rel="stylesheet" href="main.css">
+<%-- The code writes its links as ../main2.aspx, ../pman/..., ../images/...: they resolve from one folder down. --%>
+<base href="<%= Request.ApplicationPath %>/pprm/">
+<link rel="stylesheet" href="../main.css">
 <script language="javascript">
 function openwin(u, n, w, h) { return window.open(u, n, 'width=' + w + ',height=' + h + ',resizable=yes,scrollbars=yes'); }
 </script>

@@ -132,7 +132,7 @@ Public Class login
                 HttpContext.Current.Response.Write("document.forms[0].usercode.focus();")
             Else
                 HttpContext.Current.Response.Write("if(window.confirm('" & sMsg & "')) {")
-                HttpContext.Current.Response.Write("openwin640('help/register.htm', '');}")
+                HttpContext.Current.Response.Write("openwin640('help_" & common.utils.gLangCode() & "/register.htm', '');}")
             End If
         Else
             HttpContext.Current.Response.Write("document.forms[0].usercode.focus();")

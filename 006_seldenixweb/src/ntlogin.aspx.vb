@@ -49,7 +49,7 @@ Public Class ntlogin
                 Response.Write("window.top.location = 'login.aspx?u=" & Server.UrlEncode(Request.QueryString("u")) & "';")
             Else
                 Response.Write("if(window.confirm('" & sMsg & "')) {")
-                Response.Write("openwin640('help/register.htm', ''); }")
+                Response.Write("openwin640('help_" & common.utils.gLangCode() & "/register.htm', ''); }")
 
             End If
         End If

@@ -18,8 +18,8 @@ function showdetailbugr3(n, g) { location = 'bugr_detail_frame.aspx?bguid=' + g 
 <form name="frmSearch" method="get" action="bugr_list_debug_nw.aspx">
 <input type="hidden" name="pguid" value="<%= Server.HtmlEncode(msPGuid & "") %>"><input type="hidden" name="uguid" value="<%= Server.HtmlEncode(Request.QueryString("uguid") & "") %>"><input type="hidden" name="tiid" value="<%= Server.HtmlEncode(sTiid & "") %>">
 <table>
-<tr><td class="tdcap">Keyword</td><td><input type="text" name="kwd" class="input" value="<%= Server.HtmlEncode(sKeyWord & "") %>"></td></tr>
-<tr><td class="tdcap">State</td><td><select name="sstate" class="input"><%= utils.getCollListHtmlOptions("pWORKSTATE", sState & "", "", True) %></select></td></tr>
+<tr><td class="tdcap"><%= ptWORD() %></td><td><input type="text" name="kwd" class="input" value="<%= Server.HtmlEncode(sKeyWord & "") %>"></td></tr>
+<tr><td class="tdcap"><%= ptALL_STATUS() %></td><td><select name="sstate" class="input"><%= utils.getCollListHtmlOptions("pWORKSTATE", sState & "", "", True) %></select></td></tr>
 <tr><td class="tdcap"><%= utils.getRes("ptest_res", "ptVER_VALID") %></td><td><select name="vguid" class="input"><%= utils.getPVerListHtmlOptions(msPGuid, sVGuid & "", "", True) %></select></td></tr>
 <tr><td class="tdcap"><%= utils.getRes("bugr_res", "ptBUGR_TESTFLOW_MAN") %></td><td><select name="wkuguid" class="input"><%= utils.getPMemListHTMLOptions(msPGuid, swkuguid & "", "", True) %></select></td></tr>
 <tr><td></td><td><input type="submit" value="Search" class="btn"></td></tr>

@@ -22,7 +22,7 @@ function changechksel() {
 <form name="frmBatchReport" method="post" action="bugr_list_test_n.aspx?IfBatch=Y&amp;pguid=<%= Server.UrlEncode(msPGuid & "") %>&amp;uguid=<%= Server.UrlEncode(Request.QueryString("uguid") & "") %>">
 <input type="hidden" name="tiid" value="<%= Server.HtmlEncode(sTiid & "") %>">
 <table>
-<tr><td class="tdcap">Keyword</td><td><input type="text" name="kwd" class="input" value="<%= Server.HtmlEncode(sKeyWord & "") %>"></td></tr>
+<tr><td class="tdcap"><%= ptWORD() %></td><td><input type="text" name="kwd" class="input" value="<%= Server.HtmlEncode(sKeyWord & "") %>"></td></tr>
 <tr><td class="tdcap"><%= utils.getRes("ptest_res", "ptVER_VALID") %></td><td><select name="vguid" class="input"><%= utils.getPVerListHtmlOptions(msPGuid, sVGuid & "", "", True) %></select></td></tr>
 <tr><td class="tdcap"><%= utils.getRes("bugr_res", "ptBUGR_CONF_MAN") %></td><td><select name="cnuguid" class="input"><%= utils.getPMemListHTMLOptions(msPGuid, scnuguid & "", "", True) %></select></td></tr>
 <tr><td></td><td><input type="submit" value="Search" class="btn" onclick="this.form.issubmit.value='';"></td></tr>

@@ -18,8 +18,8 @@ function showdetailbugr3(n, g) { location = 'bugr_detail_frame.aspx?bguid=' + g 
 <form name="frmSearch" method="get" action="bugr_list_wcy.aspx">
 <input type="hidden" name="pguid" value="<%= Server.HtmlEncode(msPGuid & "") %>">
 <table>
-<tr><td class="tdcap">Keyword</td><td><input type="text" name="kwd" class="input" value="<%= Server.HtmlEncode(sKeyWord & "") %>"></td></tr>
-<tr><td class="tdcap">State</td><td><select name="sstate" class="input"><%= utils.getCollListHtmlOptions("pBUGRSTATE", sState & "", "", True) %></select></td></tr>
+<tr><td class="tdcap"><%= ptWORD() %></td><td><input type="text" name="kwd" class="input" value="<%= Server.HtmlEncode(sKeyWord & "") %>"></td></tr>
+<tr><td class="tdcap"><%= ptALL_STATUS() %></td><td><select name="sstate" class="input"><%= utils.getCollListHtmlOptions("pBUGRSTATE", sState & "", "", True) %></select></td></tr>
 <tr><td class="tdcap"><%= utils.getRes("ptest_res", "ptVER_VALID") %></td><td><select name="vguid" class="input"><%= utils.getPVerListHtmlOptions(msPGuid, sVGuid & "", "", True) %></select></td></tr>
 <tr><td class="tdcap"><%= utils.getRes("ptest_res", "ptSolver") %></td><td><select name="workuguid" class="input"><%= utils.getPMemListHTMLOptions(msPGuid, sWUGuid & "", "", True) %></select></td></tr>
 <tr><td class="tdcap"><%= utils.getRes("bugr_res", "ptREPORT_MAN") %></td><td><select name="uguid" class="input"><%= utils.getPMemListHTMLOptions(msPGuid, sUGuid & "", "", True) %></select></td></tr>

@@ -14,8 +14,8 @@ Do While Not objRst.EOF
 <td nowrap><%= utils.FmtTime100(objRst("btime").Value.ToString()) %></td>
 <td nowrap><%= Server.HtmlEncode(utils.getUserValue(objRst("uguid").Value.ToString(), "uname") & "") %></td>
 <td nowrap><%= Server.HtmlEncode(objRst("actiontype").Value.ToString()) %></td>
-<td nowrap><%= utils.getCollInfo(sStateCode, objRst("stateold").Value.ToString(), "") %></td>
-<td nowrap><%= utils.getCollInfo(sStateCode, objRst("statenew").Value.ToString(), "") %></td>
+<td nowrap><%= utils.getCollInfo(sStateCode & "", objRst("stateold").Value.ToString(), "") %></td>
+<td nowrap><%= utils.getCollInfo(sStateCode & "", objRst("statenew").Value.ToString(), "") %></td>
 <td><%= Server.HtmlEncode(objRst("actionmemo").Value.ToString()).Replace(vbLf, "<br>") %></td>
 </tr>
 <%  objRst.MoveNext()

@@ -11,7 +11,7 @@ function openwin(u, n, w, h) { return window.open(u, n, 'width=' + w + ',height=
 function showdetailreqr2(n, g) { location = 'reqr_detail_frame.aspx?rguid=' + g + '&m=2'; }
 function showdetailreqr3(n, g) { location = 'reqr_detail_frame.aspx?rguid=' + g + '&m=3'; }
 </script>
-<%= writeContextClientFunction("reqr_list") %>
+<%= writeContextClientFunction("reqr_list_ny") %>
 </head>
 <body>
 <p class="title"><%= Server.HtmlEncode(msPName & "") %></p>

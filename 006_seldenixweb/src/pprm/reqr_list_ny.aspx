@@ -11,7 +11,7 @@ function openwin(u, n, w, h) { return window.open(u, n, 'width=' + w + ',height=
 function showdetailreqr2(n, g) { location = 'reqr_detail_frame.aspx?rguid=' + g + '&m=2'; }
 function showdetailreqr3(n, g) { location = 'reqr_detail_frame.aspx?rguid=' + g + '&m=3'; }
 </script>
-<%= writeContextClientFunction("reqr_list") %>
+<%= writeContextClientFunction("reqr_list_ny") %>
 </head>
 <body>
 <p class="title"><%= Server.HtmlEncode(msPName & "") %></p>
@@ -19,7 +19,7 @@ function showdetailreqr3(n, g) { location = 'reqr_detail_frame.aspx?rguid=' + g 
 <input type="hidden" name="pguid" value="<%= Server.HtmlEncode(msPGuid & "") %>">
 <table>
 <tr><td class="tdcap">Keyword</td><td><input type="text" name="kwd" class="input" value="<%= Server.HtmlEncode(sKeyWord & "") %>"></td></tr>
-<tr><td class="tdcap">State</td><td><select name="sstate" class="input"><%= utils.getCollListHtmlOptions("pREQRSTATE", sState & "", "", True) %></select></td></tr>
+<tr><td class="tdcap"><%= ptALL_STATUS() %></td><td><select name="sstate" class="input"><%= utils.getCollListHtmlOptions("pREQRSTATE", sState & "", "", True) %></select></td></tr>
 <tr><td class="tdcap"><%= utils.getRes("ptest_res", "ptVER_VALID") %></td><td><select name="vguid" class="input"><%= utils.getPVerListHtmlOptions(msPGuid, sVGuid & "", "", True) %></select></td></tr>
 <tr><td class="tdcap"><%= utils.getRes("ptest_res", "ptMD_NAME") %></td><td><select name="mguid" class="input"><%= utils.getPModTreeHtmlOptions(msPGuid, sMGuid & "", "", True) %></select></td></tr>
 <tr><td class="tdcap"><%= utils.getRes("bugr_res", "ptREPORT_MAN") %></td><td><select name="uguid" class="input"><%= utils.getPMemListHTMLOptions(msPGuid, sUGuid & "", "", True) %></select></td></tr>
