@@ -27,8 +27,7 @@ Public Class Job23_UpgradeEncodeTests
     Public Sub UpgradeRecodesOneRowOfEachTable()
         Dim sRoot As String = Environment.GetEnvironmentVariable("PRM_ROOT")
         Dim sDb As String = Path.Combine(Path.GetTempPath(), "job23_" & Guid.NewGuid().ToString("N") & ".db")
-        Dim sSchema As String = Path.Combine(sRoot, "006_seldenixweb/sql/schema.sql")
-        If File.Exists(sSchema) Then Process.Start("sh", "-c ""sqlite3 '" & sDb & "' < '" & sSchema & "'""").WaitForExit()
+        Process.Start("sh", "-c ""cat '" & sRoot & "/006_seldenixweb/sql/schema.sql' '" & sRoot & "/006_seldenixweb/sql/system.sql' | sqlite3 '" & sDb & "'""").WaitForExit()
         Dim oPort As New TcpListener(IPAddress.Loopback, 0)
         oPort.Start()
         Dim sServer As String = "127.0.0.1," & CType(oPort.LocalEndpoint, IPEndPoint).Port
@@ -41,7 +40,8 @@ Public Class Job23_UpgradeEncodeTests
             Using cn As New SqlConnection("data source=" & sServer & ";initial catalog=prm;user id=sa;password=")
                 cn.Open()
                 For i As Integer = 0 To 3
-                    If Not File.Exists(sSchema) Then Exec(cn, "create table " & aRows(i, 0) & " (gguid, " & aRows(i, 1) & ")")
+                    ' A database from before the upgrade: every value in the old codec.
+                    Exec(cn, "delete from " & aRows(i, 0))
                     Exec(cn, "insert into " & aRows(i, 0) & " (gguid, " & aRows(i, 1) & ") values (@p0, @p1)",
                          "job23", New seldenix.license.clsLicense().DordatraEncode2(aRows(i, 2), ""))
                 Next
