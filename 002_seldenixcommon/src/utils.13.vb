@@ -112,9 +112,9 @@ Partial Public Module utils
         ret = "select changevalue from daily_workcost where caltype=" & SqlEncodeUnicode(caltype) & " and dworkstyle=" & SqlEncodeUnicode(dworkstyle) & ""
         Database.OpenDbRst("", ret, rs, False)
         If rs.eof Then
-            ' With no matching row the factor is 1, so cost is left unchanged. A found value is
-            ' returned as a string instead.
-            LoadWorkCostInfo = 1 ' 默认值
+            ' With no matching row the factor is 1, so cost is left unchanged; like a found value it
+            ' is text, which the callers compare with "".
+            LoadWorkCostInfo = "1" ' 默认值
         Else
             LoadWorkCostInfo = rs.Fields("changevalue").value.ToString()
         End If

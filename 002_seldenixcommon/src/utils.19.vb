@@ -174,4 +174,42 @@ Partial Public Module utils
         SendSysMessage = rcid
     End Function
 
+    ' The receivers that the message and comment forms name, comma-separated: a user guid, <> for
+    ' every valid user, <pguid> for a project's valid members, [department] for its valid users.
+    ' Gives their guids, each followed by a comma.
+    Public Function getReceiverGuids(ByVal sNames)
+        Dim arrSharer, tmpUser, tmpStr, tmpRef, sSql, objRst
+        tmpStr = ""
+        For Each tmpUser In Split(sNames & "", ",")
+            tmpUser = Trim(tmpUser)
+            If tmpUser = "<>" Then
+                arrSharer = getUserList()
+                For Each tmpRef In arrSharer
+                    If Not IsDBNull(tmpRef) And tmpRef(3) = "Y" Then tmpStr = tmpStr & tmpRef(0) & ","
+                Next
+            ElseIf Mid(tmpUser, 1, 1) = "<" Then
+                arrSharer = getPMemList(Replace(Replace(tmpUser, "<", ""), ">", ""))
+                For Each tmpRef In arrSharer
+                    If Not IsDBNull(tmpRef) And tmpRef(1) = "Y" Then tmpStr = tmpStr & tmpRef(0) & ","
+                Next
+            ElseIf Mid(tmpUser, 1, 1) = "[" Then
+                sSql = "SELECT gguid FROM sys_user WHERE isvalid ='Y' AND department=" & SqlEncode(Replace(Replace(tmpUser, "[", ""), "]", ""))
+                If Database.OpenDbRst("", sSql, objRst, False) <> 0 Then
+                    HttpContext.Current.Response.Write(getRes("pub_res", "gsDataBaseError"))
+                    HttpContext.Current.Response.End()
+                End If
+                If Not (objRst.eof And objRst.bof) Then
+                    objRst.movefirst
+                    While Not objRst.eof
+                        tmpStr = tmpStr & objRst.fields("gguid").value.ToString & ","
+                        objRst.movenext
+                    End While
+                End If
+            Else
+                tmpStr = tmpStr & tmpUser & ","
+            End If
+        Next
+        getReceiverGuids = tmpStr
+    End Function
+
 End Module

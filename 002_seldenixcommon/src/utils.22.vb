@@ -73,7 +73,7 @@ Partial Public Module utils
         lc = str
         ' The first level gets no padding, and each further level adds two spaces. An lcount of 3
         ' adds four &nbsp; and an lcount of 1 or less adds none.
-        For j = 2 To lcount
+        For j = 2 To Val(lcount & "")
             lc = "&nbsp;&nbsp;" & lc
         Next
         mPTaskLeftPrefix = lc

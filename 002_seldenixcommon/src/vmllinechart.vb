@@ -73,7 +73,7 @@ Public Class vmllinechart
         If max_number > 0 Then
             max_number = Int(max_number)
 
-            x_number = Mid(CStr(max_number), 2, 1)
+            x_number = Val(Mid(CStr(max_number), 2, 1))
             If x_number > 4 Then
                 tx_number = (Int(max_number / 10 ^ (Len(CStr(max_number)) - 1)) - 1) * (10 ^ (Len(CStr(max_number)) - 1))
             Else
@@ -85,7 +85,7 @@ Public Class vmllinechart
             ' For a negative smallest value, the magnitude is rounded up and negated. For example,
             ' -37 gives -(3+1)*10 = -40 and -32 gives -(3+0.5)*10 = -35.
             max_number = Int(-max_number)
-            x_number = Mid(CStr(max_number), 2, 1)
+            x_number = Val(Mid(CStr(max_number), 2, 1))
             If x_number > 4 Then
                 tx_number = (Int(max_number / 10 ^ (Len(CStr(max_number)) - 1)) + 1) * (10 ^ (Len(CStr(max_number)) - 1))
             Else

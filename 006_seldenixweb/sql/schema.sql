@@ -869,7 +869,7 @@ CREATE TABLE sys_pmodule (
     pmdesc TEXT,
     pguid TEXT,
     mlevel INTEGER,
-    childnumber INTEGER,
+    childnumber INTEGER DEFAULT 0,
     sortid INTEGER DEFAULT 0,
     mparent TEXT,
     mcd TEXT,

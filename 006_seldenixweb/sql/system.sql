@@ -467,7 +467,7 @@ INSERT INTO sys_resource(resgroup,rescode,res_1250) SELECT 'infolist_res',column
 ('BUGROBJECT_BUGR','Bug'),
 ('calculatetype_FIXED','Fixed price'),
 ('calculatetype_TIME','By time'),
-('CALTYPE_STANDARD','Standard calendar'),
+('CALTYPE_CAL_DEFAULT','Standard calendar'),
 ('CHKRACTION_C__N','Submit as new'),
 ('CHKRACTION_C__Y','Submit as confirmed'),
 ('CHKRACTION_C_CHANGE','Change state'),
@@ -608,6 +608,7 @@ INSERT INTO sys_resource(resgroup,rescode,res_1250) SELECT 'infolist_res',column
 ('PROJPHASE_PROJPHASE1','Analysis'),
 ('PROJPHASE_PROJPHASE2','Development'),
 ('PROJPHASE_PROJPHASE3','Test'),
+('PROJPHASE_TPCODING','Coding'),
 ('PROJSTATEACTION_P__N','Submit as new'),
 ('PROJSTATEACTION_P_DELETE_D','Delete'),
 ('PROJSTATEACTION_P_N_N','Save'),
@@ -621,6 +622,7 @@ INSERT INTO sys_resource(resgroup,rescode,res_1250) SELECT 'infolist_res',column
 ('pTASKSTATE_W','Waiting'),
 ('pTASKSTATE_Y','Done'),
 ('pTASKSTATE_Z','Suspended'),
+('pTASKSTATE_X','Cancelled'),
 ('pudf_objtp_BUGR','Bug'),
 ('pudf_objtp_CHKR','Check record'),
 ('pudf_objtp_REQR','Requirement'),
@@ -757,9 +759,9 @@ INSERT INTO sys_resource(resgroup,rescode,res_1250) SELECT 'mailtemplate_res',co
 ('DR_ALERT_CONTENT','Daily report missing: $UNAME$.'),
 ('DR_ALERT_CONTENT2',' '),
 ('DR_ALERT_SUBJECT','Daily report missing: $UNAME$'),
-('MSG2EMAILAUTO_CONTENT','Message for $UNAME$.'),
+('MSG2EMAILAUTO_CONTENT','Message for $UNAME$ from $UFROM$ at $MSGTIME$: $MSGTITLE$<br>$MSGCONTENTLINK$'),
 ('MSG2EMAILAUTO_CONTENT2',' '),
-('MSG2EMAILAUTO_SUBJECT','Message for $UNAME$'),
+('MSG2EMAILAUTO_SUBJECT','Message for $UNAME$: $MSGTITLE$'),
 ('MSGLIST_NOTIFY_CONTENT','New messages for $UNAME$.'),
 ('MSGLIST_NOTIFY_CONTENT2',' '),
 ('MSGLIST_NOTIFY_SUBJECT','New messages for $UNAME$'),
@@ -917,6 +919,7 @@ INSERT INTO sys_resource(resgroup,rescode,res_1250) SELECT 'menu_res',column1,co
 ('MONTH_C_n','Manager check'),
 ('MONTH_D_n','Person review'),
 ('MONTH_E_n','Project month'),
+('MONTH_F_n','Month evaluation'),
 ('MONTH_n','Monthly review'),
 ('MYHOME','Myhome'),
 ('mytask_left','Mytask left'),
@@ -2337,7 +2340,7 @@ INSERT INTO sys_resource(resgroup,rescode,res_1250) SELECT 'wksmsg_res',column1,
 ('REQRACTION_R_Z_N','$USER$: Suspended to new - $CODE$ ($STATE$)'));
 INSERT INTO sys_infolist(gguid,infocode,infovalue,infodesc,infosort,isvalid,managedesc,canedit) VALUES
 ('{00000000-0000-0000-0001-000000000001}','LANGUAGE','res_1250','English',1,'Y',NULL,'Y'),
-('{00000000-0000-0000-0001-000000000002}','CALTYPE','STANDARD','Standard calendar',1,'Y',NULL,'Y'),
+('{00000000-0000-0000-0001-000000000002}','CALTYPE','CAL_DEFAULT','Standard calendar',1,'Y',NULL,'Y'),
 ('{00000000-0000-0000-0001-000000000003}','DATESTYLE','DSNORMAL','Workday',1,'Y',NULL,'Y'),
 ('{00000000-0000-0000-0001-000000000004}','DATESTYLE','DSWEEKEND','Weekend',2,'Y',NULL,'Y'),
 ('{00000000-0000-0000-0001-000000000005}','DATESTYLE','DSSPECIAL','Holiday',3,'Y',NULL,'Y'),
@@ -2351,9 +2354,10 @@ INSERT INTO sys_infolist(gguid,infocode,infovalue,infodesc,infosort,isvalid,mana
 ('{00000000-0000-0000-0001-000000000013}','SEVERITY','SERIOUS','Serious',1,'Y',NULL,'Y'),
 ('{00000000-0000-0000-0001-000000000014}','SEVERITY','AVERAGE','Average',2,'Y',NULL,'Y'),
 ('{00000000-0000-0000-0001-000000000015}','SEVERITY','SLIGHT','Slight',3,'Y',NULL,'Y'),
-('{00000000-0000-0000-0001-000000000016}','PROJPHASE','PROJPHASE1','8500',1,'Y','10','Y'),
-('{00000000-0000-0000-0001-000000000017}','PROJPHASE','PROJPHASE2','8500',2,'Y','10','Y'),
-('{00000000-0000-0000-0001-000000000018}','PROJPHASE','PROJPHASE3','8500',3,'Y','10','Y'),
+('{00000000-0000-0000-0001-000000000016}','PROJPHASE','PROJPHASE1','8500',1,'Y','2500','Y'),
+('{00000000-0000-0000-0001-000000000017}','PROJPHASE','PROJPHASE2','8500',2,'Y','2500','Y'),
+('{00000000-0000-0000-0001-000000000018}','PROJPHASE','PROJPHASE3','8500',3,'Y','2500','Y'),
+('{00000000-0000-0000-0011-000000000001}','PROJPHASE','TPCODING','8500',4,'Y','2500','Y'),
 ('{00000000-0000-0000-0001-000000000019}','VALID','Y','Valid',1,'Y',NULL,'Y'),
 ('{00000000-0000-0000-0001-000000000020}','VALID','N','Invalid',2,'Y',NULL,'Y'),
 ('{00000000-0000-0000-0001-000000000021}','WHETHER','Y','Yes',1,'Y',NULL,'Y'),
@@ -2419,6 +2423,7 @@ INSERT INTO sys_infolist(gguid,infocode,infovalue,infodesc,infosort,isvalid,mana
 ('{00000000-0000-0000-0001-000000000081}','pTASKSTATE','W','Waiting',3,'Y',NULL,'Y'),
 ('{00000000-0000-0000-0001-000000000082}','pTASKSTATE','Y','Done',4,'Y',NULL,'Y'),
 ('{00000000-0000-0000-0001-000000000083}','pTASKSTATE','Z','Suspended',5,'Y',NULL,'Y'),
+('{00000000-0000-0000-0011-000000000002}','pTASKSTATE','X','Cancelled',6,'Y',NULL,'Y'),
 ('{00000000-0000-0000-0001-000000000084}','TCSTATE','N','Unchecked',1,'Y',NULL,'Y'),
 ('{00000000-0000-0000-0001-000000000085}','TCSTATE','Y','Checked',2,'Y',NULL,'Y'),
 ('{00000000-0000-0000-0001-000000000086}','TCSTATE','X','Rejected',3,'Y',NULL,'Y'),
@@ -2766,6 +2771,7 @@ INSERT INTO sys_menu(menucd,menuparent,treelevel,rescd,descrescd,isvisible,menuh
 ('MONTH_C','MONTH',3,'MONTH_C_n','MONTH_C_n','Y','pdaily/drpt_monthcheck_gm.aspx',3,'N','Y','Y'),
 ('MONTH_D','MONTH',3,'MONTH_D_n','MONTH_D_n','Y','pdaily/rpt_mreview_person.aspx',4,'N','Y','Y'),
 ('MONTH_E','MONTH',3,'MONTH_E_n','MONTH_E_n','Y','pdaily/rpt_total_project_month.aspx',5,'N','Y','Y'),
+('MONTH_F','MONTH',3,'MONTH_F_n','MONTH_F_n','Y','pdaily/drpt_montheval.aspx',0,'N','Y','Y'),
 ('STAFF','DAILY',2,'STAFF_n','STAFF_n','Y','',3,'N','Y','Y'),
 ('STAFF_A','STAFF',3,'STAFF_A_n','STAFF_A_n','Y','pdaily/staff_evaluate.aspx',1,'N','Y','Y'),
 ('STAFF_B','STAFF',3,'STAFF_B_n','STAFF_B_n','Y','pdaily/headlevel_list.aspx',2,'N','Y','Y'),
@@ -2953,9 +2959,46 @@ INSERT INTO role_permission(role_code,permission) VALUES
 ('TEST','chkr_caddnew'),
 ('TEST','task_tbrow');
 INSERT INTO daily_calendar(gguid,caltype,caldate,datestyle,datememo,uguid) VALUES
-('{00000000-0000-0000-0002-000000000001}','STANDARD','2025-01-01','DSSPECIAL','New Year','{00000000-0000-0000-0000-000000000001}'),
-('{00000000-0000-0000-0002-000000000002}','STANDARD','2025-12-25','DSSPECIAL','Christmas','{00000000-0000-0000-0000-000000000001}'),
-('{00000000-0000-0000-0002-000000000003}','STANDARD','2026-01-01','DSSPECIAL','New Year','{00000000-0000-0000-0000-000000000001}'),
-('{00000000-0000-0000-0002-000000000004}','STANDARD','2026-12-25','DSSPECIAL','Christmas','{00000000-0000-0000-0000-000000000001}');
+('{00000000-0000-0000-0002-000000000001}','CAL_DEFAULT','2025-01-01','DSSPECIAL','New Year','{00000000-0000-0000-0000-000000000001}'),
+('{00000000-0000-0000-0002-000000000002}','CAL_DEFAULT','2025-12-25','DSSPECIAL','Christmas','{00000000-0000-0000-0000-000000000001}'),
+('{00000000-0000-0000-0002-000000000003}','CAL_DEFAULT','2026-01-01','DSSPECIAL','New Year','{00000000-0000-0000-0000-000000000001}'),
+('{00000000-0000-0000-0002-000000000004}','CAL_DEFAULT','2026-12-25','DSSPECIAL','Christmas','{00000000-0000-0000-0000-000000000001}');
+INSERT INTO daily_workcost(caltype,dworkstyle,changevalue,uguid) VALUES
+('CAL_DEFAULT','DWSNORMAL',1,''),
+('CAL_DEFAULT','DWSOVER',1.5,''),
+('CAL_DEFAULT','DWSWEEKEND',2,''),
+('CAL_DEFAULT','DWSSPECIAL',3,'');
 INSERT INTO sys_user(gguid,ucd,uname,pwd,email,status,isvalid,deflang,home_files,mailsiteurl,template,pagereccount,hitcount,landcounts,iscustomer,btime) VALUES
 ('{00000000-0000-0000-0000-000000000001}','ADMIN','Administrator','l5SUIBO2d1U=','admin@localhost','Y','Y','res_1250','home_all.aspx','localhost',0,0,0,0,'N','2025-01-01');
+CREATE TABLE sys_catetree(cgroup TEXT COLLATE NOCASE,cateparent TEXT COLLATE NOCASE DEFAULT '',catecode TEXT COLLATE NOCASE,rescode TEXT COLLATE NOCASE,sortid INTEGER DEFAULT 0,wcunit TEXT DEFAULT '',isworktime TEXT DEFAULT '',isrest TEXT DEFAULT '',isvalid TEXT DEFAULT 'Y',tasktypegroup TEXT DEFAULT '',btime DATETIME,mtime DATETIME);
+INSERT INTO sys_catetree(cgroup,cateparent,catecode,rescode,sortid,isworktime,isrest,isvalid,tasktypegroup) VALUES
+('country','','CN','country__CN',1,'','','Y',''),
+('country','CN','BJ','country_CN_BJ',1,'','','Y',''),
+('country','CN','SH','country_CN_SH',2,'','','Y',''),
+('media','','BOOK','media__BOOK',1,'','','Y',''),
+('media','BOOK','TECH','media_BOOK_TECH',1,'','','Y',''),
+('workcate','','DEV','workcate__DEV',1,'1','','Y','DEVELOP'),
+('workcate','','REWORK','workcate__REWORK',2,'1','','Y','DEVELOP'),
+('workcate','','MANAGE','workcate__MANAGE',3,'1','','Y','MANAGE'),
+('workcate','','TEST','workcate__TEST',4,'1','','Y','SQA'),
+('workcate','','OTHER','workcate__OTHER',5,'1','','Y','OTHER');
+INSERT INTO sys_resource(resgroup,rescode,res_1250) SELECT 'catetree_res',column1,column2 FROM (VALUES
+('country__CN','China'),
+('country_CN_BJ','Beijing'),
+('country_CN_SH','Shanghai'),
+('media__BOOK','Book'),
+('media_BOOK_TECH','Technical'),
+('workcate__DEV','Development'),
+('workcate__REWORK','Rework'),
+('workcate__MANAGE','Management'),
+('workcate__TEST','Test'),
+('workcate__OTHER','Other'));
+-- Project states D (in development) and T (in test): the project form's default and the "active" states the lists filter on.
+INSERT INTO sys_infolist(gguid,infocode,infovalue,infodesc,infosort,isvalid,managedesc,canedit) VALUES
+('{00000000-0000-0000-0005-000000000001}','pPROJSTATE','D','Developing',4,'Y',NULL,'Y'),
+('{00000000-0000-0000-0005-000000000002}','pPROJSTATE','T','Testing',5,'Y',NULL,'Y');
+INSERT INTO sys_resource(resgroup,rescode,res_1250) VALUES ('infolist_res','pPROJSTATE_D','Developing'),('infolist_res','pPROJSTATE_T','Testing');
+-- Default user-defined fields (pguid ''): the udf1..udf8 columns of reqr, chkr and bugr, kept by udfman/pudf_edit and imported into a project by pudf_edit's IMPORT.
+INSERT INTO proj_udf(gguid,pguid,objtp,udfsort,fldname,shortdesc,longdesc,udftype,udfdefault,udfnull,isvalid,udflength)
+SELECT '{00000000-0000-0000-0006-0000000000' || o.column2 || f.column1 || '}','',o.column1,f.column1,'udf' || f.column1,'UDF' || f.column1,'','INPUT_TEXT','','Y','N',50
+FROM (VALUES ('REQR',1),('CHKR',2),('BUGR',3)) o, (VALUES (1),(2),(3),(4),(5),(6),(7),(8)) f;

@@ -222,11 +222,11 @@ Public Class bugr_copy
                     Next
                 End If
                 ' Reverses a clone of the version list, so versions show in the opposite order to
-                ' getPVerList while aVer keeps its order. For 5 entries, ii runs 0 to 2, and the
-                ' middle entry swaps with itself.
+                ' getPVerList while aVer keeps its order. For 5 entries, ii runs 0 to 1; a project
+                ' without versions gives no pass.
                 Dim vClone = aVer.clone()
                 Dim ii
-                For ii = 0 To UBound(vClone) \ 2
+                For ii = 0 To (UBound(vClone) - 1) \ 2
                     Dim old = vClone(ii)
                     vClone(ii) = vClone(UBound(vClone) - ii)
                     vClone(UBound(vClone) - ii) = old

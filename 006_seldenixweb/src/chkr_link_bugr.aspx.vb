@@ -227,21 +227,21 @@ Public Class chkr_link_bugr
         Case "state"
             '状态
             If listlib.gsWGShowType <> "" Then
-                txt = seldenix.common.utils.getCollInfo("PBUGRSTATE", listlib.goWGRecordSet(aField).Value.ToString, "")
+                txt = seldenix.common.utils.getCollInfo("PBUGRSTATE", listlib.goWGRecordSet(sFieldName).Value.ToString, "")
             Else
-                txt = seldenix.common.utils.getStateImgHtml("PBUGRSTATE", listlib.goWGRecordSet(aField).Value.ToString, listlib.goWGRecordSet("lockuguid").Value.ToString, listlib.goWGRecordSet("locktime").Value.ToString, listlib.goWGRecordSet("pausestate").Value.ToString, listlib.goWGRecordSet("pauseuguid").Value.ToString, listlib.goWGRecordSet("pausetime").Value.ToString)
+                txt = seldenix.common.utils.getStateImgHtml("PBUGRSTATE", listlib.goWGRecordSet(sFieldName).Value.ToString, listlib.goWGRecordSet("lockuguid").Value.ToString, listlib.goWGRecordSet("locktime").Value.ToString, listlib.goWGRecordSet("pausestate").Value.ToString, listlib.goWGRecordSet("pauseuguid").Value.ToString, listlib.goWGRecordSet("pausetime").Value.ToString)
             End If
             sReturnValue = sReturnValue & txt
 
         Case "bugrcd"
             '故障编号
             If listlib.gsWGShowType <> "" Then
-                txt = listlib.goWGRecordSet(aField).Value.ToString
+                txt = listlib.goWGRecordSet(sFieldName).Value.ToString
             Else
                 ' giWGTRCount and the row gguid are passed to the script, so each link opens the
                 ' detail for its own row.
                 hlink = "<a href=""javascript:showdetailbugr(" & listlib.giWGTRCount & ", '" & listlib.goWGRecordSet("gguid").Value.ToString & "');"" alt=" & ptMsgViewDetail & ">"
-                txt = hlink & listlib.goWGRecordSet(aField).Value.ToString & "</a>"
+                txt = hlink & listlib.goWGRecordSet(sFieldName).Value.ToString & "</a>"
 
                 If listlib.goWGRecordSet("attachfiles0").Value > 0 Then
                     txt = txt & "<img src=../images/clip.gif>"
@@ -261,12 +261,12 @@ Public Class chkr_link_bugr
         Case "bugroutline"
             '题目
             If listlib.gsWGShowType <> "" Then
-                txt = listlib.goWGRecordSet(aField).Value.ToString
+                txt = listlib.goWGRecordSet(sFieldName).Value.ToString
             Else
-                txt = "<font title=""" & seldenix.common.utils.HtmlEncode(listlib.goWGRecordSet(aField).Value.ToString) & """>"
+                txt = "<font title=""" & seldenix.common.utils.HtmlEncode(listlib.goWGRecordSet(sFieldName).Value.ToString) & """>"
                 ' The outline is cut to 50 characters by GetBrief, and the full encoded text stays
                 ' in the title attribute.
-                txt = txt & seldenix.common.utils.GetBrief(seldenix.common.utils.HtmlEncode(listlib.goWGRecordSet(aField).Value.ToString & ""), 50) & "</font>"
+                txt = txt & seldenix.common.utils.GetBrief(seldenix.common.utils.HtmlEncode(listlib.goWGRecordSet(sFieldName).Value.ToString & ""), 50) & "</font>"
             End If
             sReturnValue = sReturnValue & txt
 
@@ -277,7 +277,7 @@ Public Class chkr_link_bugr
             txt = txt & listlib.goWGRecordSet("gguid").value.ToString
             txt = txt & "');"" "
             txt = txt & "title=""" & seldenix.common.utils.getRes("reqr_res", "RELATECHKR_tips") & """>"
-            txt = txt & listlib.goWGRecordSet(aField).Value.ToString
+            txt = txt & listlib.goWGRecordSet(sFieldName).Value.ToString
             txt = txt & "</a>"
 
             sReturnValue = sReturnValue & txt
@@ -289,7 +289,7 @@ Public Class chkr_link_bugr
             txt = txt & listlib.goWGRecordSet("gguid").value.ToString
             txt = txt & "');"" "
             txt = txt & "title=""" & seldenix.common.utils.getRes("reqr_res", "RELATEREQR_tips") & """>"
-            txt = txt & listlib.goWGRecordSet(aField).Value.ToString
+            txt = txt & listlib.goWGRecordSet(sFieldName).Value.ToString
             txt = txt & "</a>"
 
             sReturnValue = sReturnValue & txt

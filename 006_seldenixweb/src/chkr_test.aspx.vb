@@ -121,4 +121,13 @@ Public Class chkr_test
         WorkflowLibrary.WKSChangeReportState("chkr", "chkr_result", gPguid, sChkrGuid, sWorkGuid, sState, sActionType, sAction, sIfContinue, sMemo, "")
         bSaved = True
     End Sub
+
+    ' The message link of the tester and confirmer fields (editlib asks its host for it).
+    Public Function WEGetMessageContent(ByVal sName, ByRef sTitle, ByRef sContent, ByRef sURL)
+        Select Case LCase(sName)
+            Case "uguid", "checkuguid"
+                sTitle = utils.getRes("chk_res", "MSGCHK") & editlib.WEGetControlValue("chkrcd", 12)
+                sURL = "pprm/chkr_detail_frame.aspx?cguid=" & utils.SUrlEnc(sChkrGuid) & "&lastpcd=" & utils.SUrlEnc(gPguid)
+        End Select
+    End Function
 End Class

@@ -75,38 +75,8 @@ Public Class comment_add
             strUname = Request.Form("uname")
 
 
-            Dim tmpArr, arrSharer, tmpUser, tmpStr, tmpRef
-            tmpStr = ""
-            tmpArr = Split(strUname, ",")
-            For Each tmpUser In tmpArr
-                tmpUser = Trim(tmpUser)
-                If tmpUser = "<>" Then
-                    arrSharer = utils.getUserList()
-                    For Each tmpRef In arrSharer
-                        If Not IsDBNull(tmpRef) And tmpRef(3) = "Y" Then tmpStr = tmpStr & tmpRef(0) & ","
-                    Next
-                ElseIf Mid(tmpUser, 1, 1) = "<" Then
-                    arrSharer = utils.getPMemList(Replace(Replace(tmpUser, "<", ""), ">", ""))
-                    For Each tmpRef In arrSharer
-                        If Not IsDBNull(tmpRef) And tmpRef(1) = "Y" Then tmpStr = tmpStr & tmpRef(0) & ","
-                    Next
-                ElseIf Mid(tmpUser, 1, 1) = "[" Then
-                    strSql = "SELECT gguid FROM sys_user WHERE isvalid ='Y' AND department=" & utils.SqlEncode(Replace(Replace(tmpUser, "[", ""), "]", ""))
-                    If db.OpenDbRst("", strSql, objRst, False) <> 0 Then
-                        Response.Write(utils.getRes("pub_res", "gsDataBaseError"))
-                        Response.End()
-                    End If
-                    If Not (objRst.eof And objRst.bof) Then
-                        objRst.movefirst
-                        While Not objRst.eof
-                            tmpStr = tmpStr & objRst.fields("gguid").value.ToString & ","
-                            objRst.movenext
-                        End While
-                    End If
-                Else
-                    tmpStr = tmpStr & tmpUser & ","
-                End If
-            Next
+            Dim tmpStr
+            tmpStr = utils.getReceiverGuids(strUname)
 
             '默认给相关的项目成员发送通知信
             If Request.Form("chkDefaultReceiver") & "" = "on" Then

@@ -59,6 +59,19 @@ Public Class drpt_edit
         Select Case sAct
             Case "save"
                 If Not bCanEdit Then Exit Sub
+                Dim i As Integer, n As Integer = CInt(Val(Request.Form("rowcount") & ""))
+                ' A day's hours, over all of the user's reports, may not pass daily_maxworktime.
+                Dim dDay As Object = 0, dDayOver As Object = 0, dThis As Object = 0, dThisOver As Object = 0
+                oDaily.GetTotalWorkTimeByUserDate(uguid, sDate, dDay, dDayOver)
+                If tcguid <> "" Then oDaily.GetSumTimeFromWorkContent(tcguid, dThis, dThisOver)
+                Dim dNew As Double = dDay + dDayOver - dThis - dThisOver
+                For i = 1 To n
+                    dNew = dNew + Val(Request.Form("worktime" & i) & "")
+                Next
+                If dNew > Val(utils.getConfigInfo("daily_maxworktime") & "") Then
+                    sMsg = utils.SFormat1(utils.getRes("pdaily_res", "msNO_TooMuch_Time"), utils.getConfigInfo("daily_maxworktime"))
+                    Exit Sub
+                End If
                 Dim sOld = utils.getProjTaskValue(pguid, tguid, "progress") & ""
                 If Not oDaily.SaveTaskContent(tcguid, caltype, sDate, utils.getDateStyleForDay(caltype, sDate), pguid, tguid, uguid, _
                         CStr(Val(Request.Form("progress") & "")), False, sOld) Then
@@ -66,7 +79,6 @@ Public Class drpt_edit
                     Exit Sub
                 End If
                 oDaily.DeleteWorkContentByTCGUID(tcguid)
-                Dim i As Integer, n As Integer = CInt(Val(Request.Form("rowcount") & ""))
                 For i = 1 To n
                     Dim sContent = Trim(Request.Form("workcontent" & i) & "")
                     Dim dHours As Double = Val(Request.Form("worktime" & i) & "")

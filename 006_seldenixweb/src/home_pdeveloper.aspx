@@ -1,14 +1,19 @@
 <%@ Page Language="vb" AutoEventWireup="false" Inherits="seldenix.web.home_pdeveloper" %>
+<%@ Import Namespace="seldenix.common" %>
+<% Dim oTask As New seldenix.business.TaskPage %>
 <html>
 <head>
-<title>Developer</title>
-<link rel="stylesheet" href="main.css">
+<title><%= utils.getWindowTitle() %></title>
+<%-- The task lists link as ../main2.aspx and ../images: they resolve from one folder down. --%>
+<base href="<%= Request.ApplicationPath %>/pprm/">
+<link rel="stylesheet" href="../main.css">
 </head>
 <body>
-<ul>
-<li><a href="pprm/bugr_list_debug_nw.aspx">Bugs to fix</a></li>
-<li><a href="pprm/bugr_list_test_nw.aspx">Bugs to retest</a></li>
-<li><a href="pprm/myworks.aspx">My work</a></li>
-</ul>
+<p class="title"><%= Server.HtmlEncode(utils.getProjValue(utils.getLastPCd(), "pname") & "") %> - <%= Server.HtmlEncode(utils.getLoginInfo("uname") & "") %></p>
+<%-- A developer's bug work in the current project, as on myworks. --%>
+<% For Each sFuntp As String In New String() {"B_DEBUG", "B_DCONF"} %>
+<%= oTask.GetTaskListHtml(utils.getLastPCd(), utils.getLoginInfo("gguid"), sFuntp, 1) %>
+<% Next %>
+<a href="myworks.aspx"><%= utils.getRes("menu_res", "PERSONAL_B_n") %></a>
 </body>
 </html>

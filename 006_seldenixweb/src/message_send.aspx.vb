@@ -55,6 +55,17 @@ Public Class message_send
         sGuid=utils.DealNull(Request.QueryString("guid"))
         sURL=utils.DealNull(server.URLDecode(Request.QueryString("l")))
         message_send_init("fsend","../")
+        IF Action="send" Then
+            Dim oUpload As New common.upload, sTo
+            oUpload.doRequest()
+            sUname = utils.getReceiverGuids(oUpload.getForm("uname"))
+            For Each sTo In Split(sUname, ",")
+                If sTo <> "" Then
+                    sNewGuid = utils.SendSysMessage("", sTo, "", oUpload.getForm("txtTitle"), oUpload.getForm("txtContent"), oUpload.getForm("Url"))
+                    oUpload.saveAllFile("MESSAGE", sNewGuid)
+                End If
+            Next
+        End If
         
         IF (Action="reply") or (Action="forward") Then 'need get the original message detail to display
             sSql="select * from user_message where gguid = '" & Replace(sGuid & "", "'", "''") & "'"

@@ -555,7 +555,7 @@ Public Class plan_edit_batch
     Protected objList As Object = New common.GridPage
     '任务数组
     Protected sVersionList As String = ""
-    Protected arrVersionList() As Object
+    Protected arrVersionList() As Object = New Object() {}
     Protected arrVersion(4) As Object
     Protected bHasTask As Boolean = False
     Protected bHasDirTask As Boolean = False

@@ -27,6 +27,9 @@ Public Class pprm_his_list
                 sObjGuid = Request.QueryString("cguid") & ""
                 sStateCode = "pCHKRSTATE"
                 sPerm = "chkr_cbrow"
+            Case "PROJ_STATE"
+                sObjGuid = Request.QueryString("eguid") & ""
+                sStateCode = "PROJECTSTATE"
             Case Else
                 sObjGuid = ""
         End Select

@@ -12,9 +12,11 @@
     If sTopMenu = "" Then sTopMenu = utils.GetDefaultMenu("") & ""
     Dim oMenus As Object = utils.getMenuTree("")
     Dim oMenu As Object
+    ' Project menus only for a user who has a project to work in (a member, an admin of one, or g_pcheck).
+    Dim bHasProject As Boolean = (utils.getLastPCd() & "" <> "")
     If IsArray(oMenus) Then
         For Each oMenu In oMenus
-            If IsArray(oMenu) AndAlso UCase(oMenu(2) & "") = "Y" AndAlso UCase(oMenu(6) & "") = "Y" Then
+            If IsArray(oMenu) AndAlso UCase(oMenu(2) & "") = "Y" AndAlso UCase(oMenu(6) & "") = "Y" AndAlso (bHasProject OrElse UCase(oMenu(8) & "") <> "Y") Then
                 Dim bLevel2 As Boolean = (oMenu(1) & "" = sTopMenu)
                 If bLevel2 OrElse (oMenu(1) & "" <> "" AndAlso utils.getMenuValue("", oMenu(1), "menuparent") & "" = sTopMenu) Then
 %>

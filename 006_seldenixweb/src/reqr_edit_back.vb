@@ -11,9 +11,10 @@ Imports seldenix.business
 
 Public Class reqr_edit_back
 	Inherits seldenix.business.RequirementForm
-	' Column indexes of editlib's controls: the value and the tag (the attached files' guid).
+	' Column indexes of editlib's controls: the value, whether the action takes the field, and the
+	' tag (the attached files' guid).
 	Private Const ENC_String As Integer = EditPage.giWEValue
-	Private Const CTL_VALUE As Integer = EditPage.giWEValue
+	Private Const CTL_VALUE As Integer = EditPage.giWECanInput
 	Private Const ENC_INPUTFILE As Integer = EditPage.giWETag
 
 	Public sActionType, sAction, sContinueAdd, sIfContinue, gPguid, gUguid, sReqrGuid, sWorkGuid

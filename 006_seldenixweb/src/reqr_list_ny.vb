@@ -253,10 +253,6 @@ Public Class reqr_list_ny
         '绑定数据
         Call listlib.WGBindRecordSet(objRst, "objRst", "frmSearch", "../", mlngTotalRds, Me)
 
-        ' The recordset is closed only after binding has consumed it.
-        Call objRst.Close()
-        '释放记录集变量
-        objRst = Nothing
 
         '导出数据时，中止页面的进一步输出
         If listlib.WGExport(False) Then

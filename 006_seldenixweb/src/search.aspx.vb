@@ -63,11 +63,11 @@ Public Class chkr_search
         editlib.WEResetControlsArray(34)
         '此段为添加查询选择域的代码 (总数，标签，表 [.字段 ]，字段类型，取值表达式，缺省值，是否必须，dom宽度属性)
         editlib.WEAddControlExt("chkrcd", "chkrcd", _
-                     "CODEINPUT", "CHKR", "NVARCHAR", ptALL_CD(), "50", False, "width:120px", "colspan=3")
+                     "CODEINPUT", "CHKR", "NVARCHAR", ptALL_CD(), "50", False, "width:120px", "colspan=3", True)
         editlib.WEAddControlExt("keyword", "", _
-                 "INPUT", "TEXT", "NVARCHAR", ptSCHWord(), "", False, "width:323px", "colspan=3")
+                 "INPUT", "TEXT", "NVARCHAR", ptSCHWord(), "", False, "width:323px", "colspan=3", True)
         editlib.WEAddControlExt("state", "state", _
-                     "SELECT", "INFO", "NVARCHAR", ptCHKR_CURSTATE(), "", False, "width:120px", "colspan=3", , , , "pCHKRSTATE", "")
+                     "SELECT", "INFO", "NVARCHAR", ptCHKR_CURSTATE(), "", False, "width:120px", "colspan=3", True, , , "pCHKRSTATE", "")
         editlib.WEAddControlExt("pguid", "pguid", _
                      "HIDDEN", "PROJ", "VARCHAR", getRes("ptest_res", "ptPROJ_NAME"), "", False, "width:120px", "", False, , msPGuid)
         editlib.WEAddControlExt("projphase", "projphase", _
@@ -81,12 +81,12 @@ Public Class chkr_search
         editlib.WEAddControlExt("mguid", "mguid", _
                      "MULTISELECT", "PMOD", "VARCHAR", ptMD_NAME(), "", False, "width:120px", "", True, True, , "")
         editlib.WEAddControlExt("testenv", "testenv", _
-                     "INPUT", "TEXT", "NVARCHAR", ptCHKR_ENVI(), "", False, "width:323px", "colspan=3")
+                     "INPUT", "TEXT", "NVARCHAR", ptCHKR_ENVI(), "", False, "width:323px", "colspan=3", True)
 
         editlib.WEAddControlExt("chkroutline", "chkroutline", _
-                     "INPUT", "TEXT", "NVARCHAR", ptCHKR_FUN_DESC(), "", False, "width:323px", "colspan=3")
+                     "INPUT", "TEXT", "NVARCHAR", ptCHKR_FUN_DESC(), "", False, "width:323px", "colspan=3", True)
         editlib.WEAddControlExt("chkrexpectation", "chkrexpectation", _
-                     "INPUT", "TEXT", "NVARCHAR", ptCHKR_RESULT(), "", False, "width:323px", "colspan=3")
+                     "INPUT", "TEXT", "NVARCHAR", ptCHKR_RESULT(), "", False, "width:323px", "colspan=3", True)
 
         ' Both branches add the same uguid control and differ only in the final flag. Exactly one
         ' uguid control exists either way.

@@ -39,6 +39,8 @@ Public Module SqliteEngine
     End Function
 
     Private ReadOnly DateLit As New Regex("^(\d{4})-(\d{1,2})-(\d{1,2})(?:[ T](\d{1,2}):(\d{1,2})(?::(\d{1,2})(?:\.\d+)?)?)?$")
+    ' A date that VB wrote with "& d" (m/d/yyyy [h:mm[:ss] [AM|PM]]), read month first as SQL Server's us_english does.
+    Private ReadOnly DateLitMdy As New Regex("^(\d{1,2})/(\d{1,2})/(\d{4})(?: (\d{1,2}):(\d{1,2})(?::(\d{1,2}))?(?: ?([AP])M)?)?$", RegexOptions.IgnoreCase)
 
     ' Tokens: kind "'" literal, """" identifier, " " space/comment, "w" word, "n" number, "p" other.
     Private Class Tok
@@ -153,10 +155,16 @@ Public Module SqliteEngine
             Dim k = t(i), nk = At(t, Nx(t, i))
             If k.K = "'"c AndAlso k.S.Length > 1 AndAlso k.S.EndsWith("'") Then
                 Dim m = DateLit.Match(k.S.Substring(1, k.S.Length - 2))
+                Dim ymd As Integer() = {1, 2, 3}, pm As Integer = 0
+                If Not m.Success Then
+                    m = DateLitMdy.Match(k.S.Substring(1, k.S.Length - 2))
+                    ymd = New Integer() {3, 1, 2}
+                    If m.Groups(7).Success Then pm = If(UCase(m.Groups(7).Value) = "P", 12, 0) - If(m.Groups(4).Value = "12", 12, 0)
+                End If
                 If m.Success Then
                     Dim g = Function(x As Integer) If(m.Groups(x).Success, CInt(m.Groups(x).Value), 0)
                     Try
-                        k.S = "'" & DbDate(New DateTime(g(1), g(2), g(3), g(4), g(5), g(6))) & "'"
+                        k.S = "'" & DbDate(New DateTime(g(ymd(0)), g(ymd(1)), g(ymd(2)), g(4) + pm, g(5), g(6))) & "'"
                     Catch ex As ArgumentOutOfRangeException
                     End Try
                 End If
@@ -183,6 +191,11 @@ Public Module SqliteEngine
                 Dim e As Integer = ScopeEnd(t, j, "limit", "union", "for", "option")
                 Dim d As Integer = 0, last As Integer = -1
                 For m As Integer = j To e
+                    ' table.col of a table that FROM gave an alias: the alias (SQL Server 2000 took either).
+                    If m < e AndAlso t(m).K = "w"c AndAlso At(t, Nx(t, m)).S = "." AndAlso At(t, Pv(t, m)).S <> "." Then
+                        Dim a As String = AliasOf(t, i, t(m).S)
+                        If a <> "" Then t(m).S = a
+                    End If
                     Dim s As String = If(m < e, t(m).S, ",")
                     If s = "(" Then d += 1
                     If s = ")" Then d -= 1
@@ -227,7 +240,41 @@ Public Module SqliteEngine
                 t.Insert(ScopeEnd(t, nn), New Tok("w"c, " LIMIT " & n))
             End If
         Next
+        ' INFORMATION_SCHEMA.TABLES / .COLUMNS -> the same columns read from SQLite's own catalogue.
+        For i = 0 To t.Count - 3
+            If t(i).Is_("INFORMATION_SCHEMA") AndAlso t(i + 1).S = "." AndAlso t(i + 2).Is_("TABLES", "COLUMNS") Then
+                t(i).S = If(t(i + 2).Is_("TABLES"), InfoTables, InfoColumns) : t(i + 1).S = "" : t(i + 2).S = ""
+            End If
+        Next
         Return Join(t, 0, t.Count)
+    End Function
+    Private Const InfoTables As String = "(select name as TABLE_NAME, 'BASE TABLE' as TABLE_TYPE from sqlite_master where type='table' and name not like 'sqlite%')"
+    Private Const InfoColumns As String = "(select m.name as TABLE_NAME, p.cid+1 as ORDINAL_POSITION, p.name as COLUMN_NAME, lower(p.type) as DATA_TYPE, " & _
+        "case when p.""notnull"" then 'NO' else 'YES' end as IS_NULLABLE, p.dflt_value as COLUMN_DEFAULT, null as CHARACTER_OCTET_LENGTH " & _
+        "from sqlite_master m join pragma_table_info(m.name) p where m.type='table')"
+
+    ' The alias that "from/join/, table [as] alias" gives a table in the statement before token i, at
+    ' the same subquery level as token i, or "".
+    Private Function AliasOf(ByVal t As List(Of Tok), ByVal i As Integer, ByVal table As String) As String
+        Dim s As Integer = i
+        While s > 0 AndAlso t(s - 1).S <> ";" : s -= 1 : End While
+        Dim stack As New List(Of Boolean), found As New Dictionary(Of Integer, String)
+        For x As Integer = s To i - 1
+            If t(x).S = "(" Then stack.Add(At(t, Nx(t, x)).Is_("select"))
+            If t(x).S = ")" AndAlso stack.Count > 0 Then stack.RemoveAt(stack.Count - 1)
+            If t(x).K = "w"c AndAlso t(x).Is_(table) AndAlso At(t, Pv(t, x)).Is_("from", "join", ",", "(") AndAlso At(t, Nx(t, x)).S <> "." Then
+                Dim y As Integer = Nx(t, x)
+                If At(t, y).Is_("as") Then y = Nx(t, y)
+                If At(t, y).K = "w"c AndAlso Not At(t, y).Is_("on", "where", "left", "right", "inner", "outer", "full", "cross", "join", "order", "group", "having", "union", "with") Then
+                    found(stack.FindAll(Function(b) b).Count) = t(y).S
+                Else
+                    found(stack.FindAll(Function(b) b).Count) = ""
+                End If
+            End If
+        Next
+        Dim a As String = ""
+        found.TryGetValue(stack.FindAll(Function(b) b).Count, a)
+        Return a
     End Function
 
     Private Function Join(ByVal t As List(Of Tok), ByVal a As Integer, ByVal b As Integer) As String

@@ -13,7 +13,7 @@ function doPost(a) { document.frmDrpt.formact.value = a; document.frmDrpt.submit
 <tr><td nowrap><%= utils.getRes("ptest_res", "ptPROJ_NAME") %></td><td><%= Server.HtmlEncode(utils.getProjValue(pguid, "pname") & "") %></td>
 <td nowrap><%= utils.getRes("plan_res", "ptTASK_NAME") %></td><td><%= Server.HtmlEncode(utils.getProjTaskValue(pguid, tguid, "name") & "") %></td></tr>
 <tr><td nowrap><%= utils.getRes("pdaily_res", "ptDRPT_USER") %></td><td><%= Server.HtmlEncode(utils.getUserValue(uguid, "uname") & "") %></td>
-<td nowrap><%= utils.getRes("pdaily_res", "msDAILY_REPORT_DATE") %></td><td><%= sDate %> (<%= utils.getRes("pdaily_res", "DATESTYLE_" & utils.getDateStyleForDay(caltype, sDate)) %>)</td></tr>
+<td nowrap><%= utils.getRes("pdaily_res", "msDAILY_REPORT_DATE") %></td><td><%= sDate %> (<%= utils.getCollInfo("DATESTYLE", utils.getDateStyleForDay(caltype, sDate), "") %>)</td></tr>
 <tr><td nowrap><%= utils.getRes("pdaily_res", "msNORMAL_WORK") %>/<%= utils.getRes("pdaily_res", "msOVERTIME_WORK") %></td><td colspan="3">
 <%= utils.SFormatNumber(fOtherTime) %>/<%= utils.SFormatNumber(fOtherOverTime) %> <%= utils.getRes("pdaily_res", "msHOUR") %>
 <% If tcguid & "" <> "" Then %> - <%= utils.getCollInfo("TCSTATE", checkstate & "", "") %> <%= Server.HtmlEncode(utils.getUserValue(checker & "", "uname") & "") %> <%= datecheck %><% End If %></td></tr>

@@ -11,6 +11,7 @@ function AddReceiver(o) {
 </script>
 </head>
 <body>
+<% If Action = "send" Then %><p class="msg"><% For Each g As String In Split(sUname & "", ",") %><% If g <> "" Then %><%= Server.HtmlEncode(utils.getUserValue(g, "uname") & "") %> (<%= utils.getRes("personal_res", If(utils.getOnlineInfobyUserGuid(g) Is Nothing, "msPERSONAL_NOTONLINE", "msPERSONAL_ONLINE")) %>) <% End If %><% Next %></p><% End If %>
 <form name="fsend" id="fsend" method="post" enctype="multipart/form-data" action="message_send.aspx?action=send" onsubmit="return WECheck();">
 <table width="100%" class="tb1">
 <% For Each c As Object In oEdit.garrWEControls %><% If IsArray(c) Then %><tr><%= oEdit.WEShowControl(c(0)) %></tr>

@@ -8,6 +8,15 @@
 <tr><td nowrap><%= utils.getRes("sysconfig_res", "strsys_uname") %></td><td><%= Server.HtmlEncode(utils.getLoginInfo("uname") & "") %></td></tr>
 <tr><td nowrap><%= utils.getRes("sysconfig_res", "strsys_department") %></td><td><%= utils.getCollInfo("user_department", utils.getLoginInfo("department") & "", "") %></td></tr>
 <tr><td nowrap><%= utils.getRes("sysconfig_res", "strsys_uemail") %></td><td><%= Server.HtmlEncode(utils.getLoginInfo("email") & "") %></td></tr>
+<%-- The settings that personal_config saves. --%>
+<tr><td nowrap><%= utils.getRes("sysconfig_res", "msCFG_SYS_PAGERECCOUNT_Name") %></td><td><%= utils.getLoginInfo("pagereccount") %></td></tr>
+<tr><td nowrap><%= utils.getRes("sysconfig_res", "msCFG_MSG_SHOWFORM_Name") %></td><td><%= utils.getCollInfo("WHETHER", utils.getLoginInfo("msgshowform") & "", "") %></td></tr>
+<tr><td nowrap><%= utils.getRes("sysconfig_res", "msCFG_MSG_AUTOMAIL_Name") %></td><td><%= utils.getCollInfo("WHETHER", utils.getLoginInfo("msgautomail") & "", "") %></td></tr>
+<tr><td nowrap><%= utils.getRes("sysconfig_res", "msCFG_PERSON_PROPPOPUP_name") %></td><td><%= utils.getCollInfo("WHETHER", utils.getLoginInfo("proppopup") & "", "") %></td></tr>
+<tr><td nowrap><%= utils.getRes("menu_res", "pdaily_left") %></td><td><%= Server.HtmlEncode(utils.getLoginInfo("drptdate") & "") %></td></tr>
+<tr><td nowrap><%= utils.getRes("personal_res", "msCFG_PERSON_DEFLANG_Name") %></td><td><%= utils.getCollInfo("language", utils.getLoginInfo("deflang") & "", "") %></td></tr>
+<tr><td nowrap><%= utils.getRes("sysconfig_res", "msCFG_SYS_DOMAINNAME_name") %></td><td><%= utils.getCollInfo("mail_siteurl", utils.getLoginInfo("mailsiteurl") & "", "") %></td></tr>
+<tr><td nowrap><%= utils.getRes("menu_res", "MYHOME") %></td><td><%= utils.getCollInfo("homepage", utils.getLoginInfo("home_files") & "", "") %></td></tr>
 </table>
 <p>
 <a href="pupdate_info.aspx"><%= utils.getRes("plan_res", "ptDETAIL") %></a> |

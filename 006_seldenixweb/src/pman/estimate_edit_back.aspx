@@ -11,7 +11,7 @@
 <p align="center"><%= utils.getRes("sysconfig_res", "strUpdateSuccess") %></p>
 <script language="javascript">
 <% If sFromLink & "" <> "" And Left(sFromLink & "", 2) <> "//" And InStr(sFromLink & "", ":") = 0 Then %>location.replace('<%= HttpUtility.JavaScriptStringEncode(sFromLink & "") %>');
-<% ElseIf sActionType <> "DELETE" Then %>location.replace('proj_state_edit.aspx?pguid=<%= Server.UrlEncode(gPguid & "") %>&eguid=<%= Server.UrlEncode(sEstiGuid & "") %>');
+<% ElseIf sActionType <> "DELETE" Then %>location.replace('estimate_edit.aspx?pguid=<%= Server.UrlEncode(gPguid & "") %>&eguid=<%= Server.UrlEncode(sEstiGuid & "") %>');
 <% Else %>try { if (window.opener) window.opener.location.reload(); } catch (e) {}
 <% End If %>
 </script>

@@ -19,6 +19,9 @@ function openwin(u, n, w, h) { return window.open(u, n, 'width=' + w + ',height=
 <%= utils.getRes("pman_res", "pmPROPOSER") %><select name="cboUser" class="input"><%= utils.getUserListHtmlOptions(sUGuid & "", "", True) %></select>
 <input type="submit" class="btn" value="<%= utils.getRes("sysconfig_res", "strsearchtitle") %>">
 <input type="button" class="btn" value="<%= utils.getRes("reqr_res", "ptREQR_Approval") %>" onclick="document.frmSearch.hidAct.value='UNCONFIRM'; document.frmSearch.submit();">
+<% If msPGuid & "" <> "all" And sVGuid & "" <> "" Then %>
+<input type="button" class="btn" value="<%= utils.getRes("pub_res", "gsBTN_SUBMIT_ADD") %>" onclick="location.href='estimate_edit.aspx?acttype=SUBMIT&act=E__N&pguid=<%= Server.UrlEncode(msPGuid & "") %>&vguid=<%= Server.UrlEncode(sVGuid & "") %>';">
+<% End If %>
 </td></tr></table>
 <table width="100%"><tr><%= listlib.WGDisplayGridTopHeader() %></tr></table>
 <% listlib.WGDisplayGrid("100%", "") %>

@@ -10,6 +10,12 @@ function recalc() {
 	d.hidReportDate.value = f.report_date ? f.report_date.value : '';
 	d.submit();
 }
+function isWhitespace(s) { return (s == null) || (/^\s*$/).test(s); }
+function isInteger(s) { return /^-?\d+$/.test(s); }
+function isFloat(s) { return /^-?\d*\.?\d+$/.test(s); }
+function strlength(s) { return s.length; }
+function isDateFormat(s) { return !isNaN(Date.parse(s.replace(/-/g, '/'))); }
+function isDateFormat1(s) { return isDateFormat(s); }
 <%= editlib.WEExtendFieldSetScript() %>
 </script>
 </head>
@@ -23,7 +29,7 @@ function recalc() {
 <input type="hidden" name="eguid" value="<%= Server.HtmlEncode(sProjsGuid & "") %>">
 <input type="hidden" name="link" value="">
 <input type="hidden" name="continueadd" value="">
-<input type="hidden" name="ifcontinue" value="">
+<input type="hidden" name="ifcontinue" value="Y">
 <table width="100%" class="tb1">
 <% For Each c As Object In editlib.garrWEControls %><% If IsArray(c) Then %><tr><%= editlib.WEShowControl(c(0)) %></tr>
 <% End If %><% Next %>

@@ -14,8 +14,7 @@ function openwin(u, n, w, h) { return window.open(u, n, 'width=' + w + ',height=
 <input type="hidden" name="acttype" value="<%= Server.HtmlEncode(sActionType & "") %>">
 <input type="hidden" name="act" value="<%= Server.HtmlEncode(sAction & "") %>">
 <input type="hidden" name="bguid" value="<%= Server.HtmlEncode(sBugrGuid & "") %>">
-<input type="hidden" name="wguid" value="<%= Server.HtmlEncode(sWorkGuid & "") %>">
-<input type="hidden" name="tguid" value="<%= Server.HtmlEncode(sTaskGuid & "") %>">
+<%-- wguid and tguid come with editlib's hidden controls of the same names (bugr_test_init). --%>
 <input type="hidden" name="resultguid" value="<%= Server.HtmlEncode(sResultGuid & "") %>">
 <input type="hidden" name="ifcontinue" value="Y">
 <input type="hidden" name="continueadd" value="">

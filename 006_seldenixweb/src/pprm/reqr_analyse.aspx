@@ -17,6 +17,7 @@ function openwin(u, n, w, h) { return window.open(u, n, 'width=' + w + ',height=
 <input type="hidden" name="wguid" value="<%= Server.HtmlEncode(sWorkGuid & "") %>">
 <input type="hidden" name="tguid" value="<%= Server.HtmlEncode(sTaskGuid & "") %>">
 <input type="hidden" name="resultguid" value="<%= Server.HtmlEncode(sResultGuid & "") %>">
+<input type="hidden" name="state" value="<%= Server.HtmlEncode(sState & "") %>">
 <input type="hidden" name="ifcontinue" value="Y">
 <input type="hidden" name="continueadd" value="">
 <table>

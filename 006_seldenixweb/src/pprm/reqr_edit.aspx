@@ -25,7 +25,7 @@ Next %>
 </table>
 <% If sActionType & "" = "MODIFY" And sAction & "" = "R_N_Y" Then %>
 <table class="tb1">
-<tr><td class="tdcap"><input type="checkbox" name="addnewtask" value="Y" checked> <%= utils.getRes("plan_res", "ptTASK") %></td>
+<tr><td class="tdcap"><input type="checkbox" name="addnewtask" value="Y" checked> <%= utils.getRes("plan_res", "ptAddTask") %></td>
 <td><select name="sltTGuid" class="input"><%= utils.getPTaskTreeHtmlOptions(gPguid & "", "", " ", "", True) %></select>
 <input type="radio" name="optNodeType" value="son" checked>son <input type="radio" name="optNodeType" value="brother">brother</td></tr>
 <tr><td class="tdcap">Task</td><td><input type="text" name="txt_name" class="input" style="width:400px" value="<%= Server.HtmlEncode(sTaskname & "") %>"></td></tr>

@@ -7,7 +7,7 @@ function createDatePicker(n, y, m, d) { function p(v) { return (v < 10 ? '0' : '
 </script>
 </head>
 <body>
-<font color="red"><%= msLicenseError %> <%= sNoRecordMsg %></font>
+<font color="red"><%= msLicenseError %> <%= sMsg %> <%= sNoRecordMsg %></font>
 <form name="frmbgadd" id="frmbgadd" method="post" action="user_edit.aspx?acttype=<%= Server.UrlEncode(sActionType & "") %>&act=<%= Server.UrlEncode(sAction & "") %>&uguid=<%= Server.UrlEncode(sUguid & "") %>&submit=Y" onsubmit="return WECheck();">
 <table width="100%" class="tb1">
 <% For Each c As Object In oUser.Editor.garrWEControls %><% If IsArray(c) Then %><tr><%= oUser.Editor.WEShowControl(c(0)) %></tr>

@@ -1,0 +1,94 @@
+Imports Xunit
+Imports seldenix.common
+
+' Makes users for the tests in the site's domain, as the user form of job 21 leaves them: valid, with
+' the password encoded as login expects.
+Public Class UserProbe
+    Inherits MarshalByRefObject
+
+    Public Function AddUser(ByVal sUcd As String, ByVal sPwd As String) As String
+        Dim sGuid As String = utils.GetGGUID()
+        Dim oCmd As Object = CreateObject("ADODB.Command")
+        oCmd.CommandText = "insert into sys_user(gguid,ucd,uname,pwd,email,status,isvalid,department,deflang,home_files,iscustomer) values (?,?,?,?,?,'Y','Y','DEV','res_1250','home_all.aspx','N')"
+        For Each v As String In New String() {sGuid, sUcd, sUcd & " name", utils.DordatraEncode(sPwd), LCase(sUcd) & "@localhost"}
+            oCmd.Parameters.Append(oCmd.CreateParameter(, 200, 1, 200, v))
+        Next
+        oCmd.ActiveConnection = db.ConnectDb("")
+        oCmd.Execute()
+        utils.resetUserInfo(sGuid)
+        Return sGuid
+    End Function
+
+    ' A signed-in browser (behind the licence check) of a new user.
+    Public Shared Function SignIn(ByVal sUcd As String, ByVal sPwd As String, ByRef sGuid As String) As Site
+        Site.Host()
+        sGuid = CType(Site.Host().InSite(GetType(UserProbe)), UserProbe).AddUser(sUcd, sPwd)
+        Dim b As New Site
+        b.GetPage("login.aspx")
+        b.PostPage("login.aspx", "usercode=" & sUcd & "&userpwd=" & sPwd, "action=login&u=")
+        Site.PassLicence()
+        Return b
+    End Function
+
+    ' Signs the users out again: the refused licence that the sign-in page reads lets five users in at once.
+    Public Shared Sub SignOut(ByVal ParamArray aUsers As Site())
+        For Each u As Site In aUsers
+            u.GetPage("login.aspx", "action=logout")
+        Next
+        Site.PassLicence()
+    End Sub
+
+    ' A project added through the project form (job 5), as ADMIN; gives its guid.
+    Public Shared Function AddProject(ByVal sName As String) As String
+        Dim b As Site = Site.Admin()
+        Const sAdmin As String = "{00000000-0000-0000-0000-000000000001}"
+        b.PostPage("pman/proj_edit.aspx", "pname=" & sName & "&padmin=" & sAdmin & "&sadmin=" & sAdmin & "&pstatus=D&isvalid=Y" & _
+                   "&plancontractfee=0&planworktimefee=0&planprojworktime=0&planeventfee=0&ifcheckworktime=Y&iscontrol_esti=N" & _
+                   "&reqrnotify=Y&chkrnotify=Y&bugrnotify=Y&plannotify=Y&ptracenotify=Y", _
+                   "acttype=SUBMIT&act=ADD&submit=Y")
+        Return System.Text.RegularExpressions.Regex.Match(b.Headers, "pguid=(\{[^}&]*\})").Groups(1).Value
+    End Function
+End Class
+
+' Job 3: the frames, the menu, the project switch in the top frame, the home pages and noperm.
+Public Class Job03_FramesMenusTests
+    <Fact>
+    Public Sub ProjectShowsInTopFrameAndHomePagesAndMenusDifferByPermission()
+        Dim sPguid As String = UserProbe.AddProject("J3 Frames")
+        Dim b As Site = Site.Admin()
+        Assert.Contains("src=""prm_topframe.aspx""", b.GetPage("main.aspx"))
+        Assert.Contains("J3 Frames", b.GetPage("prm_topframe.aspx"))
+        Assert.Contains("J3 Frames</a>", b.GetPage("home_all.aspx"))
+        Assert.Contains("J3 Frames</a>", b.GetPage("home_pmanager.aspx"))
+        Assert.Contains("pprm/bugr_list.aspx", b.GetPage("prm_menu.aspx", "m1=QUALITY"))
+
+        Dim sGuid As String = Nothing
+        Dim u As Site = UserProbe.SignIn("J3USER", "pw3", sGuid)
+        Assert.DoesNotContain("pprm/bugr_list.aspx", u.GetPage("prm_menu.aspx", "m1=QUALITY"))
+        Assert.DoesNotContain("J3 Frames", u.GetPage("prm_topframe.aspx"))
+        Assert.DoesNotContain("J3 Frames", u.GetPage("home_all.aspx"))
+        u.GetPage("home_pmanager.aspx")
+        Assert.Contains("Location: /prm/noperm.aspx?pguid=&funcid=sys_paddnew", u.Headers)
+        UserProbe.SignOut(u)
+    End Sub
+
+    <Fact>
+    Public Sub SwitchingProjectInTheMenuFrameSetsTheLastProjectAndAnUnknownOneFallsBack()
+        Dim sPguid As String = UserProbe.AddProject("J3 Switch")
+        Dim b As Site = Site.Admin()
+        b.GetPage("prm_menu.aspx", "curpguid=" & sPguid)
+        Assert.Contains(">*J3 Switch*</OPTION>", b.GetPage("prm_topframe.aspx"))
+        Dim sName As String = System.Text.RegularExpressions.Regex.Match(b.GetPage("prm_menu.aspx", "curpguid={J3-NO-SUCH}"), "<p class=""msg"">([^<]+)</p>").Groups(1).Value
+        Assert.NotEqual("", sName)
+        Assert.Contains(">*" & sName & "*</OPTION>", b.GetPage("prm_topframe.aspx"))
+    End Sub
+
+    <Fact>
+    Public Sub Main2OpensThePageUnderItsMenuAndNopermNamesTheMissingPermission()
+        Dim b As Site = Site.Admin()
+        Assert.Contains("m1=HOME&amp;m2=PERSONAL&amp;m3=PERSONAL_B&amp;u=pprm%2fmyworks.aspx", b.GetPage("main2.aspx", "u=pprm/myworks.aspx"))
+        Assert.Contains("No permission: Add projects", b.GetPage("noperm.aspx", "pguid=&funcid=sys_paddnew"))
+        Assert.Contains("No permission: Noperm padmin", b.GetPage("noperm.aspx", "pguid=x&funcid=padmin"))
+        Assert.Contains("No permission: sys_nosuch", b.GetPage("noperm.aspx", "pguid=&funcid=sys_nosuch"))
+    End Sub
+End Class

@@ -1,0 +1,48 @@
+Imports Xunit
+
+' Job 4: the user's own password, settings and status, and the work and tasks assigned to the user.
+Public Class Job04_PersonalTests
+    <Fact>
+    Public Sub PasswordChangesOnlyWithTheCurrentOneAndSettingsShowInTheStatus()
+        Dim sGuid As String = Nothing
+        Dim u As Site = UserProbe.SignIn("J4USER", "old4", sGuid)
+        Assert.Contains("Personal alert wrongpwd", u.PostPage("personal/pupdate_pwd.aspx", "curpwd=nope&txtpwd1=new4&txtpwd2=new4", "action=update"))
+        Assert.Contains("Personal chanpwd succeed", u.PostPage("personal/pupdate_pwd.aspx", "curpwd=old4&txtpwd1=new4&txtpwd2=new4", "action=update"))
+
+        Assert.Contains("Personal msgok", u.PostPage("personal/personal_config.aspx", "lstpagereccount=15&lstmsgshowform=N&lstmsgautomail=Y&lstpersonproppopup=N" & _
+                                                     "&lstdrptdate=yesterday&lstdeflang=res_1250&mailsiteurl=localhost&lsthomepage=home_pdeveloper.aspx"))
+        Dim sStatus As String = u.GetPage("personal/personal_status.aspx")
+        Assert.Contains(">15<", sStatus)
+        Assert.Contains(">yesterday<", sStatus)
+        Assert.Contains(">Developer<", sStatus)
+
+        Dim sFrame As String = System.Text.RegularExpressions.Regex.Match(u.GetPage("personal/pupdate_info.aspx"), "src=""\.\./([^""]*)""").Groups(1).Value
+        Assert.Contains("act=UPDATE", sFrame)
+        u.PostPage(sFrame.Split("?"c)(0), "uname=J4+renamed&email=j4@localhost", sFrame.Split("?"c)(1) & "&submit=Y")
+        Assert.Contains(">J4 renamed<", u.GetPage("personal/personal_status.aspx"))
+
+        u.GetPage("login.aspx", "action=logout")
+        u.GetPage("login.aspx")
+        u.PostPage("login.aspx", "usercode=J4USER&userpwd=new4", "action=login&u=")
+        Assert.Contains("Location: /prm/main.aspx", u.Headers)
+        Site.PassLicence()
+        Assert.Contains("home_pdeveloper.aspx", u.GetPage("main.aspx"))
+        UserProbe.SignOut(u)
+    End Sub
+
+    ' A task that the project's manager assigns through the plan form (jobs 10 and 11) is listed on the
+    ' worker's task page and on the project's member page.
+    <Fact>
+    Public Sub TaskAssignedThroughThePlanFormIsListedForTheWorker()
+        Dim sGuid As String = Nothing
+        Dim u As Site = UserProbe.SignIn("J4WORK", "pw", sGuid)
+        Dim sPguid As String = UserProbe.AddProject("J4 Proj")
+        Dim b As Site = Site.Admin()
+        b.PostPage("sysconfig/uproj_edit.aspx", "type=ENTER&enterdate=2026-01-01&memberposition=DEV&isvalid=Y&chk_task_tbrow=on", "pguid=" & sPguid & "&uguid=" & sGuid & "&submit=Y")
+        b.PostPage("pprm/plan_add.aspx", "pguid=" & sPguid & "&txt_name=J4+task&sel_tasktp=REQR&sel_state=P&txt_dur=8&sel_user_ms=" & sGuid & "&sel_user_wk=" & sGuid & "&sel_user_cn=" & sGuid, "act=add&upd=1&pguid=" & sPguid)
+        Assert.Contains("J4 task", u.GetPage("pprm/mytasks.aspx", "pguid=" & sPguid))
+        Assert.Contains("J4WORK name(J4WORK)", b.GetPage("pprm/alltasks.aspx", "pguid=" & sPguid))
+        Assert.Contains("J4 Proj==>", u.GetPage("personal/message_list.aspx"))
+        UserProbe.SignOut(u)
+    End Sub
+End Class

@@ -1,0 +1,103 @@
+Imports Xunit
+Imports System.Text.RegularExpressions
+
+' Job 8: check records (test cases) entered through chkr_edit/chkr_edit_back, listed, confirmed into a
+' test task, tested through chkr_test, linked to a bug (job 9's form) and deleted, as the pages join them.
+Public Class Job08_CheckRecordTests
+
+    ' A check record through the add form's post; returns its guid.
+    Private Shared Function AddChkr(ByVal b As Site, ByVal p As String(), ByVal sOutline As String, ByVal sDesc As String) As String
+        b.PostPage("pprm/chkr_edit_back.aspx", J78.Form("acttype", "SUBMIT", "act", "C__N", "cguid", "", "ifcontinue", "Y", "chkrcd", "", "chk_chkrcd", "Y", _
+            "pguid", p(0), "projphase", "PROJPHASE3", "priority", "HIGH", "severity", "AVERAGE", "testtp", "", "weight", "1", "vguid", p(1), "mguid", p(2), _
+            "testenv", "linux", "uguid", J78.Admin, "chkroutline", sOutline, "chkrtestdesc", sDesc, "chkrexpectation", "saved"), J78.Q(p))
+        Return J78.Data().Value("select gguid from chkr where pguid=? and chkroutline=?", p(0), sOutline)
+    End Function
+
+    ' Confirms a check record (C_N_Y) into a new test task; returns the work's guid.
+    Private Shared Function Confirm(ByVal b As Site, ByVal p As String(), ByVal c As String) As String
+        b.PostPage("pprm/chkr_edit_back.aspx", J78.Form("acttype", "MODIFY", "act", "C_N_Y", "cguid", c, "state", "N", "ifcontinue", "Y", _
+            "priority", "HIGH", "severity", "AVERAGE", "projphase", "PROJPHASE3", "testtp", "", "weight", "1", "checkuguid", J78.Admin, "checkresult", "ok") & _
+            "&" & J78.TaskBlock(p, "J08 test task", "workcate__TEST"), J78.Q(p))
+        Return J78.Data().Value("select gguid from prm_works where mainguid=?", c)
+    End Function
+
+    ' The test report form's post (W_P_N: tested, waiting for the check).
+    Private Shared Function Report(ByVal b As Site, ByVal p As String(), ByVal c As String, ByVal w As String, ByVal sState As String) As String
+        Dim d As J78Data = J78.Data()
+        Return b.PostPage("pprm/chkr_test.aspx", J78.Form("acttype", "REPORT_SUBMIT", "act", "W_P_N", "cguid", c, "wguid", w, _
+            "tguid", d.Value("select tguid from prm_works where gguid=?", w), "resultguid", d.Value("select gguid from chkr_result where wguid=?", w), _
+            "state", sState, "ifcontinue", "Y", "testresult", "J08 works", "isok", "Y"), J78.Q(p))
+    End Function
+
+    ' A bug found by a check record, through the bug form's post.
+    Private Shared Sub AddBug(ByVal b As Site, ByVal p As String(), ByVal c As String, ByVal sOutline As String)
+        b.PostPage("pprm/bugr_edit_back.aspx", J78.Form("acttype", "SUBMIT", "act", "B__N", "bguid", "", "ifcontinue", "Y", "bugrcd", "", "chk_bugrcd", "Y", _
+            "pguid", p(0), "txt_chid", c, "vguid", p(1), "mguid", p(2), "priority", "HIGH", "severity", "AVERAGE", "projphase", "PROJPHASE3", _
+            "testlanguage", "", "reshow", "", "bugroutline", sOutline, "bugrdesc", "trace", "weight", "1", "uguid", J78.Admin), J78.Q(p))
+    End Sub
+
+    <Fact>
+    Public Sub TwoCheckRecordsAreListedOneIsTestedAndLinkedToABug()
+        Dim b As Site = Site.Admin()
+        Dim p As String() = J78.NewProject(b, "J08 project")
+        Assert.Contains("name=""chkroutline""", b.GetPage("pprm/chkr_edit.aspx", J78.Q(p) & "&acttype=SUBMIT&act=C__N"))
+        Dim c1 As String = AddChkr(b, p, "J08 check export", "press export")
+        Dim c2 As String = AddChkr(b, p, "J08 check import", "load a sheet")
+        Dim sList As String = b.GetPage("pprm/chkr_list.aspx", J78.Q(p))
+        Assert.Contains("J08 check export", sList)
+        Assert.Contains("J08 check import", sList)
+        Assert.Contains(J78.Data().Value("select chkrcd from chkr where gguid=?", c1), b.GetPage("pprm/chkr_detail_top.aspx", J78.Q(p) & "&cguid=" & c1))
+
+        Dim w As String = Confirm(b, p, c1)
+        Assert.Contains("chkr_test.aspx?", b.GetPage("pprm/chkr_workflow.aspx", J78.Q(p) & "&cguid=" & c1))
+        Assert.Contains("J08 check export", b.GetPage("pprm/chkr_list_test_nw.aspx", J78.Q(p)))
+        Dim sNy As String = b.GetPage("pprm/chkr_list_ny.aspx", J78.Q(p))
+        Assert.Contains("J08 check import", sNy)
+        Assert.DoesNotContain("J08 check export", sNy)
+
+        Assert.Contains("name='testresult'", b.GetPage("pprm/chkr_test.aspx", J78.Q(p) & "&cguid=" & c1 & "&wguid=" & w & "&acttype=REPORT_SUBMIT&act=W_P_N&state=P"))
+        Report(b, p, c1, w, "P")
+        Assert.Equal("N", J78.Data().Value("select state from prm_works where gguid=?", w))
+        Assert.Contains("J08 check export", b.GetPage("pprm/chkr_list_test_n.aspx", J78.Q(p)))
+
+        AddBug(b, p, c1, "J08 export crashes")
+        Assert.Contains("J08 export crashes", b.GetPage("pprm/chkr_link_bugr.aspx", J78.Q(p) & "&cguid=" & c1))
+    End Sub
+
+    ' The test description goes into the table through the field codec and the workflow page shows it plain.
+    <Fact>
+    Public Sub TestDescriptionIsStoredEncodedAndShownPlain()
+        Dim b As Site = Site.Admin()
+        Dim p As String() = J78.NewProject(b, "J08 codec")
+        Dim c As String = AddChkr(b, p, "J08 coded", "J08 secret steps")
+        Dim d As J78Data = J78.Data()
+        Dim sStored As String = d.Value("select chkrtestdesc from chkr where gguid=?", c)
+        Assert.NotEqual("J08 secret steps", sStored)
+        Assert.Equal("J08 secret steps", d.Decode(sStored))
+        Assert.Contains("J08 secret steps", b.GetPage("pprm/chkr_workflow.aspx", J78.Q(p) & "&cguid=" & c))
+    End Sub
+
+    ' A report posted from a form whose work state is out of date is refused with the page's message.
+    <Fact>
+    Public Sub ReportFromAnOutdatedStateIsRefused()
+        Dim b As Site = Site.Admin()
+        Dim p As String() = J78.NewProject(b, "J08 stale")
+        Dim c As String = AddChkr(b, p, "J08 stale check", "s")
+        Dim w As String = Confirm(b, p, c)
+        Report(b, p, c, w, "P")
+        Assert.Contains("State changed to", Report(b, p, c, w, "P"))
+        Assert.Equal("N", J78.Data().Value("select state from prm_works where gguid=?", w))
+    End Sub
+
+    ' Deleting a check record takes its history with it and unlinks the bugs it found.
+    <Fact>
+    Public Sub DeleteRemovesTheRecordAndUnlinksItsBugs()
+        Dim b As Site = Site.Admin()
+        Dim p As String() = J78.NewProject(b, "J08 delete")
+        Dim c As String = AddChkr(b, p, "J08 doomed", "s")
+        AddBug(b, p, c, "J08 orphan bug")
+        b.PostPage("pprm/chkr_edit_back.aspx", J78.Form("acttype", "DELETE", "act", "C_DELETE_D", "cguid", c, "state", "N"), J78.Q(p))
+        Assert.Equal("0|0|", J78.Data().Value("select (select count(*) from chkr where gguid=?)||'|'||(select count(*) from prm_state_his where mainguid=?)||'|'||chkrguid from bugr where bugroutline='J08 orphan bug'", c, c))
+        Assert.DoesNotContain("J08 doomed", b.GetPage("pprm/chkr_list.aspx", J78.Q(p)))
+    End Sub
+End Class

@@ -1,0 +1,76 @@
+Imports System.Text.RegularExpressions
+Imports Xunit
+
+' Job 17: project orders kept through porder_edit, listed, shown per project and reported with their sums;
+' porder_worktime reckons an order's work time from the project's checked daily reports.
+Public Class Job17_OrderTests
+    Private Const Admin As String = "{00000000-0000-0000-0000-000000000001}"
+
+    Private Shared Function Form(ByVal ParamArray kv As String()) As String
+        Dim a As New ArrayList
+        For i As Integer = 0 To kv.Length - 1 Step 2
+            a.Add(kv(i) & "=" & Uri.EscapeDataString(kv(i + 1)))
+        Next
+        Return String.Join("&", CType(a.ToArray(GetType(String)), String()))
+    End Function
+
+    ' A project through proj_edit (job 5) with two days of checked daily work on it (job 13's figures: 120 and 60 minutes).
+    Private Shared Function AddProject(ByVal b As Site, ByVal sName As String) As String
+        b.PostPage("pman/proj_edit.aspx", Form("pname", sName, "padmin", Admin, "sadmin", Admin, "tadmin", Admin, "pstatus", "D", "isvalid", "Y", _
+            "starttime", "2026-01-01", "endtime", "2026-12-31", "plancontractfee", "0", "planworktimefee", "0", "planprojworktime", "0", "planeventfee", "0", _
+            "reqrnotify", "N", "chkrnotify", "N", "bugrnotify", "N", "plannotify", "N", "ptracenotify", "N", "ifcheckworktime", "Y"), "acttype=SUBMIT&act=ADD&submit=Y")
+        Dim p As String = Regex.Match(b.Headers, "pguid=(\{[^&]+\})").Groups(1).Value
+        Dim s As Job15Seed = CType(Site.Host().InSite(GetType(Job15Seed)), Job15Seed)
+        s.Figures(p, sName & " code", "TPCODING", "workcate__DEV", 120, "2026-03-10", 1)
+        s.Figures(p, sName & " test", "TPCODING", "workcate__TEST", 60, "2026-03-20", 1)
+        Return p
+    End Function
+
+    Private Shared Function WorkTime(ByVal b As Site, ByVal p As String, ByVal sType As String, ByVal sFrom As String, ByVal sTo As String) As String
+        Dim s As String = b.PostPage("pman/porder_worktime.aspx", Form("formname", "frmporderadd", "durname", "developworktime", "caltype", sType, "pguid", p, "vguid", "", "datefrom", sFrom, "dateto", sTo))
+        Return Regex.Match(s, "\.value = '([^']*)'").Groups(1).Value
+    End Function
+
+    Private Shared Function AddOrder(ByVal b As Site, ByVal p As String, ByVal sName As String, ByVal sHours As String, ByVal sDevHours As String) As String
+        b.PostPage("pman/porder_edit.aspx", Form("orderdate", "2026-03-25", "ordercd", "", "chk_ordercd", "Y", "ordername", sName, "pguid", p, "vguid", "", _
+            "orderfee", "100", "contactman", "Ann", "masterman", "Bob", "orderworktime", sHours, "developworktime", sDevHours, "state", "N", "ordertype", "DEV", _
+            "calculatetype", "TIME", "orderstartdate", "2026-03-01", "orderenddate", "2026-03-31", "ordermemo", "m"), "acttype=SUBMIT&act=ADD&submit=Y&pguid=&fguid=")
+        Return "fguid=" & Uri.EscapeDataString(Regex.Match(b.Headers, "fguid=(\{[^&]+\})").Groups(1).Value)
+    End Function
+
+    <Fact>
+    Public Sub TwoOrdersWithWorkTimeAreListedShownAndSummed()
+        Dim b As Site = Site.Admin()
+        Dim p As String = AddProject(b, "J17 Works")
+        Dim sDev As String = WorkTime(b, p, "P", "", "")
+        Assert.Equal("3", sDev)
+        Dim q As String = AddOrder(b, p, "J17 first", "8", sDev)
+        AddOrder(b, p, "J17 second", "4", "2")
+        Assert.Contains("J17 first", b.GetPage("pman/porder_edit.aspx", "act=view&acttype=view&" & q))
+        Dim sList As String = b.GetPage("pman/porder_list.aspx", "kwd=J17")
+        Assert.Contains("J17 first", sList)
+        Assert.Contains("J17 second", sList)
+        Assert.Contains("J17 second", b.GetPage("pman/porder_view.aspx", "pguid=" & Uri.EscapeDataString(p)))
+        Dim sReport As String = Regex.Replace(b.GetPage("pman/porder_report.aspx", "kwd=J17"), "<[^>]*>|\s+", " ")
+        Assert.Contains("J17 Works", sReport)
+        Assert.Matches("Project order fee: \$200 &nbsp; Project order worktime: 12 &nbsp; Project develop worktime: 5 ", sReport)
+    End Sub
+
+    <Fact>
+    Public Sub WorkTimeIsReckonedOverTheChosenDaysOrNotAtAll()
+        Dim b As Site = Site.Admin()
+        Dim p As String = AddProject(b, "J17 Span")
+        Assert.Equal("2", WorkTime(b, p, "D", "2026-03-01", "2026-03-15"))
+        Assert.Equal("0", WorkTime(b, p, "N", "2026-03-01", "2026-03-31"))
+    End Sub
+
+    <Fact>
+    Public Sub ADeletedOrderLeavesTheReportAndItsPageSaysSo()
+        Dim b As Site = Site.Admin()
+        Dim p As String = AddProject(b, "J17 Gone")
+        Dim q As String = AddOrder(b, p, "J17 dropped", "1", "1")
+        b.GetPage("pman/porder_edit.aspx", "act=DELETE&acttype=DELETE&" & q)
+        Assert.DoesNotContain("J17 dropped", b.GetPage("pman/porder_report.aspx", "kwd=J17"))
+        Assert.Contains("No such record.", b.GetPage("pman/porder_edit.aspx", "act=view&acttype=view&" & q))
+    End Sub
+End Class
