@@ -21,7 +21,6 @@ Public Class UserProbe
 
     ' A signed-in browser (behind the licence check) of a new user.
     Public Shared Function SignIn(ByVal sUcd As String, ByVal sPwd As String, ByRef sGuid As String) As Site
-        Site.Host()
         sGuid = CType(Site.Host().InSite(GetType(UserProbe)), UserProbe).AddUser(sUcd, sPwd)
         Dim b As New Site
         b.GetPage("login.aspx")
@@ -37,25 +36,14 @@ Public Class UserProbe
         Next
         Site.PassLicence()
     End Sub
-
-    ' A project added through the project form (job 5), as ADMIN; gives its guid.
-    Public Shared Function AddProject(ByVal sName As String) As String
-        Dim b As Site = Site.Admin()
-        Const sAdmin As String = "{00000000-0000-0000-0000-000000000001}"
-        b.PostPage("pman/proj_edit.aspx", "pname=" & sName & "&padmin=" & sAdmin & "&sadmin=" & sAdmin & "&pstatus=D&isvalid=Y" & _
-                   "&plancontractfee=0&planworktimefee=0&planprojworktime=0&planeventfee=0&ifcheckworktime=Y&iscontrol_esti=N" & _
-                   "&reqrnotify=Y&chkrnotify=Y&bugrnotify=Y&plannotify=Y&ptracenotify=Y", _
-                   "acttype=SUBMIT&act=ADD&submit=Y")
-        Return System.Text.RegularExpressions.Regex.Match(b.Headers, "pguid=(\{[^}&]*\})").Groups(1).Value
-    End Function
 End Class
 
 ' Job 3: the frames, the menu, the project switch in the top frame, the home pages and noperm.
 Public Class Job03_FramesMenusTests
     <Fact>
     Public Sub ProjectShowsInTopFrameAndHomePagesAndMenusDifferByPermission()
-        Dim sPguid As String = UserProbe.AddProject("J3 Frames")
         Dim b As Site = Site.Admin()
+        J09Steps.NewProject(b, "J3 Frames", "", "")
         Assert.Contains("src=""prm_topframe.aspx""", b.GetPage("main.aspx"))
         Assert.Contains("J3 Frames", b.GetPage("prm_topframe.aspx"))
         Assert.Contains("J3 Frames</a>", b.GetPage("home_all.aspx"))
@@ -74,8 +62,10 @@ Public Class Job03_FramesMenusTests
 
     <Fact>
     Public Sub SwitchingProjectInTheMenuFrameSetsTheLastProjectAndAnUnknownOneFallsBack()
-        Dim sPguid As String = UserProbe.AddProject("J3 Switch")
         Dim b As Site = Site.Admin()
+        Dim sPguid As String = J09Steps.NewProject(b, "J3 Switch", "", "")(0)
+        J09Steps.NewProject(b, "J3 Other", "", "")
+        Assert.Contains(">*J3 Other*</OPTION>", b.GetPage("prm_topframe.aspx"))
         b.GetPage("prm_menu.aspx", "curpguid=" & sPguid)
         Assert.Contains(">*J3 Switch*</OPTION>", b.GetPage("prm_topframe.aspx"))
         Dim sName As String = System.Text.RegularExpressions.Regex.Match(b.GetPage("prm_menu.aspx", "curpguid={J3-NO-SUCH}"), "<p class=""msg"">([^<]+)</p>").Groups(1).Value

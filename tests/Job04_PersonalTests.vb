@@ -36,10 +36,12 @@ Public Class Job04_PersonalTests
     Public Sub TaskAssignedThroughThePlanFormIsListedForTheWorker()
         Dim sGuid As String = Nothing
         Dim u As Site = UserProbe.SignIn("J4WORK", "pw", sGuid)
-        Dim sPguid As String = UserProbe.AddProject("J4 Proj")
         Dim b As Site = Site.Admin()
-        b.PostPage("sysconfig/uproj_edit.aspx", "type=ENTER&enterdate=2026-01-01&memberposition=DEV&isvalid=Y&chk_task_tbrow=on", "pguid=" & sPguid & "&uguid=" & sGuid & "&submit=Y")
-        b.PostPage("pprm/plan_add.aspx", "pguid=" & sPguid & "&txt_name=J4+task&sel_tasktp=REQR&sel_state=P&txt_dur=8&sel_user_ms=" & sGuid & "&sel_user_wk=" & sGuid & "&sel_user_cn=" & sGuid, "act=add&upd=1&pguid=" & sPguid)
+        Dim p As String() = J09Steps.NewProject(b, "J4 Proj", "V1.0", "")
+        Dim sPguid As String = J09Steps.Q(p(0))
+        J09Steps.Form(b, "sysconfig/uproj_edit.aspx", "type=ENTER&pguid=" & sPguid & "&uguid=" & J09Steps.Q(sGuid), "frmModify").SetField("memberposition", "DEV").Submit(b)
+        J09Steps.Form(b, "pprm/plan_add.aspx", "act=add&pguid=" & sPguid, "frmplan").SetField("txt_name", "J4 task").SetField("sel_tasktp", "workcate__DEV") _
+            .SetField("sel_ver", p(1)).SetField("sel_state", "P").SetField("txt_dur", "8").SetField("sel_user_wk", sGuid).SetField("sel_user_cn", sGuid).Submit(b)
         Assert.Contains("J4 task", u.GetPage("pprm/mytasks.aspx", "pguid=" & sPguid))
         Assert.Contains("J4WORK name(J4WORK)", b.GetPage("pprm/alltasks.aspx", "pguid=" & sPguid))
         Assert.Contains("J4 Proj==>", u.GetPage("personal/message_list.aspx"))

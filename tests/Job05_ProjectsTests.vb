@@ -35,16 +35,16 @@ Public Module PageForm
     End Function
 
     ' The first group of a pattern in a page or its headers.
-    Public Function FindIn(ByVal sText As String, ByVal sPattern As String) As String
+    Public Function Find(ByVal sText As String, ByVal sPattern As String) As String
         Return Uri.UnescapeDataString(Regex.Match(sText, sPattern).Groups(1).Value)
     End Function
 
     ' A project added through its form, as ADMIN (project, second and test administrator); gives its guid.
     Public Function AddProject(ByVal b As Site, ByVal sName As String, Optional ByVal sControlEstimate As String = "N") As String
         Dim sForm As String = b.GetPage("pman/proj_edit.aspx", "acttype=SUBMIT&act=ADD")
-        b.PostPage("pman/proj_edit.aspx", Fields(sForm, "frmprojadd", "pname=" & sName, "sadmin=" & AdminGuid, "tadmin=" & AdminGuid, "iscontrol_esti=" & sControlEstimate), _
+        b.PostPage("pman/proj_edit.aspx", Fields(sForm, "frmprojadd", "pname=" & sName, "sadmin=" & PageForm.AdminGuid, "tadmin=" & PageForm.AdminGuid, "iscontrol_esti=" & sControlEstimate), _
                    "pguid=&acttype=SUBMIT&act=ADD&submit=Y")
-        Return FindIn(b.Headers, "pguid=(\{[^}&]*\})")
+        Return PageForm.Find(b.Headers, "pguid=(\{[^}&]*\})")
     End Function
 
     ' A version added through its form (planned effort 100 h, tolerances 10 %); gives its guid.
@@ -53,7 +53,7 @@ Public Module PageForm
         b.PostPage("pman/pver_edit.aspx", Fields(sForm, "frmpveradd", "pvname=" & sName, "planstartdate=2026-12-01", "planfinishdate=2027-01-31", _
                    "planprojworktime=100", "pver_estimate_size=10", "pver_new_worktime_warp=10", "pver_new_span_warp=10", "pver_new_max_worktime=120"), _
                    "pguid=" & sPguid & "&vguid=&acttype=SUBMIT&act=ADD&submit=Y")
-        Return FindIn(b.Headers, "vguid=(\{[^}&]*\})")
+        Return PageForm.Find(b.Headers, "vguid=(\{[^}&]*\})")
     End Function
 
     Public Const AdminGuid As String = "{00000000-0000-0000-0000-000000000001}"
@@ -63,7 +63,7 @@ End Module
 Public Class Job05_ProjectsTests
     <Fact>
     Public Sub TwoProjectsWithMembersAndAStateReportShowInTheListsAndTheMonitor()
-        Dim b As Site = Site.AdminGuid()
+        Dim b As Site = Site.Admin()
         Dim p1 As String = AddProject(b, "J5 Alpha")
         Dim p2 As String = AddProject(b, "J5 Beta")
         Assert.Contains("J5 Beta", b.GetPage("pman/proj_list.aspx", "kwd=J5"))
@@ -71,13 +71,13 @@ Public Class Job05_ProjectsTests
 
         ' ADMIN joins Alpha as project manager (batch form) and Beta as developer (user's project form).
         Dim sBatch As String = b.GetPage("pman/pmember_add_batch.aspx", "pguid=" & p1)
-        b.PostPage("pman/pmember_add_batch.aspx", "__VIEWSTATE=" & Uri.EscapeDataString(FindIn(sBatch, "id=""__VIEWSTATE"" value=""([^""]*)""")) & _
-                   "&dgProjMem$ctl01$ddlSysUser=" & AdminGuid & "&dgProjMem$ctl01$ddlRole=PM&dgProjMem$ctl01$txtAddDate=12-01&btnOK=OK", "pguid=" & p1)
-        Dim sEnter As String = b.GetPage("sysconfig/uproj_edit.aspx", "caller=uproj&type=ENTER&uguid=" & AdminGuid)
+        b.PostPage("pman/pmember_add_batch.aspx", "__VIEWSTATE=" & Uri.EscapeDataString(PageForm.Find(sBatch, "id=""__VIEWSTATE"" value=""([^""]*)""")) & _
+                   "&dgProjMem$ctl01$ddlSysUser=" & PageForm.AdminGuid & "&dgProjMem$ctl01$ddlRole=PM&dgProjMem$ctl01$txtAddDate=12-01&btnOK=OK", "pguid=" & p1)
+        Dim sEnter As String = b.GetPage("sysconfig/uproj_edit.aspx", "caller=uproj&type=ENTER&uguid=" & PageForm.AdminGuid)
         Assert.Contains("Insert success", b.PostPage("sysconfig/uproj_edit.aspx", Fields(sEnter, "frmModify", "pguid=" & p2, "memberposition=DEV", "type=ENTER"), _
-                   "submit=Y&caller=UPROJ&type=ENTER&uguid=" & AdminGuid & "&pguid=&url="))
+                   "submit=Y&caller=UPROJ&type=ENTER&uguid=" & PageForm.AdminGuid & "&pguid=&url="))
         Assert.Contains("Project manager", b.GetPage("pman/pmem_list.aspx", "pguid=" & p1))
-        Dim sMine As String = b.GetPage("sysconfig/uproj_list.aspx", "uguid=" & AdminGuid & "&kwd=J5")
+        Dim sMine As String = b.GetPage("sysconfig/uproj_list.aspx", "uguid=" & PageForm.AdminGuid & "&kwd=J5")
         Assert.Contains("J5 Alpha", sMine)
         Assert.Contains("Developer", sMine)
 
@@ -95,7 +95,7 @@ Public Class Job05_ProjectsTests
 
     <Fact>
     Public Sub EmptyNameIsRefusedByTheFormAndATakenNameByThePage()
-        Dim b As Site = Site.AdminGuid()
+        Dim b As Site = Site.Admin()
         Dim sForm As String = b.GetPage("pman/proj_edit.aspx", "acttype=SUBMIT&act=ADD")
         Assert.Contains("function isWhitespace(", sForm)
         Assert.Matches("if\(isWhitespace\(pnameValue\)\)\s*\{[^}]*alert\(""\[Projname\]\\nMessage nonull""\)", sForm)
@@ -109,7 +109,7 @@ Public Class Job05_ProjectsTests
 
     <Fact>
     Public Sub LicenceProjectLimitClosesTheAddForm()
-        Dim b As Site = Site.AdminGuid()
+        Dim b As Site = Site.Admin()
         AddProject(b, "J5 Limit")
         Dim oLimit As New Hashtable
         oLimit("MaxProj") = New seldenix.license.encrypt().Encrypting("1")
@@ -125,10 +125,10 @@ Public Class Job05_ProjectsTests
 
     <Fact>
     Public Sub MemberCannotJoinTwiceAndKeepsTheProjectFromBeingDeleted()
-        Dim b As Site = Site.AdminGuid()
+        Dim b As Site = Site.Admin()
         Dim p As String = AddProject(b, "J5 Kept")
         Dim sEnter As String = b.GetPage("sysconfig/uproj_edit.aspx", "type=ENTER&caller=proj&pguid=" & p)
-        Dim sBody As String = Fields(sEnter, "frmModify", "uguid=" & AdminGuid, "memberposition=TEST", "type=ENTER")
+        Dim sBody As String = Fields(sEnter, "frmModify", "uguid=" & PageForm.AdminGuid, "memberposition=TEST", "type=ENTER")
         Dim sQuery As String = "submit=Y&caller=PROJ&type=ENTER&uguid=&pguid=" & p & "&url="
         Assert.Contains("Insert success", b.PostPage("sysconfig/uproj_edit.aspx", sBody, sQuery))
         Assert.Contains("Member Administrator exists", b.PostPage("sysconfig/uproj_edit.aspx", sBody, sQuery))
@@ -139,11 +139,11 @@ Public Class Job05_ProjectsTests
 
     <Fact>
     Public Sub ApprovedStateReportIsRecordedInItsHistory()
-        Dim b As Site = Site.AdminGuid()
+        Dim b As Site = Site.Admin()
         Dim p As String = AddProject(b, "J5 Approved")
         Dim v As String = AddVersion(b, p, "J5 V1")
         Dim sForm As String = b.GetPage("pman/proj_state_edit.aspx", "acttype=SUBMIT&act=P__N&pguid=" & p & "&vguid=" & v)
-        Dim e As String = FindIn(b.PostPage("pman/proj_state_edit_back.aspx", Fields(sForm, "frmbgadd", "estimate_chance=J5 approved", "report_date=2026-12-11")), "eguid=(%7b[^&']*%7d)")
+        Dim e As String = PageForm.Find(b.PostPage("pman/proj_state_edit_back.aspx", Fields(sForm, "frmbgadd", "estimate_chance=J5 approved", "report_date=2026-12-11")), "eguid=(%7b[^&']*%7d)")
         Dim sApprove As String = b.GetPage("pman/proj_state_edit.aspx", "pguid=" & p & "&eguid=" & e & "&state=N&acttype=MODIFY&act=P_N_O")
         Assert.Contains("Update success", b.PostPage("pman/proj_state_edit_back.aspx", Fields(sApprove, "frmbgadd", "confirm_memo=fine")))
 

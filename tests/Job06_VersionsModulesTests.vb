@@ -7,12 +7,12 @@ Public Class Job06_VersionsModulesTests
     Private Shared Function AddModule(ByVal b As Site, ByVal sPguid As String, ByVal sName As String, ByVal sParent As String) As String
         Dim sForm As String = b.GetPage("pman/pmod_edit.aspx", "acttype=SUBMIT&act=ADD&pguid=" & sPguid)
         b.PostPage("pman/pmod_edit.aspx", Fields(sForm, "frmpmodadd", "pmname=" & sName, "mparent=" & sParent), "pguid=" & sPguid & "&mguid=&acttype=SUBMIT&act=ADD&submit=Y")
-        Return FindIn(b.Headers, "mguid=(\{[^}&]*\})")
+        Return PageForm.Find(b.Headers, "mguid=(\{[^}&]*\})")
     End Function
 
     <Fact>
     Public Sub VersionAndTwoLevelModuleTreeShowInTheTreeFrames()
-        Dim b As Site = Site.AdminGuid()
+        Dim b As Site = Site.Admin()
         Dim p As String = AddProject(b, "J6 Tree")
         Dim v As String = AddVersion(b, p, "J6 V1")
         Assert.Contains("J6 V1", b.GetPage("pman/pver_list.aspx", "pguid=" & p))
@@ -37,7 +37,7 @@ Public Class Job06_VersionsModulesTests
 
     <Fact>
     Public Sub TakenVersionNameAndSelfAsPreviousVersionAreRefused()
-        Dim b As Site = Site.AdminGuid()
+        Dim b As Site = Site.Admin()
         Dim p As String = AddProject(b, "J6 Versions")
         Dim v As String = AddVersion(b, p, "J6 V1")
         Dim sForm As String = b.GetPage("pman/pver_edit.aspx", "acttype=SUBMIT&act=ADD&pguid=" & p)
@@ -49,11 +49,11 @@ Public Class Job06_VersionsModulesTests
 
     <Fact>
     Public Sub ModulesAddedInABatchGoUnderTheParentAndOneWithChildrenIsKept()
-        Dim b As Site = Site.AdminGuid()
+        Dim b As Site = Site.Admin()
         Dim p As String = AddProject(b, "J6 Batch")
         Dim m1 As String = AddModule(b, p, "J6 Root", "")
         Dim sBatch As String = b.GetPage("pman/pmod_edit_batch.aspx", "mpguid=" & p)
-        Dim sState As String = "__VIEWSTATE=" & Uri.EscapeDataString(FindIn(sBatch, "id=""__VIEWSTATE"" value=""([^""]*)""")) & "&ddlParentModule=" & Uri.EscapeDataString(m1)
+        Dim sState As String = "__VIEWSTATE=" & Uri.EscapeDataString(PageForm.Find(sBatch, "id=""__VIEWSTATE"" value=""([^""]*)""")) & "&ddlParentModule=" & Uri.EscapeDataString(m1)
         Assert.Contains("alert('Batch module error')", b.PostPage("pman/pmod_edit_batch.aspx", sState & "&btnOK=OK", "mpguid=" & p))
         b.PostPage("pman/pmod_edit_batch.aspx", sState & "&dgModule$ctl01$txtModuleName=J6 Left&dgModule$ctl02$txtModuleName=J6 Right&btnOK=OK", "mpguid=" & p)
         Dim sTree As String = b.GetPage("pprm/pmod_treeshow.aspx", "type=bugr&pguid=" & p)

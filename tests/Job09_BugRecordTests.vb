@@ -62,24 +62,24 @@ Public Class J09Form
 End Class
 
 ' The steps the bug and task tests share, each done through the pages a user opens.
-Public Module J09Steps
-    Public ReadOnly Admin As String = "{00000000-0000-0000-0000-000000000001}"
+Public Class J09Steps
+    Public Shared ReadOnly Admin As String = "{00000000-0000-0000-0000-000000000001}"
 
-    Public Function Form(ByVal b As Site, ByVal sPage As String, ByVal sQuery As String, ByVal sName As String) As J09Form
+    Public Shared Function Form(ByVal b As Site, ByVal sPage As String, ByVal sQuery As String, ByVal sName As String) As J09Form
         Dim sHtml As String = b.GetPage(sPage, sQuery)
         Assert.Equal(200, b.Status)
         Return New J09Form(sPage, sHtml, sName)
     End Function
 
     ' The first group of a pattern in a text (a guid in a link or a Location header), decoded.
-    Public Function Find(ByVal sText As String, ByVal sPattern As String) As String
+    Public Shared Function Find(ByVal sText As String, ByVal sPattern As String) As String
         Dim m As Match = Regex.Match(sText, sPattern)
         Assert.True(m.Success, "no " & sPattern)
         Return HttpUtility.UrlDecode(m.Groups(1).Value)
     End Function
 
     ' A new project (made the current one), with a version and, if named, a module; returns their guids.
-    Public Function NewProject(ByVal b As Site, ByVal sName As String, ByVal sVersion As String, ByVal sModule As String) As String()
+    Public Shared Function NewProject(ByVal b As Site, ByVal sName As String, ByVal sVersion As String, ByVal sModule As String) As String()
         Form(b, "pman/proj_edit.aspx", "acttype=SUBMIT&act=ADD", "frmprojadd").SetField("pname", sName).Submit(b)
         Dim sP As String = Find(b.Headers, "pguid=([^&\s]+)")
         b.GetPage("main2.aspx", "lastpcd=" & HttpUtility.UrlEncode(sP))
@@ -96,20 +96,21 @@ Public Module J09Steps
     End Function
 
     ' A bug entered on the bug form; returns its guid (from the link the save page goes on to).
-    Public Function NewBug(ByVal b As Site, ByVal sVguid As String, ByVal sOutline As String, ByVal sDesc As String) As String
+    Public Shared Function NewBug(ByVal b As Site, ByVal sVguid As String, ByVal sOutline As String, ByVal sDesc As String) As String
         Dim sHtml As String = Form(b, "pprm/bugr_edit.aspx", "acttype=SUBMIT&act=B__N", "frmbgadd") _
             .SetField("vguid", sVguid).SetField("projphase", "TPCODING").SetField("testlanguage", "EN") _
             .SetField("bugroutline", sOutline).SetField("bugrdesc", sDesc).Submit(b)
         Return Find(sHtml, "bguid=([^&'""]+)")
     End Function
 
-    Public Function Q(ByVal s As String) As String
+    Public Shared Function Q(ByVal s As String) As String
         Return HttpUtility.UrlEncode(s)
     End Function
-End Module
+End Class
 
 ' Job 9: bug records.
 Public Class Job09_BugRecordTests
+    Inherits J09Steps
 
     <Fact>
     Public Sub TwoBugsEnteredOneDebuggedTestedClosedOneCopied()
@@ -120,6 +121,8 @@ Public Class Job09_BugRecordTests
         Dim sList As String = b.GetPage("pprm/bugr_list.aspx", "sstate=N&kwd=Crash")
         Assert.Contains("Crash on save", sList)
         Assert.DoesNotContain("Wrong total", sList)
+        Assert.Contains("Wrong total", b.GetPage("pprm/bugr_list_ny.aspx"))
+        Assert.Contains("Crash on save", Form(b, "pprm/bugr_search.aspx", "", "frmbgadd").SetField("keyword", "crash").Submit(b))
 
         ' Confirmed, and the repair given to a new task: the bug is being fixed.
         Form(b, "pprm/bugr_edit.aspx", "bguid=" & Q(sBug) & "&state=N&acttype=MODIFY&act=B_N_Y", "frmbgadd") _
@@ -135,6 +138,7 @@ Public Class Job09_BugRecordTests
         ' The repair is accepted and the retest given to a new task.
         Form(b, "pprm/bugr_debug.aspx", sDebug & "&state=N&acttype=REPORT_MODIFY&act=W_N_Y", "frmbgadd") _
             .SetField("checkresult", "Fix accepted").SetField("txt_name", "Retest crash").SetField("sel_user_wk", Admin).Submit(b)
+        Assert.Contains("Crash on save", b.GetPage("pprm/bugr_list_test_nw.aspx"))
         sFlow = b.GetPage("pprm/bugr_workflow.aspx", "bguid=" & Q(sBug))
         Dim sTest As String = "bguid=" & Q(sBug) & "&wguid=" & Q(Find(sFlow, "bugr_test\.aspx\?[^""]*wguid=([^&]+)")) & "&tguid=" & Q(Find(sFlow, "bugr_test\.aspx\?[^""]*tguid=([^&""]+)"))
         Form(b, "pprm/bugr_test.aspx", sTest & "&state=P&acttype=REPORT_SUBMIT&act=W_P_Y", "frmbgadd") _
@@ -153,6 +157,50 @@ Public Class Job09_BugRecordTests
             .SetField("version", p(1)).SetField("module", p(2)).SetField("language", "EN").Submit(b)
         Assert.Contains("Bug copy success: 1", sCopy)
         Assert.Equal(2, Regex.Matches(b.GetPage("pprm/bugr_list.aspx", "kwd=Wrong+total"), "title=""Wrong total""").Count)
+    End Sub
+
+    ' The save page refuses a form opened before someone else moved the bug on.
+    <Fact>
+    Public Sub FormOpenedBeforeTheBugMovedOnIsRefusedWithStateChanged()
+        Dim b As Site = Site.Admin()
+        Dim p As String() = NewProject(b, "J09 stale", "V1.0", "")
+        Dim sBug As String = NewBug(b, p(1), "Slow start", "Takes a minute")
+        Dim fLate As J09Form = Form(b, "pprm/bugr_edit.aspx", "bguid=" & Q(sBug) & "&state=N&acttype=MODIFY&act=B_N_Y", "frmbgadd")
+        Form(b, "pprm/bugr_edit.aspx", "bguid=" & Q(sBug) & "&state=N&acttype=MODIFY&act=B_N_W", "frmbgadd").SetField("checkresult", "Need logs").Submit(b)
+        Assert.Contains("State changed to Waiting", fLate.SetField("checkresult", "Confirmed").Submit(b))
+        Assert.Contains("Slow start", b.GetPage("pprm/bugr_list_wcy.aspx"))
+    End Sub
+
+    ' Copying needs a version picked; a project without versions still opens the copy form.
+    <Fact>
+    Public Sub CopyWithoutVersionPickedSaysSoAndCopiesNothing()
+        Dim b As Site = Site.Admin()
+        NewProject(b, "J09 copy", "", "")
+        Dim sBug As String = NewBug(b, "", "Typo in title", "Titel")
+        Dim f As J09Form = Form(b, "pprm/bugr_copy.aspx", "bguid=" & Q(sBug), "frmCopy")
+        Assert.Contains("Bug copy version", f.Submit(b))
+        Assert.Contains("1 records", b.GetPage("pprm/bugr_list.aspx"))
+    End Sub
+
+    ' A bug turned into a requirement keeps its description (through the field codec) and its
+    ' user-defined field, and the requirement links back to it.
+    <Fact>
+    Public Sub ConvertedBugBecomesLinkedRequirementWithItsFields()
+        Dim b As Site = Site.Admin()
+        Dim p As String() = NewProject(b, "J09 convert", "V1.0", "")
+        b.GetPage("pman/pudf_edit.aspx", "acttype=FUNCTION&act=IMPORT&objtp=BUGR&pguid=" & Q(p(0)))
+        Dim sUdf As String = Find(b.GetPage("pman/pudf_list.aspx", "objtp=BUGR&pguid=" & Q(p(0))), "udfguid=([^&""']+)")
+        Form(b, "pman/pudf_edit.aspx", "acttype=MODIFY&act=EDIT&objtp=BUGR&pguid=" & Q(p(0)) & "&udfguid=" & Q(sUdf), "frmpfilesadd") _
+            .SetField("shortdesc", "Build").SetField("isvalid", "Y").SetField("udflength", "20").Submit(b)
+        Dim sHtml As String = Form(b, "pprm/bugr_edit.aspx", "acttype=SUBMIT&act=B__N", "frmbgadd") _
+            .SetField("vguid", p(1)).SetField("projphase", "TPCODING").SetField("testlanguage", "EN") _
+            .SetField("bugroutline", "Export as PDF").SetField("bugrdesc", "Wanted by 客户").SetField("SODICKudf1", "build 42").Submit(b)
+        Dim sBug As String = Find(sHtml, "bguid=([^&'""]+)")
+        Assert.Contains("build 42", b.GetPage("pprm/bugr_edit.aspx", "bguid=" & Q(sBug)))
+        Form(b, "pprm/bugr_edit.aspx", "bguid=" & Q(sBug) & "&state=N&acttype=CONVERT&act=B_CONVERT_Z", "frmbgadd").SetField("checkresult", "A feature").Submit(b)
+        Assert.Contains("Suspended", b.GetPage("pprm/bugr_detail_top.aspx", "bguid=" & Q(sBug)))
+        Dim sRguid As String = Find(b.GetPage("pprm/bugr_link_reqr.aspx", "bguid=" & Q(sBug)), "showdetailreqr\(\d+, *'([^']+)'")
+        Assert.Contains("Wanted by 客户", b.GetPage("pprm/reqr_edit.aspx", "rguid=" & Q(sRguid)))
     End Sub
 
 End Class

@@ -9,7 +9,7 @@ Public Class Job12_EstimatesTests
         Dim sBack As String = b.PostPage("pman/estimate_edit_back.aspx", Fields(sForm, "frmbgadd", "estimate_chance=" & sChance, "estimate_size=20", _
                         "estimate_worktime=" & sHours, "estimate_finishdate=" & sFinish, "new_worktime_warp=15", "new_span_warp=5", "new_max_worktime=200"))
         Assert.Contains("Update success", sBack)
-        Return FindIn(sBack, "eguid=(%7b[^&']*%7d)")
+        Return PageForm.Find(sBack, "eguid=(%7b[^&']*%7d)")
     End Function
 
     ' Moves an estimate along its workflow from its own form.
@@ -20,7 +20,7 @@ Public Class Job12_EstimatesTests
 
     <Fact>
     Public Sub LaterOfTwoEstimatesIsShownAsCurrent()
-        Dim b As Site = Site.AdminGuid()
+        Dim b As Site = Site.Admin()
         Dim p As String = AddProject(b, "J12 Estimated", "Y")
         Dim v As String = AddVersion(b, p, "J12 V1")
         AddEstimate(b, p, v, "J12 first", "150", "2027-02-15")
@@ -37,7 +37,7 @@ Public Class Job12_EstimatesTests
 
     <Fact>
     Public Sub ApprovalCopiesTheEstimateOntoTheVersion()
-        Dim b As Site = Site.AdminGuid()
+        Dim b As Site = Site.Admin()
         Dim p As String = AddProject(b, "J12 Approved", "Y")
         Dim v As String = AddVersion(b, p, "J12 V1")
         Dim e As String = AddEstimate(b, p, v, "J12 agreed", "240", "2027-03-10")
@@ -52,7 +52,7 @@ Public Class Job12_EstimatesTests
 
     <Fact>
     Public Sub ApprovedEstimateIsNotReopenedWhileANewerOneWaits()
-        Dim b As Site = Site.AdminGuid()
+        Dim b As Site = Site.Admin()
         Dim p As String = AddProject(b, "J12 Waiting", "Y")
         Dim v As String = AddVersion(b, p, "J12 V1")
         Dim e As String = AddEstimate(b, p, v, "J12 old", "100", "2027-02-01")

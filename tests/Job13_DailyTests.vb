@@ -79,7 +79,7 @@ Public Class Job13_DailyTests
                        sFoot & "$tllevel_add=7", sFoot & "$tldesc_add=J13 Senior", sFoot & "$tlbasebonus_add=1000"))
         Assert.Contains("J13 Senior", s)
         ' ADMIN gets level 7 on the staff page, which then keeps the level from being deleted.
-        Assert.Matches("<td>ADMIN</td>[\s\S]*?Administrator[\s\S]*?<td>7</td>", SetAdminStaff(b, "teclevel_edit=7"))
+        Assert.Matches("<td>ADMIN</td><td>Administrator</td><td>[^<]*</td><td[^>]*>7</td>", SetAdminStaff(b, "teclevel_edit=7"))
         s = b.GetPage("pdaily/techlevel_list.aspx")
         s = b.PostPage("pdaily/techlevel_list.aspx", ServerForm(s, "__EVENTTARGET=" & PageForm.Find(s, "J13 Senior[\s\S]*?__doPostBack\(&#39;([^&]*)&#39;,&#39;&#39;\)"">X<")))
         Assert.Contains(Res("pdaily_res", "mslevelDel"), s)

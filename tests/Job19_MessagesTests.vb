@@ -19,7 +19,7 @@ End Class
 ' Job 19: messages between users, chat lines, comments on a record and the notices they send.
 Public Class Job19_MessagesTests
     <Fact>
-    Public Sub MessageToTwoUsersIsReadByOneAndACommentNotifiesTheProjectAdmin()
+    Public Sub MessageToTwoUsersIsReadByOneAndACommentNotifiesItsReceiver()
         Dim sGuid1 As String = Nothing, sGuid2 As String = Nothing
         Dim u1 As Site = UserProbe.SignIn("J19A", "pw", sGuid1)
         Dim u2 As Site = UserProbe.SignIn("J19B", "pw", sGuid2)
@@ -31,8 +31,7 @@ Public Class Job19_MessagesTests
         Assert.Contains("ok.gif", u1.GetPage("personal/message_list.aspx"))
         Assert.Contains("new.gif", u2.GetPage("personal/message_list.aspx"))
 
-        Dim sPguid As String = UserProbe.AddProject("J19 Proj")
-        b.GetPage("prm_menu.aspx", "curpguid=" & sPguid)
+        Dim sPguid As String = J09Steps.NewProject(b, "J19 Proj", "", "")(0)
         b.GetPage("lib/comment_add.aspx", "act=add&objguid=" & sPguid & "&objtp=PROJ")
         b.PostPage("lib/comment_add.aspx", "txt_title=J19+note&ta_Desc=J19+comment&chkDefaultReceiver=on&uname=" & sGuid2, "act=add&upd=1&objguid=" & sPguid & "&objtp=PROJ")
         Assert.Contains("J19 comment", u1.GetPage("lib/comment_detail.aspx", "objguid=" & sPguid & "&objtp=PROJ"))
@@ -73,6 +72,22 @@ Public Class Job19_MessagesTests
         Assert.DoesNotContain("act=edit&gguid=", v.GetPage("lib/comment_detail.aspx", "objguid={J19-OBJ}&objtp=BUGR"))
         Assert.Contains("alert('No such record.')", v.GetPage("lib/comment_add.aspx", "act=edit&gguid={J19-NONE}"))
         UserProbe.SignOut(u, v)
+    End Sub
+
+    ' A step of the bug workflow (job 9) that gives the repair to a worker tells him so, and the work
+    ' shows on his works page.
+    <Fact>
+    Public Sub BugGivenToAWorkerNotifiesHimAndShowsOnHisWorks()
+        Dim sGuid As String = Nothing
+        Dim u As Site = UserProbe.SignIn("J19W", "pw", sGuid)
+        Dim b As Site = Site.Admin()
+        Dim p As String() = J09Steps.NewProject(b, "J19 Bugs", "V1.0", "")
+        Dim sBug As String = J09Steps.NewBug(b, p(1), "J19 crash", "On save")
+        J09Steps.Form(b, "pprm/bugr_edit.aspx", "bguid=" & J09Steps.Q(sBug) & "&state=N&acttype=MODIFY&act=B_N_Y", "frmbgadd") _
+            .SetField("checkresult", "Confirmed").SetField("bugroccurphase", "TPCODING").SetField("sel_user_wk", sGuid).Submit(b)
+        Assert.Contains("J19 Bugs==>", u.GetPage("personal/message_list.aspx"))
+        Assert.Contains("J19 crash", u.GetPage("pprm/myworks.aspx", "pguid=" & J09Steps.Q(p(0))))
+        UserProbe.SignOut(u)
     End Sub
 
     ' A receiver who is not signed in and asked for his messages by mail gets them through the mailer.

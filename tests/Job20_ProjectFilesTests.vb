@@ -85,7 +85,8 @@ Public Class Job20_ProjectFilesTests
     End Sub
 End Class
 
-' Runs in the site's domain: multipart posts and byte-exact responses, which the shared harness doesn't do.
+' Runs in the site's domain: multipart posts, byte-exact responses and a User-Agent, which the shared harness doesn't do
+' (also used by the job 21 and 22 tests).
 Public Class Job20Raw
     Inherits MarshalByRefObject
     Public Headers As String
@@ -117,7 +118,7 @@ Public Class Job20Raw
             Put(ms, vbCrLf)
         Next
         Put(ms, "--J20b--" & vbCrLf)
-        Dim r As Job20Request = Run(sPage, sQuery, sCookie, ms.ToArray())
+        Dim r As Job20Request = Run(sPage, sQuery, sCookie, ms.ToArray(), Nothing)
         Return New String() {CStr(r.Status), r.Headers.ToString(), Text.Encoding.UTF8.GetString(r.Output.ToArray())}
     End Function
 
@@ -126,14 +127,15 @@ Public Class Job20Raw
         ms.Write(a, 0, a.Length)
     End Sub
 
-    Public Function GetBytes(ByVal sPage As String, ByVal sQuery As String, ByVal sCookie As String) As Byte()
-        Dim r As Job20Request = Run(sPage, sQuery, sCookie, Nothing)
+    Public Function GetBytes(ByVal sPage As String, ByVal sQuery As String, ByVal sCookie As String, Optional ByVal sAgent As String = Nothing) As Byte()
+        Dim r As Job20Request = Run(sPage, sQuery, sCookie, Nothing, sAgent)
         Headers = r.Headers.ToString()
         Return r.Output.ToArray()
     End Function
 
-    Private Function Run(ByVal sPage As String, ByVal sQuery As String, ByVal sCookie As String, ByVal aBody As Byte()) As Job20Request
+    Private Function Run(ByVal sPage As String, ByVal sQuery As String, ByVal sCookie As String, ByVal aBody As Byte(), ByVal sAgent As String) As Job20Request
         Dim r As New Job20Request(sPage, sQuery, sCookie, aBody)
+        r.UserAgent = sAgent
         HttpRuntime.ProcessRequest(r)
         r.Done.WaitOne(60000)
         Return r
@@ -144,6 +146,7 @@ Public Class Job20Request
     Inherits TestRequest
     Private mBody As Byte()
     Public Output As New MemoryStream
+    Public UserAgent As String
 
     Public Sub New(ByVal sPage As String, ByVal sQuery As String, ByVal sCookie As String, ByVal aBody As Byte())
         MyBase.New(sPage, sQuery, New StringWriter, If(aBody Is Nothing, "GET", "POST"), "", sCookie)
@@ -151,6 +154,7 @@ Public Class Job20Request
     End Sub
 
     Public Overrides Function GetKnownRequestHeader(ByVal index As Integer) As String
+        If index = HeaderUserAgent Then Return UserAgent
         If mBody IsNot Nothing AndAlso index = HeaderContentType Then Return "multipart/form-data; boundary=J20b"
         If mBody IsNot Nothing AndAlso index = HeaderContentLength Then Return CStr(mBody.Length)
         Return MyBase.GetKnownRequestHeader(index)

@@ -47,7 +47,7 @@ Partial Public Class TaskPage
         rtnstr = mstr
         ' Each level above 1 adds two spaces. For example, lcount 3 adds four, and lcount 1 or
         ' less adds none.
-        For i = 2 To lcount
+        For i = 2 To Val(lcount & "")
             rtnstr = "&nbsp;&nbsp;" & rtnstr
         Next
 

@@ -59,8 +59,8 @@ Inherits Page
         ' it must stay a column of sys_project or sys_pmember.
         olist.WGAddSearch("pname", "nkeyword", sKeyWord, "")
         olist.WGAddSearch("padmin", "ntext", sPadmin, "")
-        olist.WGAddSearch("status", "ntext", sStatus, "")
-        olist.WGAddSearch("isvalid", "text", sValid, "")
+        olist.WGAddSearch("sys_project.pstatus", "ntext", sStatus, "")
+        olist.WGAddSearch("sys_pmember.isvalid", "text", sValid, "")
         'UPGRADE_WARNING: Couldn't resolve default property of object msUGuid. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
         olist.WGAddSearch("sys_pmember.uguid", "text", msUGuid, "")
         

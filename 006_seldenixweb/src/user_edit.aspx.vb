@@ -103,7 +103,7 @@ Public Class user_edit
                     sMsg = utils.SFormat(utils.getRes("sysconfig_res", "msUcdrepeat"), New Object() {Server.HtmlEncode(.WEGetControlValue("ucd", 12))})
                 ElseIf msLicenseError & "" = "" Then
                     sMsg = oUser.UpdateData(sUguid, .WEGetControlValue("ucd", 12), .WEGetControlValue("uname", 12), .WEGetControlValue("pwd", 12), .WEGetControlValue("ntaccount", 12), .WEGetControlValue("department", 12), .WEGetControlValue("positionlevel", 12), .WEGetControlValue("isvalid", 12), .WEGetControlValue("icq", 12), .WEGetControlValue("oicq", 12), .WEGetControlValue("email", 12), .WEGetControlValue("homepage", 12), conn)
-                    Response.Redirect(utils.IIF(sUguid = "", "user_list.aspx", "user_edit.aspx?acttype=view&act=view&uguid=" & Server.UrlEncode(sUguid)))
+                    Response.Redirect(utils.IIF(sUguid = "", "user_list.aspx", "user_edit.aspx?acttype=" & utils.IIF(sAction = "UPDATE", "MODIFY&act=UPDATE", "view&act=view") & "&uguid=" & Server.UrlEncode(sUguid)))
                 End If
             End With
         End If

@@ -14,6 +14,7 @@ function Restore_bg(id, c) { var e = document.getElementById(id); if (e) e.class
 <b><%= Server.HtmlEncode(utils.getUserValue(msUGuid & "", "uname") & "") %></b>
 <%= utils.getRes("bugr_res", "ptWORD") %><input name="kwd" class="input" value="<%= Server.HtmlEncode(sKeyWord & "") %>">
 <%= utils.getRes("sysconfig_res", "strproj_admin") %><select name="padmin" class="input"><%= utils.getUserListHtmlOptions(sPadmin & "", "", True) %></select>
+<%= utils.getRes("sysconfig_res", "strproj_valid") %><select name="isvalid" class="input"><%= utils.getCollListHtmlOptions("VALID", sValid & "", "", True) %></select>
 <input type="submit" class="btn" value="<%= utils.getRes("sysconfig_res", "strsearchtitle") %>">
 <input type="button" class="btn" value="<%= utils.getRes("pub_res", "gsBTN_SUBMIT_ADD") %>" onclick="location.href='uproj_edit.aspx?caller=uproj&type=ENTER&uguid=<%= Server.UrlEncode(msUGuid & "") %>&url=<%= sUrl %>';">
 </td></tr></table>
