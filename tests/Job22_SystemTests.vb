@@ -103,7 +103,6 @@ Public Class Job22_SystemTests
         Dim r As Job20Raw = Raw()
         Dim sEnc As Text.Encoding = Text.Encoding.UTF8
         Assert.Contains("Fail<BR><BR>", sEnc.GetString(r.GetBytes("sysconfig/selfcheck.aspx", "pcode=MYTASK", "")))
-        IO.File.WriteAllText("/tmp/j2x/sc.html", sEnc.GetString(r.GetBytes("sysconfig/selfcheck.aspx", "pcode=MYTASK", "", "PRM_Tear")))
         Assert.Contains("My task list report", sEnc.GetString(r.GetBytes("sysconfig/selfcheck.aspx", "pcode=MYTASK", "", "PRM_Tear")))
         Assert.Contains("Error<BR><BR>", sEnc.GetString(r.GetBytes("sysconfig/selfcheck.aspx", "pcode=NONE", "", "PRM_Tear")))
     End Sub
