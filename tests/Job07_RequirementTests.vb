@@ -7,18 +7,18 @@ Public Class Job07_RequirementTests
 
     ' A requirement through the add form's post; returns its guid.
     Private Shared Function AddReqr(ByVal b As Site, ByVal p As String(), ByVal sAct As String, ByVal sOutline As String, ByVal sDesign As String, ByVal sParent As String) As String
-        b.PostPage("pprm/reqr_edit_back.aspx", J78.Form("acttype", "SUBMIT", "act", sAct, "rguid", "", "ifcontinue", "Y", "continueadd", "", _
+        b.PostPage("pprm/reqr_edit_back.aspx", Site.Form("acttype", "SUBMIT", "act", sAct, "rguid", "", "ifcontinue", "Y", "continueadd", "", _
             "reqrcd", "", "chk_reqrcd", "Y", "pguid", p(0), "projphase", "PROJPHASE1", "priority", "HIGH", "severity", "AVERAGE", "vguid", p(1), "mguid", p(2), _
             "requestuser", "Ann", "requestdate", "2026-02-01", "reqrenv", "web", "reqroutline", sOutline, "reqrdesigndesc", sDesign, _
-            "reqrexpectation", "done", "uguid", J78.Admin, "reqrtp", "", "weight", "3", "txt_reqrid", sParent), J78.Q(p))
+            "reqrexpectation", "done", "uguid", Site.AdminGuid, "reqrtp", "", "weight", "3", "txt_reqrid", sParent), J78.Q(p))
         Return J78.Data().Value("select gguid from reqr where pguid=? and reqroutline=?", p(0), sOutline)
     End Function
 
     ' Confirms a new requirement (R_N_Y) and gives it a new task through the form's task block.
     Private Shared Function Confirm(ByVal b As Site, ByVal p As String(), ByVal r As String, ByVal sState As String) As String
-        Return b.PostPage("pprm/reqr_edit_back.aspx", J78.Form("acttype", "MODIFY", "act", "R_N_Y", "rguid", r, "state", sState, "ifcontinue", "Y", _
+        Return b.PostPage("pprm/reqr_edit_back.aspx", Site.Form("acttype", "MODIFY", "act", "R_N_Y", "rguid", r, "state", sState, "ifcontinue", "Y", _
             "projphase", "PROJPHASE1", "priority", "HIGH", "severity", "AVERAGE", "reqrtp", "", "weight", "3", "requestuser", "Ann", "requestdate", "2026-02-01", _
-            "checkuguid", J78.Admin, "checkresult", "accepted") & "&" & J78.TaskBlock(p, "J07 develop export", "workcate__DEV"), J78.Q(p))
+            "checkuguid", Site.AdminGuid, "checkresult", "accepted") & "&" & J78.TaskBlock(p, "J07 develop export", "workcate__DEV"), J78.Q(p))
     End Function
 
     <Fact>
@@ -44,14 +44,14 @@ Public Class Job07_RequirementTests
         Dim t As String = d.Value("select tguid from prm_works where mainguid=?", r1)
         Dim sForm As String = b.GetPage("pprm/reqr_analyse.aspx", J78.Q(p) & "&rguid=" & r1 & "&wguid=" & w & "&tguid=" & t & "&state=P&acttype=REPORT_SUBMIT&act=W_P_N")
         Assert.Contains("name='designresult'", sForm)
-        b.PostPage("pprm/reqr_analyse_back.aspx", J78.Form("acttype", "REPORT_SUBMIT", "act", "W_P_N", "rguid", r1, "wguid", w, "tguid", t, _
+        b.PostPage("pprm/reqr_analyse_back.aspx", Site.Form("acttype", "REPORT_SUBMIT", "act", "W_P_N", "rguid", r1, "wguid", w, "tguid", t, _
             "resultguid", Regex.Match(sForm, "name=""resultguid"" value=""([^""]*)""").Groups(1).Value, "state", Regex.Match(sForm, "name=""state"" value=""([^""]*)""").Groups(1).Value, _
             "ifcontinue", "Y", "vguidchange", p(1), "changesource", "J07 done it", "designresult", "designed", "worktime", "2"), J78.Q(p))
         Assert.Equal("N", d.Value("select state from prm_works where gguid=?", w))
         Assert.Contains("J07 export report", b.GetPage("pprm/reqr_list_anyly_n.aspx", J78.Q(p)))
 
         Assert.Contains("J07 import sheet", b.GetPage("pprm/reqr_link_reqr.aspx", J78.Q(p) & "&rguid=" & r1))
-        Dim sFound As String = b.PostPage("pprm/reqr_search.aspx", J78.Form("keyword", "J07", "state", "Y"), "submit=Y&pguid=" & Uri.EscapeDataString(p(0)))
+        Dim sFound As String = b.PostPage("pprm/reqr_search.aspx", Site.Form("keyword", "J07", "state", "Y"), "submit=Y&pguid=" & Uri.EscapeDataString(p(0)))
         Assert.Contains("J07 import sheet", sFound)
         Assert.DoesNotContain("J07 export report", sFound)
         Assert.Contains(d.Value("select reqrcd from reqr where gguid=?", r1), b.GetPage("pprm/reqr_detail_top.aspx", J78.Q(p) & "&rguid=" & r1))
@@ -76,7 +76,7 @@ Public Class Job07_RequirementTests
         Dim b As Site = Site.Admin()
         Dim p As String() = J78.NewProject(b, "J07 history")
         Dim r As String = AddReqr(b, p, "R__N", "J07 before", "d", "")
-        b.PostPage("pprm/reqr_edit_back.aspx", J78.Form("acttype", "MODIFY", "act", "R_N_N", "rguid", r, "state", "N", "ifcontinue", "Y", "reqrcd", "", _
+        b.PostPage("pprm/reqr_edit_back.aspx", Site.Form("acttype", "MODIFY", "act", "R_N_N", "rguid", r, "state", "N", "ifcontinue", "Y", "reqrcd", "", _
             "projphase", "PROJPHASE1", "priority", "LOW", "severity", "AVERAGE", "vguid", p(1), "mguid", p(2), "reqrtp", "", "weight", "3", "requestuser", "Ann", _
             "requestdate", "2026-02-01", "reqrenv", "web", "reqroutline", "J07 after", "reqrdesigndesc", "d", "reqrexpectation", "done"), J78.Q(p))
         Dim sHis As String = b.GetPage("pprm/pprm_his_list.aspx", J78.Q(p) & "&objtp=REQR&rguid=" & r)
@@ -98,15 +98,7 @@ End Class
 ' The set-up shared by the tests of jobs 7 and 8: a project made through proj_edit, with a version, a
 ' module and ADMIN as member, chosen as the current project the way the menu does.
 Friend Class J78
-    Public Const Admin As String = "{00000000-0000-0000-0000-000000000001}"
 
-    Public Shared Function Form(ByVal ParamArray kv As String()) As String
-        Dim a As New ArrayList
-        For i As Integer = 0 To kv.Length - 1 Step 2
-            a.Add(kv(i) & "=" & Uri.EscapeDataString(kv(i + 1)))
-        Next
-        Return String.Join("&", CType(a.ToArray(GetType(String)), String()))
-    End Function
 
     Public Shared Function Data() As J78Data
         Site.Admin()
@@ -121,22 +113,22 @@ Friend Class J78
     ' Returns project, version and module guids.
     Public Shared Function NewProject(ByVal b As Site, ByVal sName As String) As String()
         sName = sName & " " & Guid.NewGuid().ToString("N").Substring(0, 6)
-        b.PostPage("pman/proj_edit.aspx", Form("pname", sName, "padmin", Admin, "sadmin", Admin, "tadmin", Admin, "pstatus", "D", "isvalid", "Y", _
+        b.PostPage("pman/proj_edit.aspx", Site.Form("pname", sName, "padmin", Site.AdminGuid, "sadmin", Site.AdminGuid, "tadmin", Site.AdminGuid, "pstatus", "D", "isvalid", "Y", _
             "starttime", "2026-01-01", "endtime", "2026-12-31", "plancontractfee", "0", "planworktimefee", "0", "planprojworktime", "0", "planeventfee", "0", _
             "allowpoweredit", "Y", "allowstateedit", "Y", "ifcheckworktime", "Y"), "acttype=SUBMIT&act=ADD&submit=Y")
         Dim p As String() = {Regex.Match(b.Headers, "pguid=(\{[^&]+\})").Groups(1).Value, "{" & Guid.NewGuid().ToString().ToUpper() & "}", "{" & Guid.NewGuid().ToString().ToUpper() & "}"}
         Dim d As J78Data = Data()
         d.Value("insert into sys_pver(gguid,pguid,pvname,pvstate,isvalid,sortid) values(?,?,'V1','D','Y',1)", p(1), p(0))
-        d.Value("insert into sys_pmodule(gguid,pguid,pmname,mcd,pmstate,mparent,mlevel,sortid,isvalid,uprogrammer,udesigner,utestor) values(?,?,'Core','M1','D','',1,1,'Y',?,?,?)", p(2), p(0), Admin, Admin, Admin)
-        d.Value("insert into sys_pmember(pguid,uguid,isvalid,enterdate) values(?,?,'Y','2026-01-01')", p(0), Admin)
+        d.Value("insert into sys_pmodule(gguid,pguid,pmname,mcd,pmstate,mparent,mlevel,sortid,isvalid,uprogrammer,udesigner,utestor) values(?,?,'Core','M1','D','',1,1,'Y',?,?,?)", p(2), p(0), Site.AdminGuid, Site.AdminGuid, Site.AdminGuid)
+        d.Value("insert into sys_pmember(pguid,uguid,isvalid,enterdate) values(?,?,'Y','2026-01-01')", p(0), Site.AdminGuid)
         b.GetPage("prm_menu.aspx", "curpguid=" & Uri.EscapeDataString(p(0)))
         Return p
     End Function
 
     ' The "add to a new task" block of the confirm forms, ADMIN doing and checking the work.
     Public Shared Function TaskBlock(ByVal p As String(), ByVal sTask As String, ByVal sKind As String) As String
-        Return Form("addnewtask", "Y", "sltTGuid", "", "optNodeType", "son", "txt_name", sTask, "sel_ver", p(1), "sel_taskphase", "PROJPHASE2", _
-            "sel_tasktp", sKind, "sel_user_ms", Admin, "sel_user_wk", Admin, "sel_user_cn", Admin, "txtdtbegin", "2026-03-02", "txtdtend", "2026-03-06", _
+        Return Site.Form("addnewtask", "Y", "sltTGuid", "", "optNodeType", "son", "txt_name", sTask, "sel_ver", p(1), "sel_taskphase", "PROJPHASE2", _
+            "sel_tasktp", sKind, "sel_user_ms", Site.AdminGuid, "sel_user_wk", Site.AdminGuid, "sel_user_cn", Site.AdminGuid, "txtdtbegin", "2026-03-02", "txtdtend", "2026-03-06", _
             "txt_dur", "8", "sel_caltype", "CAL_DEFAULT", "chkTrace", "Y", "sel_priority", "NORMAL", "sel_severity", "AVERAGE", "ta_memo", "m")
     End Function
 End Class

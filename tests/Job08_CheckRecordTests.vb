@@ -7,16 +7,16 @@ Public Class Job08_CheckRecordTests
 
     ' A check record through the add form's post; returns its guid.
     Private Shared Function AddChkr(ByVal b As Site, ByVal p As String(), ByVal sOutline As String, ByVal sDesc As String) As String
-        b.PostPage("pprm/chkr_edit_back.aspx", J78.Form("acttype", "SUBMIT", "act", "C__N", "cguid", "", "ifcontinue", "Y", "chkrcd", "", "chk_chkrcd", "Y", _
+        b.PostPage("pprm/chkr_edit_back.aspx", Site.Form("acttype", "SUBMIT", "act", "C__N", "cguid", "", "ifcontinue", "Y", "chkrcd", "", "chk_chkrcd", "Y", _
             "pguid", p(0), "projphase", "PROJPHASE3", "priority", "HIGH", "severity", "AVERAGE", "testtp", "", "weight", "1", "vguid", p(1), "mguid", p(2), _
-            "testenv", "linux", "uguid", J78.Admin, "chkroutline", sOutline, "chkrtestdesc", sDesc, "chkrexpectation", "saved"), J78.Q(p))
+            "testenv", "linux", "uguid", Site.AdminGuid, "chkroutline", sOutline, "chkrtestdesc", sDesc, "chkrexpectation", "saved"), J78.Q(p))
         Return J78.Data().Value("select gguid from chkr where pguid=? and chkroutline=?", p(0), sOutline)
     End Function
 
     ' Confirms a check record (C_N_Y) into a new test task; returns the work's guid.
     Private Shared Function Confirm(ByVal b As Site, ByVal p As String(), ByVal c As String) As String
-        b.PostPage("pprm/chkr_edit_back.aspx", J78.Form("acttype", "MODIFY", "act", "C_N_Y", "cguid", c, "state", "N", "ifcontinue", "Y", _
-            "priority", "HIGH", "severity", "AVERAGE", "projphase", "PROJPHASE3", "testtp", "", "weight", "1", "checkuguid", J78.Admin, "checkresult", "ok") & _
+        b.PostPage("pprm/chkr_edit_back.aspx", Site.Form("acttype", "MODIFY", "act", "C_N_Y", "cguid", c, "state", "N", "ifcontinue", "Y", _
+            "priority", "HIGH", "severity", "AVERAGE", "projphase", "PROJPHASE3", "testtp", "", "weight", "1", "checkuguid", Site.AdminGuid, "checkresult", "ok") & _
             "&" & J78.TaskBlock(p, "J08 test task", "workcate__TEST"), J78.Q(p))
         Return J78.Data().Value("select gguid from prm_works where mainguid=?", c)
     End Function
@@ -24,16 +24,16 @@ Public Class Job08_CheckRecordTests
     ' The test report form's post (W_P_N: tested, waiting for the check).
     Private Shared Function Report(ByVal b As Site, ByVal p As String(), ByVal c As String, ByVal w As String, ByVal sState As String) As String
         Dim d As J78Data = J78.Data()
-        Return b.PostPage("pprm/chkr_test.aspx", J78.Form("acttype", "REPORT_SUBMIT", "act", "W_P_N", "cguid", c, "wguid", w, _
+        Return b.PostPage("pprm/chkr_test.aspx", Site.Form("acttype", "REPORT_SUBMIT", "act", "W_P_N", "cguid", c, "wguid", w, _
             "tguid", d.Value("select tguid from prm_works where gguid=?", w), "resultguid", d.Value("select gguid from chkr_result where wguid=?", w), _
             "state", sState, "ifcontinue", "Y", "testresult", "J08 works", "isok", "Y"), J78.Q(p))
     End Function
 
     ' A bug found by a check record, through the bug form's post.
     Private Shared Sub AddBug(ByVal b As Site, ByVal p As String(), ByVal c As String, ByVal sOutline As String)
-        b.PostPage("pprm/bugr_edit_back.aspx", J78.Form("acttype", "SUBMIT", "act", "B__N", "bguid", "", "ifcontinue", "Y", "bugrcd", "", "chk_bugrcd", "Y", _
+        b.PostPage("pprm/bugr_edit_back.aspx", Site.Form("acttype", "SUBMIT", "act", "B__N", "bguid", "", "ifcontinue", "Y", "bugrcd", "", "chk_bugrcd", "Y", _
             "pguid", p(0), "txt_chid", c, "vguid", p(1), "mguid", p(2), "priority", "HIGH", "severity", "AVERAGE", "projphase", "PROJPHASE3", _
-            "testlanguage", "", "reshow", "", "bugroutline", sOutline, "bugrdesc", "trace", "weight", "1", "uguid", J78.Admin), J78.Q(p))
+            "testlanguage", "", "reshow", "", "bugroutline", sOutline, "bugrdesc", "trace", "weight", "1", "uguid", Site.AdminGuid), J78.Q(p))
     End Sub
 
     <Fact>
@@ -96,7 +96,7 @@ Public Class Job08_CheckRecordTests
         Dim p As String() = J78.NewProject(b, "J08 delete")
         Dim c As String = AddChkr(b, p, "J08 doomed", "s")
         AddBug(b, p, c, "J08 orphan bug")
-        b.PostPage("pprm/chkr_edit_back.aspx", J78.Form("acttype", "DELETE", "act", "C_DELETE_D", "cguid", c, "state", "N"), J78.Q(p))
+        b.PostPage("pprm/chkr_edit_back.aspx", Site.Form("acttype", "DELETE", "act", "C_DELETE_D", "cguid", c, "state", "N"), J78.Q(p))
         Assert.Equal("0|0|", J78.Data().Value("select (select count(*) from chkr where gguid=?)||'|'||(select count(*) from prm_state_his where mainguid=?)||'|'||chkrguid from bugr where bugroutline='J08 orphan bug'", c, c))
         Assert.DoesNotContain("J08 doomed", b.GetPage("pprm/chkr_list.aspx", J78.Q(p)))
     End Sub

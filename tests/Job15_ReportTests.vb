@@ -27,15 +27,7 @@ End Class
 
 ' Job 15: the reports and charts, computed from a project's figures and from the research answers entered on cmm_research.
 Public Class Job15_ReportTests
-    Private Const Admin As String = "{00000000-0000-0000-0000-000000000001}"
 
-    Private Shared Function Form(ByVal ParamArray kv As String()) As String
-        Dim a As New ArrayList
-        For i As Integer = 0 To kv.Length - 1 Step 2
-            a.Add(kv(i) & "=" & Uri.EscapeDataString(kv(i + 1)))
-        Next
-        Return String.Join("&", CType(a.ToArray(GetType(String)), String()))
-    End Function
 
     ' The page as text: tags dropped, &nbsp; as "_", white space squeezed.
     Private Shared Function Text(ByVal sHtml As String) As String
@@ -45,7 +37,7 @@ Public Class Job15_ReportTests
     <Fact>
     Public Sub ReportsComputeTheProjectFiguresAndDrawThemAsCharts()
         Dim b As Site = Site.Admin()
-        b.PostPage("pman/proj_edit.aspx", Form("pname", "J15 Figures", "padmin", Admin, "sadmin", Admin, "tadmin", Admin, "pstatus", "D", "isvalid", "Y", _
+        b.PostPage("pman/proj_edit.aspx", Site.Form("pname", "J15 Figures", "padmin", Site.AdminGuid, "sadmin", Site.AdminGuid, "tadmin", Site.AdminGuid, "pstatus", "D", "isvalid", "Y", _
             "starttime", "2026-01-01", "endtime", "2026-12-31", "plancontractfee", "0", "planworktimefee", "0", "planprojworktime", "0", "planeventfee", "0", _
             "reqrnotify", "N", "chkrnotify", "N", "bugrnotify", "N", "plannotify", "N", "ptracenotify", "N", "ifcheckworktime", "Y"), "acttype=SUBMIT&act=ADD&submit=Y")
         Dim p As String = Regex.Match(b.Headers, "pguid=(\{[^&]+\})").Groups(1).Value
@@ -60,12 +52,12 @@ Public Class Job15_ReportTests
         Next
         Assert.Matches("(<td align='left'>0</td>.*){2}<td align='left'>3</td>", sHub)
         ' Effort: hours per phase and task type, the development subtotal, the shares and the two pies.
-        Dim sEffort As String = b.PostPage("pman/effort_report.aspx", Form("selProj", p, "selVer", ""))
+        Dim sEffort As String = b.PostPage("pman/effort_report.aspx", Site.Form("selProj", p, "selVer", ""))
         Assert.Contains("Type total 2 _ 2 _ 1 _ 3 ", Text(sEffort))
         Assert.Contains("Coding 2 100% 25% 300% ", Text(sEffort))
         Assert.Contains("Coding: 2", sEffort)
         ' Quality: bug weights by phase, bugs per hour, by severity, and the VML bars.
-        Dim sQuality As String = Text(b.PostPage("pman/quality_report.aspx", Form("selProj", p, "selVer", "")))
+        Dim sQuality As String = Text(b.PostPage("pman/quality_report.aspx", Site.Form("selProj", p, "selVer", "")))
         Assert.Contains("Coding _ _ _ 3 3 3 100.00% 85.00% 17.65% ", sQuality)
         Assert.Contains("Test 2 1 2.000 ", sQuality)
         Assert.Contains("Serious _ _ 2 3 5 ", sQuality)
@@ -82,9 +74,9 @@ Public Class Job15_ReportTests
             a.Add("grp" & i) : a.Add("opt" & i & "_" & If(i = 9 Or i = 11, 4, 2))
         Next
         Dim aForm As String() = CType(a.ToArray(GetType(String)), String())
-        Assert.Contains("[1. CMM适合我们公司吗]，请选择", b.PostPage("pman/cmm_research.aspx", Form(aForm) & "&grp1="))
-        Assert.Contains("提交成功", b.PostPage("pman/cmm_research.aspx", Form(aForm) & "&grp1=opt1_2"))
-        Assert.Contains("提交成功", b.PostPage("pman/cmm_research.aspx", Form(aForm) & "&grp1=opt1_3"))
+        Assert.Contains("[1. CMM适合我们公司吗]，请选择", b.PostPage("pman/cmm_research.aspx", Site.Form(aForm) & "&grp1="))
+        Assert.Contains("提交成功", b.PostPage("pman/cmm_research.aspx", Site.Form(aForm) & "&grp1=opt1_2"))
+        Assert.Contains("提交成功", b.PostPage("pman/cmm_research.aspx", Site.Form(aForm) & "&grp1=opt1_3"))
         Dim sReport As String = b.GetPage("pman/cmm_research_report.aspx")
         Assert.Contains("for=""opt1_2"">B=<font color=red>0</font>", sReport)
         Assert.Contains("for=""opt1_3"">C=<font color=red>1</font>", sReport)
@@ -95,13 +87,13 @@ Public Class Job15_ReportTests
     <Fact>
     Public Sub DbReportListsTheTablesThenTheColumnsOfTheChosenOnes()
         Dim b As Site = Site.Admin()
-        Dim sNone As String = b.PostPage("pman/dbreport.aspx", Form("server", "127.0.0.1", "dbname", "/nonexistent/prm.db", "user", "sa", "pwd", "x", "type", "make"))
+        Dim sNone As String = b.PostPage("pman/dbreport.aspx", Site.Form("server", "127.0.0.1", "dbname", "/nonexistent/prm.db", "user", "sa", "pwd", "x", "type", "make"))
         Assert.Contains("Unable to open the database file", sNone)
         Assert.DoesNotContain("Database Report", sNone)
-        Dim sTables As String = b.PostPage("pman/dbreport.aspx", Form("server", "127.0.0.1", "dbname", Site.DbFile, "user", "sa", "pwd", "x", "type", "make"))
+        Dim sTables As String = b.PostPage("pman/dbreport.aspx", Site.Form("server", "127.0.0.1", "dbname", Site.DbFile, "user", "sa", "pwd", "x", "type", "make"))
         Assert.Contains("value='res_book'", sTables)
         Assert.DoesNotContain("sqlite_", sTables)
-        Dim sColumns As String = b.PostPage("pman/dbreport.aspx", Form("type", "makeReports", "selectedTables", "cust|res_book"))
+        Dim sColumns As String = b.PostPage("pman/dbreport.aspx", Site.Form("type", "makeReports", "selectedTables", "cust|res_book"))
         Assert.Contains("2 Of ", sColumns)
         Assert.Contains("<TD>custname</TD><TD>text(0)</TD><TD>YES</TD>", sColumns)
         Assert.Contains("<TD>borrowtimes</TD><TD>integer(0)</TD><TD>YES</TD><TD>0</TD>", sColumns)

@@ -4,19 +4,11 @@ Imports Xunit
 ' Job 17: project orders kept through porder_edit, listed, shown per project and reported with their sums;
 ' porder_worktime reckons an order's work time from the project's checked daily reports.
 Public Class Job17_OrderTests
-    Private Const Admin As String = "{00000000-0000-0000-0000-000000000001}"
 
-    Private Shared Function Form(ByVal ParamArray kv As String()) As String
-        Dim a As New ArrayList
-        For i As Integer = 0 To kv.Length - 1 Step 2
-            a.Add(kv(i) & "=" & Uri.EscapeDataString(kv(i + 1)))
-        Next
-        Return String.Join("&", CType(a.ToArray(GetType(String)), String()))
-    End Function
 
     ' A project through proj_edit (job 5) with two days of checked daily work on it (job 13's figures: 120 and 60 minutes).
     Private Shared Function AddProject(ByVal b As Site, ByVal sName As String) As String
-        b.PostPage("pman/proj_edit.aspx", Form("pname", sName, "padmin", Admin, "sadmin", Admin, "tadmin", Admin, "pstatus", "D", "isvalid", "Y", _
+        b.PostPage("pman/proj_edit.aspx", Site.Form("pname", sName, "padmin", Site.AdminGuid, "sadmin", Site.AdminGuid, "tadmin", Site.AdminGuid, "pstatus", "D", "isvalid", "Y", _
             "starttime", "2026-01-01", "endtime", "2026-12-31", "plancontractfee", "0", "planworktimefee", "0", "planprojworktime", "0", "planeventfee", "0", _
             "reqrnotify", "N", "chkrnotify", "N", "bugrnotify", "N", "plannotify", "N", "ptracenotify", "N", "ifcheckworktime", "Y"), "acttype=SUBMIT&act=ADD&submit=Y")
         Dim p As String = Regex.Match(b.Headers, "pguid=(\{[^&]+\})").Groups(1).Value
@@ -27,12 +19,12 @@ Public Class Job17_OrderTests
     End Function
 
     Private Shared Function WorkTime(ByVal b As Site, ByVal p As String, ByVal sType As String, ByVal sFrom As String, ByVal sTo As String) As String
-        Dim s As String = b.PostPage("pman/porder_worktime.aspx", Form("formname", "frmporderadd", "durname", "developworktime", "caltype", sType, "pguid", p, "vguid", "", "datefrom", sFrom, "dateto", sTo))
+        Dim s As String = b.PostPage("pman/porder_worktime.aspx", Site.Form("formname", "frmporderadd", "durname", "developworktime", "caltype", sType, "pguid", p, "vguid", "", "datefrom", sFrom, "dateto", sTo))
         Return Regex.Match(s, "\.value = '([^']*)'").Groups(1).Value
     End Function
 
     Private Shared Function AddOrder(ByVal b As Site, ByVal p As String, ByVal sName As String, ByVal sHours As String, ByVal sDevHours As String) As String
-        b.PostPage("pman/porder_edit.aspx", Form("orderdate", "2026-03-25", "ordercd", "", "chk_ordercd", "Y", "ordername", sName, "pguid", p, "vguid", "", _
+        b.PostPage("pman/porder_edit.aspx", Site.Form("orderdate", "2026-03-25", "ordercd", "", "chk_ordercd", "Y", "ordername", sName, "pguid", p, "vguid", "", _
             "orderfee", "100", "contactman", "Ann", "masterman", "Bob", "orderworktime", sHours, "developworktime", sDevHours, "state", "N", "ordertype", "DEV", _
             "calculatetype", "TIME", "orderstartdate", "2026-03-01", "orderenddate", "2026-03-31", "ordermemo", "m"), "acttype=SUBMIT&act=ADD&submit=Y&pguid=&fguid=")
         Return "fguid=" & Uri.EscapeDataString(Regex.Match(b.Headers, "fguid=(\{[^&]+\})").Groups(1).Value)

@@ -3,27 +3,19 @@ Imports Xunit
 
 ' Job 18: books kept through bookr_edit, lent and returned through bookr_management, their history in bookr_history.
 Public Class Job18_BookTests
-    Private Const Admin As String = "{00000000-0000-0000-0000-000000000001}"
 
-    Private Shared Function Form(ByVal ParamArray kv As String()) As String
-        Dim a As New ArrayList
-        For i As Integer = 0 To kv.Length - 1 Step 2
-            a.Add(kv(i) & "=" & Uri.EscapeDataString(kv(i + 1)))
-        Next
-        Return String.Join("&", CType(a.ToArray(GetType(String)), String()))
-    End Function
 
     ' bookr_edit's add form; the guid comes back in the redirect to the book's detail frame.
     Private Shared Function AddBook(ByVal b As Site, ByVal sName As String) As String
-        b.PostPage("pother/bookr_edit.aspx", Form("bklabel", "", "chk_bklabel", "Y", "state", "Y", "bkname", sName, "volume", "1", "bklangtype", "EN", _
-            "bkcatetype", "media__BOOK", "bkdisk", "media_BOOK_TECH", "bkprice", "20", "totalnumber", "1", "buyer", Admin, "bkplace", "Shelf 1", _
-            "uguid", Admin, "btime", "2026-03-01", "mtime", "2026-03-01"), "acttype=SUBMIT&act=ADD&submit=Y&bguid=")
+        b.PostPage("pother/bookr_edit.aspx", Site.Form("bklabel", "", "chk_bklabel", "Y", "state", "Y", "bkname", sName, "volume", "1", "bklangtype", "EN", _
+            "bkcatetype", "media__BOOK", "bkdisk", "media_BOOK_TECH", "bkprice", "20", "totalnumber", "1", "buyer", Site.AdminGuid, "bkplace", "Shelf 1", _
+            "uguid", Site.AdminGuid, "btime", "2026-03-01", "mtime", "2026-03-01"), "acttype=SUBMIT&act=ADD&submit=Y&bguid=")
         Return "bguid=" & Uri.EscapeDataString(Regex.Match(b.Headers, "bguid=(\{[^&]+\})").Groups(1).Value)
     End Function
 
     Private Shared Sub Lend(ByVal b As Site, ByVal q As String, ByVal sDay As String)
-        b.PostPage("pother/bookr_management.aspx", Form("borrower", Admin, "borrowdate", sDay & " 10:00:00", "preturndate", "2026-03-09 10:00:00", _
-            "uguid", Admin, "btime", sDay & " 10:00:00", "borrowdesc", "J18 lent"), q & "&submit=Y")
+        b.PostPage("pother/bookr_management.aspx", Site.Form("borrower", Site.AdminGuid, "borrowdate", sDay & " 10:00:00", "preturndate", "2026-03-09 10:00:00", _
+            "uguid", Site.AdminGuid, "btime", sDay & " 10:00:00", "borrowdesc", "J18 lent"), q & "&submit=Y")
     End Sub
 
     <Fact>
@@ -39,7 +31,7 @@ Public Class Job18_BookTests
         Dim sOut As String = b.GetPage("pother/bookr_management.aspx", q)
         Assert.Contains("name=""returndate""", sOut)
         Assert.DoesNotContain("No such record.", sOut)
-        b.PostPage("pother/bookr_management.aspx", Form("returndate", "2026-03-05 11:00:00", "uguid", Admin, "mtime", "2026-03-05 11:00:00", "borrowdesc", "J18 back"), q & "&submit=Y")
+        b.PostPage("pother/bookr_management.aspx", Site.Form("returndate", "2026-03-05 11:00:00", "uguid", Site.AdminGuid, "mtime", "2026-03-05 11:00:00", "borrowdesc", "J18 back"), q & "&submit=Y")
         Dim sHistory As String = Regex.Replace(b.GetPage("pother/bookr_history.aspx", q), "<[^>]*>|\s+", " ")
         Assert.Matches("Administrator\s+0?3/0?2/2026 10:00:00.*?0?3/0?9/2026 10:00:00.*?0?3/0?5/2026 11:00:00.*?J18 back", sHistory)
         Assert.Matches("J18 Handbook.*Available.*&nbsp;.*\s1\s", Regex.Replace(b.GetPage("pother/bookr_list.aspx", "sKeyWord=J18+Handbook"), "<[^>]*>|\s+", " "))

@@ -43,6 +43,17 @@ Public Class Site
         Next
     End Sub
 
+    Public Const AdminGuid As String = "{00000000-0000-0000-0000-000000000001}"
+
+    ' A form body from name and value pairs.
+    Public Shared Function Form(ByVal ParamArray kv As String()) As String
+        Dim a As New ArrayList
+        For i As Integer = 0 To kv.Length - 1 Step 2
+            a.Add(kv(i) & "=" & Uri.EscapeDataString(kv(i + 1)))
+        Next
+        Return String.Join("&", CType(a.ToArray(GetType(String)), String()))
+    End Function
+
     ' What a valid licence leaves in the application state (the program's own start never does).
     Public Shared Sub PassLicence()
         Host()
