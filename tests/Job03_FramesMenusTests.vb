@@ -1,3 +1,4 @@
+Imports System.Text.RegularExpressions
 Imports Xunit
 Imports seldenix.common
 
@@ -80,5 +81,44 @@ Public Class Job03_FramesMenusTests
         Assert.Contains("No permission: Add projects", b.GetPage("noperm.aspx", "pguid=&funcid=sys_paddnew"))
         Assert.Contains("No permission: Noperm padmin", b.GetPage("noperm.aspx", "pguid=x&funcid=padmin"))
         Assert.Contains("No permission: sys_nosuch", b.GetPage("noperm.aspx", "pguid=&funcid=sys_nosuch"))
+    End Sub
+End Class
+
+' Every menu entry opens a working page, and so do the frames it holds, from where the menu puts it.
+Public Class Job03_MenuWalkTests
+    <Fact>
+    Public Sub AUserWithNoProjectReachesTheProjectListAndEveryMenuEntryOpens()
+        Dim sGuid As String = Nothing
+        Dim u As Site = UserProbe.SignIn("J3WALK", "pw", sGuid)
+        Assert.Contains("pman/proj_list.aspx", u.GetPage("prm_menu.aspx", "m1=PROJECT"))
+        UserProbe.SignOut(u)
+
+        Dim b As Site = Site.Admin()
+        Assert.Contains("proj_edit.aspx?acttype=SUBMIT&act=ADD", b.GetPage("pman/proj_list.aspx"))
+        Dim p As String() = J09Steps.NewProject(b, "J3 Walk", "", "M1")
+        J09Steps.Form(b, "pman/pver_edit.aspx", "acttype=SUBMIT&act=ADD&pguid=" & HttpUtility.UrlEncode(p(0)), "frmpveradd").SetField("pvname", "V1").SetField("planstartdate", "2026-01-01").Submit(b)
+        Site.Host().TakeLog()
+        Dim aFailed As New ArrayList
+        For Each sMenu1 As String In New String() {"HOME", "QUALITY", "PLAN", "PROJECT", "DAILY", "CRM", "SYSTEM"}
+            For Each m As Match In Regex.Matches(b.GetPage("prm_menu.aspx", "m1=" & sMenu1), "<a href=""([^""]+)""")
+                Open(b, HttpUtility.HtmlDecode(m.Groups(1).Value), True, aFailed)
+            Next
+        Next
+        Dim sEnter As String = Regex.Match(b.GetPage("pman/pmem_list.aspx", "pguid=" & HttpUtility.UrlEncode(p(0))), "href='([^']*uproj_edit.aspx[^']*)'").Groups(1).Value
+        Open(b, "pman/" & sEnter, False, aFailed)
+        Assert.True(aFailed.Count = 0, String.Join(vbLf, CType(aFailed.ToArray(GetType(String)), String())))
+    End Sub
+
+    ' Opens a page (a path below the site) and, once, the frames it holds; notes what fails.
+    Private Shared Sub Open(ByVal b As Site, ByVal sUrl As String, ByVal bFrames As Boolean, ByVal aFailed As ArrayList)
+        Dim oUri As New Uri(New Uri("http://site/prm/"), sUrl)
+        Dim sBody As String = b.GetPage(oUri.AbsolutePath.Substring(5), oUri.Query.TrimStart("?"c))
+        Dim sLog As String = Site.Host().TakeLog()
+        If b.Status <> 200 OrElse sBody.Trim() = "" OrElse sBody.Contains("Exception") OrElse sLog.Contains("OpenDbRst:") OrElse sLog.Contains("ExecuteSQL:") Then aFailed.Add(sUrl & " " & b.Status & " " & sLog & Mid(sBody, sBody.LastIndexOf("[System.") + 1, 3000))
+        If bFrames Then
+            For Each m As Match In Regex.Matches(sBody, "<i?frame [^>]*src=""([^""]+)""", RegexOptions.IgnoreCase)
+                Open(b, New Uri(oUri, HttpUtility.HtmlDecode(m.Groups(1).Value)).AbsolutePath.Substring(5) & New Uri(oUri, m.Groups(1).Value).Query, False, aFailed)
+            Next
+        End If
     End Sub
 End Class

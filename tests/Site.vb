@@ -132,6 +132,14 @@ Public Class SiteHost
         Return Activator.CreateInstance(oType)
     End Function
 
+    ' What the site writes to its server log (standard error) from now on; returns what it wrote since the last call.
+    Private mLog As StringWriter
+    Public Function TakeLog() As String
+        TakeLog = If(mLog Is Nothing, "", mLog.ToString())
+        mLog = New StringWriter
+        Console.SetError(mLog)
+    End Function
+
     Public Sub SetRegister(ByVal oValues As Hashtable)
         Run("help_en/register.htm", "", "GET", "", "")
         HttpContext.Current = New HttpContext(New SimpleWorkerRequest("login.aspx", "", New StringWriter))

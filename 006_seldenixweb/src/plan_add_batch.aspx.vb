@@ -786,7 +786,7 @@ Public Class plan_add_batch
 
         Dim oNode As Collections.Specialized.NameValueCollection = New Collections.Specialized.NameValueCollection
         Dim total_Pduration As Double
-        Dim From_Finishdate, To_Finishdate As Date
+        Dim From_Finishdate, To_Finishdate As Object
         Dim From_worktime As Double
         Dim mNew_Worktime As Double
         Dim sTmpNewFinishDate As Object
