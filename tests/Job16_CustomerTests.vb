@@ -36,6 +36,11 @@ Public Class Job16_CustomerTests
         Dim sList As String = b.GetPage("pcrm/cust_list.aspx", "kwd=J16")
         Assert.Contains("J16 Alpha", sList)
         Assert.Contains("J16 Beta", sList)
+        ' The list's CSV export is a file of its rows.
+        Dim sCsv As String = b.GetPage("pcrm/cust_list.aspx", "kwd=J16&showtype=CSV")
+        Assert.Contains("attachment;filename=""cust_list.", b.Headers)
+        Assert.Contains("J16 Alpha", sCsv)
+        Assert.Contains("J16 Beta", sCsv)
         Assert.Contains("Beijing", b.GetPage("pcrm/cust_edit.aspx", Q(sA)))
         Assert.Contains("Sixteenshire", b.GetPage("pcrm/cust_edit.aspx", Q(sB)))
         Assert.Contains("J16 visit", b.GetPage("pcrm/cust_link_event.aspx", Q(sB)))

@@ -211,4 +211,16 @@ Function WGDisplayCSV(Optional ByVal bSummary = False)
     End If
     WGDisplayCSV = True
 End Function
+
+' The list pages make their grid with New: ASP.NET never serves it, so it writes to the request being served.
+Shadows ReadOnly Property Response As HttpResponse
+    Get
+        Return HttpContext.Current.Response
+    End Get
+End Property
+Shadows ReadOnly Property Request As HttpRequest
+    Get
+        Return HttpContext.Current.Request
+    End Get
+End Property
 End Class
