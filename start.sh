@@ -30,6 +30,9 @@ error_log stderr;
 events {}
 http {
   access_log off;
+  # As large a request as web.config's maxRequestLength (11264K), so that a file over the upload pages'
+  # own limit (10,240K) gets their message.
+  client_max_body_size 11m;
   client_body_temp_path $RUN;
   fastcgi_temp_path $RUN;
   server {

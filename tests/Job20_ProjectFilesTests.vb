@@ -6,9 +6,10 @@ Imports System.Text.RegularExpressions
 ' listed by pfiles_list and given back by lib/fileshow.
 Public Class Job20_ProjectFilesTests
     Private Const Admin As String = "{00000000-0000-0000-0000-000000000001}"
+    ' 9 MB: more than ASP.NET takes unless web.config lets the page's own limit (10,240K) answer.
     Private Shared Function AllBytes() As Byte()
-        Dim a(255) As Byte
-        For i As Integer = 0 To 255 : a(i) = CByte(i) : Next
+        Dim a(9 * 1048576 - 1) As Byte
+        For i As Integer = 0 To a.Length - 1 : a(i) = CByte(i Mod 256) : Next
         Return a
     End Function
 
@@ -67,9 +68,9 @@ Public Class Job20_ProjectFilesTests
         Assert.DoesNotContain("J20 one", b.GetPage("pman/pfiles_list.aspx", "pguid=" & p))
     End Sub
 
-    ' Under a time-limited licence the upload limit is 64K: a bigger file is refused with upload's message.
+    ' Under a time-limited licence the upload limit is 64K, else 10,240K: a bigger file is refused with upload's message.
     <Fact>
-    Public Sub TooBigAFileUnderATimeLimitedLicenceIsRefused()
+    Public Sub TooBigAFileIsRefusedWithUploadsMessage()
         Dim b As Site = Site.Admin()
         Dim r As Job20Raw = Raw()
         r.SetRegister("TimeOut", "True")
@@ -81,6 +82,9 @@ Public Class Job20_ProjectFilesTests
         Finally
             r.SetRegister("TimeOut", "False")
         End Try
+        Dim s2 As String() = r.Post("pman/pfiles_edit.aspx", "acttype=SUBMIT&act=ADD&submit=Y&pguid={J20-P3}", b.Cookie, _
+            New String() {"pfcaption", "J20 big", "state", "Y"}, New Object() {"file1", "big.bin", New Byte(10485760 + 262144) {}})
+        Assert.Contains("File too long<font color=red>10,240K<", s2(2))
         Assert.DoesNotContain("J20 big", b.GetPage("pman/pfiles_list.aspx", "pguid={J20-P3}"))
     End Sub
 End Class
