@@ -5,28 +5,24 @@ Imports System.Text.RegularExpressions
 ' test task, tested through chkr_test, linked to a bug (job 9's form) and deleted, as the pages join them.
 Public Class Job08_CheckRecordTests
 
-    ' A check record through the add form's post; returns its guid.
+    ' A check record through the add form as chkr_edit renders it; returns its guid.
     Private Shared Function AddChkr(ByVal b As Site, ByVal p As String(), ByVal sOutline As String, ByVal sDesc As String) As String
-        b.PostPage("pprm/chkr_edit_back.aspx", Site.Form("acttype", "SUBMIT", "act", "C__N", "cguid", "", "ifcontinue", "Y", "chkrcd", "", "chk_chkrcd", "Y", _
-            "pguid", p(0), "projphase", "PROJPHASE3", "priority", "HIGH", "severity", "AVERAGE", "testtp", "", "weight", "1", "vguid", p(1), "mguid", p(2), _
-            "testenv", "linux", "uguid", Site.AdminGuid, "chkroutline", sOutline, "chkrtestdesc", sDesc, "chkrexpectation", "saved"), J78.Q(p))
+        J09Steps.Form(b, "pprm/chkr_edit.aspx", J78.Q(p) & "&acttype=SUBMIT&act=C__N", "frmbgadd").SetField("vguid", p(1)).SetField("mguid", p(2)) _
+            .SetField("testenv", "linux").SetField("chkroutline", sOutline).SetField("chkrtestdesc", sDesc).SetField("chkrexpectation", "saved").Submit(b)
         Return J78.Data().Value("select gguid from chkr where pguid=? and chkroutline=?", p(0), sOutline)
     End Function
 
-    ' Confirms a check record (C_N_Y) into a new test task; returns the work's guid.
+    ' Confirms a check record (C_N_Y) on its rendered form into a new test task; returns the work's guid.
     Private Shared Function Confirm(ByVal b As Site, ByVal p As String(), ByVal c As String) As String
-        b.PostPage("pprm/chkr_edit_back.aspx", Site.Form("acttype", "MODIFY", "act", "C_N_Y", "cguid", c, "state", "N", "ifcontinue", "Y", _
-            "priority", "HIGH", "severity", "AVERAGE", "projphase", "PROJPHASE3", "testtp", "", "weight", "1", "checkuguid", Site.AdminGuid, "checkresult", "ok") & _
-            "&" & J78.TaskBlock(p, "J08 test task", "workcate__TEST"), J78.Q(p))
+        J09Steps.Form(b, "pprm/chkr_edit.aspx", J78.Q(p) & "&cguid=" & c & "&state=N&acttype=MODIFY&act=C_N_Y", "frmbgadd").SetField("checkresult", "ok") _
+            .SetField("txt_name", "J08 test task").SetField("sel_user_wk", Site.AdminGuid).SetField("sel_user_cn", Site.AdminGuid).Submit(b)
         Return J78.Data().Value("select gguid from prm_works where mainguid=?", c)
     End Function
 
-    ' The test report form's post (W_P_N: tested, waiting for the check).
-    Private Shared Function Report(ByVal b As Site, ByVal p As String(), ByVal c As String, ByVal w As String, ByVal sState As String) As String
-        Dim d As J78Data = J78.Data()
-        Return b.PostPage("pprm/chkr_test.aspx", Site.Form("acttype", "REPORT_SUBMIT", "act", "W_P_N", "cguid", c, "wguid", w, _
-            "tguid", d.Value("select tguid from prm_works where gguid=?", w), "resultguid", d.Value("select gguid from chkr_result where wguid=?", w), _
-            "state", sState, "ifcontinue", "Y", "testresult", "J08 works", "isok", "Y"), J78.Q(p))
+    ' The test report form (W_P_N: tested, waiting for the check) as the workflow page links to it.
+    Private Shared Function ReportForm(ByVal b As Site, ByVal p As String(), ByVal c As String) As J09Form
+        Dim sLink As String = J09Steps.Find(b.GetPage("pprm/chkr_workflow.aspx", J78.Q(p) & "&cguid=" & c), "chkr_test\.aspx\?([^""]*act=W_P_N)")
+        Return J09Steps.Form(b, "pprm/chkr_test.aspx", sLink, "frmbgadd")
     End Function
 
     ' A bug found by a check record, through the bug form's post.
@@ -43,6 +39,9 @@ Public Class Job08_CheckRecordTests
         Assert.Contains("name=""chkroutline""", b.GetPage("pprm/chkr_edit.aspx", J78.Q(p) & "&acttype=SUBMIT&act=C__N"))
         Dim c1 As String = AddChkr(b, p, "J08 check export", "press export")
         Dim c2 As String = AddChkr(b, p, "J08 check import", "load a sheet")
+        ' Saved as a new record, not a draft: a history row, and C_N_Y offered on its page.
+        Assert.Equal("1", J78.Data().Value("select count(*) from prm_state_his where mainguid=?", c1))
+        Assert.Contains("name=""C_N_Y""", b.GetPage("pprm/chkr_edit.aspx", J78.Q(p) & "&cguid=" & c1))
         Dim sList As String = b.GetPage("pprm/chkr_list.aspx", J78.Q(p))
         Assert.Contains("J08 check export", sList)
         Assert.Contains("J08 check import", sList)
@@ -55,9 +54,10 @@ Public Class Job08_CheckRecordTests
         Assert.Contains("J08 check import", sNy)
         Assert.DoesNotContain("J08 check export", sNy)
 
-        Assert.Contains("name='testresult'", b.GetPage("pprm/chkr_test.aspx", J78.Q(p) & "&cguid=" & c1 & "&wguid=" & w & "&acttype=REPORT_SUBMIT&act=W_P_N&state=P"))
-        Report(b, p, c1, w, "P")
-        Assert.Equal("N", J78.Data().Value("select state from prm_works where gguid=?", w))
+        Dim f As J09Form = ReportForm(b, p, c1)
+        Assert.NotNull(f.Value("testresult"))
+        f.SetField("testresult", "J08 works").SetField("isok", "Y").Submit(b)
+        Assert.Equal("N|J08 works", J78.Data().Value("select state||'|'||(select testresult from chkr_result where wguid=?) from prm_works where gguid=?", w, w))
         Assert.Contains("J08 check export", b.GetPage("pprm/chkr_list_test_n.aspx", J78.Q(p)))
 
         AddBug(b, p, c1, "J08 export crashes")
@@ -84,8 +84,9 @@ Public Class Job08_CheckRecordTests
         Dim p As String() = J78.NewProject(b, "J08 stale")
         Dim c As String = AddChkr(b, p, "J08 stale check", "s")
         Dim w As String = Confirm(b, p, c)
-        Report(b, p, c, w, "P")
-        Assert.Contains("State changed to", Report(b, p, c, w, "P"))
+        Dim fLate As J09Form = ReportForm(b, p, c)
+        ReportForm(b, p, c).SetField("testresult", "J08 first").Submit(b)
+        Assert.Contains("State changed to", fLate.SetField("testresult", "J08 late").Submit(b))
         Assert.Equal("N", J78.Data().Value("select state from prm_works where gguid=?", w))
     End Sub
 

@@ -27,6 +27,7 @@ function datecompile(a,b,sep){if(!a||!b)return true;return new Date(a.replace(/-
 <input type="hidden" name="act" value="<%= utils.SInputEnc(sAction) %>">
 <input type="hidden" name="cguid" value="<%= utils.SInputEnc(sChkrGuid) %>">
 <input type="hidden" name="link" value="">
+<% If sAction <> "C_N_Y" Then %><input type="hidden" name="ifcontinue" value="Y"><% End If %>
 <input type="hidden" name="iscontrol" value="<%= utils.SInputEnc(outIsControl) %>">
 <input type="hidden" name="max_worktime" value="<%= utils.SInputEnc(outMax_Worktime) %>">
 <input type="hidden" name="warning_finishdate" value="<%= utils.SInputEnc(outWarning_FinishDate) %>">

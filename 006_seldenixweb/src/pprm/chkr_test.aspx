@@ -31,6 +31,9 @@ function isDateFormat1(s){return isDateFormat(s);}
 <input type="hidden" name="act" value="<%= utils.SInputEnc(sAction) %>">
 <input type="hidden" name="cguid" value="<%= utils.SInputEnc(sChkrGuid) %>">
 <input type="hidden" name="resultguid" value="<%= utils.SInputEnc(sResultGuid) %>">
+<input type="hidden" name="wguid" value="<%= utils.SInputEnc(sWorkGuid) %>">
+<input type="hidden" name="tguid" value="<%= utils.SInputEnc(sTaskGuid) %>">
+<input type="hidden" name="chkrguid" value="<%= utils.SInputEnc(sChkrGuid) %>">
 <input type="hidden" name="ifcontinue" value="Y">
 <table width="98%" align="center" border="1" cellpadding="2" cellspacing="0" class="tb1">
 <tr><td class="tdtitle" colspan="8"><%= ptCHKR_TEST_REPORT() %><%= sLockFlag %></td></tr>
@@ -41,7 +44,7 @@ function isDateFormat1(s){return isDateFormat(s);}
 <tr><%= editlib.WEShowControl("checkuguid") %><%= editlib.WEShowControl("checktime") %><td colspan="4">&nbsp;</td></tr>
 <tr><%= editlib.WEShowControl("checkresult") %></tr>
 <tr><%= editlib.WEShowControl("fileguid") %></tr>
-<tr style="display:none"><%= editlib.WEShowControl("mtime") %><td><%= editlib.WEShowControl("wguid") %><%= editlib.WEShowControl("tguid") %><%= editlib.WEShowControl("chkrguid") %></td></tr>
+<tr style="display:none"><%= editlib.WEShowControl("mtime") %></tr>
 </table>
 <script language="javascript">
 function WECheckForm(){
