@@ -157,6 +157,12 @@ Public Class Job09_BugRecordTests
             .SetField("version", p(1)).SetField("module", p(2)).SetField("language", "EN").Submit(b)
         Assert.Contains("Bug copy success: 1", sCopy)
         Assert.Equal(2, Regex.Matches(b.GetPage("pprm/bugr_list.aspx", "kwd=Wrong+total"), "title=""Wrong total""").Count)
+        ' The copy and its original are both on the "new" list; the copy's code (the original's and A) finds the copy alone.
+        Assert.Equal(2, Regex.Matches(b.GetPage("pprm/bugr_list_ny.aspx"), "title=""Wrong total""").Count)
+        Dim sCopyCd As String = Find(b.GetPage("pprm/bugr_detail_top.aspx", "bguid=" & Q(sBug2)), "<b>([^<]+)</b>") & "A"
+        Dim sFound As String = b.GetPage("pprm/bugr_list_ny.aspx", "kwd=" & Q(sCopyCd))
+        Assert.Contains(sCopyCd & "</a>", sFound)
+        Assert.Equal(1, Regex.Matches(sFound, "title=""Wrong total""").Count)
     End Sub
 
     ' The save page refuses a form opened before someone else moved the bug on.

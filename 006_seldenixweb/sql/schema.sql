@@ -35,10 +35,10 @@ CREATE TABLE _research (
 CREATE TABLE bugr (
     gguid TEXT,
     state TEXT DEFAULT '',
-    lockuguid TEXT,
+    lockuguid TEXT DEFAULT '',
     locktime DATETIME,
-    pausestate TEXT,
-    pauseuguid TEXT,
+    pausestate TEXT DEFAULT '',
+    pauseuguid TEXT DEFAULT '',
     pausetime DATETIME,
     assignto TEXT,
     uguid TEXT,
