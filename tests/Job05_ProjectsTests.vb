@@ -97,7 +97,15 @@ Public Class Job05_ProjectsTests
     Public Sub EmptyNameIsRefusedByTheFormAndATakenNameByThePage()
         Dim b As Site = Site.Admin()
         Dim sForm As String = b.GetPage("pman/proj_edit.aspx", "acttype=SUBMIT&act=ADD")
-        Assert.Contains("function isWhitespace(", sForm)
+        Assert.Contains("src=""../check.js""", sForm)
+        ' Every page whose markup writes a check script takes the helpers from check.js, which defines each one they call.
+        For Each f As String In IO.Directory.GetFiles(Environment.GetEnvironmentVariable("PRM_SITE"), "*.aspx", IO.SearchOption.AllDirectories)
+            If Regex.IsMatch(IO.File.ReadAllText(f), "gsWECheckScript|WriteCheckWarpJScript") Then Assert.Contains("src=""../check.js""", IO.File.ReadAllText(f))
+        Next
+        Dim sJs As String = b.GetPage("check.js")
+        For Each sName As String In "isWhitespace isInteger isFloat CheckNumber strlength isDateFormat isDateFormat1 datecompile getMDataValue".Split(" "c)
+            Assert.Contains("function " & sName & "(", sJs)
+        Next
         Assert.Matches("if\(isWhitespace\(pnameValue\)\)\s*\{[^}]*alert\(""\[Projname\]\\nMessage nonull""\)", sForm)
 
         AddProject(b, "J5 Twice")

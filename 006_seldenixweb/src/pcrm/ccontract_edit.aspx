@@ -2,6 +2,7 @@
 <%@ Import Namespace="seldenix.common" %>
 <html>
 <head><title><%= utils.getRes("pcrm_res", "cust_contract_title") %></title><link rel="stylesheet" href="../main.css">
+<script language="javascript" src="../check.js"></script>
 <script language="javascript">
 function openwin(u, n, w, h) { return window.open(u, n, 'width=' + w + ',height=' + h + ',resizable=yes,scrollbars=yes'); }
 function Hightlight_bg(id) { document.getElementById(id).style.backgroundColor = '#e3ecf8'; }
@@ -30,7 +31,7 @@ function createDatePicker(n, y, m, d) { function p(v) { return (v < 10 ? '0' : '
 </td></tr>
 </table>
 </form>
-<script language="javascript">function WECheck() { <%= oEdit.gsWECheckScript %> return true; }</script>
+<script language="javascript"><%= oEdit.WEExtendFieldSetScript() %>function WECheck() { <%= oEdit.gsWECheckScript %> return true; }</script>
 <% End If %>
 </body>
 </html>

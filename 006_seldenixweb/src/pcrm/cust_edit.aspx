@@ -2,6 +2,7 @@
 <%@ Import Namespace="seldenix.common" %>
 <html>
 <head><title><%= utils.getRes("menu_res", "cust_list") %></title><link rel="stylesheet" href="../main.css">
+<script language="javascript" src="../check.js"></script>
 <script language="javascript">
 function createDatePicker(n, y, m, d) { function p(v) { return (v < 10 ? '0' : '') + v; } document.write('<input class="input" size="10" name="' + n + '" id="' + n + '" value="' + y + '-' + p(m) + '-' + p(d) + '">'); }
 </script>
@@ -23,7 +24,7 @@ function createDatePicker(n, y, m, d) { function p(v) { return (v < 10 ? '0' : '
 </td></tr>
 </table>
 </form>
-<script language="javascript">function WECheck() { <%= oEdit.gsWECheckScript %> return true; }</script>
+<script language="javascript"><%= oEdit.WEExtendFieldSetScript() %>function WECheck() { <%= oEdit.gsWECheckScript %> return true; }</script>
 <%= oEdit.WriteLoadSubCateTree("../lib/loadsubcate.aspx", "fLoadSubCate", "frmcustadd", "ccountry", "cprovince", "") %>
 <iframe name="fLoadSubCate" style="display:none"></iframe>
 <% End If %>

@@ -2,6 +2,7 @@
 <%@ Import Namespace="seldenix.common" %>
 <html>
 <head><title><%= utils.getRes("sysconfig_res", "strsearchtitle") %></title><link rel="stylesheet" href="../main.css">
+<script language="javascript" src="../check.js"></script>
 <script language="javascript">
 function openwin(u, n, w, h) { return window.open(u, n, 'width=' + w + ',height=' + h + ',resizable=yes,scrollbars=yes'); }
 function Hightlight_bg(id) { document.getElementById(id).style.backgroundColor = '#e3ecf8'; }
@@ -27,7 +28,7 @@ function SetRtnVal(sGuid, sCode) {
 <table width="100%"><tr><%= oList.WGDisplayGridTopHeader() %></tr></table>
 <% oList.WGDisplayGrid("100%", "") %>
 </form>
-<script language="javascript">function WECheck() { <%= oEdit.gsWECheckScript %> return true; }</script>
+<script language="javascript"><%= oEdit.WEExtendFieldSetScript() %>function WECheck() { <%= oEdit.gsWECheckScript %> return true; }</script>
 <%= oList.WGWriteShowDetail("cust", sGuidListString & "", "cust_detail_frame.aspx") %>
 </body>
 </html>

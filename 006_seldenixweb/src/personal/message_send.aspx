@@ -2,6 +2,7 @@
 <%@ Import Namespace="seldenix.common" %>
 <html>
 <head><title><%= utils.getRes("personal_res", "msPERSONAL_MSGDETAIL_TITLE") %></title><link rel="stylesheet" href="../main.css">
+<script language="javascript" src="../check.js"></script>
 <script language="javascript">
 function AddReceiver(o) {
 	var f = document.fsend.uname;
@@ -26,7 +27,7 @@ function AddReceiver(o) {
 </table>
 </form>
 <script language="javascript">
-function WECheck() { <%= oEdit.gsWECheckScript %> return true; }
+<%= oEdit.WEExtendFieldSetScript() %>function WECheck() { <%= oEdit.gsWECheckScript %> return true; }
 if (document.fsend.uname.value == '') document.fsend.uname.value = '<%= HttpUtility.JavaScriptStringEncode(sOriginSender & "") %>';
 </script>
 </body>

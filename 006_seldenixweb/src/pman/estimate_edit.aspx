@@ -3,14 +3,9 @@
 <% Dim sSelf As String = "estimate_edit.aspx?pguid=" & Server.UrlEncode(gPguid & "") & "&eguid=" & Server.UrlEncode(sEstiGuid & "") & "&state=" & Server.UrlEncode(sState & "") %>
 <html>
 <head><title><%= utils.getRes("cateman_res", "EVALUATETIME_name") %></title><link rel="stylesheet" href="../main.css">
+<script language="javascript" src="../check.js"></script>
 <script language="javascript">
 function createDatePicker(n, y, m, d) { function p(v) { return (v < 10 ? '0' : '') + v; } document.write('<input class="input" size="10" name="' + n + '" id="' + n + '" value="' + y + '-' + p(m) + '-' + p(d) + '">'); }
-function isWhitespace(s) { return (s == null) || (/^\s*$/).test(s); }
-function isInteger(s) { return /^-?\d+$/.test(s); }
-function isFloat(s) { return /^-?\d*\.?\d+$/.test(s); }
-function strlength(s) { return s.length; }
-function isDateFormat(s) { return !isNaN(Date.parse(s.replace(/-/g, '/'))); }
-function isDateFormat1(s) { return isDateFormat(s); }
 <%= editlib.WEExtendFieldSetScript() %>
 </script>
 </head>

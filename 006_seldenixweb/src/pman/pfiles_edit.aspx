@@ -2,6 +2,7 @@
 <%@ Import Namespace="seldenix.common" %>
 <html>
 <head><title><%= utils.getRes("pman_res", "proj_Files_Title") %></title><link rel="stylesheet" href="../main.css">
+<script language="javascript" src="../check.js"></script>
 <script language="javascript">
 function createDatePicker(n, y, m, d) { function p(v) { return (v < 10 ? '0' : '') + v; } document.write('<input class="input" size="10" name="' + n + '" id="' + n + '" value="' + y + '-' + p(m) + '-' + p(d) + '">'); }
 <%= oedit.WEExtendFieldSetScript() %>

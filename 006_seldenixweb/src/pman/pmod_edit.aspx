@@ -3,13 +3,8 @@
 <% Dim bInput As Boolean = (sAction = "ADD" Or sAction = "EDIT") %>
 <html>
 <head><title><%= utils.getRes("pman_res", "proj_Module_Title") %></title><link rel="stylesheet" href="../main.css">
+<script language="javascript" src="../check.js"></script>
 <script language="javascript">
-function isWhitespace(s) { return (s == null) || (/^\s*$/).test(s); }
-function isInteger(s) { return /^-?\d+$/.test(s); }
-function isFloat(s) { return /^-?\d*\.?\d+$/.test(s); }
-function strlength(s) { return s.length; }
-function isDateFormat(s) { return !isNaN(Date.parse(s.replace(/-/g, '/'))); }
-function isDateFormat1(s) { return isDateFormat(s); }
 <%= oedit.WEExtendFieldSetScript() %>
 </script>
 </head>

@@ -1,7 +1,7 @@
 <%@ Page Language="vb" AutoEventWireup="false" Inherits="seldenix.web.bookr_edit" %>
 <%@ Import Namespace="seldenix.common" %>
 <html>
-<head><title><%= utils.getRes("resource_res", "book_detail") %></title><link rel="stylesheet" href="../main.css"></head>
+<head><title><%= utils.getRes("resource_res", "book_detail") %></title><link rel="stylesheet" href="../main.css"><script language="javascript" src="../check.js"></script></head>
 <body>
 <font color="red"><%= sMsg %> <%= sNoRecordMsg %></font>
 <% If Not bDeleteFlag Then %>
@@ -19,7 +19,7 @@
 </td></tr>
 </table>
 </form>
-<script language="javascript">function WECheck() { <%= bkEdit.gsWECheckScript %> return true; }</script>
+<script language="javascript"><%= bkEdit.WEExtendFieldSetScript() %>function WECheck() { <%= bkEdit.gsWECheckScript %> return true; }</script>
 <%= bkEdit.WriteLoadSubCateTree("../lib/loadsubcate.aspx", "fLoadSubCate", "frmbookadd", "bkcatetype", "bkdisk", "media") %>
 <iframe name="fLoadSubCate" style="display:none"></iframe>
 <% End If %>

@@ -3,6 +3,7 @@
 <head>
 <title><%= ptbugr_DeubgFLOW() %></title>
 <link rel="stylesheet" href="../main.css">
+<script language="javascript" src="../check.js"></script>
 <script language="javascript">
 function openwin(u, n, w, h) { return window.open(u, n, 'width=' + w + ',height=' + h + ',resizable=yes,scrollbars=yes'); }
 <%= editlib.WEExtendFieldSetScript() %>

@@ -4,16 +4,9 @@
 <title><%= ptCHKR_DETAIL() %></title>
 <meta http-equiv="Content-Type" content="text/html; charset=utf-8">
 <link rel="stylesheet" href="../main.css">
+<script language="javascript" src="../check.js"></script>
 <script language="javascript">
 function openwin(u,n,w,h){return window.open(u,n,'width='+w+',height='+h+',resizable=yes,scrollbars=yes');}
-function isWhitespace(s){return (s==null)||(/^\s*$/).test(s);}
-function isInteger(s){return /^-?\d+$/.test(s);}
-function isFloat(s){return /^-?\d*\.?\d+$/.test(s);}
-function CheckNumber(s){return /^\d*\.?\d+$/.test(s);}
-function strlength(s){return s.length;}
-function isDateFormat(s){return !isNaN(Date.parse(s.replace(/-/g,'/')));}
-function isDateFormat1(s){return isDateFormat(s);}
-function datecompile(a,b,sep){if(!a||!b)return true;return new Date(a.replace(/-/g,'/'))<=new Date(b.replace(/-/g,'/'));}
 <%= editlib.WEExtendFieldSetScript() %>
 </script>
 </head>

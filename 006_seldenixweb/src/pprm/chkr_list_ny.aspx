@@ -4,12 +4,11 @@
 <title><%= ptCHKR_CONFTITLE() %></title>
 <meta http-equiv="Content-Type" content="text/html; charset=utf-8">
 <link rel="stylesheet" href="../main.css">
+<script language="javascript" src="../check.js"></script>
 <script language="javascript">
 function openwin(u,n,w,h){return window.open(u,n,'width='+w+',height='+h+',resizable=yes,scrollbars=yes');}
 function Hightlight_bg(id){var o=document.getElementById(id);if(o)o.style.backgroundColor='#ffffcc';}
 function Restore_bg(id,c){var o=document.getElementById(id);if(o)o.style.backgroundColor='';}
-function CheckNumber(s){return /^\d*\.?\d+$/.test(s);}
-function datecompile(a,b,sep){if(!a||!b)return true;return new Date(a.replace(/-/g,'/'))<=new Date(b.replace(/-/g,'/'));}
 function showdetailchkr2(n,g){var f=document.getElementById('FrmShowDetailchkr');f.action='chkr_detail_frame.aspx?m=2';showdetailchkr(n,g);f.action='chkr_detail_frame.aspx';}
 function changechksel(){var a=document.getElementsByName('chkSel');for(var i=0;i<a.length;i++)a[i].checked=document.getElementById('chkselall').checked;}
 function dosearch(){document.frmbgadd.issubmit.value='';document.frmbgadd.submit();}

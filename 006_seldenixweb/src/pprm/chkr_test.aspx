@@ -4,14 +4,9 @@
 <title><%= ptCHKR_TEST_REPORT() %></title>
 <meta http-equiv="Content-Type" content="text/html; charset=utf-8">
 <link rel="stylesheet" href="../main.css">
+<script language="javascript" src="../check.js"></script>
 <script language="javascript">
 function openwin(u,n,w,h){return window.open(u,n,'width='+w+',height='+h+',resizable=yes,scrollbars=yes');}
-function isWhitespace(s){return (s==null)||(/^\s*$/).test(s);}
-function isInteger(s){return /^-?\d+$/.test(s);}
-function isFloat(s){return /^-?\d*\.?\d+$/.test(s);}
-function strlength(s){return s.length;}
-function isDateFormat(s){return !isNaN(Date.parse(s.replace(/-/g,'/')));}
-function isDateFormat1(s){return isDateFormat(s);}
 <%= editlib.WEExtendFieldSetScript() %>
 </script>
 </head>

@@ -4,11 +4,10 @@
 <title><%= ptWorkFlow_TITLE() %></title>
 <meta http-equiv="Content-Type" content="text/html; charset=utf-8">
 <link rel="stylesheet" href="../main.css">
+<script language="javascript" src="../check.js"></script>
 <script language="javascript">
 function openwin(u,n,w,h){return window.open(u,n,'width='+w+',height='+h+',resizable=yes,scrollbars=yes');}
 function SendMsg(u,t,l){openwin('../personal/message_send.aspx?r='+encodeURIComponent(u||'')+'&t='+encodeURIComponent(t||'')+'&l='+(l||''),'SendMessage','640','480');}
-function CheckNumber(s){return /^\d*\.?\d+$/.test(s);}
-function datecompile(a,b,sep){if(!a||!b)return true;return new Date(a.replace(/-/g,'/'))<=new Date(b.replace(/-/g,'/'));}
 function CheckTaskForm(){
 if(document.form1.addnewtask[0].checked){
 <%= tasklib.WriteCheckWarpJScript("form1", "txtdtend", "txt_dur", "sel_tasktp", "iscontrol", "max_worktime", "warning_finishdate", "error_finishdate", "warning_pduration", "error_pduration", "", "P") %>

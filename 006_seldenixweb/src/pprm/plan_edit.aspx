@@ -4,9 +4,8 @@
 <title><%= utils.getRes("plan_res", "ptEditTask") %></title>
 <meta http-equiv="Content-Type" content="text/html; charset=utf-8">
 <link rel="stylesheet" href="../main.css">
+<script language="javascript" src="../check.js"></script>
 <script language="javascript">
-function CheckNumber(s){return /^\d*\.?\d+$/.test(s);}
-function datecompile(a,b,sep){if(!a||!b)return true;return new Date(a.replace(/-/g,'/'))<=new Date(b.replace(/-/g,'/'));}
 function CheckForm(){
 var f=document.frmplan;
 if(/^\s*$/.test(f.txt_name.value)){alert('<%= utils.SJScriptStrEnc(utils.getRes("plan_res", "ptTASK_NAME")) %>');f.txt_name.focus();return false;}

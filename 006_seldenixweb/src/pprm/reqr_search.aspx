@@ -3,6 +3,7 @@
 <head>
 <title><%= Server.HtmlEncode(msPName & "") %></title>
 <link rel="stylesheet" href="../main.css">
+<script language="javascript" src="../check.js"></script>
 <script language="javascript">
 function Hightlight_bg(id) { var e = document.getElementById(id); if (e) e.className = 'tdover'; }
 function Restore_bg(id, c) { var e = document.getElementById(id); if (e) e.className = c; }

@@ -2,6 +2,7 @@
 <%@ Import Namespace="seldenix.common" %>
 <html>
 <head><title><%= utils.getRes("plan_res", "ptDETAIL") %></title><link rel="stylesheet" href="../main.css">
+<script language="javascript" src="../check.js"></script>
 <script language="javascript">
 function createDatePicker(n, y, m, d) { function p(v) { return (v < 10 ? '0' : '') + v; } document.write('<input class="input" size="10" name="' + n + '" id="' + n + '" value="' + y + '-' + p(m) + '-' + p(d) + '">'); }
 </script>
@@ -22,6 +23,6 @@ function createDatePicker(n, y, m, d) { function p(v) { return (v < 10 ? '0' : '
 </td></tr>
 </table>
 </form>
-<script language="javascript">function WECheck() { <%= oUser.Editor.gsWECheckScript %> return true; }</script>
+<script language="javascript"><%= oUser.Editor.WEExtendFieldSetScript() %>function WECheck() { <%= oUser.Editor.gsWECheckScript %> return true; }</script>
 </body>
 </html>
