@@ -57,6 +57,11 @@ Public Class Job11_PlanTests
         Dim tA As String = AddTask(b, p, "", "J11 Phase", "", "2026-03-02", "2026-03-13", "80")
         Dim tB As String = AddTask(b, p, tA, "J11 Build", "workcate__DEV", "2026-03-02", "2026-03-13", "60")
         Dim tC As String = AddTask(b, p, tA, "J11 Check", "workcate__TEST", "2026-03-09", "2026-03-13", "20")
+        ' The batch form's first view, opened from the plan list, lists the child tasks; its "all tasks" choice is the one the page reads.
+        Dim sFirst As String = b.GetPage("pprm/plan_edit_batch.aspx", PageForm.Find(b.GetPage("pprm/plan_list.aspx", "lastpcd=" & p), "href=""plan_edit_batch\.aspx\?([^""]*)""").Replace("&amp;", "&"))
+        Assert.Contains("J11 Check", sFirst)
+        Dim sAll As String = PageForm.Find(sFirst, "name=""sltTGuid""[^>]*>\s*<option value=['""]?([^'"">]*)")
+        Assert.Contains("J11 Check", b.PostPage("pprm/plan_edit_batch.aspx", "sltTGuid=" & sAll, "lastpcd=" & p))
         ' The batch form posts its rows behind one empty row; the build task gets a new name, a later
         ' end, 50 % and 100 h.
         Dim s As String = b.PostPage("pprm/plan_edit_batch.aspx", "issubmit=Y&sltTGuid=all&gguid=&gguid=" & tB & "&task_name=&task_name=J11 Build2" & _

@@ -11,6 +11,11 @@ Public Class Job13_DailyTests
         Return b.PostPage("pdaily/drpt_edit.aspx", sForm, "action=" & sAction & "&thedate=" & sDay & "&uguid=" & PlanAdmin & "&pguid=" & p & "&tguid=" & t)
     End Function
 
+    ' The first work type that drpt_edit's list offers for a task.
+    Private Shared Function WorkType(ByVal b As Site, ByVal p As String, ByVal t As String) As String
+        Return PageForm.Find(Report(b, p, t, "2026-03-02", "add", ""), "name=""wcate1""[^>]*><OPTION value='([^']+)'")
+    End Function
+
     ' ADMIN's row of the staff page, edited and updated with these fields ("teclevel_edit=7", ...).
     Private Shared Function SetAdminStaff(ByVal b As Site, ByVal ParamArray aFields As String()) As String
         Dim s As String = b.GetPage("pdaily/staff_evaluate.aspx")
@@ -31,7 +36,7 @@ Public Class Job13_DailyTests
         Dim t As String = AddTask(b, p, "", "J13 Coding", "workcate__DEV", "2026-03-02", "2026-03-13", "40")
         Assert.Matches("J13 Coding[\s\S]*drpt_edit\.aspx\?[^']*tguid=" & t & "[^']*&action=add", _
                        b.GetPage("pdaily/drpt_showtask.aspx", "issubmit=Y&txtdatesel=2026-03-02&uguid=" & PlanAdmin & "&curpguid=" & p))
-        Report(b, p, t, "2026-03-02", "add", "formact=save&rowcount=1&wcate1=workcate__DEV&worktime1=8&workcontent1=J13 day one&progress=20")
+        Report(b, p, t, "2026-03-02", "add", "formact=save&rowcount=1&wcate1=" & WorkType(b, p, t) & "&worktime1=8&workcontent1=J13 day one&progress=20")
         Report(b, p, t, "2026-03-03", "add", "formact=save&rowcount=2&wcate1=workcate__DEV&worktime1=5&workcontent1=J13 day two" & _
                "&wcate2=workcate__TEST&worktime2=1.5&workcontent2=J13 tests&progress=35")
         Assert.Contains("J13 day one", b.PostPage("pdaily/drpt_check.aspx", "action="))
@@ -43,7 +48,7 @@ Public Class Job13_DailyTests
         ' unchecked ones apart.
         Assert.Matches("J13 Coding[\s\S]*?8 / 40", b.GetPage("pprm/plan_list.aspx", "lastpcd=" & p))
         s = b.GetPage("pdaily/drpt_monthrpt.aspx", "show=data&seluguid=" & PlanAdmin & "&selpguid=" & p & "&datstartdate=2026-03-01&datfinishdate=2026-03-31")
-        Assert.Matches("Development[\s\S]*?8h", s)
+        Assert.Matches("Development[\s\S]*?" & Res("pdaily_res", "ptNormalWork") & "<B>: 8h", s)
         Assert.Contains("6.5h", s)
     End Sub
 
@@ -78,6 +83,16 @@ Public Class Job13_DailyTests
         s = b.PostPage("pdaily/techlevel_list.aspx", ServerForm(s, "__EVENTTARGET=" & PostBackTarget(s, "\+"), _
                        sFoot & "$tllevel_add=7", sFoot & "$tldesc_add=J13 Senior", sFoot & "$tlbasebonus_add=1000"))
         Assert.Contains("J13 Senior", s)
+        ' A level that is there already gets the page's message and no second row, technical and head levels alike.
+        For Each k As String() In New String()() {New String() {"techlevel_list", "tl", "7"}, New String() {"headlevel_list", "hl", "9"}}
+            For i As Integer = 1 To 2
+                s = b.GetPage("pdaily/" & k(0) & ".aspx")
+                sFoot = PageForm.Find(s, "name=""([^""]*)\$" & k(1) & "level_add""")
+                s = b.PostPage("pdaily/" & k(0) & ".aspx", ServerForm(s, "__EVENTTARGET=" & PostBackTarget(s, "\+"), sFoot & "$" & k(1) & "level_add=" & k(2), sFoot & "$" & k(1) & "desc_add=J13 Twice" & i))
+            Next
+            Assert.Contains(Res("pdaily_res", k(1) & "level_dup"), s)
+            Assert.DoesNotContain("J13 Twice2", s)
+        Next
         ' ADMIN gets level 7 on the staff page, which then keeps the level from being deleted.
         Assert.Matches("<td>ADMIN</td><td>Administrator</td><td>[^<]*</td><td[^>]*>7</td>", SetAdminStaff(b, "teclevel_edit=7"))
         s = b.GetPage("pdaily/techlevel_list.aspx")
@@ -92,6 +107,11 @@ Public Class Job13_DailyTests
     Public Sub AMonthIsEvaluatedCheckedByTheManagerConfirmedAndReviewed()
         Dim b As Site = Site.Admin()
         SetAdminStaff(b, "seniormember_edit=" & PlanAdmin)
+        ' Seven checked hours of a work type from the report form's list, in April: the period of "05" with months starting on the 1st.
+        Dim p As String = PageForm.AddProject(b, "J13 Month")
+        Dim t As String = AddTask(b, p, "", "J13 April task", "workcate__DEV", "2026-04-06", "2026-04-10", "40")
+        Report(b, p, t, "2026-04-06", "add", "formact=save&rowcount=1&wcate1=" & WorkType(b, p, t) & "&worktime1=7&workcontent1=J13 april&progress=10")
+        Report(b, p, t, "2026-04-06", "check", "formact=check&checkmemo=ok")
         Const sMonth As String = "txtYear=2026&sel_mon=05"
         Dim s As String = b.PostPage("pdaily/drpt_montheval.aspx", sMonth & "&sear=search")
         Dim k As String = PageForm.Find(s, "name=""uguid(\d+)"" value=""" & PlanAdmin)
@@ -110,7 +130,10 @@ Public Class Job13_DailyTests
         sConfirm = b.PostPage("pdaily/drpt_monthconfirm.aspx", sMonth & "&sear=search")
         b.PostPage("pdaily/drpt_monthconfirm.aspx", PageForm.Fields(sConfirm, "frmConfirm", "submi=submit", "checkbox" & k & "=Y"), PageForm.Find(sConfirm, "drpt_monthconfirm\.aspx\?(i=\d+)"))
         Assert.Matches("Administrator[\s\S]*?9\.3", b.PostPage("pdaily/drpt_monthreview.aspx", sMonth & "&sear=search"))
-        Assert.Matches("Administrator[\s\S]*?9\.3", b.PostPage("pdaily/rpt_mreview_person.aspx", "sear=search&txtStartYear=2026&sel_monStart=05&txtEndYear=2026&sel_monEnd=05"))
+        s = b.PostPage("pdaily/rpt_mreview_person.aspx", "sear=search&txtStartYear=2026&sel_monStart=05&txtEndYear=2026&sel_monEnd=05")
+        Assert.Matches("Administrator[\s\S]*?9\.3", s)
+        ' The evaluation's normal hours are April's seven.
+        Assert.Matches("Administrator</A></td>\s*<td[^>]*>[^<]*</td>\s*<td align=""right"">7\.0</td>", s)
     End Sub
 
 End Class

@@ -333,7 +333,7 @@ CREATE TABLE daily_workcost (
 );
 
 CREATE TABLE month_headshiplevel (
-    hllevel INTEGER,
+    hllevel INTEGER UNIQUE,
     hldesc TEXT,
     hldesclong TEXT,
     hlbasebonus NUMERIC,
@@ -382,7 +382,7 @@ CREATE TABLE month_score (
 );
 
 CREATE TABLE month_techlevel (
-    tllevel INTEGER,
+    tllevel INTEGER UNIQUE,
     tldesc TEXT,
     tldesclong TEXT,
     tlworkfeelv NUMERIC,

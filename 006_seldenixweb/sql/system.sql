@@ -2981,7 +2981,12 @@ INSERT INTO sys_catetree(cgroup,cateparent,catecode,rescode,sortid,isworktime,is
 ('workcate','','REWORK','workcate__REWORK',2,'1','','Y','DEVELOP'),
 ('workcate','','MANAGE','workcate__MANAGE',3,'1','','Y','MANAGE'),
 ('workcate','','TEST','workcate__TEST',4,'1','','Y','SQA'),
-('workcate','','OTHER','workcate__OTHER',5,'1','','Y','OTHER');
+('workcate','','OTHER','workcate__OTHER',5,'1','','Y','OTHER'),
+('workcate','DEV','CODE','workcate_DEV_CODE',1,'','','Y',''),
+('workcate','REWORK','FIX','workcate_REWORK_FIX',1,'','','Y',''),
+('workcate','MANAGE','PLAN','workcate_MANAGE_PLAN',1,'','','Y',''),
+('workcate','TEST','RUN','workcate_TEST_RUN',1,'','','Y',''),
+('workcate','OTHER','MISC','workcate_OTHER_MISC',1,'','','Y','');
 INSERT INTO sys_resource(resgroup,rescode,res_1250) SELECT 'catetree_res',column1,column2 FROM (VALUES
 ('country__CN','China'),
 ('country_CN_BJ','Beijing'),
@@ -2992,7 +2997,12 @@ INSERT INTO sys_resource(resgroup,rescode,res_1250) SELECT 'catetree_res',column
 ('workcate__REWORK','Rework'),
 ('workcate__MANAGE','Management'),
 ('workcate__TEST','Test'),
-('workcate__OTHER','Other'));
+('workcate__OTHER','Other'),
+('workcate_DEV_CODE','Coding'),
+('workcate_REWORK_FIX','Fixing'),
+('workcate_MANAGE_PLAN','Planning'),
+('workcate_TEST_RUN','Testing'),
+('workcate_OTHER_MISC','Miscellaneous'));
 -- Project states D (in development) and T (in test): the project form's default and the "active" states the lists filter on.
 INSERT INTO sys_infolist(gguid,infocode,infovalue,infodesc,infosort,isvalid,managedesc,canedit) VALUES
 ('{00000000-0000-0000-0005-000000000001}','pPROJSTATE','D','Developing',4,'Y',NULL,'Y'),

@@ -126,7 +126,7 @@ Public Class headlevel_list
                 utils.getSQL(sqlstr, Cols, tableName, "insert")
                 Try
                     sqlstr2 = ""
-                    db.ExecuteSQL(sqlstr2, sqlstr)
+                    If db.ExecuteSQL(sqlstr2, sqlstr) <> 0 Then Throw New Exception(sqlstr)
                 Catch err
                     err_label.Text = utils.getRes("pdaily_res", "hllevel_dup")
                     err_label.Visible = True

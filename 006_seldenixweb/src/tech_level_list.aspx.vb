@@ -110,7 +110,7 @@ Public Class techlevel_list
                 ' Any failed insert is reported as a duplicate level. The grid is still rebound
                 ' and the grade info refreshed afterwards.
                 Try
-                    ExecuteSQL("", re)
+                    If ExecuteSQL("", re) <> 0 Then Throw New Exception(re)
                 Catch ex As Exception
                     err_label.Text = getRes("pdaily_res", "tllevel_dup")
                     err_label.Visible = True

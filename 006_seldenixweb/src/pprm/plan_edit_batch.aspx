@@ -28,7 +28,7 @@ function dosearch(){document.frmBatch.issubmit.value='';document.frmBatch.submit
  <font color="red"><%= sMsg %></font><%= msMsg %></td>
 <td nowrap align="right">
  <select name="sltVguid" class="input"><%= utils.getPVerListHtmlOptions(mPguid, sSelectedVGuid, utils.getRes("ptest_res", "ptALL_VERSION"), True) %></select>
- <select name="sltTGuid" class="input"><%= utils.getPTaskTreeHtmlOptions(mPguid, sParentTaskGuid, utils.getRes("ptest_res", "ptALL_TASK"), "", True) %></select>
+ <select name="sltTGuid" class="input"><option value="all"><%= utils.HtmlEncode(utils.getRes("ptest_res", "ptALL_TASK")) %></option><%= utils.getPTaskTreeHtmlOptions(mPguid, sParentTaskGuid, "", "", True) %></select>
  <select name="taskstate" class="input"><%= utils.getCollListHtmlOptions("pTASKSTATE", mstaskstates & "", utils.getRes("ptest_res", "ptALL_STATUS"), True) %></select>
  <input type="button" class="btn" value="<%= utils.getRes("chkr_res", "ptSearch") %>" onclick="dosearch();">
  <a href="plan_list.aspx?sltVguid=<%= Server.UrlEncode(sSelectedVGuid & "") %>&taskstate=<%= Server.UrlEncode(mstaskstates & "") %>"><%= utils.getRes("menu_res", "plan_list") %></a>

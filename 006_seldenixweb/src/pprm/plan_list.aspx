@@ -23,7 +23,7 @@ function goContext(g,n,h,d){return false;}
  <% If utils.getPerm(mPguid, "task_tadmin") Then %>
  <input type="button" class="btn" value="<%= utils.getRes("plan_res", "ptAddTask") %>" onclick="openwin('plan_add.aspx?act=add&pguid=<%= utils.SJScriptStrEnc(Server.UrlEncode(mPguid & "")) %>&sltVguid=<%= utils.SJScriptStrEnc(Server.UrlEncode(sSelectedVGuid & "")) %>','planadd','800','600');">
  <a href="plan_add_batch.aspx?pguid=<%= Server.UrlEncode(mPguid & "") %>&sltVguid=<%= Server.UrlEncode(sSelectedVGuid & "") %>"><%= utils.getRes("pdaily_res", "msADDRow") %></a>
- <a href="plan_edit_batch.aspx?sltVguid=<%= Server.UrlEncode(sSelectedVGuid & "") %>&states=<%= Server.UrlEncode(mstaskstates & "") %>"><%= utils.getRes("plan_res", "ptEditTask") %></a>
+ <a href="plan_edit_batch.aspx?sltTGuid=all&sltVguid=<%= Server.UrlEncode(sSelectedVGuid & "") %>&states=<%= Server.UrlEncode(mstaskstates & "") %>"><%= utils.getRes("plan_res", "ptEditTask") %></a>
  <a href="plan_import.aspx"><%= utils.getRes("menu_res", "plan_import") %></a>
  <% End If %>
  <a href="plan_list_workdetail.aspx?sltVguid=<%= Server.UrlEncode(sSelectedVGuid & "") %>&taskstate=<%= Server.UrlEncode(mstaskstates & "") %>"><%= utils.getRes("plan_res", "ptVIEWWORK") %></a>
