@@ -51,6 +51,13 @@ Public Class Job15_ReportTests
             Assert.Contains("ALT='" & v & "'", sHub)
         Next
         Assert.Matches("(<td align='left'>0</td>.*){2}<td align='left'>3</td>", sHub)
+        ' The images that draw the bars are served.
+        Dim aImages As MatchCollection = Regex.Matches(sHub, "SRC='\.\./(images/[^']+)'")
+        Assert.NotEmpty(aImages)
+        For Each m As Match In aImages
+            b.GetPage(m.Groups(1).Value)
+            Assert.Equal(200, b.Status)
+        Next
         ' Effort: hours per phase and task type, the development subtotal, the shares and the two pies.
         Dim sEffort As String = b.PostPage("pman/effort_report.aspx", Site.Form("selProj", p, "selVer", ""))
         Assert.Contains("Type total 2 _ 2 _ 1 _ 3 ", Text(sEffort))

@@ -26,7 +26,7 @@ Public Class Job17_OrderTests
     Private Shared Function AddOrder(ByVal b As Site, ByVal p As String, ByVal sName As String, ByVal sHours As String, ByVal sDevHours As String) As String
         b.PostPage("pman/porder_edit.aspx", Site.Form("orderdate", "2026-03-25", "ordercd", "", "chk_ordercd", "Y", "ordername", sName, "pguid", p, "vguid", "", _
             "orderfee", "100", "contactman", "Ann", "masterman", "Bob", "orderworktime", sHours, "developworktime", sDevHours, "state", "N", "ordertype", "DEV", _
-            "calculatetype", "TIME", "orderstartdate", "2026-03-01", "orderenddate", "2026-03-31", "ordermemo", "m"), "acttype=SUBMIT&act=ADD&submit=Y&pguid=&fguid=")
+            "calculatetype", "P", "orderstartdate", "2026-03-01", "orderenddate", "2026-03-31", "ordermemo", "m"), "acttype=SUBMIT&act=ADD&submit=Y&pguid=&fguid=")
         Return "fguid=" & Uri.EscapeDataString(Regex.Match(b.Headers, "fguid=(\{[^&]+\})").Groups(1).Value)
     End Function
 
@@ -52,8 +52,12 @@ Public Class Job17_OrderTests
     Public Sub WorkTimeIsReckonedOverTheChosenDaysOrNotAtAll()
         Dim b As Site = Site.Admin()
         Dim p As String = AddProject(b, "J17 Span")
-        Assert.Equal("2", WorkTime(b, p, "D", "2026-03-01", "2026-03-15"))
-        Assert.Equal("0", WorkTime(b, p, "N", "2026-03-01", "2026-03-31"))
+        ' Each type the order form lists gives its figure: the project's checked hours, the version's (none chosen: all), the chosen days', none.
+        Dim a As New ArrayList
+        For Each m As Match In Regex.Matches(Regex.Match(b.GetPage("pman/porder_edit.aspx", "acttype=SUBMIT&act=ADD"), "name=['""]?calculatetype[\s\S]*?</select>").Value, "value=['""]?(\w+)")
+            a.Add(m.Groups(1).Value & "=" & WorkTime(b, p, m.Groups(1).Value, "2026-03-01", "2026-03-15"))
+        Next
+        Assert.Equal("P=3 V=3 D=2 N=0", String.Join(" ", a.ToArray()))
     End Sub
 
     <Fact>
