@@ -465,8 +465,10 @@ INSERT INTO sys_resource(resgroup,rescode,res_1250) SELECT 'infolist_res',column
 ('BUGRACTION_B_Y_V','Confirmed to verified'),
 ('BUGRACTION_B_Z_N','Suspended to new'),
 ('BUGROBJECT_BUGR','Bug'),
-('calculatetype_FIXED','Fixed price'),
-('calculatetype_TIME','By time'),
+('calculatetype_D','Checked hours in the order period'),
+('calculatetype_N','No work time'),
+('calculatetype_P','Checked hours of the project'),
+('calculatetype_V','Checked hours of the version'),
 ('CALTYPE_CAL_DEFAULT','Standard calendar'),
 ('CHKRACTION_C__N','Submit as new'),
 ('CHKRACTION_C__Y','Submit as confirmed'),
@@ -2515,8 +2517,10 @@ INSERT INTO sys_infolist(gguid,infocode,infovalue,infodesc,infosort,isvalid,mana
 ('{00000000-0000-0000-0001-000000000175}','order_type','MAINT','Maintenance',2,'Y',NULL,'Y'),
 ('{00000000-0000-0000-0001-000000000176}','orderstate','N','Open',1,'Y',NULL,'Y'),
 ('{00000000-0000-0000-0001-000000000177}','orderstate','Y','Done',2,'Y',NULL,'Y'),
-('{00000000-0000-0000-0001-000000000178}','calculatetype','FIXED','Fixed price',1,'Y',NULL,'Y'),
-('{00000000-0000-0000-0001-000000000179}','calculatetype','TIME','By time',2,'Y',NULL,'Y'),
+('{00000000-0000-0000-0001-000000000178}','calculatetype','P','Checked hours of the project',1,'Y',NULL,'Y'),
+('{00000000-0000-0000-0001-000000000179}','calculatetype','V','Checked hours of the version',2,'Y',NULL,'Y'),
+('{00000000-0000-0000-0001-000000000230}','calculatetype','D','Checked hours in the order period',3,'Y',NULL,'Y'),
+('{00000000-0000-0000-0001-000000000231}','calculatetype','N','No work time',4,'Y',NULL,'Y'),
 ('{00000000-0000-0000-0001-000000000180}','res_borrowtype','N','Available',1,'Y',NULL,'Y'),
 ('{00000000-0000-0000-0001-000000000181}','res_borrowtype','Y','Borrowed',2,'Y',NULL,'Y'),
 ('{00000000-0000-0000-0001-000000000182}','res_statustype','Y','Normal',1,'Y',NULL,'Y'),
@@ -2975,7 +2979,12 @@ INSERT INTO sys_catetree(cgroup,cateparent,catecode,rescode,sortid,isworktime,is
 ('workcate','','REWORK','workcate__REWORK',2,'1','','Y','DEVELOP'),
 ('workcate','','MANAGE','workcate__MANAGE',3,'1','','Y','MANAGE'),
 ('workcate','','TEST','workcate__TEST',4,'1','','Y','SQA'),
-('workcate','','OTHER','workcate__OTHER',5,'1','','Y','OTHER');
+('workcate','','OTHER','workcate__OTHER',5,'1','','Y','OTHER'),
+('workcate','DEV','CODE','workcate_DEV_CODE',1,'','','Y',''),
+('workcate','REWORK','FIX','workcate_REWORK_FIX',1,'','','Y',''),
+('workcate','MANAGE','PLAN','workcate_MANAGE_PLAN',1,'','','Y',''),
+('workcate','TEST','RUN','workcate_TEST_RUN',1,'','','Y',''),
+('workcate','OTHER','MISC','workcate_OTHER_MISC',1,'','','Y','');
 INSERT INTO sys_resource(resgroup,rescode,res_1250) SELECT 'catetree_res',column1,column2 FROM (VALUES
 ('country__CN','China'),
 ('country_CN_BJ','Beijing'),
@@ -2986,7 +2995,12 @@ INSERT INTO sys_resource(resgroup,rescode,res_1250) SELECT 'catetree_res',column
 ('workcate__REWORK','Rework'),
 ('workcate__MANAGE','Management'),
 ('workcate__TEST','Test'),
-('workcate__OTHER','Other'));
+('workcate__OTHER','Other'),
+('workcate_DEV_CODE','Coding'),
+('workcate_REWORK_FIX','Fixing'),
+('workcate_MANAGE_PLAN','Planning'),
+('workcate_TEST_RUN','Testing'),
+('workcate_OTHER_MISC','Miscellaneous'));
 -- Project states D (in development) and T (in test): the project form's default and the "active" states the lists filter on.
 INSERT INTO sys_infolist(gguid,infocode,infovalue,infodesc,infosort,isvalid,managedesc,canedit) VALUES
 ('{00000000-0000-0000-0005-000000000001}','pPROJSTATE','D','Developing',4,'Y',NULL,'Y'),
