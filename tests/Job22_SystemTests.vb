@@ -43,6 +43,12 @@ Public Class Job22_SystemTests
 
         Dim sMenu As String = AddMenu(b, "PERSONAL", "J22 Menu")
         Assert.Contains("<a href=""pprm/mytasks.aspx?j22"" target=""main"">J22 Menu</a>", b.GetPage("prm_menu.aspx"))
+        ' Edited: moved before the first home page, with another link and a flag.
+        Dim fEdit As J09Form = J09Steps.Form(b, "sysconfig/menu_edit.aspx", "action=edit&showcd=&menucd=" & sMenu, "frmmenu")
+        Assert.Equal("9", fEdit.Value("sort_id"))
+        fEdit.SetField("mparent", "HOMEPAGES").SetField("sort_id", "0").SetField("menuhref", "pprm/myworks.aspx?j22").SetField("isvisible", "on").SetField("targetname", "on").Submit(b)
+        Assert.Matches("(?s)myworks.aspx\?j22""[^>]*>J22 Menu</a>.*home_all.aspx", b.GetPage("prm_menu.aspx"))
+        Assert.Matches("\[" & sMenu & "\]</font></td>\s*<td[^>]*>[^<]*</td>\s*<td[^>]*>pprm/myworks.aspx\?j22</td>\s*<td[^>]*>Y</td>", b.GetPage("sysconfig/menu_list.aspx"))
         b.GetPage("sysconfig/menu_edit.aspx", "action=delete&showcd=&menucd=" & sMenu)
         Assert.DoesNotContain("J22 Menu", b.GetPage("prm_menu.aspx"))
     End Sub
@@ -105,5 +111,21 @@ Public Class Job22_SystemTests
         Assert.Contains("Fail<BR><BR>", sEnc.GetString(r.GetBytes("sysconfig/selfcheck.aspx", "pcode=MYTASK", "")))
         Assert.Contains("My task list report", sEnc.GetString(r.GetBytes("sysconfig/selfcheck.aspx", "pcode=MYTASK", "", "PRM_Tear")))
         Assert.Contains("Error<BR><BR>", sEnc.GetString(r.GetBytes("sysconfig/selfcheck.aspx", "pcode=NONE", "", "PRM_Tear")))
+
+        ' A message waiting on a working day: the report and the mail list it.
+        Dim sUser As String = CType(Site.Host().InSite(GetType(UserProbe)), UserProbe).AddUser("J22M", "pw")
+        b.PostPage("personal/message_send.aspx", "uname=" & sUser & "&txtTitle=J22+waiting&txtContent=x&Url=", "action=send")
+        Dim sToday As String = Now.ToString("yyyy-MM-dd")
+        b.GetPage("pdaily/calendar_config.aspx", "saction=save&sltYear=" & Now.Year & "&lstcalendar2=CAL_DEFAULT&sltDateType2=DSNORMAL&memo=J22&txtdateselFrom=" & sToday & "&txtdateselTo=" & sToday)
+        Dim sDir As String = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "j22mail" & Guid.NewGuid().ToString("N"))).FullName
+        CType(Site.Host().InSite(GetType(MailProbe)), MailProbe).SetMailServer(sDir)
+        Try
+            Assert.Matches("(?s)New messages for J22M name\.<table.*>J22 waiting</a>", sEnc.GetString(r.GetBytes("sysconfig/selfcheck.aspx", "pcode=MSGLIST_NOTIFY&sendmail=Y", "", "PRM_Tear")))
+            Dim sMail As String = Array.Find(IO.Directory.GetFiles(sDir), Function(f) IO.File.ReadAllText(f).Contains("j22m@localhost"))
+            Assert.Contains(">J22 waiting</a>", sEnc.GetString(Convert.FromBase64String(IO.File.ReadAllText(sMail).Split(New String() {vbCrLf & vbCrLf}, 2, StringSplitOptions.None)(1))))
+        Finally
+            CType(Site.Host().InSite(GetType(MailProbe)), MailProbe).SetMailServer("localhost")
+            IO.Directory.Delete(sDir, True)
+        End Try
     End Sub
 End Class

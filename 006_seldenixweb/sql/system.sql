@@ -3,7 +3,7 @@ CREATE TABLE sys_resource(resgroup TEXT COLLATE NOCASE NOT NULL,rescode TEXT COL
 CREATE TABLE sys_infolist(gguid TEXT PRIMARY KEY,infocode TEXT COLLATE NOCASE,infovalue TEXT COLLATE NOCASE,infodesc TEXT,infosort INTEGER,isvalid TEXT,btime DATETIME,mtime DATETIME,managedesc TEXT,canedit TEXT);
 CREATE TABLE sys_infocfg(infocode TEXT COLLATE NOCASE,canvalid TEXT,canadd TEXT,candelete TEXT,canupdate TEXT,delchecksql1 TEXT,delchecksql2 TEXT,delchecksql3 TEXT,delchecksql4 TEXT,delchecksql5 TEXT);
 CREATE TABLE sys_config(cfgcd TEXT COLLATE NOCASE,cfgvalue TEXT,cfgdefault TEXT);
-CREATE TABLE sys_menu(menucd TEXT COLLATE NOCASE,menuparent TEXT COLLATE NOCASE,treelevel INTEGER,rescd TEXT,descrescd TEXT,isvisible TEXT,imgsrc TEXT DEFAULT '',menuhref TEXT,targetname TEXT DEFAULT '',btime DATETIME,sortid INTEGER,ifprojshow TEXT,issystem TEXT,isvalid TEXT,versioncheck TEXT DEFAULT '',userguid TEXT DEFAULT '',projguid TEXT DEFAULT '');
+CREATE TABLE sys_menu(menucd TEXT COLLATE NOCASE,menuparent TEXT COLLATE NOCASE,treelevel INTEGER,rescd TEXT,descrescd TEXT,isvisible TEXT,imgsrc TEXT DEFAULT '',menuhref TEXT,targetname TEXT DEFAULT '',btime DATETIME,mtime DATETIME,sortid INTEGER,ifprojshow TEXT,issystem TEXT,isvalid TEXT,versioncheck TEXT DEFAULT '',userguid TEXT DEFAULT '',projguid TEXT DEFAULT '');
 CREATE TABLE sys_function(funccd TEXT COLLATE NOCASE,treelevel INTEGER,funcparent TEXT COLLATE NOCASE,rescd TEXT,descrescd TEXT,funcstyle TEXT,sysobjtp TEXT COLLATE NOCASE,sortid INTEGER);
 CREATE TABLE sys_permission(uguid TEXT,pguid TEXT,funcid TEXT COLLATE NOCASE);
 CREATE TABLE role_permission(role_code TEXT COLLATE NOCASE,permission TEXT COLLATE NOCASE);
@@ -753,22 +753,22 @@ INSERT INTO sys_resource(resgroup,rescode,res_1250) SELECT 'login_res',column1,c
 ('msNOPERM_PROJECT','Noperm project'),
 ('topmenu','Menu'));
 INSERT INTO sys_resource(resgroup,rescode,res_1250) SELECT 'mailtemplate_res',column1,column2 FROM (VALUES
-('DR_ALERT_CHECK_CONTENT','Daily reports to check: $UNAME$.'),
+('DR_ALERT_CHECK_CONTENT','Daily reports to check: $UNAME$.$DRCONTENTCHECK$'),
 ('DR_ALERT_CHECK_CONTENT2',' '),
 ('DR_ALERT_CHECK_SUBJECT','Daily reports to check: $UNAME$'),
-('DR_ALERT_CONTENT','Daily report missing: $UNAME$.'),
+('DR_ALERT_CONTENT','Daily report missing: $UNAME$.$DRDATECONTENT$'),
 ('DR_ALERT_CONTENT2',' '),
 ('DR_ALERT_SUBJECT','Daily report missing: $UNAME$'),
 ('MSG2EMAILAUTO_CONTENT','Message for $UNAME$ from $UFROM$ at $MSGTIME$: $MSGTITLE$<br>$MSGCONTENTLINK$'),
 ('MSG2EMAILAUTO_CONTENT2',' '),
 ('MSG2EMAILAUTO_SUBJECT','Message for $UNAME$: $MSGTITLE$'),
-('MSGLIST_NOTIFY_CONTENT','New messages for $UNAME$.'),
+('MSGLIST_NOTIFY_CONTENT','New messages for $UNAME$.$MSGCONTENTLINK$'),
 ('MSGLIST_NOTIFY_CONTENT2',' '),
 ('MSGLIST_NOTIFY_SUBJECT','New messages for $UNAME$'),
-('MYTASK_CONTENT','Tasks of $UNAME$.'),
+('MYTASK_CONTENT','Tasks of $UNAME$.$MYTASKCONTENTLINK$'),
 ('MYTASK_CONTENT2',' '),
 ('MYTASK_SUBJECT','Tasks of $UNAME$'),
-('MYWORK_CONTENT','Works of $UNAME$.'),
+('MYWORK_CONTENT','Works of $UNAME$.$MYTASKCONTENTLINK$'),
 ('MYWORK_CONTENT2',' '),
 ('MYWORK_SUBJECT','Works of $UNAME$'));
 INSERT INTO sys_resource(resgroup,rescode,res_1250) SELECT 'marray_res',column1,column2 FROM (VALUES

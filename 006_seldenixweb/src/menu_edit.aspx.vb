@@ -289,6 +289,16 @@ Public Class menu_edit
 			End If
 		End If
 
+		' The edit form shows the stored sort order.
+		If Sact = "edit" And sSort & "" = "" Then
+			Dim oCmd = CreateObject("ADODB.Command")
+			oCmd.CommandText = "select sortid from sys_menu where menucd=?"
+			oCmd.Parameters.Append(oCmd.CreateParameter(, 200, 1, 50, sMenucd & ""))
+			oCmd.ActiveConnection = db.ConnectDb("")
+			Dim oRs = oCmd.Execute()
+			If Not oRs.EOF Then sSort = oRs("sortid").Value
+		End If
+
 		'basic信息部分.
 		sHtml = getResource("name",150,"Y")
 		sHtml2 = getResource("desc",300,"")

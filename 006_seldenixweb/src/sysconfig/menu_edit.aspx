@@ -27,7 +27,7 @@ If bEdit Then sParent = utils.getMenuValue("", sMenucd, "menuparent") & ""
 <% End If %>
 <%= sHtml %>
 <%= sHtml2 %>
-<tr><td align="right">sortid</td><td><input name="sort_id" class="input" size="5"></td></tr>
+<tr><td align="right">sortid</td><td><input name="sort_id" class="input" size="5" value="<%= Server.HtmlEncode(sSort & "") %>"></td></tr>
 <tr><td align="right">menuhref</td><td><input name="menuhref" class="input" style="width:300px" value="<%= Server.HtmlEncode(utils.getMenuValue("", sMenucd, "menuhref") & "") %>"></td></tr>
 <tr><td align="right">imgsrc</td><td><input name="imgsrc" class="input" style="width:300px" value="<%= Server.HtmlEncode(utils.getMenuValue("", sMenucd, "imgsrc") & "") %>"></td></tr>
 <tr><td align="right"></td><td>
