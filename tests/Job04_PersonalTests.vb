@@ -18,8 +18,10 @@ Public Class Job04_PersonalTests
 
         Dim sFrame As String = System.Text.RegularExpressions.Regex.Match(u.GetPage("personal/pupdate_info.aspx"), "src=""\.\./([^""]*)""").Groups(1).Value
         Assert.Contains("act=UPDATE", sFrame)
-        u.PostPage(sFrame.Split("?"c)(0), "uname=J4+renamed&email=j4@localhost", sFrame.Split("?"c)(1) & "&submit=Y")
+        J09Steps.Form(u, sFrame.Split("?"c)(0), sFrame.Split("?"c)(1), "frmbgadd").SetField("uname", "J4 renamed").SetField("umobile", "J4m").SetField("utelephone", "J4t").Submit(u)
         Assert.Contains(">J4 renamed<", u.GetPage("personal/personal_status.aspx"))
+        Dim fInfo As J09Form = J09Steps.Form(u, sFrame.Split("?"c)(0), sFrame.Split("?"c)(1), "frmbgadd")
+        Assert.Equal("J4m J4t", fInfo.Value("umobile") & " " & fInfo.Value("utelephone"))
 
         u.GetPage("login.aspx", "action=logout")
         u.GetPage("login.aspx")

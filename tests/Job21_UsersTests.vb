@@ -1,12 +1,12 @@
 Imports Xunit
 Imports System.Text.RegularExpressions
 
-' Job 21: users added and edited through user_edit (001's UserPage saves them), listed by user_list,
+' Job 21: users added and edited through user_edit (the form engine saves each action's fields), listed by user_list,
 ' user_listaddr and user_listtext, shown by user_detail_top, levelled by user_level_set and added in bulk by user_addtext.
 Public Class Job21_UsersTests
     Private Shared Function AddUser(ByVal b As Site, ByVal sUcd As String, ByVal sName As String, ByVal sPwd As String) As String
         Return b.PostPage("sysconfig/user_edit.aspx", "ucd=" & sUcd & "&uname=" & sName & "&pwd=" & sPwd & "&pwd_confirm=" & sPwd & _
-            "&ntaccount=&worknumber=&email=" & sUcd & "@x&status=Y&isvalid=Y&department=&contractprice=0&worktimeprice=0", "acttype=SUBMIT&act=ADD&uguid=&submit=Y")
+            "&ntaccount=&worknumber=W" & sUcd & "&officenumber=O1&umobile=M" & sUcd & "&email=" & sUcd & "@x&status=Y&isvalid=Y&department=&contractprice=0&worktimeprice=0", "acttype=SUBMIT&act=ADD&uguid=&submit=Y")
     End Function
 
     Private Shared Function UserGuid(ByVal b As Site, ByVal sUcd As String) As String
@@ -41,9 +41,10 @@ Public Class Job21_UsersTests
         Dim b As Site = Site.Admin()
         AddUser(b, "J21C", "Carol", "pc")
         Dim g As String = UserGuid(b, "J21C")
-        b.PostPage("sysconfig/user_edit.aspx", "ucd=J21C&uname=Caroline&ntaccount=&worknumber=&email=c@x&status=Y&isvalid=Y&contractprice=0&worktimeprice=0", _
-            "acttype=MODIFY&act=EDIT&submit=Y&uguid=" & g)
+        J09Steps.Form(b, "sysconfig/user_edit.aspx", "acttype=MODIFY&act=EDIT&uguid=" & g, "frmbgadd").SetField("uname", "Caroline").SetField("officenumber", "O2").Submit(b)
         Assert.Contains("act=view&uguid=", b.Headers)
+        Assert.Equal("MJ21C", J09Steps.Form(b, "sysconfig/user_edit.aspx", "acttype=MODIFY&act=EDIT&uguid=" & g, "frmbgadd").Value("umobile"))
+        Assert.Matches("(?s)>WJ21C<.*>O2<", b.GetPage("sysconfig/user_listaddr.aspx", "kwd=J21C"))
         Assert.Contains("Caroline", b.GetPage("sysconfig/user_detail_top.aspx", "uguid=" & g))
         Assert.Contains("user_edit.aspx?acttype=view&act=view&", b.GetPage("sysconfig/user_detail_top.aspx", "uguid=" & g))
 

@@ -102,7 +102,18 @@ Public Class user_edit
                 If oUser.CheckUserData(conn, sUguid, .WEGetControlValue("ucd", 12), .WEGetControlValue("ntaccount", 12)) <> 0 Then
                     sMsg = utils.SFormat(utils.getRes("sysconfig_res", "msUcdrepeat"), New Object() {Server.HtmlEncode(.WEGetControlValue("ucd", 12))})
                 ElseIf msLicenseError & "" = "" Then
-                    sMsg = oUser.UpdateData(sUguid, .WEGetControlValue("ucd", 12), .WEGetControlValue("uname", 12), .WEGetControlValue("pwd", 12), .WEGetControlValue("ntaccount", 12), .WEGetControlValue("department", 12), .WEGetControlValue("positionlevel", 12), .WEGetControlValue("isvalid", 12), .WEGetControlValue("icq", 12), .WEGetControlValue("oicq", 12), .WEGetControlValue("email", 12), .WEGetControlValue("homepage", 12), conn)
+                    ' A new user's row first, then the fields of the action's list through the form engine.
+                    Dim oCmd = Interaction.CreateObject("ADODB.Command")
+                    oCmd.ActiveConnection = conn
+                    oCmd.Parameters.Append(oCmd.CreateParameter(, 200, 1, 50, utils.IIF(sUguid = "", utils.GetGGUID(), sUguid)))
+                    If sUguid = "" Then
+                        oCmd.CommandText = "insert into sys_user(gguid,template,hitcount,landcounts,iscustomer,btime,mtime) values(?,1,0,0,'N',getDate(),getDate())"
+                        oCmd.Execute()
+                    End If
+                    oCmd.CommandText = "update sys_user set " & .WEBuildUpdateSQL() & " where gguid=?"
+                    oCmd.Execute()
+                    utils.resetUserInfo(sUguid)
+                    utils.WriteLog2("USERMANAGE", utils.getRes("sysconfig_res", utils.IIF(sUguid = "", "straddtitle", "strmodifytitle")), 3, sUguid)
                     Response.Redirect(utils.IIF(sUguid = "", "user_list.aspx", "user_edit.aspx?acttype=" & utils.IIF(sAction = "UPDATE", "MODIFY&act=UPDATE", "view&act=view") & "&uguid=" & Server.UrlEncode(sUguid)))
                 End If
             End With
