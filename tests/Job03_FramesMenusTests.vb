@@ -114,7 +114,7 @@ Public Class Job03_MenuWalkTests
         Dim oUri As New Uri(New Uri("http://site/prm/"), sUrl)
         Dim sBody As String = b.GetPage(oUri.AbsolutePath.Substring(5), oUri.Query.TrimStart("?"c))
         Dim sLog As String = Site.Host().TakeLog()
-        If b.Status <> 200 OrElse sBody.Trim() = "" OrElse sBody.Contains("Exception") OrElse sLog.Contains("OpenDbRst:") OrElse sLog.Contains("ExecuteSQL:") Then aFailed.Add(sUrl & " " & b.Status & " " & sLog & Mid(sBody, sBody.LastIndexOf("[System.") + 1, 3000))
+        If b.Status <> 200 OrElse sBody.Trim() = "" OrElse sBody.Contains("Exception") OrElse sBody.Contains("Database error.") OrElse sLog.Contains("OpenDbRst:") OrElse sLog.Contains("ExecuteSQL:") Then aFailed.Add(sUrl & " " & b.Status & " " & sLog & Mid(sBody, sBody.LastIndexOf("[System.") + 1, 3000))
         If bFrames Then
             For Each m As Match In Regex.Matches(sBody, "<i?frame [^>]*src=""([^""]+)""", RegexOptions.IgnoreCase)
                 Open(b, New Uri(oUri, HttpUtility.HtmlDecode(m.Groups(1).Value)).AbsolutePath.Substring(5) & New Uri(oUri, m.Groups(1).Value).Query, False, aFailed)
