@@ -99,13 +99,17 @@ Public Class Job03_MenuWalkTests
         J09Steps.Form(b, "pman/pver_edit.aspx", "acttype=SUBMIT&act=ADD&pguid=" & HttpUtility.UrlEncode(p(0)), "frmpveradd").SetField("pvname", "V1").SetField("planstartdate", "2026-01-01").Submit(b)
         Site.Host().TakeLog()
         Dim aFailed As New ArrayList
-        For Each sMenu1 As String In New String() {"HOME", "QUALITY", "PLAN", "PROJECT", "DAILY", "CRM", "SYSTEM"}
-            For Each m As Match In Regex.Matches(b.GetPage("prm_menu.aspx", "m1=" & sMenu1), "<a href=""([^""]+)""")
-                Open(b, HttpUtility.HtmlDecode(m.Groups(1).Value), True, aFailed)
+        Try
+            For Each sMenu1 As String In New String() {"HOME", "QUALITY", "PLAN", "PROJECT", "DAILY", "CRM", "SYSTEM"}
+                For Each m As Match In Regex.Matches(b.GetPage("prm_menu.aspx", "m1=" & sMenu1), "<a href=""([^""]+)""")
+                    Open(b, HttpUtility.HtmlDecode(m.Groups(1).Value), True, aFailed)
+                Next
             Next
-        Next
-        Dim sEnter As String = Regex.Match(b.GetPage("pman/pmem_list.aspx", "pguid=" & HttpUtility.UrlEncode(p(0))), "href='([^']*uproj_edit.aspx[^']*)'").Groups(1).Value
-        Open(b, "pman/" & sEnter, False, aFailed)
+            Dim sEnter As String = Regex.Match(b.GetPage("pman/pmem_list.aspx", "pguid=" & HttpUtility.UrlEncode(p(0))), "href='([^']*uproj_edit.aspx[^']*)'").Groups(1).Value
+            Open(b, "pman/" & sEnter, False, aFailed)
+        Finally
+            Site.Host().EndLog()
+        End Try
         Assert.True(aFailed.Count = 0, String.Join(vbLf, CType(aFailed.ToArray(GetType(String)), String())))
     End Sub
 

@@ -133,12 +133,18 @@ Public Class SiteHost
     End Function
 
     ' What the site writes to its server log (standard error) from now on; returns what it wrote since the last call.
+    ' EndLog hands the log back to standard error.
     Private mLog As StringWriter
+    Private ReadOnly mStdErr As TextWriter = Console.Error
     Public Function TakeLog() As String
         TakeLog = If(mLog Is Nothing, "", mLog.ToString())
         mLog = New StringWriter
         Console.SetError(mLog)
     End Function
+
+    Public Sub EndLog()
+        Console.SetError(mStdErr)
+    End Sub
 
     Public Sub SetRegister(ByVal oValues As Hashtable)
         Run("help_en/register.htm", "", "GET", "", "")
