@@ -45,11 +45,39 @@ Public Class Job13_DailyTests
         Assert.Matches("J13 day two[\s\S]*Unchecked[\s\S]*J13 day one[\s\S]*Checked", s)
         Assert.DoesNotContain("J13 day one", b.PostPage("pdaily/drpt_check.aspx", "action="))
         ' Checked hours count as done work of the task; the month report counts them and the
-        ' unchecked ones apart.
+        ' unchecked ones apart. (A session's first project page opens the user's first project, whatever
+        ' it asks for; the list then shows the one asked for.)
+        b.GetPage("pprm/plan_list.aspx", "lastpcd=" & p)
         Assert.Matches("J13 Coding[\s\S]*?8 / 40", b.GetPage("pprm/plan_list.aspx", "lastpcd=" & p))
         s = b.GetPage("pdaily/drpt_monthrpt.aspx", "show=data&seluguid=" & PlanAdmin & "&selpguid=" & p & "&datstartdate=2026-03-01&datfinishdate=2026-03-31")
         Assert.Matches("Development[\s\S]*?" & Res("pdaily_res", "ptNormalWork") & "<B>: 8h", s)
         Assert.Contains("6.5h", s)
+    End Sub
+
+    <Fact>
+    Public Sub EachWorkRowKeepsItsSubTypeAndCountsForTheMonthReport()
+        Dim b As Site = Site.Admin()
+        Dim p As String = PageForm.AddProject(b, "J13 Counts")
+        Dim t As String = AddTask(b, p, "", "J13 Counted", "workcate__DEV", "2026-03-09", "2026-03-13", "40")
+        ' A new row offers its type's sub-types; the page's script holds every type's list for a changed type.
+        Dim s As String = Report(b, p, t, "2026-03-09", "add", "")
+        Assert.Matches("name=""wsubcate1""[^>]*><OPTION value='workcate_DEV_CODE'", s)
+        Assert.Contains("""workcate__TEST"": ""\u003cOPTION value=\u0027workcate_TEST_RUN\u0027\u003eTesting", s)
+        Report(b, p, t, "2026-03-09", "add", PageForm.Fields(s, "frmDrpt", "formact=save", "wcate1=workcate__DEV", "wsubcate1=workcate_DEV_CODE", "worktime1=6", _
+               "insertvalue1=120", "updatevalue1=30", "deletevalue1=5", "workcontent1=J13 coded", "wcate2=workcate__TEST", "wsubcate2=workcate_TEST_RUN", _
+               "worktime2=1", "workcontent2=J13 tested", "progress=30"))
+        ' Opened again, both rows show their sub-types and counts; saved unchanged, they stay.
+        s = Report(b, p, t, "2026-03-09", "edit", "")
+        Assert.Matches("name=""wsubcate1""[^>]*><OPTION value='workcate_DEV_CODE' SELECTED>[\s\S]*value=""120""[\s\S]*value=""30""[\s\S]*value=""5""[\s\S]*" & _
+                       "name=""wsubcate2""[^>]*><OPTION value='workcate_TEST_RUN' SELECTED>", s)
+        Report(b, p, t, "2026-03-09", "edit", PageForm.Fields(s, "frmDrpt", "formact=save"))
+        s = Report(b, p, t, "2026-03-09", "check", "")
+        Report(b, p, t, "2026-03-09", "check", PageForm.Fields(s, "frmDrpt", "formact=check"))
+        s = b.GetPage("pdaily/drpt_monthrpt.aspx", "show=data&seluguid=" & PlanAdmin & "&selpguid=" & p & "&datstartdate=2026-03-01&datfinishdate=2026-03-31")
+        Assert.Matches("Coding</STRONG></TD>\s*<TD noWrap>120</TD>\s*<TD noWrap>30</TD>\s*<TD noWrap>5</TD>\s*<TD noWrap>lines</TD>\s*<TD noWrap>6h</TD>", s)
+        Assert.Matches("Development" & Res("pdaily_res", "ptMONTHRPT_TOTAL") & "</STRONG></TD>\s*<TD noWrap>&nbsp;</TD>\s*<TD noWrap>120</TD>\s*<TD noWrap>30</TD>\s*<TD noWrap>5</TD>\s*<TD noWrap>lines</TD>\s*<TD noWrap>6h</TD>", s)
+        Assert.Matches("Testing</STRONG></TD>\s*<TD noWrap colSpan = 4>&nbsp;</TD>\s*<TD noWrap>1h</TD>", s)
+        Assert.Matches("Test" & Res("pdaily_res", "ptMONTHRPT_TOTAL") & "</STRONG></TD>\s*<TD noWrap>&nbsp;</TD>\s*<TD noWrap colSpan = 4>&nbsp;</TD>\s*<TD noWrap>1h</TD>", s)
     End Sub
 
     <Fact>

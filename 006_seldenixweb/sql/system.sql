@@ -2969,22 +2969,22 @@ INSERT INTO daily_workcost(caltype,dworkstyle,changevalue,uguid) VALUES
 INSERT INTO sys_user(gguid,ucd,uname,pwd,email,status,isvalid,deflang,home_files,mailsiteurl,template,pagereccount,hitcount,landcounts,iscustomer,btime) VALUES
 ('{00000000-0000-0000-0000-000000000001}','ADMIN','Administrator','l5SUIBO2d1U=','admin@localhost','Y','Y','res_1250','home_all.aspx','localhost',0,0,0,0,'N','2025-01-01');
 CREATE TABLE sys_catetree(cgroup TEXT COLLATE NOCASE,cateparent TEXT COLLATE NOCASE DEFAULT '',catecode TEXT COLLATE NOCASE,rescode TEXT COLLATE NOCASE,sortid INTEGER DEFAULT 0,wcunit TEXT DEFAULT '',isworktime TEXT DEFAULT '',isrest TEXT DEFAULT '',isvalid TEXT DEFAULT 'Y',tasktypegroup TEXT DEFAULT '',btime DATETIME,mtime DATETIME);
-INSERT INTO sys_catetree(cgroup,cateparent,catecode,rescode,sortid,isworktime,isrest,isvalid,tasktypegroup) VALUES
-('country','','CN','country__CN',1,'','','Y',''),
-('country','CN','BJ','country_CN_BJ',1,'','','Y',''),
-('country','CN','SH','country_CN_SH',2,'','','Y',''),
-('media','','BOOK','media__BOOK',1,'','','Y',''),
-('media','BOOK','TECH','media_BOOK_TECH',1,'','','Y',''),
-('workcate','','DEV','workcate__DEV',1,'1','','Y','DEVELOP'),
-('workcate','','REWORK','workcate__REWORK',2,'1','','Y','DEVELOP'),
-('workcate','','MANAGE','workcate__MANAGE',3,'1','','Y','MANAGE'),
-('workcate','','TEST','workcate__TEST',4,'1','','Y','SQA'),
-('workcate','','OTHER','workcate__OTHER',5,'1','','Y','OTHER'),
-('workcate','DEV','CODE','workcate_DEV_CODE',1,'','','Y',''),
-('workcate','REWORK','FIX','workcate_REWORK_FIX',1,'','','Y',''),
-('workcate','MANAGE','PLAN','workcate_MANAGE_PLAN',1,'','','Y',''),
-('workcate','TEST','RUN','workcate_TEST_RUN',1,'','','Y',''),
-('workcate','OTHER','MISC','workcate_OTHER_MISC',1,'','','Y','');
+INSERT INTO sys_catetree(cgroup,cateparent,catecode,rescode,sortid,isworktime,isrest,isvalid,tasktypegroup,wcunit) VALUES
+('country','','CN','country__CN',1,'','','Y','',''),
+('country','CN','BJ','country_CN_BJ',1,'','','Y','',''),
+('country','CN','SH','country_CN_SH',2,'','','Y','',''),
+('media','','BOOK','media__BOOK',1,'','','Y','',''),
+('media','BOOK','TECH','media_BOOK_TECH',1,'','','Y','',''),
+('workcate','','DEV','workcate__DEV',1,'1','','Y','DEVELOP','lines'),
+('workcate','','REWORK','workcate__REWORK',2,'1','','Y','DEVELOP',''),
+('workcate','','MANAGE','workcate__MANAGE',3,'1','','Y','MANAGE',''),
+('workcate','','TEST','workcate__TEST',4,'1','','Y','SQA',''),
+('workcate','','OTHER','workcate__OTHER',5,'1','','Y','OTHER',''),
+('workcate','DEV','CODE','workcate_DEV_CODE',1,'','','Y','',''),
+('workcate','REWORK','FIX','workcate_REWORK_FIX',1,'','','Y','',''),
+('workcate','MANAGE','PLAN','workcate_MANAGE_PLAN',1,'','','Y','',''),
+('workcate','TEST','RUN','workcate_TEST_RUN',1,'','','Y','',''),
+('workcate','OTHER','MISC','workcate_OTHER_MISC',1,'','','Y','','');
 INSERT INTO sys_resource(resgroup,rescode,res_1250) SELECT 'catetree_res',column1,column2 FROM (VALUES
 ('country__CN','China'),
 ('country_CN_BJ','Beijing'),

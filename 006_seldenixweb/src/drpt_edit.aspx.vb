@@ -84,7 +84,8 @@ Public Class drpt_edit
                     Dim dHours As Double = Val(Request.Form("worktime" & i) & "")
                     If sContent <> "" Or dHours > 0 Then
                         Dim wcguid = ""
-                        oDaily.SaveWorkContent(wcguid, tcguid, Request.Form("wcate" & i) & "", "", 0, 0, 0, dHours, 2, 0, _
+                        oDaily.SaveWorkContent(wcguid, tcguid, Request.Form("wcate" & i) & "", Request.Form("wsubcate" & i) & "", _
+                            Request.Form("insertvalue" & i) & "", Request.Form("updatevalue" & i) & "", Request.Form("deletevalue" & i) & "", dHours, 2, 0, _
                             If(Request.Form("isovertime" & i) & "" = "Y", "Y", "N"), sContent, Request.Form("workmemo" & i) & "", i)
                     End If
                 Next

@@ -4,6 +4,8 @@
 <head><title><%= utils.getRes("pdaily_res", "msDAILY_REPORT_DATE") %></title><link rel="stylesheet" href="../main.css">
 <script language="javascript">
 function doPost(a) { document.frmDrpt.formact.value = a; document.frmDrpt.submit(); }
+var aSub = {<% For Each c As Object In utils.getWorkCateList() %>"<%= c(0) %>": "<%= HttpUtility.JavaScriptStringEncode(oDaily.GetSubworkTypekListHtmlOptions(c(0), "", "", True)) %>", <% Next %>"": ""};
+function doSub(i) { var f = document.frmDrpt; f["wsubcate" + i].innerHTML = aSub[f["wcate" + i].value] || ""; }
 <% If bPosted Then %>try { if (window.opener) window.opener.location.reload(); } catch (e) {}<% End If %>
 </script>
 </head>
@@ -21,25 +23,29 @@ function doPost(a) { document.frmDrpt.formact.value = a; document.frmDrpt.submit
 <form name="frmDrpt" id="frmDrpt" method="post" action="drpt_edit.aspx?action=<%= Server.UrlEncode(sAction & "") %>&thedate=<%= Server.UrlEncode(sDate & "") %>&uguid=<%= Server.UrlEncode(uguid & "") %>&pguid=<%= Server.UrlEncode(pguid & "") %>&tguid=<%= Server.UrlEncode(tguid & "") %>&tcguid=<%= Server.UrlEncode(tcguid & "") %>&caltype=<%= Server.UrlEncode(caltype & "") %>&fOtherTime=<%= fOtherTime %>&fOtherOverTime=<%= fOtherOverTime %>">
 <input type="hidden" name="formact" value="">
 <table width="100%" class="tb1" border="1" cellspacing="0" cellpadding="1">
-<tr class="tdtitle" align="center"><td>Work type</td><td><%= utils.getRes("plan_res", "ptHOUR") %></td><td><%= utils.getRes("pdaily_res", "msOVERTIME_WORK") %></td><td>Work content</td><td><%= utils.getRes("ptest_res", "ptMEMO") %></td></tr>
+<tr class="tdtitle" align="center"><td>Work type</td><td>Sub-type</td><td><%= utils.getRes("plan_res", "ptHOUR") %></td><td><%= utils.getRes("pdaily_res", "msOVERTIME_WORK") %></td><td>Added/Changed/Removed</td><td>Work content</td><td><%= utils.getRes("ptest_res", "ptMEMO") %></td></tr>
 <% Dim iRow As Integer = 0 %>
 <% For Each w As Object In arrWork %><% iRow = iRow + 1 %>
 <% If sAction = "add" Or sAction = "edit" Then %>
-<tr><td><select name="wcate<%= iRow %>" class="input"><%= oDaily.getWorkCateListHtmlOptionsWithoutCR(w(2) & "", "", True) %></select></td>
+<tr><td><select name="wcate<%= iRow %>" class="input" onchange="doSub(<%= iRow %>);"><%= oDaily.getWorkCateListHtmlOptionsWithoutCR(w(2) & "", "", True) %></select></td>
+<td><select name="wsubcate<%= iRow %>" class="input"><%= oDaily.GetSubworkTypekListHtmlOptions(w(2) & "", "", w(3) & "", True) %></select></td>
 <td><input name="worktime<%= iRow %>" class="input" size="5" value="<%= w(7) %>"></td>
 <td align="center"><input type="checkbox" name="isovertime<%= iRow %>" value="Y"<%= If(w(10) & "" = "Y", " checked", "") %>></td>
+<td nowrap><input name="insertvalue<%= iRow %>" class="input" size="4" value="<%= w(4) %>">/<input name="updatevalue<%= iRow %>" class="input" size="4" value="<%= w(5) %>">/<input name="deletevalue<%= iRow %>" class="input" size="4" value="<%= w(6) %>"></td>
 <td><input name="workcontent<%= iRow %>" class="input" size="50" maxlength="200" value="<%= Server.HtmlEncode(w(11) & "") %>"></td>
 <td><input name="workmemo<%= iRow %>" class="input" size="30" maxlength="200" value="<%= Server.HtmlEncode(w(12) & "") %>"></td></tr>
 <% Else %>
-<tr><td><%= Server.HtmlEncode(utils.getWorkCateValue(w(2) & "", "wcdesc") & "") %>&nbsp;</td><td align="center"><%= w(7) %></td>
-<td align="center"><%= w(10) %></td><td><%= Server.HtmlEncode(w(11) & "") %>&nbsp;</td><td><%= Server.HtmlEncode(w(12) & "") %>&nbsp;</td></tr>
+<tr><td><%= Server.HtmlEncode(utils.getWorkCateValue(w(2) & "", "wcdesc") & "") %>&nbsp;</td><td><%= Server.HtmlEncode(utils.getRes("catetree_res", w(3) & "")) %>&nbsp;</td><td align="center"><%= w(7) %></td>
+<td align="center"><%= w(10) %></td><td align="center"><%= w(4) %>/<%= w(5) %>/<%= w(6) %></td><td><%= Server.HtmlEncode(w(11) & "") %>&nbsp;</td><td><%= Server.HtmlEncode(w(12) & "") %>&nbsp;</td></tr>
 <% End If %>
 <% Next %>
 <% If sAction = "add" Or sAction = "edit" Then %>
 <% For k As Integer = 1 To 3 %><% iRow = iRow + 1 %>
-<tr><td><select name="wcate<%= iRow %>" class="input"><%= oDaily.getWorkCateListHtmlOptionsWithoutCR(oDaily.GetFirstWorkCate() & "", "", True) %></select></td>
+<tr><td><select name="wcate<%= iRow %>" class="input" onchange="doSub(<%= iRow %>);"><%= oDaily.getWorkCateListHtmlOptionsWithoutCR(oDaily.GetFirstWorkCate() & "", "", True) %></select></td>
+<td><select name="wsubcate<%= iRow %>" class="input"><%= oDaily.GetSubworkTypekListHtmlOptions(oDaily.GetFirstWorkCate() & "", "", "", True) %></select></td>
 <td><input name="worktime<%= iRow %>" class="input" size="5" value=""></td>
 <td align="center"><input type="checkbox" name="isovertime<%= iRow %>" value="Y"<%= If(oDaily.IsOvertimeForDate(caltype, sDate) = "Y", " checked", "") %>></td>
+<td nowrap><input name="insertvalue<%= iRow %>" class="input" size="4" value="">/<input name="updatevalue<%= iRow %>" class="input" size="4" value="">/<input name="deletevalue<%= iRow %>" class="input" size="4" value=""></td>
 <td><input name="workcontent<%= iRow %>" class="input" size="50" maxlength="200" value=""></td>
 <td><input name="workmemo<%= iRow %>" class="input" size="30" maxlength="200" value=""></td></tr>
 <% Next %>
