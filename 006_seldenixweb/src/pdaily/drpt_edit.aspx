@@ -40,9 +40,10 @@ function doSub(i) { var f = document.frmDrpt; f["wsubcate" + i].innerHTML = aSub
 <% End If %>
 <% Next %>
 <% If sAction = "add" Or sAction = "edit" Then %>
+<% Dim sFirstCate As String = oDaily.GetFirstWorkCate() & "" %>
 <% For k As Integer = 1 To 3 %><% iRow = iRow + 1 %>
-<tr><td><select name="wcate<%= iRow %>" class="input" onchange="doSub(<%= iRow %>);"><%= oDaily.getWorkCateListHtmlOptionsWithoutCR(oDaily.GetFirstWorkCate() & "", "", True) %></select></td>
-<td><select name="wsubcate<%= iRow %>" class="input"><%= oDaily.GetSubworkTypekListHtmlOptions(oDaily.GetFirstWorkCate() & "", "", "", True) %></select></td>
+<tr><td><select name="wcate<%= iRow %>" class="input" onchange="doSub(<%= iRow %>);"><%= oDaily.getWorkCateListHtmlOptionsWithoutCR(sFirstCate, "", True) %></select></td>
+<td><select name="wsubcate<%= iRow %>" class="input"><%= oDaily.GetSubworkTypekListHtmlOptions(sFirstCate, "", "", True) %></select></td>
 <td><input name="worktime<%= iRow %>" class="input" size="5" value=""></td>
 <td align="center"><input type="checkbox" name="isovertime<%= iRow %>" value="Y"<%= If(oDaily.IsOvertimeForDate(caltype, sDate) = "Y", " checked", "") %>></td>
 <td nowrap><input name="insertvalue<%= iRow %>" class="input" size="4" value="">/<input name="updatevalue<%= iRow %>" class="input" size="4" value="">/<input name="deletevalue<%= iRow %>" class="input" size="4" value=""></td>
