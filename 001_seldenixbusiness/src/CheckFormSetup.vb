@@ -161,7 +161,7 @@ Partial Public Class CheckFormSetup
         editlib.WEResetActionsArray(12)
         editlib.WEAddAction("", "", "")
         '			REPORT
-        editlib.WEAddAction("REPORT_SUBMIT", "W_P_N", "fileguid,mtime,wguid,tguid,chkrguid,<uguid>,<btime>,[testresult],[isok]")
+        editlib.WEAddAction("REPORT_SUBMIT", "W_P_N", "fileguid,<mtime>,wguid,tguid,chkrguid,<uguid>,<btime>,[testresult],[isok]")
         editlib.WEAddAction("REPORT_SUBMIT", "W_P_Y", "fileguid,<mtime>,<uguid>,<btime>,[testresult],checkresult,isok,<checktime>")
         editlib.WEAddAction("REPORT_MODIFY", "W_N_Z", "fileguid,<mtime>,<checkuguid>,[testresult],<checktime>,isok")
         editlib.WEAddAction("REPORT_MODIFY", "W_Z_N", "fileguid,<mtime>,<checkuguid>,[testresult],<checktime>,isok")
