@@ -95,7 +95,7 @@ Public class RequirementForm
         call WorkspaceLibrary.WKSAddAction("REPORT_DELETE","","W_DELETE_D","",utils.getRes("infolist_res","REPORT_ACTION_W_DELETE_D"),"[project]","padmin", "","","")
         ' This row and the six after it also make up the whole list in reqr_workflow_init.
         call WorkspaceLibrary.WKSAddAction("REPORT_SUBMIT","","W__P","P","","[project]","reqr_rconfirm", "prm_task","testuguid","")
-        call WorkspaceLibrary.WKSAddAction("MODIFY","Y","R_Y_A","A",utils.getCollInfo("REQRACTION","R_A_Y",""),"","", "","","")
+        call WorkspaceLibrary.WKSAddAction("MODIFY","Y","R_Y_A","A",utils.getCollInfo("REQRACTION","R_Y_A",""),"","", "","","")
         call WorkspaceLibrary.WKSAddAction("MODIFY","Y","R_Y_V","V",utils.getCollInfo("REQRACTION","R_Y_V",""),"","","reqr,reqr","uguid,checkuguid","")
         call WorkspaceLibrary.WKSAddAction("MODIFY","A","R_A_Y","Y",utils.getCollInfo("REQRACTION","R_A_Y",""),"","", "","","")
         call WorkspaceLibrary.WKSAddAction("MODIFY","A","R_A_V","V",utils.getCollInfo("REQRACTION","R_A_V",""),"","","reqr,reqr","uguid,checkuguid","")
@@ -301,7 +301,7 @@ Public class RequirementForm
         ' one has no blank first row.
         call WorkspaceLibrary.WKSResetActionsArray(7)
         call WorkspaceLibrary.WKSAddAction("REPORT_SUBMIT","","W__P","P","","[project]","reqr_rconfirm", "prm_task","testuguid","")
-        call WorkspaceLibrary.WKSAddAction("MODIFY","Y","R_Y_A","A",utils.getCollInfo("REQRACTION","R_A_Y",""),"","", "","","")
+        call WorkspaceLibrary.WKSAddAction("MODIFY","Y","R_Y_A","A",utils.getCollInfo("REQRACTION","R_Y_A",""),"","", "","","")
         call WorkspaceLibrary.WKSAddAction("MODIFY","Y","R_Y_V","V",utils.getCollInfo("REQRACTION","R_Y_V",""),"","","reqr,reqr","uguid,checkuguid","")
         call WorkspaceLibrary.WKSAddAction("MODIFY","A","R_A_Y","Y",utils.getCollInfo("REQRACTION","R_A_Y",""),"","", "","","")
         call WorkspaceLibrary.WKSAddAction("MODIFY","A","R_A_V","V",utils.getCollInfo("REQRACTION","R_A_V",""),"","","reqr,reqr","uguid,checkuguid","")
