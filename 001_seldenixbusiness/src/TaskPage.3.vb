@@ -82,7 +82,7 @@ Partial Public Class TaskPage
         If ifAll <> "" Then
             ' Here the caller's ifAll text itself is shown in angle brackets, as an option
             ' with an empty value.
-            mstr = mstr & vbTab & "<option value=''><" & ifAll & "></option>" & vbCrLf
+            mstr = mstr & vbTab & "<option value=''>&lt;" & ifAll & "&gt;</option>" & vbCrLf
         End If
         mstr = mstr & utils.getCollListHtmlOptions(infocode, defVal, "", True)
         mstr = mstr & vbTab & "</select>" & vbCrLf
