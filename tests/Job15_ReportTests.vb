@@ -50,6 +50,8 @@ Public Class Job15_ReportTests
         For Each v As String In New String() {"2", "5", "180"}
             Assert.Contains("ALT='" & v & "'", sHub)
         Next
+        Assert.DoesNotContain("'<TD COLSPAN", sHub)
+        Assert.DoesNotContain("BORDER='<", sHub)
         Assert.Matches("(<td align='left'>0</td>.*){2}<td align='left'>3</td>", sHub)
         ' The images that draw the bars are served.
         Dim aImages As MatchCollection = Regex.Matches(sHub, "SRC='\.\./(images/[^']+)'")

@@ -12,7 +12,7 @@ Public Class ChartPage
     Private GRAPH_HEIGHT As Integer = 250
     Private GRAPH_BORDER As Integer = 5  'Side and bottom border
     ''' <summary>
-    ''' The Grid methods overwrite this field when they cap the bar width at 54.
+    ''' No method changes this field; the Grid methods use a local spacer when they cap the bar width at 54.
     ''' </summary>
     Private GRAPH_SPACER As Integer = 2  'Space between bars
     Private TABLE_BORDER As Integer = 0
@@ -48,7 +48,7 @@ Public Class ChartPage
                 'Begin Graph Table
                 HttpContext.Current.Response.Write("<TABLE BORDER='" & TABLE_BORDER & "' CELLSPACING='0' CELLPADDING='0'> ")
                 HttpContext.Current.Response.Write("<TR>")
-                HttpContext.Current.Response.Write("'<TD COLSPAN='3' ALIGN='center'><H2> " & HtmlText(strTitle) & "</H2></TD> ")
+                HttpContext.Current.Response.Write("<TD COLSPAN='3' ALIGN='center'><H2> " & HtmlText(strTitle) & "</H2></TD> ")
                 HttpContext.Current.Response.Write("</TR>")
                 'Y Axis Label
                 HttpContext.Current.Response.Write("<TR>")
@@ -57,7 +57,7 @@ Public Class ChartPage
                 'Begin the Graph
                 HttpContext.Current.Response.Write("<TD VALIGN='top'>")
                 'Create a Separate "Table within a Table" to hold the Y Axis label
-                HttpContext.Current.Response.Write("	<TABLE BORDER='<" & TABLE_BORDER & "' CELLSPACING='0' CELLPADDING='0'>")
+                HttpContext.Current.Response.Write("	<TABLE BORDER='" & TABLE_BORDER & "' CELLSPACING='0' CELLPADDING='0'>")
                 'Max Value - Top Edge of the Graph
                 HttpContext.Current.Response.Write("        <TR>")
                 ' The spacer spans both rows and fixes the axis column at GRAPH_HEIGHT, so the
@@ -137,6 +137,7 @@ Public Class ChartPage
         Dim iStarHeight As Integer
         Dim i, iWidth As Integer
         Dim aa
+        Dim iSpacer As Integer = GRAPH_SPACER
 
         Dim bb As Object
         Dim xx As Integer
@@ -186,10 +187,10 @@ Public Class ChartPage
                     iWidth = (GRAPH_WIDTH) / (UBound(aValues) + 1) - GRAPH_SPACER
                 End If
                 If iWidth > 54 Then
-                    ' This assigns the field itself, so later charts drawn by the same page object
-                    ' use the new spacing. With 3 values each slot is 450 / 3 = 150, so the bar
+                    ' This sets the spacing for this chart only; the field keeps its value for
+                    ' later charts. With 3 values each slot is 450 / 3 = 150, so the bar
                     ' becomes 54 and the spacer 150 - 58 = 92.
-                    GRAPH_SPACER = (GRAPH_WIDTH) / (UBound(aValues) + 1) - 58
+                    iSpacer = (GRAPH_WIDTH) / (UBound(aValues) + 1) - 58
                     iWidth = 54
                 End If
                 'Begin Graph Table
@@ -237,7 +238,7 @@ Public Class ChartPage
                     If iStarHeight = 0 Then iStarHeight = 1 'Always show at least 1 pixel
                     HttpContext.Current.Response.Write("<TD VALIGN='bottom'><IMG SRC='../images/spacer_hardred.gif' BORDER='0' WIDTH='" & iWidth & "' HEIGHT='" & iStarHeight & "' ALT='" & aValues(i) & "'></TD>")
 
-                    HttpContext.Current.Response.Write("<TD VALIGN='bottom'><IMG SRC='../images/spacer.gif' BORDER='0' WIDTH='" & GRAPH_SPACER & "' HEIGHT='1'></TD>")
+                    HttpContext.Current.Response.Write("<TD VALIGN='bottom'><IMG SRC='../images/spacer.gif' BORDER='0' WIDTH='" & iSpacer & "' HEIGHT='1'></TD>")
                 Next
                 HttpContext.Current.Response.Write("</TR>")
                 'Graph base (X Axis) 
@@ -446,6 +447,7 @@ Public Class ChartPage
         Dim aa As Object
         Dim xx As Integer
         Dim yy() As Integer
+        Dim iSpacer As Integer = GRAPH_SPACER
         If UBound(aValues) >= 0 Then
 
             iMaxValue = 0
@@ -527,9 +529,9 @@ Public Class ChartPage
                 iWidth = (GRAPH_WIDTH) / (UBound(aValues) + 1) - GRAPH_SPACER
                 If iWidth > 54 Then
                     ' Bars wider than 54 pixels are capped and the rest of each slot goes to the
-                    ' spacer field, which keeps the new value for later calls on this page object.
+                    ' spacer of this chart only; the field keeps its value for later calls.
                     ' With 3 values the spacer becomes 150 - 54 = 96.
-                    GRAPH_SPACER = (GRAPH_WIDTH) / (UBound(aValues) + 1) - 54
+                    iSpacer = (GRAPH_WIDTH) / (UBound(aValues) + 1) - 54
                     iWidth = 54
                 End If
 
@@ -579,7 +581,7 @@ Public Class ChartPage
                     If iBlackBarHeight = 0 Then iBlackBarHeight = 1
                     'Draw Spacer
                     HttpContext.Current.Response.Write(" <TD VALIGN='bottom'><IMG SRC='../images/spacer.gif' BORDER='0'")
-                    HttpContext.Current.Response.Write("    WIDTH='" & GRAPH_SPACER & "' HEIGHT='1'></TD>")
+                    HttpContext.Current.Response.Write("    WIDTH='" & iSpacer & "' HEIGHT='1'></TD>")
                     HttpContext.Current.Response.Write("  <TD VALIGN='bottom'>")
                     'Add together all the stacked values to determine the difference
                     'between the bars.
@@ -611,7 +613,7 @@ Public Class ChartPage
                 HttpContext.Current.Response.Write("   <TABLE BORDER='" & TABLE_BORDER & "' CELLSPACING='0' CELLPADDING='0'>")
                 HttpContext.Current.Response.Write("   <TR>")
                 HttpContext.Current.Response.Write("      <TD COLSPAN='" & (UBound(aValues) + 1) & "'><IMG SRC='../images/spacer_black.gif'")
-                HttpContext.Current.Response.Write("WIDTH = '" & GRAPH_BORDER + ((UBound(aValues) + 1) * (iWidth + GRAPH_SPACER)) & "'")
+                HttpContext.Current.Response.Write("WIDTH = '" & GRAPH_BORDER + ((UBound(aValues) + 1) * (iWidth + iSpacer)) & "'")
                 HttpContext.Current.Response.Write("         HEIGHT='" & GRAPH_BORDER & "' BORDER='0'></TD>")
                 HttpContext.Current.Response.Write("      <TD><IMG SRC='../images/triangle_rightward.gif' BORDER='0' ></TD>   ")
                 HttpContext.Current.Response.Write("   </TR>")
@@ -620,11 +622,11 @@ Public Class ChartPage
                 'Display X Axis Category Labels
                 HttpContext.Current.Response.Write("<TABLE BORDER='" & TABLE_BORDER & "' CELLSPACING='0' CELLPADDING='0'>")
                 If IsArray(aLabels) Then
-                    HttpContext.Current.Response.Write(" <TR WIDTH='" & (UBound(aValues) + 1) * (iWidth + GRAPH_SPACER) & "'>")
+                    HttpContext.Current.Response.Write(" <TR WIDTH='" & (UBound(aValues) + 1) * (iWidth + iSpacer) & "'>")
                     'Figure out how wide each X Axis Label is so they 
                     'will align with the bars on the chart
                     For i = 0 To UBound(aValues)
-                        iLabelWidth = (GRAPH_BORDER + ((UBound(aValues) + 1) * (iWidth + GRAPH_SPACER))) / (UBound(aValues) + 1)
+                        iLabelWidth = (GRAPH_BORDER + ((UBound(aValues) + 1) * (iWidth + iSpacer))) / (UBound(aValues) + 1)
                         iLabelWidth = Int(Math.Round(CDec(iLabelWidth)))
                         ' Cells are iWidth + 2 wide, the same step used between the bar offsets,
                         ' so each label sits under its bar.
