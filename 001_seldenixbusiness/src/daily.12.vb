@@ -16,7 +16,7 @@ Partial Public Class daily
 
 
     Public Function fmtTaskMemoForSaveDB(ByVal s)
-        fmtTaskMemoForSaveDB = Replace(s, "\'", "")
+        fmtTaskMemoForSaveDB = Replace(s, "\'", "'")
     End Function
     ''' <summary>
     ''' Rounds to two places first, so 0.004 becomes 0 and returns "0". Results between -1 and 1
