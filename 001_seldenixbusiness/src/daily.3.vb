@@ -140,7 +140,7 @@ Partial Public Class daily
         If strIn = "" Or strIn Is Nothing Then
             strIn = "&nbsp;"
         End If
-
+        CheckNull = strIn
     End Function
 
 End Class
