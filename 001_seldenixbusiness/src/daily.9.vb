@@ -155,6 +155,10 @@ Partial Public Class daily
                 ",checkmemo=" & SqlEncodeUnicode(checkmemo) & _
                 ",datecheck=" & SDateTimeEnc(Now) & " where gguid=" & SqlEncodeUnicode(tcguid)
             ExecuteSQL("", sql)
+            pworktime = getSQLCount2("", "select sum(worktime) from daily_taskcontent where tguid=" & SqlEncodeUnicode(tguid) & " and checkstate='Y' ")
+            preworktime = getSQLCount2("", "select sum(worktime2) from daily_taskcontent where tguid=" & SqlEncodeUnicode(tguid) & " and checkstate='Y'")
+            If pworktime & "" = "" Then pworktime = 0
+            If preworktime & "" = "" Then preworktime = 0
             tkinfo.AddTaskHistory(pguid, tguid, "DAILYCHECK", "old", "old", "old", "old", "old", progress * 100, "old", pworktime, preworktime, _
                 getRes("infolist_res", "task_changesource_DAILYCHECK"), dailydateset)
             tkinfo.UpdateTaskRealWorkTime(tguid)
