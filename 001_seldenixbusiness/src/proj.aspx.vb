@@ -10,7 +10,7 @@ Public Class ProjectManagementPage
     ''' appended in the same order their "?" placeholders are added, because ADO binds "?" by
     ''' position.
     ''' </summary>
-    Function SearchData(ByVal oRst, ByVal sPName, ByVal sPAdmin, ByVal sPStatus, ByVal sPIsValid, ByVal sOrderBy)
+    Function SearchData(ByRef oRst, ByVal sPName, ByVal sPAdmin, ByVal sPStatus, ByVal sPIsValid, ByVal sOrderBy)
         Dim oCmd = CreateObject("ADODB.COMMAND")
         Dim sSQL, sWhere
         Dim oConn
@@ -190,7 +190,7 @@ Public Class ProjectManagementPage
         End If
         UpdateData = ""
     End Function
-    Function SearchProjMember(ByVal oRst, ByVal sPGuid, ByVal sOrderBy)
+    Function SearchProjMember(ByRef oRst, ByVal sPGuid, ByVal sOrderBy)
         Dim oCmd = CreateObject("ADODB.COMMAND")
         Dim sSQL, sWhere
         Dim oConn
