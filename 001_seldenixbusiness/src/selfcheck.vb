@@ -96,7 +96,7 @@ Public Class selfcheck
                 End If
                 sContent = sContent & "<a href=""" & sTemContent & """ title=""" & utils.getRes("personal_res", "msPERSONAL_MSG_LINK", sdeflang) & """><img border=0 src='" & utils.GetRootHttp2(UserValue(0)) & "images/open.gif'></a>" & vbcrlf
             End If
-	        sContent = sContent & "<a href=""" & utils.GetRootHttp2(UserValue(0)) & "personal/message_detail.aspx?guid=" & Server.UrlEncode(objRst("gguid").Value.ToString) & """ title=""" & utils.getRes("personal_res", "msPERSONAL_CLICK", sdeflang) & """>" & objRst("title").Value.ToString & "</a>" & vbcrlf 
+	        sContent = sContent & "<a href=""" & utils.GetRootHttp2(UserValue(0)) & "personal/message_detail.aspx?guid=" & Server.UrlEncode(objRst("gguid").Value.ToString) & """ title=""" & utils.getRes("personal_res", "msPERSONAL_CLICK", sdeflang) & """>" & Server.HtmlEncode(objRst("title").Value.ToString) & "</a>" & vbcrlf 
 	        sContent = sContent & "</td>" & vbcrlf
 	        sContent = sContent & "<td align=""center""><img src='" & utils.GetRootHttp2(UserValue(0))& "images/new.gif' alt='" & utils.getRes("personal_res", "msSTATES_NO", sdeflang) & "'></td>" & vbcrlf
 	        sContent = sContent & "	</tr>"
@@ -261,7 +261,7 @@ Public Class selfcheck
                         Else
                             sTaskContent = sTaskContent & "	<tr style='color:red' align=middle>" & vbcrlf
                         End If
-                        sTaskContent = sTaskContent & "		<td>" & utils.getDateServerString(utils.FmtTime(fromdate)) & "(" & utils.getNameOfWeekDay(fromdate,"") & ")" & GetCheckMemoByUGuidDate(UserValue(0), fromdate) & "</td>" & vbcrlf & _
+                        sTaskContent = sTaskContent & "		<td>" & utils.getDateServerString(utils.FmtTime(fromdate)) & "(" & utils.getNameOfWeekDay(fromdate,sdeflang) & ")" & GetCheckMemoByUGuidDate(UserValue(0), fromdate) & "</td>" & vbcrlf & _
 					                            "		<td nowrap>" & caltypelist & "</td>" & vbcrlf & _
 					                            "		<td nowrap><a href=""" & utils.GetRootHttp2(UserValue(0)) & "pdaily/drpt_showtask.aspx?action=add&txtdatesel=" & fromdate & "&uguid=" & UserValue(0)  & """ target=_top>" & utils.getRes("pdaily_res", "msADD",sdeflang) & "</a></td>" & vbcrlf & _
       				                            "	</tr>" & vbcrlf
