@@ -148,7 +148,11 @@ Partial Class TaskPage
             ' CDate needs both startdate and finishdate to hold dates, because CDate of an
             ' empty string throws. At this point tmpTaskStateName holds the planned progress
             ' and is only replaced by the state name further down.
-            tmpTaskStateName = getScheduleProcess(caltype, CDate(tmpStartDate), CDate(tmpFinishDate), currDate)
+            If tmpStartDate = "" Or tmpFinishDate = "" Then
+                tmpTaskStateName = 0
+            Else
+                tmpTaskStateName = getScheduleProcess(caltype, CDate(tmpStartDate), CDate(tmpFinishDate), currDate)
+            End If
 
             ' Progress is stored scaled by 10000, e.g. 5000 -> 0.5.
             shijiProcress = CDbl(tmpProgress / 10000)
@@ -218,12 +222,12 @@ Partial Class TaskPage
                     If tmpTaskTp = "" Then          '列表显示  19029
                         ' iTDcount + 1 is the 1-based row number and always equals i + 1,
                         ' since both counters advance once per row.
-                        x = x & "	<a " & tmpStockName & " href=""javascript:showdetailplan(" & iTDcount + 1 & ", '" & tmpGuid & "',0);"" alt=" & getRes("plan_res", "ptMsgViewDetail") & " onContextMenu=""goContext('" & tmpGuid & "'," & iTDcount + 1 & ",186,'yes');return false;"">" & Chr(13) & Chr(10)
+                        x = x & "	<a " & tmpStockName & " href=""javascript:showdetailplan(" & iTDcount + 1 & ", '" & tmpGuid & "',0);"" alt=" & getRes("plan_res", "ptMsgViewDetail", sdeflang) & " onContextMenu=""goContext('" & tmpGuid & "'," & iTDcount + 1 & ",186,'yes');return false;"">" & Chr(13) & Chr(10)
                     Else
-                        x = x & "	<a " & tmpStockName & " href=""javascript:showdetailplan(" & iTDcount + 1 & ", '" & tmpGuid & "',0);"" alt=" & getRes("plan_res", "ptMsgViewDetail") & " onContextMenu=""goContext('" & tmpGuid & "'," & iTDcount + 1 & ",166,'no');return false;"">" & Chr(13) & Chr(10)
+                        x = x & "	<a " & tmpStockName & " href=""javascript:showdetailplan(" & iTDcount + 1 & ", '" & tmpGuid & "',0);"" alt=" & getRes("plan_res", "ptMsgViewDetail", sdeflang) & " onContextMenu=""goContext('" & tmpGuid & "'," & iTDcount + 1 & ",166,'no');return false;"">" & Chr(13) & Chr(10)
                     End If
                 Else
-                    x = x & "	<a " & tmpStockName & " href=""javascript:showdetailplan(" & iTDcount + 1 & ", '" & tmpGuid & "',0);"" alt=" & getRes("plan_res", "ptMsgViewDetail") & " >" & Chr(13) & Chr(10)
+                    x = x & "	<a " & tmpStockName & " href=""javascript:showdetailplan(" & iTDcount + 1 & ", '" & tmpGuid & "',0);"" alt=" & getRes("plan_res", "ptMsgViewDetail", sdeflang) & " >" & Chr(13) & Chr(10)
                 End If
 
                 x = x & HtmlEncode(GetBrief(tmpName, 50)) & "</a></td>" & Chr(13) & Chr(10)
