@@ -93,7 +93,7 @@ Partial Public Class TaskPage : Inherits System.Web.UI.Page
 
         i = 1
         Do While Not rst.eof
-            strtab = strtab & "<input type=""hidden"" name=""task" & i & """ id=""task" & i & """ value='" & rst("tasktp").Value.ToString & "'>" & vbCrLf
+            strtab = strtab & "<input type=""hidden"" name=""task" & i & """ id=""task" & i & """ value='" & HttpUtility.HtmlEncode(rst("tasktp").Value.ToString) & "'>" & vbCrLf
             i = i + 1
             rst.MoveNext()
         Loop
@@ -210,7 +210,7 @@ Partial Public Class TaskPage : Inherits System.Web.UI.Page
         DeleteRelationAndInsertSelf(strPguid, sTGuid)
         updateParentSchedule(strPguid, sTGuidP, strDtbegin_act, strDtend_act, sTGuid)
 
-        seldenix.common.utils.WriteLog2("TASK", seldenix.common.utils.getRes("plan_res", "ptLOG_TADD"), 3, strTaskGuid)
+        seldenix.common.utils.WriteLog2("TASK", seldenix.common.utils.getRes("plan_res", "ptLOG_TADD"), 3, sTGuid)
 
         Call SendPlanMsg(strPguid, sTGuid, seldenix.common.utils.getLoginInfo("gguid"), True)
 
@@ -242,7 +242,7 @@ Partial Public Class TaskPage : Inherits System.Web.UI.Page
             nWorkTime2Sum = "0"
         End If
 
-        dbsQuery = "update prm_task set worktime= " & nWorkTimeSum & " ,worktime2=" & nWorkTime2Sum & " where gguid='" & Replace(sTguid, "'", "''") & "'"
+        dbsQuery = "update prm_task set worktime= " & CDbl(nWorkTimeSum).ToString(System.Globalization.CultureInfo.InvariantCulture) & " ,worktime2=" & CDbl(nWorkTime2Sum).ToString(System.Globalization.CultureInfo.InvariantCulture) & " where gguid='" & Replace(sTguid, "'", "''") & "'"
         dbsTmpErrorInfo = ""
         Database.ExecuteSQL(dbsTmpErrorInfo, dbsQuery)
 
