@@ -93,6 +93,15 @@ Partial Public Class TaskPage
         If worktime2 & "" = "" Or worktime2 & "" = "old" Then
             worktime2 = "0"
         End If
+        If old_pduration & "" = "" Then
+            old_pduration = "0"
+        End If
+        If old_pspandate & "" = "" Then
+            old_pspandate = "0"
+        End If
+        If old_progress & "" = "" Then
+            old_progress = "0"
+        End If
 
         If flag Then
             ' Only one type is recorded, in this order of precedence: schedule (dates, duration,
