@@ -63,6 +63,8 @@ Partial Public Class TaskPage
         ' Dates are rebuilt as year-month-day without zero padding, so 5 March 2024 becomes
         ' "2024-3-5"; callers comparing these as strings must expect single-digit months and
         ' days.
+        If sDateFrom & "" = "" Then sDateFrom = Date.Now.Date
+        If sDateTo & "" = "" Then sDateTo = Date.Now.Date
         sDateFrom = Year(sDateFrom) & "-" & Month(sDateFrom) & "-" & Day(sDateFrom)
         sDateTo = Year(sDateTo) & "-" & Month(sDateTo) & "-" & Day(sDateTo)
         rsParent = Nothing
