@@ -5,7 +5,7 @@ Imports seldenix.common.Database
 Public Class UserPage
 	Inherits System.Web.UI.Page
 	Public Editor As New EditPage
-	Public Function SearchData(ByVal oRst, ByVal sWorkerID, ByVal sUCd, ByVal sUName, ByVal sDepartment, ByVal sPosition, ByVal sStatus, ByVal sValid, ByVal sOrderBy)
+	Public Function SearchData(ByRef oRst, ByVal sWorkerID, ByVal sUCd, ByVal sUName, ByVal sDepartment, ByVal sPosition, ByVal sStatus, ByVal sValid, ByVal sOrderBy)
 		Dim cmdData = CreateObject("ADODB.COMMAND")
 		Dim dbconn, sSQL, Err
 		Dim sqlwhere As Object = ""
