@@ -15,7 +15,7 @@ Partial Class EditPage
             sAction = UCase(garrWEActions(i)(1))
             ' Commas around the list make each match a whole entry. For example ",A,B,"
             ' matches ",B," but not ",AB,".
-            sCode = "," & UCase(garrWEActions(i)(2)) & ","
+            sCode = "," & Replace(UCase(garrWEActions(i)(2)), ", ", ",") & ","
             ' The entry's type and action are upper-cased, so gsWEActionType and gsWEAction
             ' must already be upper case to match.
             If sActionType = gsWEActionType And sAction = gsWEAction Then
