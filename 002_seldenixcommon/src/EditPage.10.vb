@@ -91,7 +91,7 @@ Partial Public Class EditPage
                 iActionType = UCase(garrWEActions(iCount)(0))
                 iAction = UCase(garrWEActions(iCount)(1))
                 sCheck = UCase(garrWEActions(iCount)(2))
-                If iActionType = sActionType And iAction = sAction Then
+                If iActionType = gsWEActionType And iAction = gsWEAction Then
                     ' Wraps the list in commas and drops spaces so InStr matches whole entries
                     ' only: "A, [B]" becomes ",A,[B],", so "A" never matches inside "AB".
                     sCheck = "," & Replace(sCheck, " ", "") & ","
