@@ -70,8 +70,8 @@ Partial Public Class EditPage
             Case "CHECKBOX"
                 sReturnval = sReturnval & WEShowCheckBox(objControl)
         End Select
-        ' Hidden fields never get a closing cell tag, since with HIDE none was opened.
-        If sControlType <> "HIDDEN" And sEditStyle <> "HIDE" Then
+        ' A hidden field with the HIDE style gets no closing cell tag, since none was opened.
+        If Not (sControlType = "HIDDEN" And sEditStyle = "HIDE") Then
             Select Case sType
                 Case "selfclose"
 
