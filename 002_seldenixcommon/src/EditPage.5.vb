@@ -74,7 +74,7 @@ Partial Public Class EditPage
             Result = Result & " class=""read"" readonly"
         End If
 
-        If [ReadOnly] <> "" Then Result = Result & " style=""" & [ReadOnly] & """"
+        If [ReadOnly] <> "" And Not ((Not CanInput) And Mode <> "" And (widesctype = "MSGUSER" Or widesctype = "MSGPMEM")) Then Result = Result & " style=""" & [ReadOnly] & """"
 
         ' The select tag is closed here, before the type branches append OPTION elements into it.
         If CanInput Then
@@ -122,7 +122,7 @@ Partial Public Class EditPage
                         ' string literal inside the onclick attribute. Reversing the order would
                         ' let quotes break the script. If goWEHost is Nothing, title, content and
                         ' link are left empty.
-                        Result = Result & " style=""text-decoration:underline;" & DefValue & """" & " onclick=""WESendMessage" & InputName & "('../personal/message_send.aspx?t=" & SJScriptStrEnc(SUrlEnc(MsgTitle)) & "&c=" & SJScriptStrEnc(SUrlEnc(MsgContent)) & "&r=" & SJScriptStrEnc(SUrlEnc(Mode)) & "&l=" & SJScriptStrEnc(SUrlEnc(MsgLink)) & "');"" onmousemove=""WESendMessageCursor" & InputName & "();"" " & vbCrLf
+                        Result = Result & " style=""" & [ReadOnly] & ";text-decoration:underline;" & DefValue & """" & " onclick=""WESendMessage" & InputName & "('../personal/message_send.aspx?t=" & SJScriptStrEnc(SUrlEnc(MsgTitle)) & "&c=" & SJScriptStrEnc(SUrlEnc(MsgContent)) & "&r=" & SJScriptStrEnc(SUrlEnc(Mode)) & "&l=" & SJScriptStrEnc(SUrlEnc(MsgLink)) & "');"" onmousemove=""WESendMessageCursor" & InputName & "();"" " & vbCrLf
                         Result = Result & " value='" & SInputEnc(getUserValue(Mode, "uname")) & "(" & SInputEnc(getUserValue(Mode, "ucd")) _
                                     & ")'"
                     End If
@@ -177,7 +177,7 @@ Partial Public Class EditPage
                 Else
                     If Mode <> "" Then
                         If Not goWEHost Is Nothing Then goWEHost.WEGetMessageContent(Cap, MsgTitle, MsgContent, MsgLink)
-                        Result = Result & " style=""text-decoration:underline;" & DefValue & """" & " onclick=""WESendMessage" & InputName & "('../personal/message_send.aspx?t=" & SJScriptStrEnc(SUrlEnc(MsgTitle)) & "&c=" & SJScriptStrEnc(SUrlEnc(MsgContent)) & "&r=" & SJScriptStrEnc(SUrlEnc(Mode)) & "&l=" & SJScriptStrEnc(SUrlEnc(MsgLink)) & "');"" onmousemove=""WESendMessageCursor" & InputName & "();"" " & vbCrLf
+                        Result = Result & " style=""" & [ReadOnly] & ";text-decoration:underline;" & DefValue & """" & " onclick=""WESendMessage" & InputName & "('../personal/message_send.aspx?t=" & SJScriptStrEnc(SUrlEnc(MsgTitle)) & "&c=" & SJScriptStrEnc(SUrlEnc(MsgContent)) & "&r=" & SJScriptStrEnc(SUrlEnc(Mode)) & "&l=" & SJScriptStrEnc(SUrlEnc(MsgLink)) & "');"" onmousemove=""WESendMessageCursor" & InputName & "();"" " & vbCrLf
                         Result = Result & " value='" & SInputEnc(getUserValue(Mode, "uname")) & "(" & SInputEnc(getUserValue(Mode, "ucd")) _
                                     & ")'"
                     End If
