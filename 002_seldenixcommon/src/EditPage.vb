@@ -231,7 +231,7 @@ Partial Public Class EditPage
         ' Walks to UBound, which is the capacity set by WEResetControlsArray, not
         ' giWEControlsCount.
         For i = 0 To UBound(garrWEControls)
-            If (UCase(sName) = UCase(garrWEControls(i)(0))) Then
+            If (IsArray(garrWEControls(i)) AndAlso UCase(sName) = UCase(garrWEControls(i)(0))) Then
                 WEFindControl = i
                 Exit Function
             End If
