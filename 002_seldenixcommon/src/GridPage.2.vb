@@ -161,7 +161,7 @@ Partial Public Class GridPage
         If sFixOrderBy <> "" Then
             x = Split(sFixOrderBy, ",")
             For Each xx In x
-                If InStr(1, xx, Split(strOrderBy, " ")(0)) <= 0 Then
+                If Split(Trim(xx), " ")(0) <> Split(Trim(strOrderBy), " ")(0) Then
                     If strOrderBy <> "" Then strOrderBy = strOrderBy & ","
                     strOrderBy = strOrderBy & xx
                 End If
