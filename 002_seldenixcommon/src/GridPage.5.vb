@@ -90,7 +90,7 @@ Function WGDisplayGridWithoutPage(ByVal sTableWidth, _
     End If
     ' Show the total data
     If bSum = True Then
-        sTemp = sTemp & sTabs & vbTab & "<tr align=""center"">" & vbCrLf
+        sTemp = sTabs & vbTab & "<tr align=""center"">" & vbCrLf
         Response.Write(sTemp)
         For Each vItem In garrWGColumn
             If IsArray(vItem) Then
