@@ -167,7 +167,7 @@ Partial Public Module utils
         removeAppInfo = True
     End Function
     Public Function existAppInfo(ByVal scate, ByVal scode)
-        existAppInfo = HttpContext.Current.Application.Contents.Item(makeKey(scate, scode)).isEmpty()
+        existAppInfo = Not HttpContext.Current.Application.Contents.Item(makeKey(scate, scode)) Is Nothing
     End Function
     Public Function clearAppInfo(ByVal scate)
         Dim i, total, curkey
@@ -194,7 +194,7 @@ Partial Public Module utils
         With HttpContext.Current.Application
             For i = 1 To .Contents.Count
                 curkey = .Contents.Keys.Get(i - 1)
-                If Left(curkey, Len(scate)) = scate Then
+                If Left(curkey, Len(scate) + 1) = scate & "_" Then
                     If rs <> "" Then
                         rs = rs & C_COMMA
                     End If
@@ -233,7 +233,8 @@ Partial Public Module utils
         If rt & "" = "" Then
             If scate & "" = "USERLOGIN" And (scode & "" = "guid" Or scode & "" = "logtime") _
                 Or scate & "" = "USERLANG" And scode & "" = "lang" Then
-                rt = HttpContext.Current.Request.Cookies.Item(scate & "")(scode & "")
+                Dim ck As HttpCookie = HttpContext.Current.Request.Cookies.Item(scate & "")
+                If Not ck Is Nothing Then rt = ck(scode & "")
                 ' Copies the cookie value into the session, so later calls are answered from
                 ' the session.
                 setSessionInfo(scate, scode, rt)
@@ -246,7 +247,7 @@ Partial Public Module utils
         removeSessionInfo = True
     End Function
     Public Function existSessionInfo(ByVal scate, ByVal scode)
-        existSessionInfo = HttpContext.Current.Session.Contents.Item(makeKey(scate, scode)).isEmpty
+        existSessionInfo = Not HttpContext.Current.Session.Contents.Item(makeKey(scate, scode)) Is Nothing
     End Function
     Public Function clearSessionInfo(ByVal scate)
         Dim i, total, curkey
