@@ -82,11 +82,13 @@ Partial Public Class VmlBarChartWriter
                     garrVMLWeekEnd(dataCount - idx - 1) = swapTemp
                 End If
             Next
-            For idx = 0 To groupSize \ 2 - 1
-                swapTemp = garrVMLBarLabel(idx)
-                garrVMLBarLabel(idx) = garrVMLBarLabel(groupSize - idx - 1)
-                garrVMLBarLabel(groupSize - idx - 1) = swapTemp
-            Next
+            If UBound(garrVMLBarLabel) + 1 >= groupSize Then
+                For idx = 0 To groupSize \ 2 - 1
+                    swapTemp = garrVMLBarLabel(idx)
+                    garrVMLBarLabel(idx) = garrVMLBarLabel(groupSize - idx - 1)
+                    garrVMLBarLabel(groupSize - idx - 1) = swapTemp
+                Next
+            End If
         End If
 
         ' About 25 px per label plus value entry, with 300 px as the floor; e.g. 4 labels and 8
@@ -128,12 +130,15 @@ Partial Public Class VmlBarChartWriter
         Next
 
         ' If no value exceeds the axis start, the range would be zero or negative, so the overload
-        ' limit or 8 is used as the maximum instead.
+        ' limit, or 8, or the start plus 8 when the start is 8 or more, is used as the maximum
+        ' instead.
         If maxValue <= gfVMLStart Then
             If gfVMLOverLoad > gfVMLStart Then
                 maxValue = gfVMLOverLoad
-            Else
+            ElseIf gfVMLStart < 8 Then
                 maxValue = 8
+            Else
+                maxValue = gfVMLStart + 8
             End If
         End If
 
@@ -265,6 +270,7 @@ Partial Public Class VmlBarChartWriter
                 ' never splits a bar.
                 If gbVMLSplitOverload Then
                     For barIdx = 0 To groupSize - 1
+                        If idx + barIdx >= dataCount Then Exit For
                         textStyle = ""
                         '柱形的上边界的y坐标
                         barTop = CLng(5000 + lVMLAdjustTop + 16584 * CLng(idx / groupSize) / labelCount + barOffset + (barHeight + giVMLAxisYTickspacing) * barIdx - 0.5)
@@ -306,6 +312,7 @@ Partial Public Class VmlBarChartWriter
 
                 Else
                     For barIdx = 0 To groupSize - 1
+                        If idx + barIdx >= dataCount Then Exit For
                         textStyle = ""
                         '柱形的上边界的y坐标
                         barTop = CLng(5000 + lVMLAdjustTop + 16584 * CLng(idx / groupSize) / labelCount + barOffset + (barHeight + giVMLAxisYTickspacing) * barIdx - 0.5)
@@ -394,6 +401,7 @@ Partial Public Class VmlBarChartWriter
         End If
 
         If gbVMLDiffGroupColor Then
+            If gbVMLAlertTooLow Then idx = idx + 1
             ' One row per group colour, so garrVMLGroupLegendText needs at least as many entries
             ' as garrVMLGroupColor.
             For barIdx = 0 To UBound(garrVMLGroupColor)
