@@ -25,7 +25,6 @@ Partial Public Class VmlBarChartWriter
         Dim VMLShowBarText
         Dim strVMLLabelXFont As String = "Arial"
         Dim intVMLLabelXFontSize As Integer = 9
-        fntLabelX = New Font(strVMLLabelXFont, intVMLLabelXFontSize)
 
         If Not gbVMLShowBarText Then
             VMLShowBarText = "display:none;"
@@ -67,7 +66,7 @@ Partial Public Class VmlBarChartWriter
         ' i starts at 1 and the index is i + k - 1, so each pass sums the bar that begins at i
         ' - 1. Together with the seed above, every bar's stack total is compared against the
         ' maximum.
-        For i = 1 To DimY - 1 Step delt
+        For i = 1 To DimY Step delt
             dblSumStack = 0
             For k = 0 To delt - 1
                 dblSumStack = dblSumStack + garrVMLData(i + k - 1)
@@ -123,6 +122,10 @@ Partial Public Class VmlBarChartWriter
         ' Adds 20% headroom above the largest value, so 40 becomes 48 before the step is
         ' chosen.
         dblMax = Round(dblMax * 1.2, giVMLAxisXLabelNumberFormat)
+        If dblMax <= gfVMLStart Then
+            HttpContext.Current.Response.Write("<font color=red>" & utils.SFormat2(utils.getRes("plan_res", "alldatatoolow"), DimY, gfVMLStart) & "</font>")
+            Exit Function
+        End If
         Dim intTemp As Long
         Dim k1
         ' Picks the step X so that glVMLXLabelCount steps cover the range above gfVMLStart.
@@ -172,6 +175,7 @@ Partial Public Class VmlBarChartWriter
         ' The scratch bitmap only provides a Graphics object for MeasureString and is disposed
         ' right after the loop. Arial 9 is used only for measuring; the labels are drawn at
         ' giVMLTextFontSize.
+        fntLabelX = New Font(strVMLLabelXFont, intVMLLabelXFontSize)
         bmpMeasure = New Bitmap(100, 100)
         gra = Graphics.FromImage(bmpMeasure)
         Dim largeSize As Integer
@@ -184,6 +188,7 @@ Partial Public Class VmlBarChartWriter
         Next
         gra.Dispose()
         bmpMeasure.Dispose()
+        fntLabelX.Dispose()
         ' Labels wrap inside a 60px column, so each full 60px of measured width adds a 16px
         ' line. A 130px label gives 32px; the minimum is 25.
         lngLabelXHeight = 16 * (lngLabelXWidth \ 60)
@@ -315,12 +320,12 @@ Partial Public Class VmlBarChartWriter
                 lngX2 = lngX1
                 ' CDate throws on strings it cannot parse. The comparison is exact, time
                 ' included, and garrVMLLabelDate must have DimX entries.
-                If CDate(gsVMLThresholdStartDate) = CDate(garrVMLLabelDate(i)) Then
+                If gsVMLThresholdStartDate <> "" AndAlso CDate(gsVMLThresholdStartDate) = CDate(garrVMLLabelDate(i)) Then
                     HttpContext.Current.Response.Write(FormatForOutput("<v:line title=""" & utils.FmtTime100(gsVMLThresholdStartDate) & """ style=""position:absolute;"" strokecolor=""" & gsVMLAxisXColor & """ from=""" & lngX1 & "," & lngY1 & """ to=""" & lngX2 & "," & lngY2 & """ >" & vbCrLf))
                     HttpContext.Current.Response.Write(FormatForOutput("<v:stroke dashstyle=""LongDash""/>" & vbCrLf))
                     HttpContext.Current.Response.Write(FormatForOutput("</v:line>" & vbCrLf))
                 End If
-                If CDate(gsVMLThresholdFinishDate) = CDate(garrVMLLabelDate(i)) Then
+                If gsVMLThresholdFinishDate <> "" AndAlso CDate(gsVMLThresholdFinishDate) = CDate(garrVMLLabelDate(i)) Then
                     HttpContext.Current.Response.Write(FormatForOutput("<v:line title=""" & utils.FmtTime100(gsVMLThresholdFinishDate) & """ style=""position:absolute;"" strokecolor=""" & gsVMLAxisXColor & """ from=""" & lngX1 & "," & lngY1 & """ to=""" & lngX2 & "," & lngY2 & """ >" & vbCrLf))
                     HttpContext.Current.Response.Write(FormatForOutput("<v:stroke dashstyle=""LongDash""/>" & vbCrLf))
                     HttpContext.Current.Response.Write(FormatForOutput("</v:line>" & vbCrLf))
@@ -384,7 +389,7 @@ Partial Public Class VmlBarChartWriter
         HttpContext.Current.Response.Write(FormatForOutput("    <v:textbox style=""FONT-SIZE: " & giVMLXYLabelFontSize & "px; COLOR: #000000; FONT-STYLE: regular; TEXT-ALIGN: left;"" inset=""1,1,1,1"">" & gsVMLXcoordinateText & "</v:textbox>" & vbCrLf))
         HttpContext.Current.Response.Write(FormatForOutput("</v:rect>" & vbCrLf))
         'y coordinate text
-        HttpContext.Current.Response.Write(FormatForOutput("<v:rect filled=""False"" stroked=""False"" align=center style=""position:absolute;left:" & CLng(1.5 * lngWarpPoint * lngx / giVMLWidth - 0.5) & ";top:" & CLng((lngWarpPoint + lngWarpPoint - 20) * 40000 / giVMLHeight - 0.5) & ";width:" & CLng((giVMLWidth - lngValueXWidth) * lngx / giVMLWidth - 0.5) & "px;height:" & CLng(lngWarpPoint / 4000 / giVMLHeight - 0.5) & "px;"">" & vbCrLf))
+        HttpContext.Current.Response.Write(FormatForOutput("<v:rect filled=""False"" stroked=""False"" align=center style=""position:absolute;left:" & CLng(1.5 * lngWarpPoint * lngx / giVMLWidth - 0.5) & ";top:" & CLng((lngWarpPoint + lngWarpPoint - 20) * 40000 / giVMLHeight - 0.5) & ";width:" & CLng((giVMLWidth - lngValueXWidth) * lngx / giVMLWidth - 0.5) & "px;height:" & CLng(lngWarpPoint * 40000 / giVMLHeight - 0.5) & "px;"">" & vbCrLf))
         HttpContext.Current.Response.Write(FormatForOutput("    <v:textbox style=""FONT-SIZE: " & giVMLXYLabelFontSize & "px; COLOR: #000000; FONT-STYLE: regular; TEXT-ALIGN: left;"" inset=""1,1,1,1"">" & gsVMLYcoordinateText & "</v:textbox>" & vbCrLf))
         HttpContext.Current.Response.Write(FormatForOutput("</v:rect>" & vbCrLf))
         'legend in right
