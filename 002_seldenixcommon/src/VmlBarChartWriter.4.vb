@@ -26,7 +26,7 @@ Partial Public Class VmlBarChartWriter
         ' The comparisons are strict, so a date equal to the block's start or finish draws
         ' nothing. Because And evaluates both sides, CDate raises an exception if any date
         ' fails to parse.
-        If CDate(Me.gsVMLThresholdStartDate) > CDate(BlockStartDate) And CDate(Me.gsVMLThresholdStartDate) < CDate(BlockFinishDate) Then
+        If Me.gsVMLThresholdStartDate <> "" AndAlso (CDate(Me.gsVMLThresholdStartDate) > CDate(BlockStartDate) And CDate(Me.gsVMLThresholdStartDate) < CDate(BlockFinishDate)) Then
             ' Each marker's x is the block's left edge plus the date's share of the block's
             ' whole-day span, then rescaled by lTotalWidth / giVMLWidth. For example, a block
             ' at 100 that is 200 wide and spans 10 days puts day 3 at 160. With a total width
@@ -40,7 +40,7 @@ Partial Public Class VmlBarChartWriter
             HttpContext.Current.Response.Write(Me.FormatForOutput("</v:line>" & vbCrLf))
         End If
 
-        If CDate(Me.gsVMLThresholdFinishDate) > CDate(BlockStartDate) And CDate(Me.gsVMLThresholdFinishDate) < CDate(BlockFinishDate) Then
+        If Me.gsVMLThresholdFinishDate <> "" AndAlso (CDate(Me.gsVMLThresholdFinishDate) > CDate(BlockStartDate) And CDate(Me.gsVMLThresholdFinishDate) < CDate(BlockFinishDate)) Then
             lFinishDateX1 = CLng((lBlockLeft + (DateDiff(DateInterval.Day, CDate(BlockStartDate), CDate(Me.gsVMLThresholdFinishDate)) * lBlockWidth) / DateDiff(DateInterval.Day, CDate(BlockStartDate), CDate(BlockFinishDate))) * lTotalWidth / Me.giVMLWidth - 0.5)
             lFinishDateX2 = lFinishDateX1
             HttpContext.Current.Response.Write(Me.FormatForOutput("<v:line title=""" & utils.FmtTime100(Me.gsVMLThresholdFinishDate) & """ style=""position:absolute;"" strokecolor=""" & gsVMLAxisXColor & """ from=""" & lFinishDateX1 & "," & lStartY & """ to=""" & lFinishDateX2 & "," & lStopY & """ >" & vbCrLf))
