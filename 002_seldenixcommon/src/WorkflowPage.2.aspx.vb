@@ -132,19 +132,19 @@ Partial Public Class WorkflowPage
 
 
                         Case "PROJ_C"
-                            sMsgText = Replace(utils.getRes("comment_res", "PROJ_C_Title"), "$USER$", utils.getUserValue(sUguid, "uname"))
+                            sMsgText = Replace(utils.getRes("comment_res", "PROJ_C_Title", old_lang), "$USER$", utils.getUserValue(sUguid, "uname"))
                         Case "ESTIMATE_C"
                             sCtxYourAttitude = utils.getRes("infolist_res", "PROAPPLYSTATE_" & sCtxYCState, old_lang)
-                            sMsgText = Replace(Replace(Replace(utils.getRes("comment_res", "ESTIMATE_C_Title"), "$USER$", utils.getUserValue(sUguid, "uname")), "$CODE$", sObjOutline), "$STATE$", sCtxYourAttitude)
+                            sMsgText = Replace(Replace(Replace(utils.getRes("comment_res", "ESTIMATE_C_Title", old_lang), "$USER$", utils.getUserValue(sUguid, "uname")), "$CODE$", sObjOutline), "$STATE$", sCtxYourAttitude)
                         Case "PROJ_STATE_C"
                             sCtxYourAttitude = utils.getRes("infolist_res", "PROAPPLYSTATE_" & sCtxYCState, old_lang)
-                            sMsgText = Replace(Replace(Replace(utils.getRes("comment_res", "PROJ_STATE_C_Title"), "$USER$", utils.getUserValue(sUguid, "uname")), "$CODE$", sObjOutline), "$STATE$", sCtxYourAttitude)
+                            sMsgText = Replace(Replace(Replace(utils.getRes("comment_res", "PROJ_STATE_C_Title", old_lang), "$USER$", utils.getUserValue(sUguid, "uname")), "$CODE$", sObjOutline), "$STATE$", sCtxYourAttitude)
                         Case "REQR_C"
-                            sMsgText = Replace(Replace(utils.getRes("comment_res", "REQR_C_Title"), "$USER$", utils.getUserValue(sUguid, "uname")), "$CODE$", sObjOutline)
+                            sMsgText = Replace(Replace(utils.getRes("comment_res", "REQR_C_Title", old_lang), "$USER$", utils.getUserValue(sUguid, "uname")), "$CODE$", sObjOutline)
                         Case "CHKR_C"
-                            sMsgText = Replace(Replace(utils.getRes("comment_res", "CHKR_C_Title"), "$USER$", utils.getUserValue(sUguid, "uname")), "$CODE$", sObjOutline)
+                            sMsgText = Replace(Replace(utils.getRes("comment_res", "CHKR_C_Title", old_lang), "$USER$", utils.getUserValue(sUguid, "uname")), "$CODE$", sObjOutline)
                         Case "BUGR_C"
-                            sMsgText = Replace(Replace(utils.getRes("comment_res", "BUGR_C_Title"), "$USER$", utils.getUserValue(sUguid, "uname")), "$CODE$", sObjOutline)
+                            sMsgText = Replace(Replace(utils.getRes("comment_res", "BUGR_C_Title", old_lang), "$USER$", utils.getUserValue(sUguid, "uname")), "$CODE$", sObjOutline)
                     End Select
 
                     If Left(UCase(sAction), 2) = "W_" Then
@@ -167,7 +167,7 @@ Partial Public Class WorkflowPage
                             sMsgCode = sMsgCode & "<font color=""gray"">" & utils.getRes("ptest_res", "ptPROJ_NAME", old_lang) & utils.getRes("pub_res", "gsColonTip", old_lang) & "</font>" & utils.getProjValue(sPGuid, "pname") & "<br>" & _
                          "<font color=""gray"">" & utils.getRes("ptest_res", "ptVER_VALID", old_lang) & utils.getRes("pub_res", "gsColonTip", old_lang) & "</font>" & utils.getProjVerValue(sPGuid, sCtxOutline, "pvname") & "<br>" & _
                          "<font color=""gray"">" & utils.getRes("ptest_res", "ptMD_NAME", old_lang) & utils.getRes("pub_res", "gsColonTip", old_lang) & "</font>" & utils.getProjModValue(sPGuid, sCtxMCState, "pmname") & "<br>" & _
-                         "<font color=""gray"">" & utils.getRes("ptest_res", "ptPPRM_DESC", old_lang) & utils.getRes("pub_res", "gsColonTip", old_lang) & "</font>" & cvalid & "<br>"
+                         "<font color=""gray"">" & utils.getRes("ptest_res", "ptPPRM_DESC", old_lang) & utils.getRes("pub_res", "gsColonTip", old_lang) & "</font>" & HttpUtility.HtmlEncode(cvalid & "") & "<br>"
 
                             sMsgText = utils.getProjValue(sPGuid, "pname") & "==>" & sMsgText
                         End If
