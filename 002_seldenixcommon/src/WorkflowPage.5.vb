@@ -18,8 +18,12 @@ Partial Public Class WorkflowPage
         If haupt_ok Or Database.getSQLCount2(, sSQL) > 0 Then
             sSQL = "update " & sObjTable & " set lockuguid='" & WKSSqlText(getLoginInfo("gguid")) & "',locktime=" & SDateTimeEnc(Now)
             sSQL = sSQL & " where gguid='" & WKSSqlText(sObjGuid) & "'"
+            If Not haupt_ok Then
+                sSQL = sSQL & " and (lockuguid is null or lockuguid='' or lockuguid='" & WKSSqlText(getLoginInfo("gguid")) & "')"
+            End If
             Database.ExecuteSQL(, sSQL)
-            WKSLockObject = True
+            sSQL = "select count(*) from " & sObjTable & " where gguid='" & WKSSqlText(sObjGuid) & "' and lockuguid='" & WKSSqlText(getLoginInfo("gguid")) & "'"
+            WKSLockObject = haupt_ok Or Database.getSQLCount2(, sSQL) > 0
         Else
             WKSLockObject = False
         End If
@@ -34,6 +38,7 @@ Partial Public Class WorkflowPage
         Dim sSQL = "select count(*) from prm_works," & sObjTable
         sSQL = sSQL & " where " & sObjTable & ".gguid='" & WKSSqlText(sObjGuid) & "' and (" & sObjTable & ".lockuguid is null or " & sObjTable & ".lockuguid='' or " & sObjTable & ".lockuguid='" & WKSSqlText(getLoginInfo("gguid")) & "')"
         ' The state is checked on prm_works, not on the locked table.
+        sSQL = sSQL & " and " & sObjTable & ".wguid=prm_works.gguid"
         sSQL = sSQL & " and (prm_works.state='" & WKSSqlText(sState) & "' or prm_works.state is null)"
 
 
@@ -42,8 +47,12 @@ Partial Public Class WorkflowPage
         If haupt_ok Or Database.getSQLCount2(, sSQL) > 0 Then
             sSQL = "update " & sObjTable & " set lockuguid='" & WKSSqlText(getLoginInfo("gguid")) & "',locktime=" & SDateTimeEnc(Now)
             sSQL = sSQL & " where gguid='" & WKSSqlText(sObjGuid) & "'"
+            If Not haupt_ok Then
+                sSQL = sSQL & " and (lockuguid is null or lockuguid='' or lockuguid='" & WKSSqlText(getLoginInfo("gguid")) & "')"
+            End If
             Database.ExecuteSQL(, sSQL)
-            WKSLockObjectReport = True
+            sSQL = "select count(*) from " & sObjTable & " where gguid='" & WKSSqlText(sObjGuid) & "' and lockuguid='" & WKSSqlText(getLoginInfo("gguid")) & "'"
+            WKSLockObjectReport = haupt_ok Or Database.getSQLCount2(, sSQL) > 0
         Else
             WKSLockObjectReport = False
         End If
