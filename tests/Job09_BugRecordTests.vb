@@ -121,6 +121,7 @@ Public Class Job09_BugRecordTests
         Dim sList As String = b.GetPage("pprm/bugr_list.aspx", "sstate=N&kwd=Crash")
         Assert.Contains("Crash on save", sList)
         Assert.DoesNotContain("Wrong total", sList)
+        Assert.Contains("<DIV id=oContext Style=""display:none;"">", sList)
         Assert.Contains("Wrong total", b.GetPage("pprm/bugr_list_ny.aspx"))
         Assert.Contains("Crash on save", Form(b, "pprm/bugr_search.aspx", "", "frmbgadd").SetField("keyword", "crash").Submit(b))
 

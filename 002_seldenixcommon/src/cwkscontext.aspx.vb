@@ -21,7 +21,7 @@ Partial Public Class WorkflowPage
 
         ' The menu starts hidden under the id oContext. A script on the page has to find it by
         ' that id to show it.
-        strRes = "<DIV id=oContext Style=""display=none;"">" & vbNewLine
+        strRes = "<DIV id=oContext Style=""display:none;"">" & vbNewLine
         strRes = strRes & "<TABLE border=0 cellpadding=0 cellspacing=0 STYLE=""position:relative; top:0; left:0; border:1px solid black;  border-top:1px solid #cccccc; border-left:1px solid #cccccc;"" >" & vbNewLine
         strRes = strRes & "<tr>" & vbNewLine
         strRes = strRes & "<td bgcolor=#0072BC width=18 valign=bottom align=center  bgcolor=buttonface>" & vbNewLine
