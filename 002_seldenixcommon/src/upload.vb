@@ -186,7 +186,7 @@ Public Class upload
 		iCount = 0
 		For Each upFile In HttpContext.Current.Request.Form 
 			if Left(upFile, len("checkboxdelfile"))="checkboxdelfile" Then 
-				delFile(HttpContext.Current.Request.Form.Get(upFile))
+				ExecuteSQL("", "delete from prm_files where gguid=" & SqlEncode(HttpContext.Current.Request.Form.Get(upFile)) & " and rpttp=" & SqlEncodeUnicode(sRptTp) & " and mainguid=" & SqlEncode(sMainGuid))
 				iCount = iCount + 1
 			End if
 		Next
