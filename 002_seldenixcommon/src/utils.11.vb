@@ -78,7 +78,7 @@ Partial Public Module utils
 
             i = PTaskLeftSpace(j) & "[" & getCollInfo("pTASKSTATE", sState, "") & "]"
             If sTaskTp <> "" Then
-                sHtml = sHtml & " (" & getCollInfo("pTASKTP", sTaskTp, "") & ")"
+                i = i & " (" & getCollInfo("pTASKTP", sTaskTp, "") & ")"
                 i = i & HtmlEncode(sName) & " (" & HtmlEncode(getUserValue(sPuGuid, "uname")) & HtmlEncode("&") & HtmlEncode(getUserValue(sPcGuid, "uname")) & ")"
             Else
                 ' Tasks with an empty tasktp are shown in angle brackets.
