@@ -74,7 +74,11 @@ Partial Public Module utils
 
             ' Pads month and day to two digits. For example, a start of 3 Jan and a finish of 14
             ' Feb give "(01-03/02-14)".
-            ol = "(" & Microsoft.VisualBasic.Right("00" & Month(opstartdate) & "", 2) & "-" & Microsoft.VisualBasic.Right("00" & Day(opstartdate) & "", 2) & "/" & Microsoft.VisualBasic.Right("00" & Month(opfinishdate) & "", 2) & "-" & Microsoft.VisualBasic.Right("00" & Day(opfinishdate) & "", 2) & ")"
+            If opstartdate <> "" And opfinishdate <> "" Then
+                ol = "(" & Microsoft.VisualBasic.Right("00" & Month(opstartdate) & "", 2) & "-" & Microsoft.VisualBasic.Right("00" & Day(opstartdate) & "", 2) & "/" & Microsoft.VisualBasic.Right("00" & Month(opfinishdate) & "", 2) & "-" & Microsoft.VisualBasic.Right("00" & Day(opfinishdate) & "", 2) & ")"
+            Else
+                ol = ""
+            End If
 
             If otasktp = "" Then
                 strOpt = strOpt & "<OPTION value='DIR'"
