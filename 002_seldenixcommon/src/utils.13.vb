@@ -207,9 +207,9 @@ Partial Public Module utils
                 userdesc = 0
             End If
             headshiplevel = getHeadShipValue(userdesc, "ismanager")
-            ' In VB, And binds tighter than Or, so a user equal to ovalue is listed even when not
+            ' In VB, And binds tighter than Or, so a user named in ovalue is listed even when not
             ' a manager or not valid.
-            If ((Not bonlyvalid) Or (bonlyvalid And UCase(arr(3)) = "Y")) And (headshiplevel = "Y") Or (ovalue = arr(0)) Then
+            If ((Not bonlyvalid) Or (bonlyvalid And UCase(arr(3)) = "Y")) And (headshiplevel = "Y") Or (InStr("," & ovalue & ",", "," & arr(0) & ",") > 0) Then
                 ' ovalue may hold several codes. Wrapping both sides in commas keeps "12" from
                 ' matching inside "112".
                 If InStr("," & ovalue & ",", "," & arr(0) & ",") > 0 Then
