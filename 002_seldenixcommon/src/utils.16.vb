@@ -170,7 +170,7 @@ Partial Public Module utils
     End Function
 
     Public Function WriteCookie(ByVal strName, ByVal strVal)
-        HttpContext.Current.Response.Cookies.Item(strName) = strVal
+        HttpContext.Current.Response.Cookies.Item(strName).Value = strVal
     End Function
 
     Public Function GetCookie(ByVal strName)
