@@ -155,7 +155,7 @@ Public Function SFormat(ByVal str, ByVal ParamArray rgArgs())
             Else
                 strRet = strRet & Mid(str, ichPrev, ichT - ichPrev)
                 strRet = strRet & "%"
-                ichPrev = ichT + 2
+                ichPrev = ichT + 1
                 ichT = ichT + 1
             End If
         End While
