@@ -191,7 +191,7 @@ Partial Public Module utils
             Else
                 shtmlStr = shtmlStr & smore
             End If
-            shtmlStr = shtmlStr & " contenteditable id='" & sname & "DIV'" & " name='" & sname & "DIV' onblur='" & sfname & "." & sname & ".value=" & sname & "DIV.innerHTML;'>"
+            shtmlStr = shtmlStr & " contenteditable id='" & sname & "DIV'" & " name='" & sname & "DIV' onblur='" & IIf(sfname = "", "", sfname & ".") & sname & ".value=" & sname & "DIV.innerHTML;'>"
             shtmlStr = shtmlStr & ssText
             shtmlStr = shtmlStr & "</DIV>" & vbNewLine
             shtmlStr = shtmlStr & "<script language=javascript>" & vbNewLine
