@@ -24,6 +24,8 @@ Partial Public Module utils
     End Function
 
 
+    Private ReadOnly bsidLock As New Object()
+
     Public Function GetBSID(strPguid, strType, strBcode)
         strBcode = ReplaceStr(strBcode)
 
@@ -31,6 +33,7 @@ Partial Public Module utils
         Dim dt As Date
         Dim gguid
         sSQL = "select idcur from sys_bsid where pguid=" & SqlEncode(strPguid) & " and BSTP =" & SqlEncodeUnicode(strType) & " and BSCD=" & SqlEncodeUnicode(strBcode) & ""
+        SyncLock bsidLock
         sTmp = ""
         If Database.OpenDbRst(sTmp, sSQL, rst, True) <> 0 Then
             HttpContext.Current.Response.Write(getRes("pub_res", "gsDataBaseError"))
@@ -57,6 +60,7 @@ Partial Public Module utils
             Database.ExecuteSQL(sTmp, sSQL)
             strCurcode = 1
         End If
+        End SyncLock
 
         DealBSCODE(strBcode, strCurcode, strOutcode)
         GetBSID = Left(strOutcode, 50)
