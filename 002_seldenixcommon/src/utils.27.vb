@@ -60,6 +60,9 @@ Partial Public Module utils
                 If iPos3 > 0 Then
                     sTagName = Left(sTagName, iPos3 - 1)
                 End If
+                If Len(sTagName) > 1 And Right(sTagName, 1) = "/" Then
+                    sTagName = Left(sTagName, Len(sTagName) - 1)
+                End If
 
                 ' A closing tag is removed but never skips content, even for SCRIPT or STYLE.
                 If Left(sTagName, 1) = "/" Then
