@@ -51,10 +51,13 @@ Partial Public Module utils
         For i = 0 To HttpContext.Current.Request.QueryString.Count - 1
             ' The separator "&" is added only between pairs, e.g. "a=1&b=2". With no
             ' parameters the result is Nothing.
+            Dim sKey As String = HttpContext.Current.Request.QueryString.Keys(i)
+            Dim sPair As String = HttpUtility.UrlEncode(HttpContext.Current.Request.QueryString(i))
+            If sKey IsNot Nothing Then sPair = HttpUtility.UrlEncode(sKey) & "=" & sPair
             If i = HttpContext.Current.Request.QueryString.Count - 1 Then
-                tstr = tstr & HttpContext.Current.Request.QueryString.Keys(i).ToString + "=" + HttpContext.Current.Request.QueryString(i).ToString
+                tstr = tstr & sPair
             Else
-                tstr = tstr & HttpContext.Current.Request.QueryString.Keys(i).ToString + "=" + HttpContext.Current.Request.QueryString(i).ToString + "&"
+                tstr = tstr & sPair & "&"
             End If
         Next
         getQueryStringPara = tstr
@@ -116,7 +119,7 @@ Partial Public Module utils
 
     Public Function OpenDbDst(ByVal sDsn As String, ByRef oDst As DataSet, ByVal sSql As String, ByVal bServer As Boolean, ByVal sTable As String)
         Dim oTbl As DataTable, oDr As Object, oField As Object, aRow As ArrayList
-        Database.OpenDbRst("", sSql, oDr, bServer)
+        Database.OpenDbRst(sDsn, sSql, oDr, bServer)
         ' The rows are copied field by field: OleDbDataAdapter.Fill can't read the recordset here.
         oTbl = oDst.Tables.Add(sTable)
         For Each oField In oDr.Fields
