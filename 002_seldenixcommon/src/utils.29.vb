@@ -187,9 +187,9 @@ Partial Public Module utils
         amenus = getMenuTree(pguid)
         For Each aMenu In amenus
             If IsArray(aMenu) Then
-                ' The entry equal to ovalue stays listed even when bonlyvalid hides invalid
+                ' Entries named in ovalue stay listed even when bonlyvalid hides invalid
                 ' entries.
-                If ((bonlyvalid And (aMenu(6) & "" = "Y")) Or (Not bonlyvalid)) Or (ovalue = aMenu(3)) Then
+                If ((bonlyvalid And (aMenu(6) & "" = "Y")) Or (Not bonlyvalid)) Or (InStr("," & ovalue & ",", "," & aMenu(3) & ",") > 0) Then
                     If aMenu(0) <> 3 Then
                         ' ovalue may be a comma list. Padding with commas matches whole codes
                         ' only, so ",12,30," does not match code "3".
