@@ -125,8 +125,8 @@ Partial Public Module utils
         sSQLWhere = " tasktp<>'' and testuguid='" & Replace(sWorkUguid & "", "'", "''") & "' and state='P' "
         sQuery = "select distinct caltype from prm_task where " & sSQLWhere
         Database.OpenDbRst("", sQuery, rstCaltp, False)
+        i = 0
         Do While Not rstCaltp.Eof
-            i = 0
             sCltp = rstCaltp("caltype").Value.ToString
             If sCltp <> "" Then
                 ' On a normal day only working-day-span tasks count; on other days only
