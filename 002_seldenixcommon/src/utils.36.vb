@@ -220,7 +220,7 @@ Partial Public Module utils
             vml.gbVMLShowEstimateThreshold = False '不显示阈值
             vml.gbVMLShowFinishdateThreshold = False
         Else
-            strlastthreshold = GetLastThreshod(pguid, vguid, arrDate(UBound(arrDate)), thresholdEstimateWorktime, icountdate, thresholdFinishDate2, startdate)
+            strlastthreshold = GetLastThreshod(pguid, vguid, vml.garrVMLLabelDate(UBound(arrDate)), thresholdEstimateWorktime, icountdate, thresholdFinishDate2, startdate)
 
             ' "none" means no threshold was found, so neither threshold marker is drawn.
             If strlastthreshold <> "none" Then
