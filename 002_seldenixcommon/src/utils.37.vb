@@ -108,6 +108,7 @@ Partial Public Module utils
                 finishWorktime = finishWorktime + sumpduration
                 rsTask.MoveNext()
             End While
+            rsTask.Close()
             arrTaskValue(ii * 8 + 0) = preFinishedWorktime
             ' Planned duration not yet due by this date.
             arrTaskValue(ii * 8 + 1) = finishWorktime - preFinishedWorktime
