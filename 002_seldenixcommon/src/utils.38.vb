@@ -191,7 +191,7 @@ Partial Public Module utils
 		end if
 
 		' If the period is 0 or non-numeric, lngDateCount stays 0 and the array ends up empty.
-		if lngperiod <> 0 AndAlso IsNumeric(lngperiod) then
+		if IsNumeric(lngperiod) AndAlso lngperiod <> 0 then
 			' An uneven span gets one extra slot so the first date falls on or before the start.
 			' For example, span 20 with period 7 gives Int(20/7)+2 = 4 dates.
 			if lngArrayLen Mod lngperiod <> 0 then
