@@ -76,9 +76,9 @@ Partial Public Module utils
         Dim sSQL, rs, avalue
         ' An empty code loads every config row, and each row is cached along the way.
         If scode = "" Then
-            sSQL = "select cfgcd, cfgvalue from sys_config order by cfgcd"
+            sSQL = "select cfgcd, cfgvalue, cfgdefault from sys_config order by cfgcd"
         Else
-            sSQL = "select cfgcd, cfgvalue from sys_config where cfgcd=" & SqlEncodeUnicode(scode) & " order by cfgcd"
+            sSQL = "select cfgcd, cfgvalue, cfgdefault from sys_config where cfgcd=" & SqlEncodeUnicode(scode) & " order by cfgcd"
         End If
 
         Database.OpenDbRst("", sSQL, rs, False)
