@@ -325,6 +325,7 @@ Partial Public Module utils
         s_val = s_val & CStr(o_rs.Fields("funcid").value & "")
         o_rs.MoveNext()
       End While
+      o_rs.Close()
       o_rs = Nothing
     End If
 
