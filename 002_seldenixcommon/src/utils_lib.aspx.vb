@@ -112,7 +112,7 @@ Partial Public Module utils
             If IsArray(arrInfo) Then
                 If arrInfo(1) = suser Then
                     sMsgCount = arrInfo(5)
-                    If Not IsNumeric(sMsgCount) Then nCounter = 0
+                    If Not IsNumeric(sMsgCount) Then sMsgCount = 0
                     sMsgCount = sMsgCount + msgcount
                     arrInfo(5) = sMsgCount
                     setAppInfo(CC_ONLINE, sKey, arrInfo)
@@ -159,12 +159,15 @@ Partial Public Module utils
     ''' </summary>
     Public Function DataLock(ByVal stable, ByVal spk)
         DataLock = True
-        If TestLock(stable, spk) Then
-            DataLock = False
-        Else
-            setAppInfo(CC_LOCK, makeKey(stable, spk), Current.Session.SessionID)
-        End If
+        SyncLock dataLockSync
+            If TestLock(stable, spk) Then
+                DataLock = False
+            Else
+                setAppInfo(CC_LOCK, makeKey(stable, spk), Current.Session.SessionID)
+            End If
+        End SyncLock
     End Function
+    Private ReadOnly dataLockSync As New Object()
     Public Function TestLock(ByVal stable, ByVal spk)
         TestLock = Not getAppInfo(CC_LOCK, makeKey(stable, spk)) Is Nothing
     End Function
