@@ -63,6 +63,7 @@ Public Class Job19_MessagesTests
         Dim sGuid As String = Nothing
         Dim u As Site = UserProbe.SignIn("J19D", "pw", sGuid)
         u.PostPage("lib/comment_add.aspx", "txt_title=J19D+note&ta_Desc=J19D+says&uname=", "act=add&upd=1&objguid={J19-OBJ}&objtp=BUGR")
+        Assert.Equal(302, u.Status)
         Dim sMine As String = u.GetPage("lib/comment_detail.aspx", "objguid={J19-OBJ}&objtp=BUGR")
         Assert.Contains("J19D says", sMine)
         Assert.Contains("act=edit&gguid=", sMine)

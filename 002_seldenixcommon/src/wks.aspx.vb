@@ -35,6 +35,7 @@ Partial Public Class WorkflowPage
 
                     'PMEMBER
                     If sObjTable = "PROJ" Then
+                        rst.close()
                         sSQL = "Select uguid from sys_pmember where pguid=" & utils.SqlEncode(sPguid) & " and isvalid='Y'" 'project menber
                         Database.OpenDbRst("", sSQL, rst, False)
                         Do While Not rst.Eof
@@ -87,9 +88,11 @@ Partial Public Class WorkflowPage
 
             mUsers = aCode
         End If
-        ' mUsers must end with a comma here; the last character is dropped before splitting into
-        ' recipients.
-        mUsers = Left(mUsers, Len(mUsers) - 1)
+        ' When not empty, mUsers ends with a comma here; the last character is dropped before
+        ' splitting into recipients.
+        If Len(mUsers) > 0 Then
+            mUsers = Left(mUsers, Len(mUsers) - 1)
+        End If
         Dim toMsg
         toMsg = Split(mUsers, ",")
 
@@ -196,6 +199,7 @@ Partial Public Class WorkflowPage
             sSystemState = ""
         End If
 
+        rst.close()
         rst = Nothing
 
         '检测是否变更
@@ -231,6 +235,8 @@ Partial Public Class WorkflowPage
             sSQL = "select willdate from bugr where gguid=" & utils.SqlEncode(sObjGuid)
             Database.OpenDbRst("", sSQL, rst, False)
             bugr_willDate = rst("willdate").Value
+            rst.close()
+            rst = Nothing
             If bugr_willDate.ToString = "" Then  '判断bugr当前的willdate是否为空
                 sSQL = "update bugr set willdate=" & utils.SDateTimeEnc(pFinishDate.ToString) & " where gguid=" & utils.SqlEncode(sObjGuid)
                 Database.ExecuteSQL("", sSQL)
