@@ -164,7 +164,7 @@ Public Class bugr_debug
             sNoRecordMsg = utils.getRes("pub_res", "gsMSG_ComNoRecord")
         End If
 
-        mguid = objRst("mguid").value.ToString
+        If Not objRst.eof Then mguid = objRst("mguid").value.ToString
 
         sUguid_wk = utils.getProjModValue(gPguid, mguid, "utestor")
 
