@@ -55,7 +55,7 @@ Public Class bugr_detail_frame : Inherits seldenix.business.bugr
                 ' aGuidArray[1] = 'b';.
                 sGuidArray = sGuidArray & "aGuidArray[" & lRecGuid & "] = '" & JsStr(aGuidArray(cint(lRecGuid))) & "';" & vbcrlf
             next
-            lRecGuid = lRecGuid + 1
+            lRecGuid = UBound(aGuidArray) + 1
         Else
             ' Without posted form data there is no id list and the record number is zero.
             lRecGuid = 0    
