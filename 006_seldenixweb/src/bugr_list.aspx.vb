@@ -54,7 +54,7 @@ Public Class bugr_list
 
         listlib.WGInit()
         listlib.WGParamParse()
-        bugr_edit_init(utils.getLastPCd, utils.getLoginInfo("gguid"), "frmsearch", "../", Me)
+        bugr_edit_init(msPGuid, utils.getLoginInfo("gguid"), "frmsearch", "../", Me)
 
         listlib.WGResetSearchArray(5)
         listlib.WGAddSearch("bugrcd,bugroutline", "nkeyword", sKeyWord, "")
@@ -238,9 +238,9 @@ Public Class bugr_list
 
                 Else
 
-                    ' The action list is built for the last-used project and is attached to the
+                    ' The action list is built for the listed project and is attached to the
                     ' link's context menu.
-                    sOValue = wkslib.WKSGetActionList(utils.getLastPCd, _
+                    sOValue = wkslib.WKSGetActionList(msPGuid, _
                                               "", _
                                               listlib.goWGRecordSet("gguid").Value.ToString, _
                                               listlib.goWGRecordSet("state").Value.ToString, _
@@ -270,8 +270,10 @@ Public Class bugr_list
                     sGuidListString = sGuidListString & listlib.goWGRecordSet("gguid").Value.ToString & ""
                 End If
             Case "bugroutline"
-                If listlib.gsWGShowType <> "" Then
-                    getTdFieldValue = listlib.goWGRecordSet(sField).Value
+                If listlib.gsWGShowType = "CSV" Then
+                    getTdFieldValue = listlib.goWGRecordSet(sField).Value.ToString & ""
+                ElseIf listlib.gsWGShowType <> "" Then
+                    getTdFieldValue = utils.HtmlEncode(listlib.goWGRecordSet(sField).Value.ToString & "")
                 Else
                     ' The tooltip holds the full encoded outline. The visible text is shortened to
                     ' 50 after encoding, so the limit applies to encoded characters, where "&"
@@ -284,13 +286,21 @@ Public Class bugr_list
             Case "chkrcount"
                 ' The link passes the row counter and the defect id, so the count opens the
                 ' related items for that row.
-                getTdFieldValue = "<a href=""javascript:showdetailbugr2(" & listlib.giWGTRCount & ",'" & listlib.goWGRecordSet("gguid").value.ToString & "');"" "
-                getTdFieldValue = getTdFieldValue & "title=""" & utils.getRes("reqr_res", "RELATECHKR_tips") & """>"
-                getTdFieldValue = getTdFieldValue & listlib.goWGRecordSet(sField).Value.ToString & "</a>"
+                If listlib.gsWGShowType <> "" Then
+                    getTdFieldValue = listlib.goWGRecordSet(sField).Value.ToString
+                Else
+                    getTdFieldValue = "<a href=""javascript:showdetailbugr2(" & listlib.giWGTRCount & ",'" & listlib.goWGRecordSet("gguid").value.ToString & "');"" "
+                    getTdFieldValue = getTdFieldValue & "title=""" & utils.getRes("reqr_res", "RELATECHKR_tips") & """>"
+                    getTdFieldValue = getTdFieldValue & listlib.goWGRecordSet(sField).Value.ToString & "</a>"
+                End If
             Case "reqrcount"
-                getTdFieldValue = "<a href=""javascript:showdetailbugr3(" & listlib.giWGTRCount & ",'" & listlib.goWGRecordSet("gguid").value.ToString & "');"" "
-                getTdFieldValue = getTdFieldValue & "title=""" & utils.getRes("reqr_res", "RELATEREQR_tips") & """>"
-                getTdFieldValue = getTdFieldValue & listlib.goWGRecordSet(sField).Value.ToString & "</a>"
+                If listlib.gsWGShowType <> "" Then
+                    getTdFieldValue = listlib.goWGRecordSet(sField).Value.ToString
+                Else
+                    getTdFieldValue = "<a href=""javascript:showdetailbugr3(" & listlib.giWGTRCount & ",'" & listlib.goWGRecordSet("gguid").value.ToString & "');"" "
+                    getTdFieldValue = getTdFieldValue & "title=""" & utils.getRes("reqr_res", "RELATEREQR_tips") & """>"
+                    getTdFieldValue = getTdFieldValue & listlib.goWGRecordSet(sField).Value.ToString & "</a>"
+                End If
 
             Case Else
                 getTdFieldValue = ""
