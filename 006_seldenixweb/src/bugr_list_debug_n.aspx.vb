@@ -61,7 +61,7 @@ Public Class bugr_list_debug_n
         listlib.WGInit()
         listlib.WGParamParse()
 
-        bugr_edit_init(utils.getLastPCd(), utils.getLoginInfo("gguid"), "frmsearch", "../", Me)
+        bugr_edit_init(msPGuid, utils.getLoginInfo("gguid"), "frmsearch", "../", Me)
 
         ''''''''''''''''''
         ''下面建立搜索SQL
@@ -80,9 +80,11 @@ Public Class bugr_list_debug_n
             Else
                 listlib.WGAddSearch("t.checkuguid", "text", msUGuid, "")
             End If
-        Else
-            ''有责任人过滤时，不检查权限
+        ElseIf utils.getPerm(msPGuid, "bugr_ballbrow") Then
+            ''有责任人过滤时，按指定责任人过滤
             listlib.WGAddSearch("t.checkuguid", "text", scnuguid, "")
+        Else
+            listlib.WGAddSearch("t.checkuguid", "text", msUGuid, "")
         End If
         listlib.WGAddSearch("t.pguid", "text", msPGuid, "")
         listlib.WGAddSearch("w.tasktp", "ntext", "BUGRR", "")
@@ -92,7 +94,7 @@ Public Class bugr_list_debug_n
 
         strWhere = listlib.WGBuildSearchSQL(strWhere)
 
-        strOrderBy = listlib.WGBuildOrderBySQL("prm_task.pfinishdate desc", "bugr.gguid")
+        strOrderBy = listlib.WGBuildOrderBySQL("t.pfinishdate desc", "bugr.gguid")
 
 
         '取得列表
@@ -136,7 +138,7 @@ Public Class bugr_list_debug_n
         ''设置详细输出（WGExport 函数）要显示的字段
 
         listlib.WGResetColumnArray(13)
-        listlib.WGAddColumn("state", "callb", "prm_works.state", ptBUGR_CURSTATE, "5%", "center", "noWrap")
+        listlib.WGAddColumn("state", "callb", "w.state", ptBUGR_CURSTATE, "5%", "center", "noWrap")
         listlib.WGAddColumn("tname", "callb", "tname", utils.getRes("pub_res", "gsBelongTask"), "10%", "center", "noWrap")
         listlib.WGAddColumn("bugrcd", "callb", "bugr.bugrcd", ptBUGR_CODE, "10%", "center", "noWrap")
         listlib.WGAddColumn("bugroutline", "callb", "bugr.bugroutline", ptOutline, "30%", "left", "")
@@ -145,11 +147,11 @@ Public Class bugr_list_debug_n
         listlib.WGAddColumn("severity", "info:SEVERITY", "bugr.severity", utils.getRes("ptest_res", "ptALL_SEVERITY"), "10%", "center", "noWrap")
         listlib.WGAddColumn("chkrcount", "callb", "chkrcount", utils.getRes("reqr_res", "RELATECHKR"), "5%", "center", "noWrap")
         listlib.WGAddColumn("reqrcount", "callb", "reqrcount", utils.getRes("reqr_res", "RELATEREQR"), "5%", "center", "noWrap")
-        listlib.WGAddColumn("masteruguid", "msguser", "prm_task.masteruguid", ptBUGR_ACT_MAN, "10%", "center", "noWrap")
-        listlib.WGAddColumn("testuguid", "msguser", "bugr_resulta.testuguid", ptBUGR_TEST_MAN, "10%", "center", "noWrap")
-        listlib.WGAddColumn("checkuguid", "msguser", "bugr_resulta.checkuguid", ptBUGR_CONF_MAN, "10%", "center", "noWrap")
+        listlib.WGAddColumn("masteruguid", "msguser", "t.masteruguid", ptBUGR_ACT_MAN, "10%", "center", "noWrap")
+        listlib.WGAddColumn("testuguid", "msguser", "t.testuguid", ptBUGR_TEST_MAN, "10%", "center", "noWrap")
+        listlib.WGAddColumn("checkuguid", "msguser", "t.checkuguid", ptBUGR_CONF_MAN, "10%", "center", "noWrap")
         '1.08增加要求完成时间
-        listlib.WGAddColumn("pfinishdate", "callb", "prm_task.pfinishdate", ptDTEND, "10%", "center", "noWrap")
+        listlib.WGAddColumn("pfinishdate", "callb", "t.pfinishdate", ptDTEND, "10%", "center", "noWrap")
 
         ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
         ''' 与显示和导出有关的函数
@@ -202,7 +204,7 @@ Public Class bugr_list_debug_n
                 '编号
             Case "bugrcd"
                 Dim sActionList As String
-                sActionList = wkslib.WKSGetActionList(utils.getLastPCd(), "", listlib.goWGRecordSet("gguid").Value.ToString, listlib.goWGRecordSet("state").Value.ToString, listlib.goWGRecordSet("pausestate").Value.ToString, listlib.goWGRecordSet("pauseuguid").Value.ToString, listlib.goWGRecordSet("lockuguid").Value.ToString, False)
+                sActionList = wkslib.WKSGetActionList(msPGuid, "", listlib.goWGRecordSet("gguid").Value.ToString, listlib.goWGRecordSet("state").Value.ToString, listlib.goWGRecordSet("pausestate").Value.ToString, listlib.goWGRecordSet("pauseuguid").Value.ToString, listlib.goWGRecordSet("lockuguid").Value.ToString, False)
                 If listlib.gsWGShowType <> "" Then
                     sTmp = listlib.goWGRecordSet(aField(0)).Value
                 Else
@@ -217,26 +219,36 @@ Public Class bugr_list_debug_n
                 End If
                 ' 问题概述
             Case "bugroutline"
-                If listlib.gsWGShowType <> "" Then
+                If listlib.gsWGShowType = "CSV" Then
                     sTmp = listlib.goWGRecordSet(aField(0)).Value.ToString
+                ElseIf listlib.gsWGShowType <> "" Then
+                    sTmp = utils.HtmlEncode(listlib.goWGRecordSet(aField(0)).Value.ToString)
                 Else
                     sTmp = "<font title=""" & utils.HtmlEncode(listlib.goWGRecordSet(aField(0)).Value.ToString) & """>"
                     sTmp = sTmp & utils.HtmlEncode(utils.GetBrief(listlib.goWGRecordSet(aField(0)).Value.ToString & "", 50)) & "</font>"
                 End If
             Case "chkrcount"
                 '验证意见记录管理登记数量
-                sTmp = "<a href=""javascript:showdetailbugr2(" & listlib.giWGTRCount & "," _
-                       & "'" & listlib.goWGRecordSet("gguid").value.ToString() _
-                       & "');"" "
-                sTmp = sTmp & "title=""" & utils.getRes("reqr_res", "RELATECHKR_tips") & """>"
-                sTmp = sTmp & listlib.goWGRecordSet(aField(0)).Value.ToString() & "</a>"
+                If listlib.gsWGShowType <> "" Then
+                    sTmp = listlib.goWGRecordSet(aField(0)).Value.ToString()
+                Else
+                    sTmp = "<a href=""javascript:showdetailbugr2(" & listlib.giWGTRCount & "," _
+                           & "'" & listlib.goWGRecordSet("gguid").value.ToString() _
+                           & "');"" "
+                    sTmp = sTmp & "title=""" & utils.getRes("reqr_res", "RELATECHKR_tips") & """>"
+                    sTmp = sTmp & listlib.goWGRecordSet(aField(0)).Value.ToString() & "</a>"
+                End If
             Case "reqrcount"
                 '需求记录管理登记数量
-                sTmp = "<a href=""javascript:showdetailbugr3(" & listlib.giWGTRCount & "," _
-                       & "'" & listlib.goWGRecordSet("gguid").value.ToString() _
-                       & "');"" "
-                sTmp = sTmp & "title=""" & utils.getRes("reqr_res", "RELATEREQR_tips") & """>"
-                sTmp = sTmp & listlib.goWGRecordSet(aField(0)).Value.ToString() & "</a>"
+                If listlib.gsWGShowType <> "" Then
+                    sTmp = listlib.goWGRecordSet(aField(0)).Value.ToString()
+                Else
+                    sTmp = "<a href=""javascript:showdetailbugr3(" & listlib.giWGTRCount & "," _
+                           & "'" & listlib.goWGRecordSet("gguid").value.ToString() _
+                           & "');"" "
+                    sTmp = sTmp & "title=""" & utils.getRes("reqr_res", "RELATEREQR_tips") & """>"
+                    sTmp = sTmp & listlib.goWGRecordSet(aField(0)).Value.ToString() & "</a>"
+                End If
             Case Else
                 sTmp = "&nbsp;"
         End Select
