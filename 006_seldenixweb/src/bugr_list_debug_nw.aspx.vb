@@ -111,7 +111,7 @@ Public Class bugr_list_debug_nw
 		End If
 
 		'设置排序
-		Me.strOrderBy = listlib.WGBuildOrderBySQL("prm_task.pfinishdate desc", "")
+		Me.strOrderBy = listlib.WGBuildOrderBySQL("t.pfinishdate desc", "")
 
 		' The count query must use the same joins and WHERE clause as the data query below.
 		' Otherwise the total no longer matches the rows listed. The inner join on bugr drops work
@@ -162,7 +162,7 @@ Public Class bugr_list_debug_nw
 
 		'设置显示列信息
 		listlib.WGResetColumnArray(13)
-		listlib.WGAddColumn("state", "callb", "prm_works.state", seldenix.common.utils.getRes("bugr_res", "ptBUGR_CURSTATE"), "5%", "center", "noWrap")
+		listlib.WGAddColumn("state", "callb", "w.state", seldenix.common.utils.getRes("bugr_res", "ptBUGR_CURSTATE"), "5%", "center", "noWrap")
 		listlib.WGAddColumn("tname", "callb", "tname", seldenix.common.utils.getRes("pub_res", "gsBelongTask"), "10%", "center", "noWrap")
 		listlib.WGAddColumn("bugrcd", "callb", "bugr.bugrcd", seldenix.common.utils.getRes("bugr_res", "ptBUGR_CODE"), "10%", "center", "noWrap")
 		listlib.WGAddColumn("bugroutline", "callb", "bugr.bugroutline", seldenix.common.utils.getRes("bugr_res", "ptOutline"), "30%", "left", "")
@@ -175,10 +175,10 @@ Public Class bugr_list_debug_nw
 		'增加关联需求评审记录数
 		listlib.WGAddColumn("reqrcount", "callb", "reqrcount", seldenix.common.utils.getRes("reqr_res", "RELATEREQR"), "5%", "center", "noWrap")
 
-		listlib.WGAddColumn("masteruguid", "msguser", "prm_task.masteruguid", seldenix.common.utils.getRes("bugr_res", "ptBUGR_ACT_MAN"), "10%", "center", "noWrap")
-		listlib.WGAddColumn("testuguid", "msguser", "prm_task.testuguid", seldenix.common.utils.getRes("bugr_res", "ptBUGR_TEST_MAN"), "10%", "center", "noWrap")
-		listlib.WGAddColumn("checkuguid", "msguser", "prm_task.checkuguid", seldenix.common.utils.getRes("bugr_res", "ptBUGR_CONF_MAN"), "10%", "center", "noWrap")
-		listlib.WGAddColumn("pfinishdate", "callb", "prm_task.pfinishdate", seldenix.common.utils.getRes("bugr_res", "ptDTEND"), "10%", "center", "noWrap")
+		listlib.WGAddColumn("masteruguid", "msguser", "t.masteruguid", seldenix.common.utils.getRes("bugr_res", "ptBUGR_ACT_MAN"), "10%", "center", "noWrap")
+		listlib.WGAddColumn("testuguid", "msguser", "t.testuguid", seldenix.common.utils.getRes("bugr_res", "ptBUGR_TEST_MAN"), "10%", "center", "noWrap")
+		listlib.WGAddColumn("checkuguid", "msguser", "t.checkuguid", seldenix.common.utils.getRes("bugr_res", "ptBUGR_CONF_MAN"), "10%", "center", "noWrap")
+		listlib.WGAddColumn("pfinishdate", "callb", "t.pfinishdate", seldenix.common.utils.getRes("bugr_res", "ptDTEND"), "10%", "center", "noWrap")
 
 		'绑定数据源
 		listlib.WGBindRecordSet(objRst, "objRst", "frmSearch", "../", Me.mlngTotalRds, Me)
@@ -266,8 +266,10 @@ Public Class bugr_list_debug_nw
 					Me.sGuidListString = Me.sGuidListString & listlib.goWGRecordSet("bguid").Value.ToString & ""
 				End If
 			Case "bugroutline"	'标题的粘贴说明
-				If listlib.gsWGShowType <> "" Then
+				If listlib.gsWGShowType = "CSV" Then
 					sFieldValue = listlib.goWGRecordSet(aField(0)).Value.ToString
+				ElseIf listlib.gsWGShowType <> "" Then
+					sFieldValue = seldenix.common.utils.HtmlEncode(listlib.goWGRecordSet(aField(0)).Value.ToString)
 				Else
 					' The full outline sits in the title attribute, and the visible text is cut to
 					' 50 characters by GetBrief. Both are HTML-encoded.
@@ -277,22 +279,30 @@ Public Class bugr_list_debug_nw
 				End If
 
 			Case "chkrcount"
-				' Unlike the columns above, the count cells are rendered as links whatever the
-				' show type.
+				' Like the columns above, the count cells are plain values when a show type is
+				' set.
+				If listlib.gsWGShowType <> "" Then
+					sFieldValue = listlib.goWGRecordSet(aField(0)).Value.ToString
+				Else
 				sFieldValue = "<a href=""javascript:showdetailbugr2(" & listlib.giWGTRCount & ",'" & listlib.goWGRecordSet("gguid").value.ToString & "');"" "
 
 				sFieldValue = sFieldValue & "title=""" & seldenix.common.utils.getRes("reqr_res", "RELATECHKR_tips") & """>"
 
 				sFieldValue = sFieldValue & listlib.goWGRecordSet(aField(0)).Value.ToString
 				sFieldValue = sFieldValue & "</a>"
+				End If
 
 			Case "reqrcount"
+				If listlib.gsWGShowType <> "" Then
+					sFieldValue = listlib.goWGRecordSet(aField(0)).Value.ToString
+				Else
 				sFieldValue = "<a href=""javascript:showdetailbugr3(" & listlib.giWGTRCount & ",'" & listlib.goWGRecordSet("gguid").value.ToString & "');"" "
 
 				sFieldValue = sFieldValue & "title=""" & seldenix.common.utils.getRes("reqr_res", "RELATEREQR_tips") & """>"
 
 				sFieldValue = sFieldValue & listlib.goWGRecordSet(aField(0)).Value.ToString
 				sFieldValue = sFieldValue & "</a>"
+				End If
 
 			' Any column key not listed above renders as a non-breaking space.
 			Case Else
