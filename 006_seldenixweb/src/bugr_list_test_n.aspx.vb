@@ -57,6 +57,11 @@ Public Class bugr_list_test_n
                 sGuids = arrSel(iLoop)
                 If sGuids <> "" Then
                     arrIds = sGuids.Split("|")
+                    strSQL = "select count(*) from prm_works w inner join prm_task t on w.tguid=t.gguid" & _
+                        " inner join bugr_resultb r on r.wguid=w.gguid where w.gguid='" & Replace(CStr(arrIds(0)), "'", "''") & _
+                        "' and w.mainguid='" & Replace(CStr(arrIds(2)), "'", "''") & "' and r.gguid='" & Replace(CStr(arrIds(3)), "'", "''") & _
+                        "' and t.pguid='" & Replace(CStr(msPGuid), "'", "''") & "' and t.checkuguid='" & Replace(CStr(msUGuid), "'", "''") & "'"
+                    If db.getSQLCount2("", strSQL) > 0 Then
                     strSQL = "select state from prm_works where gguid='" & Replace(CStr(arrIds(0)), "'", "''") & "'"
                     If db.OpenDbRst("", strSQL, objRst, False) <> 0 Then
                         Me.Response.Write(utils.getRes("pub_res", "gsDataBaseError"))
@@ -74,6 +79,7 @@ Public Class bugr_list_test_n
                     If sState = "N" Then
                         Call wkslib.WKSChangeReportState("bugr", "bugr_resultb", msPGuid, arrIds(2), arrIds(0), "N", "REPORT_MODIFY", "W_N_Y", "Y", sCheckResult, "")
                     End If
+                    End If
 
                 End If
             Next
@@ -86,7 +92,7 @@ Public Class bugr_list_test_n
         listlib.WGInit()
         listlib.WGParamParse()
 
-        Call bugr_edit_init(getLastPCd(), getLoginInfo("gguid"), "frmBatchReport", "../", Me)
+        Call bugr_edit_init(msPGuid, getLoginInfo("gguid"), "frmBatchReport", "../", Me)
         listlib.WGResetSearchArray(9)
         listlib.WGAddSearch("bugrcd,bugroutline", "nkeyword", sKeyWord, "")
         listlib.WGAddSearch("t.gguid", "text", sTiid, "")
@@ -99,8 +105,10 @@ Public Class bugr_list_test_n
             Else
                 listlib.WGAddSearch("t.checkuguid", "text", msUGuid, "")
             End If
-        Else
+        ElseIf getPerm(msPGuid, "bugr_ballbrow") Then
             listlib.WGAddSearch("t.checkuguid", "text", scnuguid, "")
+        Else
+            listlib.WGAddSearch("t.checkuguid", "text", msUGuid, "")
         End If
 
         listlib.WGAddSearch("t.pguid", "text", msPGuid, "")
@@ -111,7 +119,7 @@ Public Class bugr_list_test_n
         listlib.WGAddSearch("t.state", "instr", "PY", "")
 
         strWhere = listlib.WGBuildSearchSQL(strWhere)
-        strOrderBy = listlib.WGBuildOrderBySQL("prm_task.pfinishdate desc", "bugr.gguid")
+        strOrderBy = listlib.WGBuildOrderBySQL("t.pfinishdate desc", "bugr.gguid")
 
         strSQL = "select count(*) "
         strSQL = strSQL & " from prm_works w left join prm_task t on w.tguid=t.gguid "
@@ -144,7 +152,7 @@ Public Class bugr_list_test_n
         Call WriteLog2("BUGR", ptLOG_BD, 1, "")
 
         listlib.WGResetColumnArray(15)
-        listlib.WGAddColumn("state", "callb", "prm_works.state", ptBUGR_CURSTATE, "5%", "center", "noWrap")
+        listlib.WGAddColumn("state", "callb", "w.state", ptBUGR_CURSTATE, "5%", "center", "noWrap")
         listlib.WGAddColumn("tname", "callb", "tname", utils.getRes("pub_res", "gsBelongTask"), "10%", "center", "noWrap")
         listlib.WGAddColumn("bugrcd", "callb", "bugr.bugrcd", ptBUGR_CODE, "10%", "center", "noWrap")
         listlib.WGAddColumn("bugroutline", "callb", "bugr.bugroutline", ptOutline, "30%", "left", "")
@@ -153,11 +161,11 @@ Public Class bugr_list_test_n
         listlib.WGAddColumn("severity", "info:SEVERITY", "bugr.severity", utils.getRes("ptest_res", "ptALL_SEVERITY"), "10%", "center", "noWrap")
         listlib.WGAddColumn("chkrcount", "callb", "chkrcount", utils.getRes("reqr_res", "RELATECHKR"), "5%", "center", "noWrap")
         listlib.WGAddColumn("reqrcount", "callb", "reqrcount", utils.getRes("reqr_res", "RELATEREQR"), "5%", "center", "noWrap")
-        listlib.WGAddColumn("masteruguid", "msguser", "prm_task.masteruguid", ptBUGR_ACT_MAN, "10%", "center", "noWrap")
-        listlib.WGAddColumn("testuguid", "msguser", "bugr_resulta.testuguid", ptBUGR_TESTFLOW_MAN, "10%", "center", "noWrap")
-        listlib.WGAddColumn("checkuguid", "msguser", "bugr_resulta.checkuguid", ptBUGR_CONF_MAN, "10%", "center", "noWrap")
-        listlib.WGAddColumn("pfinishdate", "callb", "prm_task.pfinishdate", ptDTEND, "10%", "center", "noWrap")
-        listlib.WGAddColumn("isok", "callb", "chkr_result.isok", utils.getRes("ptest_res", "ptPPRM_ISOK"), "5%", "center", "noWrap")
+        listlib.WGAddColumn("masteruguid", "msguser", "t.masteruguid", ptBUGR_ACT_MAN, "10%", "center", "noWrap")
+        listlib.WGAddColumn("testuguid", "msguser", "t.testuguid", ptBUGR_TESTFLOW_MAN, "10%", "center", "noWrap")
+        listlib.WGAddColumn("checkuguid", "msguser", "t.checkuguid", ptBUGR_CONF_MAN, "10%", "center", "noWrap")
+        listlib.WGAddColumn("pfinishdate", "callb", "t.pfinishdate", ptDTEND, "10%", "center", "noWrap")
+        listlib.WGAddColumn("isok", "callb", "bugr_resultb.isok", utils.getRes("ptest_res", "ptPPRM_ISOK"), "5%", "center", "noWrap")
         If CStr(listlib.gsWGShowType & "") = "" Then
             listlib.WGAddColumn("gguid", "callb", "", "<input type=checkbox id='chkselall' name='chkselall' onclick='changechksel();' checked>" & utils.getRes("chkr_res", "ptSEL") & "</input>", "10%", "center", "noWrap")
         End If
@@ -197,7 +205,7 @@ Public Class bugr_list_test_n
                     retval = retval & "<a href=""javascript:showdetailplan(" & _
                         listlib.giWGTRCount & ", '" & listlib.goWGRecordSet("tiid").Value & _
                         "');"" alt=" & ptMsgViewDetail & ">" & _
-                        listlib.goWGRecordSet("tname").Value & "</a>"
+                        utils.HtmlEncode(listlib.goWGRecordSet("tname").Value & "") & "</a>"
                     If sPlanGuidListString <> "" Then
                         sPlanGuidListString = sPlanGuidListString & ","
                     End If
@@ -228,7 +236,7 @@ Public Class bugr_list_test_n
                 End If
 
             Case "bugrcd"
-                sActionList = wkslib.WKSGetActionList(getLastPCd, "", listlib.goWGRecordSet("gguid").Value & "", listlib.goWGRecordSet("state").Value & "", listlib.goWGRecordSet("pausestate").Value & "", listlib.goWGRecordSet("pauseuguid").Value & "", listlib.goWGRecordSet("lockuguid").Value & "", False)
+                sActionList = wkslib.WKSGetActionList(msPGuid, "", listlib.goWGRecordSet("gguid").Value & "", listlib.goWGRecordSet("state").Value & "", listlib.goWGRecordSet("pausestate").Value & "", listlib.goWGRecordSet("pauseuguid").Value & "", listlib.goWGRecordSet("lockuguid").Value & "", False)
                 If listlib.gsWGShowType <> "" Then
                     retval = listlib.goWGRecordSet(sField).Value
                 Else
@@ -236,7 +244,7 @@ Public Class bugr_list_test_n
                         listlib.giWGTRCount & ", '" & listlib.goWGRecordSet("gguid").Value
                     retval = retval & "');"""
                     retval = retval & writeOnContextEvent(listlib.giWGTRCount, "bugr", listlib.goWGRecordSet("gguid").Value & "", listlib.goWGRecordSet("state").Value & "", lngPicSize, sActionList) & " alt=""" & utils.getRes("bugr_res", "ptMsgViewDetail") & """>"
-                    retval = retval & listlib.goWGRecordSet(sField).Value & "</a>"
+                    retval = retval & utils.HtmlEncode(listlib.goWGRecordSet(sField).Value & "") & "</a>"
 
                     If listlib.goWGRecordSet("attachfiles0").Value > 0 Then
                         retval = retval & "<img src=../images/clip.gif>"
@@ -247,8 +255,10 @@ Public Class bugr_list_test_n
                     sGuidListString = sGuidListString & listlib.goWGRecordSet("bguid").Value & ""
                 End If
             Case "bugroutline"
-                If listlib.gsWGShowType <> "" Then
+                If listlib.gsWGShowType = "CSV" Then
                     retval = listlib.goWGRecordSet(sField).Value & ""
+                ElseIf listlib.gsWGShowType <> "" Then
+                    retval = utils.HtmlEncode(listlib.goWGRecordSet(sField).Value & "")
                 Else
                     retval = "<font title=""" & utils.HtmlEncode(listlib.goWGRecordSet(sField).Value & "") & """>" & _
                         utils.HtmlEncode(utils.GetBrief(listlib.goWGRecordSet(sField).Value & "", CInt(50))) & _
@@ -265,17 +275,25 @@ Public Class bugr_list_test_n
 
                 End If
             Case "chkrcount"
-                retval = "<a href=""javascript:showdetailbugr2(" & _
-                                    listlib.giWGTRCount & ",'" & listlib.goWGRecordSet("gguid").value
-                retval = retval & "');"" "
-                retval = retval & "title=""" & utils.getRes("reqr_res", "RELATECHKR_tips") & """>"
-                retval = retval & listlib.goWGRecordSet(sField).Value & "</a>"
+                If listlib.gsWGShowType <> "" Then
+                    retval = listlib.goWGRecordSet(sField).Value & ""
+                Else
+                    retval = "<a href=""javascript:showdetailbugr2(" & _
+                                        listlib.giWGTRCount & ",'" & listlib.goWGRecordSet("gguid").value
+                    retval = retval & "');"" "
+                    retval = retval & "title=""" & utils.getRes("reqr_res", "RELATECHKR_tips") & """>"
+                    retval = retval & listlib.goWGRecordSet(sField).Value & "</a>"
+                End If
             Case "reqrcount"
-                retval = "<a href=""javascript:showdetailbugr3(" & _
-                                    listlib.giWGTRCount & ",'" & listlib.goWGRecordSet("gguid").value
-                retval = retval & "');"" "
-                retval = retval & "title=""" & utils.getRes("reqr_res", "RELATEREQR_tips") & """>"
-                retval = retval & listlib.goWGRecordSet(sField).Value & "</a>"
+                If listlib.gsWGShowType <> "" Then
+                    retval = listlib.goWGRecordSet(sField).Value & ""
+                Else
+                    retval = "<a href=""javascript:showdetailbugr3(" & _
+                                        listlib.giWGTRCount & ",'" & listlib.goWGRecordSet("gguid").value
+                    retval = retval & "');"" "
+                    retval = retval & "title=""" & utils.getRes("reqr_res", "RELATEREQR_tips") & """>"
+                    retval = retval & listlib.goWGRecordSet(sField).Value & "</a>"
+                End If
             Case Else
                 retval = "&nbsp;"
         End Select
