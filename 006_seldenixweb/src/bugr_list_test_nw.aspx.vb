@@ -55,6 +55,15 @@ Public Class bugr_list_test_nw
 			sGuids = arrSel(iLoop)
 			If sGuids <> "" Then
 				arrIds = sGuids.Split("|")
+				strSQL = "select count(*) from prm_works w" _
+					& " inner join prm_task t on w.tguid=t.gguid" _
+					& " inner join bugr_resultb br on w.gguid=br.wguid" _
+					& " where w.gguid='" & Replace(arrIds(0), "'", "''") & "'" _
+					& " and w.mainguid='" & Replace(arrIds(2), "'", "''") & "'" _
+					& " and br.gguid='" & Replace(arrIds(3), "'", "''") & "'" _
+					& " and t.pguid='" & Replace(msPGuid, "'", "''") & "'" _
+					& " and t.testuguid='" & Replace(msUGuid, "'", "''") & "'"
+				If getSqlCount2(objConn,strSQL) > 0 Then
 				If InStr(strIsok,arrIds(0)) > 0 Then
 					sIsOk = "Y"
 				Else
@@ -97,6 +106,7 @@ Public Class bugr_list_test_nw
 							call ExecuteSQL(objConn,strSQL)						
 				End Select
 				Call WriteLog2("BUGR",ptLOG_B4,3,arrIds(0))
+				End If
 			End If
 		Next
 		End If
@@ -133,7 +143,7 @@ Public Class bugr_list_test_nw
 		If swkuguid = "" And me.Request.QueryString("uguid") <> "" Then
 			swkuguid = msUGuid
 		End If
-		strOrderBy = listlib.WGBuildOrderBySQL("prm_task.pfinishdate desc","bugr.gguid")
+		strOrderBy = listlib.WGBuildOrderBySQL("t.pfinishdate desc","bugr.gguid")
 		strSQL = "select count(*) "
 		strSQL = strSQL & " from prm_works w" _
 				& " left join prm_task t" _
@@ -181,7 +191,7 @@ Public Class bugr_list_test_nw
 		Call WriteLog2("BUGR",ptLOG_BC,1,"")
 
 		listlib.WGResetColumnArray(15)
-		listlib.WGAddColumn("state","callb","prm_works.state",ptBUGR_CURSTATE,"5%","center","noWrap")
+		listlib.WGAddColumn("state","callb","w.state",ptBUGR_CURSTATE,"5%","center","noWrap")
 		listlib.WGAddColumn("tname","callb","tname",getRes("pub_res","gsBelongTask"),"10%","center","noWrap")
 		listlib.WGAddColumn("bugrcd","callb","bugr.bugrcd",ptBUGR_CODE,"10%","center","noWrap")
 		listlib.WGAddColumn("bugroutline","callb","bugr.bugroutline",ptOutline,"30%","left","")
@@ -190,10 +200,10 @@ Public Class bugr_list_test_nw
 		listlib.WGAddColumn("severity","info:SEVERITY","bugr.severity",getRes("ptest_res","ptALL_SEVERITY"),"10%","center","noWrap")
 		listlib.WGAddColumn("chkrcount","callb","chkrcount",getRes("reqr_res","RELATECHKR"),"5%","center","noWrap")
 		listlib.WGAddColumn("reqrcount","callb","reqrcount",getRes("reqr_res","RELATEREQR"),"5%","center","noWrap")
-		listlib.WGAddColumn("masteruguid","msguser","prm_task.masteruguid",ptBUGR_ACT_MAN,"10%","center","noWrap")
-		listlib.WGAddColumn("testuguid","msguser","bugr_resulta.testuguid",ptBUGR_TESTFLOW_MAN,"10%","center","noWrap")
-		listlib.WGAddColumn("checkuguid","msguser","bugr_resulta.checkuguid",ptBUGR_CONF_MAN,"10%","center","noWrap")
-		listlib.WGAddColumn("pfinishdate","callb","prm_task.pfinishdate",ptDTEND,"10%","center","noWrap")
+		listlib.WGAddColumn("masteruguid","msguser","t.masteruguid",ptBUGR_ACT_MAN,"10%","center","noWrap")
+		listlib.WGAddColumn("testuguid","msguser","t.testuguid",ptBUGR_TESTFLOW_MAN,"10%","center","noWrap")
+		listlib.WGAddColumn("checkuguid","msguser","t.checkuguid",ptBUGR_CONF_MAN,"10%","center","noWrap")
+		listlib.WGAddColumn("pfinishdate","callb","t.pfinishdate",ptDTEND,"10%","center","noWrap")
 		if ""&listlib.gsWGShowType = "" Then
 		listlib.WGAddColumn("chkIsOk","callb","","<input type=checkbox id='chkisokall' name='chkisokall' onclick='changechkisok();' checked>" & getRes("chkr_res","ptTESTPASS") & "</input>",	"10%","center","noWrap")
 		listlib.WGAddColumn("chkSel","callb","","<input type=checkbox id='chkselall' name='chkselall' onclick='changechksel();' checked>" & getRes("chkr_res","ptSEL") & "</input>",	"10%","center","noWrap")
@@ -238,7 +248,7 @@ Public Class bugr_list_test_nw
 	            & "href=""javascript:showdetailplan(" & (listlib.giWGTRCount) _
 	            & ", '" & (listlib.goWGRecordSet("tiid")).Value.ToString() & "');"" " _
 	            & "alt=" & ptMsgViewDetail & ">" _
-	            & (listlib.goWGRecordSet("tname")).Value.ToString() _
+	            & HtmlEncode((listlib.goWGRecordSet("tname")).Value.ToString()) _
 	            & "</a>"
 	            if sPlanGuidListString<>"" then sPlanGuidListString=sPlanGuidListString & ","
 	            sPlanGuidListString=sPlanGuidListString & (listlib.goWGRecordSet("tiid")).Value.ToString() & ""
@@ -268,7 +278,7 @@ Public Class bugr_list_test_nw
 	            & "');""" 
 		        s=s & me.writeOnContextEvent(listlib.giWGTRCount			    ,"bugr",(listlib.goWGRecordSet("gguid")).Value.ToString(),(listlib.goWGRecordSet("state")).Value.ToString(),rowstyle,slnkact)
 		        s=s & " alt=""" & seldenix.common.utils.getRes("bugr_res","ptMsgViewDetail") & """>" _
-				    & (listlib.goWGRecordSet(aField(0))).Value.ToString() _
+				    & HtmlEncode((listlib.goWGRecordSet(aField(0))).Value.ToString()) _
 				    & "</a>"
 				if (listlib.goWGRecordSet("attachfiles0")).value>0 then
 				    s=s & "<img src=../images/clip.gif>"
