@@ -52,7 +52,7 @@ Public Class bugr_list_wcy
     Call listlib.WGInit()
     Call listlib.WGParamParse()
 
-    Call bugr_edit_init(seldenix.common.utils.getLastPCd, seldenix.common.utils.getLoginInfo("gguid"), "frmsearch", "../", Me)
+    Call bugr_edit_init(msPGuid, seldenix.common.utils.getLoginInfo("gguid"), "frmsearch", "../", Me)
     Call listlib.WGResetSearchArray(8)
     Call listlib.WGAddSearch("bugrcd,bugroutline", "nkeyword", sKeyWord, "")
     Call listlib.WGAddSearch("state", "text", sState, "")
@@ -123,7 +123,7 @@ Public Class bugr_list_wcy
     Call listlib.WGAddColumn("btime", "callb", "bugr.btime", getRes("bugr_res", "ptBUGR_ADDDATE"), "10%", "center", "noWrap")
 
     Call listlib.WGAddColumn("workername", "msguser", "workername", getRes("ptest_res", "ptSolver"), "5%", "center", "noWrap")
-    Call listlib.WGAddColumn("worktime", "callb", "bugr.btime", getRes("ptest_res", "ptSolveTime"), "10%", "center", "noWrap")
+    Call listlib.WGAddColumn("worktime", "callb", "bugr.worktime", getRes("ptest_res", "ptSolveTime"), "10%", "center", "noWrap")
 
     If listlib.gsWGShowType <> "" Then
       Call listlib.WGAddColumn("projphase", "info:PROJPHASE", "bugr.projphase", getRes("ptest_res", "ptC_ProjPhase"), "5%", "center", "noWrap")
@@ -190,7 +190,7 @@ Public Class bugr_list_wcy
           listlib.goWGRecordSet("pausetime").Value.ToString)
         End If
       Case "bugrcd"
-        Dim sActionList As String = wkslib.WKSGetActionList(getLastPCd, "", _
+        Dim sActionList As String = wkslib.WKSGetActionList(msPGuid, "", _
         listlib.goWGRecordSet("gguid").Value.ToString, _
         listlib.goWGRecordSet("state").Value.ToString, _
         listlib.goWGRecordSet("pausestate").Value.ToString, _
@@ -203,7 +203,7 @@ Public Class bugr_list_wcy
 
           sRtn = sRtn & CType(Me, seldenix.business.ProjectParamsPage).writeOnContextEvent(listlib.giWGTRCount, "bugr", listlib.goWGRecordSet("gguid").Value.ToString, listlib.goWGRecordSet("state").Value.ToString, k_strModuleID, sActionList) & " alt="""
           sRtn = sRtn & getRes("bugr_res", "ptMsgViewDetail")
-          sRtn = sRtn & """>" & listlib.goWGRecordSet(sField).Value.ToString
+          sRtn = sRtn & """>" & HtmlEncode(listlib.goWGRecordSet(sField).Value.ToString)
           sRtn = sRtn & "</a>"
           '----------是否有附件-----
           If listlib.goWGRecordSet("attachfiles0").Value > 0 Then sRtn = sRtn & "<img src=../images/clip.gif>"
@@ -213,23 +213,33 @@ Public Class bugr_list_wcy
           sGuidListString = sGuidListString & listlib.goWGRecordSet("gguid").Value.ToString & ""
         End If
       Case "bugroutline"
-        If listlib.gsWGShowType <> "" Then
+        If listlib.gsWGShowType = "CSV" Then
           sRtn = listlib.goWGRecordSet(sField).Value.ToString
+        ElseIf listlib.gsWGShowType <> "" Then
+          sRtn = HtmlEncode(listlib.goWGRecordSet(sField).Value.ToString)
         Else
           sRtn = "<font title=""" & HtmlEncode(listlib.goWGRecordSet(sField).Value.ToString) & """>"
           sRtn = sRtn & GetBrief(HtmlEncode(listlib.goWGRecordSet(sField).Value.ToString & ""), 50)
           sRtn = sRtn & "</font>"
         End If
       Case "chkrcount"
-        sRtn = "<a href=""javascript:showdetailbugr2(" & listlib.giWGTRCount & ",'" & listlib.goWGRecordSet("gguid").value.ToString & "');"" "
-        sRtn = sRtn & "title=""" & getRes("reqr_res", "RELATECHKR_tips") & """>"
-        sRtn = sRtn & listlib.goWGRecordSet(sField).Value.ToString           '-----目前只是显示静态的-------
-        sRtn = sRtn & "</a>"
+        If listlib.gsWGShowType <> "" Then
+          sRtn = listlib.goWGRecordSet(sField).Value.ToString
+        Else
+          sRtn = "<a href=""javascript:showdetailbugr2(" & listlib.giWGTRCount & ",'" & listlib.goWGRecordSet("gguid").value.ToString & "');"" "
+          sRtn = sRtn & "title=""" & getRes("reqr_res", "RELATECHKR_tips") & """>"
+          sRtn = sRtn & listlib.goWGRecordSet(sField).Value.ToString           '-----目前只是显示静态的-------
+          sRtn = sRtn & "</a>"
+        End If
       Case "reqrcount"
-        sRtn = "<a href=""javascript:showdetailbugr3(" & listlib.giWGTRCount & ",'" & listlib.goWGRecordSet("gguid").value.ToString & "');"" "
-        sRtn = sRtn & "title=""" & getRes("reqr_res", "RELATEREQR_tips") & """>"
-        sRtn = sRtn & listlib.goWGRecordSet(sField).Value.ToString           '-----目前只是显示静态的-------
-        sRtn = sRtn & "</a>"
+        If listlib.gsWGShowType <> "" Then
+          sRtn = listlib.goWGRecordSet(sField).Value.ToString
+        Else
+          sRtn = "<a href=""javascript:showdetailbugr3(" & listlib.giWGTRCount & ",'" & listlib.goWGRecordSet("gguid").value.ToString & "');"" "
+          sRtn = sRtn & "title=""" & getRes("reqr_res", "RELATEREQR_tips") & """>"
+          sRtn = sRtn & listlib.goWGRecordSet(sField).Value.ToString           '-----目前只是显示静态的-------
+          sRtn = sRtn & "</a>"
+        End If
       Case Else
         sRtn = ""
     End Select
