@@ -51,7 +51,7 @@ Public Class bugr_search
         Call NoPermEnd(msPGuid, "bugr_ballbrow")
         msPName = getProjValue(msPGuid, "pname")
         Call editlib.WEInit(msPGuid, "frmbgadd", "../")
-        bugr_edit_init(getLastPCd(), getLoginInfo("gguid"), "frmbgadd", "../", Me)
+        bugr_edit_init(msPGuid, getLoginInfo("gguid"), "frmbgadd", "../", Me)
 
 
         '	'对待插入或更新的记录进行初始化
@@ -320,8 +320,8 @@ Public Class bugr_search
             Case "selection"
                 ' Passes the row's gguid and bugrcd to the client-side SetRtnVal, which hands the
                 ' chosen report back to the calling form.
-                rtnHtml = rtnHtml & "<a href=# onclick=""SetRtnVal('" & listlib.goWGRecordSet("gguid").Value.ToString & _
-                "','" & listlib.goWGRecordSet("bugrcd").Value.ToString & "')""> "
+                rtnHtml = rtnHtml & "<a href=# onclick=""SetRtnVal('" & JsAttrStr(listlib.goWGRecordSet("gguid").Value.ToString) & _
+                "','" & JsAttrStr(listlib.goWGRecordSet("bugrcd").Value.ToString) & "')""> "
                 rtnHtml = rtnHtml & getRes("reqr_res", "ptSEL") & "</a>"
             Case "btime"
                 ' With a show type set, dates use FmtTime100; the normal list uses FmtTime2.
@@ -355,7 +355,7 @@ Public Class bugr_search
                     rtnHtml = HtmlEncode(listlib.goWGRecordSet(aField(0)).Value.ToString)
                 Else
                     Dim myActionList As String
-                    myActionList = wkslib.WKSGetActionList(getLastPCd(), "", listlib.goWGRecordSet("gguid").Value.ToString, listlib.goWGRecordSet("state").Value.ToString, listlib.goWGRecordSet("pausestate").Value.ToString, listlib.goWGRecordSet("pauseuguid").Value.ToString, listlib.goWGRecordSet("lockuguid").Value.ToString, False)
+                    myActionList = wkslib.WKSGetActionList(msPGuid, "", listlib.goWGRecordSet("gguid").Value.ToString, listlib.goWGRecordSet("state").Value.ToString, listlib.goWGRecordSet("pausestate").Value.ToString, listlib.goWGRecordSet("pauseuguid").Value.ToString, listlib.goWGRecordSet("lockuguid").Value.ToString, False)
                     ' giWGTRCount passes the current row number to the client-side detail and
                     ' context-menu handlers.
                     rtnHtml = "<a href=""javascript:showdetailbugr(" & listlib.giWGTRCount & ", '" & listlib.goWGRecordSet("gguid").Value.ToString & "');"""
@@ -380,18 +380,39 @@ Public Class bugr_search
                     rtnHtml = "<font title=""" & HtmlEncode(listlib.goWGRecordSet(aField(0)).Value.ToString) & """>" & GetBrief(HtmlEncode(listlib.goWGRecordSet(aField(0)).Value.ToString & ""), 50) & "</font>"
                 End If
             Case "chkrcount"
-                rtnHtml = "<a href=""javascript:showdetailbugr2(" & listlib.giWGTRCount & ",'" & listlib.goWGRecordSet("gguid").value.ToString & "');"" "
-                rtnHtml = rtnHtml & "title=""" & getRes("reqr_res", "RELATECHKR_tips") & """>"
-                rtnHtml = rtnHtml & listlib.goWGRecordSet(aField(0)).Value.ToString & "</a>"
+                If listlib.gsWGShowType <> "" Then
+                    rtnHtml = listlib.goWGRecordSet(aField(0)).Value.ToString
+                Else
+                    rtnHtml = "<a href=""javascript:showdetailbugr2(" & listlib.giWGTRCount & ",'" & listlib.goWGRecordSet("gguid").value.ToString & "');"" "
+                    rtnHtml = rtnHtml & "title=""" & getRes("reqr_res", "RELATECHKR_tips") & """>"
+                    rtnHtml = rtnHtml & listlib.goWGRecordSet(aField(0)).Value.ToString & "</a>"
+                End If
             Case "reqrcount"
-                rtnHtml = "<a href=""javascript:showdetailbugr3(" & listlib.giWGTRCount & ",'" & listlib.goWGRecordSet("gguid").value.ToString & "');"" "
-                rtnHtml = rtnHtml & "title=""" & getRes("reqr_res", "RELATEREQR_tips") & """>"
-                rtnHtml = rtnHtml & listlib.goWGRecordSet(aField(0)).Value.ToString & "</a>"
+                If listlib.gsWGShowType <> "" Then
+                    rtnHtml = listlib.goWGRecordSet(aField(0)).Value.ToString
+                Else
+                    rtnHtml = "<a href=""javascript:showdetailbugr3(" & listlib.giWGTRCount & ",'" & listlib.goWGRecordSet("gguid").value.ToString & "');"" "
+                    rtnHtml = rtnHtml & "title=""" & getRes("reqr_res", "RELATEREQR_tips") & """>"
+                    rtnHtml = rtnHtml & listlib.goWGRecordSet(aField(0)).Value.ToString & "</a>"
+                End If
             Case Else
                 rtnHtml = ""
         End Select
 
         getTdFieldValue = rtnHtml
+    End Function
+
+    ' Makes a value safe inside a single-quoted script string within a double-quoted attribute.
+    Private Function JsAttrStr(ByVal s As String) As String
+        s = Replace(s, "\", "\\")
+        s = Replace(s, "'", "\'")
+        s = Replace(s, """", "\x22")
+        s = Replace(s, "&", "\x26")
+        s = Replace(s, "<", "\x3C")
+        s = Replace(s, ">", "\x3E")
+        s = Replace(s, vbCr, "\r")
+        s = Replace(s, vbLf, "\n")
+        Return s
     End Function
     '###### 显示指定页的记录内容结束
 
