@@ -323,7 +323,7 @@ Public Class bugr_workflow
 
                     GetTestList = GetTestList & utils.FmtTime2(rst("finishdate").Value.ToString) & "</td>" & vbCrLf
                 Else
-                    GetTestList = GetTestList & "-"
+                    GetTestList = GetTestList & "-" & "</td>" & vbCrLf
                 End If
 
                 If strTp = "BUGRT" Then
@@ -390,6 +390,7 @@ Public Class bugr_workflow
             GetTestList = GetTestList & "<tr height=""20"">" & vbCrLf
             GetTestList = GetTestList & "<td align=""center"" colspan=10>" & vbCrLf
             GetTestList = GetTestList & utils.getRes("pub_res", "ptMsgNoResult") & "</td>" & vbCrLf
+            GetTestList = GetTestList & "</tr>" & vbCrLf
         End If
 
         rst = Nothing
