@@ -50,6 +50,7 @@ Public Class ccontract_edit
             sActionType = "VIEW"
             sAction = "VIEW"
         End If
+        If (sAction = "DELETE" Or sAction = "EDIT") And Not getPerm("", "cust_contractadmin") Then Call NoPermEnd("", "cust_contractadmin")
 		If UCase(Request.QueryString("submit")) = "Y" Then bSubmit = True Else bSubmit = False
 		bDeleteFlag = False
 
@@ -164,8 +165,15 @@ Public Class ccontract_edit
         Dim objRst = CreateObject("ADODB.Recordset")
         Dim strSql
         strSql = "select gguid,custcd,custname,crelation,ctraceuser,ctype from cust where gguid='" & Replace(cguid, "'", "''") & "'"
-        OpenDbRst("", strSql, objRst, True)
-        getCustValue = objRst(ccode).value
+        If OpenDbRst("", strSql, objRst, True) <> 0 Then
+            getCustValue = ""
+            Exit Function
+        End If
+        If objRst.eof Then
+            getCustValue = ""
+        Else
+            getCustValue = objRst(ccode).value
+        End If
         objRst.Close()
         objRst = Nothing
     End Function
