@@ -113,7 +113,11 @@ Public Class ccontract_list
         objCustRst = CreateObject("ADODB.Recordset")
         sSQL = "select gguid,custname,crelation,ctraceuser,ctype from cust where gguid='" & Replace(cguid & "", "'", "''") & "'"
         OpenDbRst("", sSQL, objCustRst, True)
-        strResult = objCustRst(ccode).value
+        If objCustRst.EOF Then
+            strResult = ""
+        Else
+            strResult = objCustRst(ccode).value
+        End If
         objCustRst.Close()
         objCustRst = Nothing
 
