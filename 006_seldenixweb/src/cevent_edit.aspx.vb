@@ -129,6 +129,7 @@ Public Class cevent_edit : Inherits System.Web.UI.Page
                 Else
                     sNoRecordMsg = utils.getRes("pub_res", "gsMSG_ComNoRecord")
                 End If
+                objRst.Close()
             End If
             If sAction = "ADD" Then
                 '清除所有没有提交的数据，加载默认值
@@ -148,6 +149,7 @@ Public Class cevent_edit : Inherits System.Web.UI.Page
             oForm.doRequest()
 
             oEdit.WEParseData()
+            If sAction = "ADD" AndAlso Not utils.getPerm("", "cust_eventadmin") Then oEdit.WESetControlValue("custmember", 12, utils.getLoginInfo("gguid"))
             oEdit.WESaveDataToSession()
 
             '首先分析数据是否有效
