@@ -119,7 +119,11 @@ Public Class cevent_list
         '取数据
         common.db.OpenDbRst("", sSQL, objRstTemp, True)
 
-        getCustValue = objRstTemp(ccode).value
+        If objRstTemp.EOF Then
+            getCustValue = ""
+        Else
+            getCustValue = objRstTemp(ccode).value
+        End If
         objRstTemp.Close()
         objRstTemp = Nothing
 	End Function
@@ -141,9 +145,9 @@ Public Class cevent_list
                     If common.utils.CanMDataInput() Then
                         sEventMemuActionList = GetEventMemuActionList(oList.goWGRecordSet("custmember").Value.ToString)
                         sTdValue = "<a href=""javascript:showdetailcevent('" & oList.goWGRecordSet("gguid").Value & "');"" onContextMenu=""goContext('" _
-                        & oList.goWGRecordSet("gguid").Value.ToString & "'," & oList.giWGTRCount & ",64,'" & sEventMemuActionList & "');return false;"">" & oList.goWGRecordSet(sField).Value & "</a>"
+                        & oList.goWGRecordSet("gguid").Value.ToString & "'," & oList.giWGTRCount & ",64,'" & sEventMemuActionList & "');return false;"">" & HttpUtility.HtmlEncode(oList.goWGRecordSet(sField).Value.ToString) & "</a>"
                     Else
-                        sTdValue = "<a href=""javascript:showdetailcevent('" & oList.goWGRecordSet("gguid").Value & "');"" >" & oList.goWGRecordSet(sField).Value & "</a>"
+                        sTdValue = "<a href=""javascript:showdetailcevent('" & oList.goWGRecordSet("gguid").Value & "');"" >" & HttpUtility.HtmlEncode(oList.goWGRecordSet(sField).Value.ToString) & "</a>"
                     End If
                     If sGuidListString <> "" Then
                         sGuidListString = sGuidListString & ","
@@ -154,7 +158,7 @@ Public Class cevent_list
                 If oList.gsWGShowType <> "" Then
                     sTdValue = getCustValue(oList.goWGRecordSet("cguid").Value.ToString, "custname")
                 Else
-                    sShowItem = getCustValue(oList.goWGRecordSet("cguid").Value.ToString, "custname")
+                    sShowItem = HttpUtility.HtmlEncode(getCustValue(oList.goWGRecordSet("cguid").Value.ToString, "custname") & "")
                     If sShowItem & "" = "" Then sShowItem = "&nbsp;"
                     sTdValue = "<a href=""javascript:showdetailcust(" & oList.giWGTRCount & ", '" & oList.goWGRecordSet("cguid").Value & "');"" >" & sShowItem & "</a>"
                     If sGuidListString2 <> "" Then
