@@ -53,13 +53,12 @@ Public Class chkr_detail_frame
         ' position and count start at 0.
         If Me.Request.Form.Count <> 0 Then
             sRecNum = Me.Request.Form("recnum")
-            Dim tGuidArray As String() = Me.Request.Form("guidlist").Split(",")
+            Dim tGuidArray As String() = (Me.Request.Form("guidlist") & "").Split(",")
             For lRecGuid = 0 To tGuidArray.Length - 1
                 sGuidArray = sGuidArray & "aGuidArray[" & lRecGuid & "] = '" & JsString(tGuidArray(lRecGuid)) & "';" & vbCrLf
             Next
-            ' After the loop the counter already equals the array length, and this adds one, so
-            ' three guids give 4.
-            lRecGuid = lRecGuid + 1
+            ' After the loop the counter holds the record count, so three guids give 3.
+            lRecGuid = tGuidArray.Length
         Else
             lRecGuid = 0
             sRecNum = "0"
