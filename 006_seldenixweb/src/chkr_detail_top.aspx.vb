@@ -102,6 +102,7 @@ Public Class chkr_detail_top
                 sOwner = objRst("assignto").Value.ToString
             End If
         End If
+        objRst.Close()
 
         msgTitle = utils.getRes("chk_res", "MSGCHK") & sChkrcd
         msgURL = Me.Server.UrlEncode("pprm/chkr_detail_frame.aspx?cguid=" & sChkrGuid)
