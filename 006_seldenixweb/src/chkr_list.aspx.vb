@@ -211,7 +211,7 @@ Public Class chkr_list
         sFld = aField(0)
         Select Case sFld
             Case "checktime", "closetime"
-                getTdFieldValue = getTdFieldValue & FmtTime100(listlib.goWGRecordSet("btime").Value.ToString())
+                getTdFieldValue = getTdFieldValue & FmtTime100(listlib.goWGRecordSet(sFld).Value.ToString())
             Case "btime"
                 ' Detailed view uses the FmtTime100 format and the list uses FmtTime2.
                 If listlib.gsWGShowType <> "" Then
