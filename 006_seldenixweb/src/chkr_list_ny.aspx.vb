@@ -130,16 +130,17 @@ Public Class chkr_list_ny
             End If
 
 
+            sChkRslt = Request.Form("checkresult") & ""
             arrCguid = sChkSel.Split(","c)
             For i = 0 To UBound(arrCguid)
                 sCguid = arrCguid(i)
                 If sCguid <> "" Then
-                    strSQL = "select chkr.state from chkr where chkr.gguid='" + Replace(sCguid, "'", "''") + "'"
+                    strSQL = "select chkr.state from chkr where chkr.gguid='" + Replace(sCguid, "'", "''") + "' and chkr.pguid='" + Replace(msPGuid & "", "'", "''") + "'"
                     If OpenDbRst("", strSQL, objRst, False) <> 0 Then
                         Response.Write(getRes("pub_res", "gsDataBaseError"))
                         Response.End()
                     End If
-                    sState = objRst(0).value().ToString()
+                    If objRst.EOF Then sState = "" Else sState = objRst(0).value().ToString()
                     '保存数据SQL
                     If sState = "N" Then
                         strSQL = "update chkr set checkresult='" & Replace(sChkRslt, "'", "''") & "',checkuguid='" & Replace(sUguid_ms & "", "'", "''") & "',checktime=" & SDateTimeEnc(Date.Now) & " where gguid='" & Replace(sCguid, "'", "''") & "'"
