@@ -69,23 +69,25 @@ Public Class chkr_list_test_n
                 sGuids = arrSel(iLoop)
                 If sGuids <> "" Then
                     arrIds = Split(sGuids, "|")
-                    strSQL = "select state from prm_works where gguid='" & Replace(arrIds(0), "'", "''") & "'"
+                    strSQL = "select w.state, t.checkuguid from prm_works w left join prm_task t on w.tguid=t.gguid where w.gguid='" & Replace(arrIds(0), "'", "''") & "'"
                     If OpenDbRst("", strSQL, objRst, False) <> 0 Then
                         Response.Write(utils.getRes("pub_res", "gsDataBaseError"))
                         Response.End()
                         Exit For
                     End If
                     sState = objRst(0).value.ToString()
+                    If objRst(1).value.ToString() = msUGuid Then
 
                     strSQL = "update chkr_result set checkresult='" & Replace(sCheckResult, "'", "''") & "'," & _
                         "checkuguid='" & msUGuid & "',checktime=" & SDateTimeEnc(Date.Now) & _
-                        " where gguid='" & Replace(arrIds(3), "'", "''") & "'"
+                        " where gguid='" & Replace(arrIds(3), "'", "''") & "' and wguid='" & Replace(arrIds(0), "'", "''") & "'"
 
                     ExecuteSQL("", strSQL)
 
                     WriteLog2("CHKR", ptLOG_C6(), 3, arrIds(0))
                     If sState = "N" Then
                         WorkflowLibrary.WKSChangeReportState("chkr", "chkr_result", msPGuid, arrIds(2), arrIds(0), "N", "REPORT_MODIFY", "W_N_Y", "Y", sCheckResult, "")
+                    End If
                     End If
                 End If
             Next
@@ -159,7 +161,7 @@ Public Class chkr_list_test_n
 
         '' 字段名称
         listLib.WGResetColumnArray(14)
-        listLib.WGAddColumn("state", "callb", "prm_works.state", ptCHKR_CURSTATE, "5%", "center", "noWrap")
+        listLib.WGAddColumn("state", "callb", "w.state", ptCHKR_CURSTATE, "5%", "center", "noWrap")
         listLib.WGAddColumn("tname", "callb", "tname", getRes("pub_res", "gsBelongTask"), "10%", "center", "noWrap")
         listLib.WGAddColumn("chkrcd", "callb", "chkr.chkrcd", ptCHKR_CODE, "10%", "center", "noWrap")
         listLib.WGAddColumn("chkroutline", "callb", "chkr.chkroutline", ptCHKR_FUN_DESC, "30%", "left", "")
@@ -167,10 +169,10 @@ Public Class chkr_list_test_n
         listLib.WGAddColumn("priority", "info:PRIORITY", "chkr.priority", getRes("ptest_res", "ptALL_PRIORITY"), "10%", "center", "noWrap")
         listLib.WGAddColumn("severity", "info:SEVERITY", "chkr.severity", getRes("ptest_res", "ptALL_SEVERITY"), "10%", "center", "noWrap")
         listLib.WGAddColumn("bugrcount", "callb", "bugrcount", getRes("chkr_res", "RELATEBUGR"), "5%", "center", "noWrap")
-        listLib.WGAddColumn("masteruguid", "msguser", "prm_task.masteruguid", ptCHKR_ACT_MAN, "10%", "center", "noWrap")
-        listLib.WGAddColumn("testuguid", "msguser", "prm_task.testuguid", ptCHKR_TEST_MAN, "10%", "center", "noWrap")
-        listLib.WGAddColumn("checkuguid", "msguser", "prm_task.checkuguid", ptCHKR_CONF_MAN, "10%", "center", "noWrap")
-        listLib.WGAddColumn("pfinishdate", "callb", "prm_task.pfinishdate", ptDTEND, "10%", "center", "noWrap")
+        listLib.WGAddColumn("masteruguid", "msguser", "t.masteruguid", ptCHKR_ACT_MAN, "10%", "center", "noWrap")
+        listLib.WGAddColumn("testuguid", "msguser", "t.testuguid", ptCHKR_TEST_MAN, "10%", "center", "noWrap")
+        listLib.WGAddColumn("checkuguid", "msguser", "t.checkuguid", ptCHKR_CONF_MAN, "10%", "center", "noWrap")
+        listLib.WGAddColumn("pfinishdate", "callb", "t.pfinishdate", ptDTEND, "10%", "center", "noWrap")
         listLib.WGAddColumn("isok", "callb", "chkr_result.isok", getRes("ptest_res", "ptPPRM_ISOK"), "5%", "center", "noWrap")
 
         If (CStr(listLib.gsWGShowType)) & "" = "" Then
@@ -209,7 +211,7 @@ Public Class chkr_list_test_n
                 If listLib.gsWGShowType <> "" Then
                     rtn = rtn & listLib.goWGRecordSet("tname").Value.ToString()
                 Else
-                    rtn = "<a href=" & Chr(34) & "javascript:showdetailplan(" & listLib.giWGTRCount & ", '" & listLib.goWGRecordSet("tiid").Value.ToString() & "');" & Chr(34) & " alt=" & ptMsgViewDetail() & ">" & listLib.goWGRecordSet("tname").Value.ToString() & "</a>"
+                    rtn = "<a href=" & Chr(34) & "javascript:showdetailplan(" & listLib.giWGTRCount & ", '" & listLib.goWGRecordSet("tiid").Value.ToString() & "');" & Chr(34) & " alt=" & ptMsgViewDetail() & ">" & seldenix.common.utils.HtmlEncode(listLib.goWGRecordSet("tname").Value.ToString()) & "</a>"
                     If sPlanGuidListString <> "" Then sPlanGuidListString = sPlanGuidListString & ","
                     sPlanGuidListString = sPlanGuidListString & listLib.goWGRecordSet("tiid").Value.ToString()
                 End If
@@ -245,8 +247,10 @@ Public Class chkr_list_test_n
                     End If
                 End If
             Case "chkrcd"
-                If listLib.gsWGShowType <> "" Then
+                If listLib.gsWGShowType = "CSV" Then
                     rtn = listLib.goWGRecordSet(sField).Value.ToString()
+                ElseIf listLib.gsWGShowType <> "" Then
+                    rtn = seldenix.common.utils.HtmlEncode(listLib.goWGRecordSet(sField).Value.ToString())
                 Else
                     strActionList = WorkflowLibrary.WKSGetActionList(getLastPCd(), "", listLib.goWGRecordSet("gguid").Value.ToString(), _
                                                                 listLib.goWGRecordSet("state").Value.ToString(), _
@@ -258,7 +262,7 @@ Public Class chkr_list_test_n
                     rtn = "<a href=""javascript:showdetailchkr(" & listLib.giWGTRCount & ", '" & listLib.goWGRecordSet("gguid").Value.ToString() & "');""" & _
                         writeOnContextEvent(listLib.giWGTRCount, "chkr", listLib.goWGRecordSet("gguid").Value.ToString(), listLib.goWGRecordSet("state").Value.ToString(), state_width, strActionList) & _
                         " alt=""" & ptMsgViewDetail() & """>" & _
-                        listLib.goWGRecordSet(sField).Value.ToString() & "</a>"
+                        seldenix.common.utils.HtmlEncode(listLib.goWGRecordSet(sField).Value.ToString()) & "</a>"
                     If listLib.goWGRecordSet("attachfiles0").Value > 0 Then
                         rtn = rtn & "<img src=../images/clip.gif>"
                     End If
