@@ -68,30 +68,36 @@ Public Class chkr_list_test_nw : Inherits seldenix.business.CheckFormSetup   ' �
                   sIsOk = "N"
                End If
 
-               Me.strSQL = "select state from prm_works where gguid='" & Replace(arrIds(0), "'", "''") & "'"
+               Me.strSQL = "select w.state, t.testuguid from prm_works w left join prm_task t on w.tguid=t.gguid where w.gguid='" & Replace(arrIds(0), "'", "''") & "'"
                If seldenix.common.db.OpenDbRst("", Me.strSQL, Me.objRst, False) <> 0 Then
                   Me.Response.Write(utils.getRes("pub_res", "gsDataBaseError"))
                   Me.Response.End()
                End If
-               Me.sState = Me.objRst(0).value.ToString
+               If Me.objRst.EOF Then
+                  Me.sState = ""
+               ElseIf Me.objRst(1).value.ToString <> msUGuid Then
+                  Me.sState = ""
+               Else
+                  Me.sState = Me.objRst(0).value.ToString
+               End If
 
                Select Case Me.sState
                   Case "P"
                      Call Me.WorkflowLibrary.WKSChangeReportState("chkr", "chkr_result", Me.msPGuid, arrIds(2), arrIds(0), "P", "REPORT_SUBMIT", "W_P_N", "Y", sTestResult, "")
                      Me.strSQL = "update chkr_result set testresult='" & Replace(sTestResult, "'", "''") & "',isok='" & sIsOk & "',uguid='" & msUGuid & "',btime=" & utils.SDateTimeEnc(Now()) & _
-                                 " where gguid='" & Replace(arrIds(3), "'", "''") & "'"
+                                 " where gguid='" & Replace(arrIds(3), "'", "''") & "' and wguid='" & Replace(arrIds(0), "'", "''") & "'"
                      Call seldenix.common.db.ExecuteSQL("", Me.strSQL)
 
                   Case "N"
                      Call Me.WorkflowLibrary.WKSChangeReportState("chkr", "chkr_result", Me.msPGuid, arrIds(2), arrIds(0), "N", "REPORT_MODIFY", "W_N_N", "Y", sTestResult, "")
                      Me.strSQL = "update chkr_result set testresult='" & Replace(sTestResult, "'", "''") & "',isok='" & sIsOk & "',uguid='" & msUGuid & "',mtime=" & utils.SDateTimeEnc(Now()) & _
-                                 " where gguid='" & Replace(arrIds(3), "'", "''") & "'"
+                                 " where gguid='" & Replace(arrIds(3), "'", "''") & "' and wguid='" & Replace(arrIds(0), "'", "''") & "'"
                      Call seldenix.common.db.ExecuteSQL("", Me.strSQL)
 
                   Case "W"
                      Call Me.WorkflowLibrary.WKSChangeReportState("chkr", "chkr_result", Me.msPGuid, arrIds(2), arrIds(0), "W", "REPORT_MODIFY", "W_W_N", "Y", sTestResult, "")
                      Me.strSQL = "update chkr_result set testresult='" & Replace(sTestResult, "'", "''") & "',isok='" & sIsOk & "',uguid='" & msUGuid & "',mtime=" & utils.SDateTimeEnc(Now()) & _
-                                 " where gguid='" & Replace(arrIds(3), "'", "''") & "'"
+                                 " where gguid='" & Replace(arrIds(3), "'", "''") & "' and wguid='" & Replace(arrIds(0), "'", "''") & "'"
                      Call seldenix.common.db.ExecuteSQL("", Me.strSQL)
 
                End Select
@@ -170,10 +176,10 @@ Public Class chkr_list_test_nw : Inherits seldenix.business.CheckFormSetup   ' �
       Call listlib.WGAddColumn("priority", "info:PRIORITY", "chkr.priority", utils.getRes("ptest_res", "ptALL_PRIORITY"), "10%", "center", "noWrap")
       Call listlib.WGAddColumn("severity", "info:SEVERITY", "chkr.severity", utils.getRes("ptest_res", "ptALL_SEVERITY"), "10%", "center", "noWrap")
       Call listlib.WGAddColumn("bugrcount", "callb", "bugrcount", utils.getRes("chkr_res", "RELATEBUGR"), "5%", "center", "noWrap")
-      Call listlib.WGAddColumn("masteruguid", "msguser", "prm_task.masteruguid", ptCHKR_ACT_MAN, "10%", "center", "noWrap")
-      Call listlib.WGAddColumn("testuguid", "msguser", "prm_task.testuguid", ptCHKR_TEST_MAN, "10%", "center", "noWrap")
-      Call listlib.WGAddColumn("checkuguid", "msguser", "prm_task.checkuguid", ptCHKR_CONF_MAN, "10%", "center", "noWrap")
-      Call listlib.WGAddColumn("pfinishdate", "callb", "prm_task.pfinishdate", ptDTEND, "10%", "center", "noWrap")
+      Call listlib.WGAddColumn("masteruguid", "msguser", "t.masteruguid", ptCHKR_ACT_MAN, "10%", "center", "noWrap")
+      Call listlib.WGAddColumn("testuguid", "msguser", "t.testuguid", ptCHKR_TEST_MAN, "10%", "center", "noWrap")
+      Call listlib.WGAddColumn("checkuguid", "msguser", "t.checkuguid", ptCHKR_CONF_MAN, "10%", "center", "noWrap")
+      Call listlib.WGAddColumn("pfinishdate", "callb", "t.pfinishdate", ptDTEND, "10%", "center", "noWrap")
       If listlib.gsWGShowType & "" = "" Then
          Call listlib.WGAddColumn("chkIsOk", "callb", "", "<input type=checkbox id='chkisokall' name='chkisokall' onclick='changechkisok();' checked>" & utils.getRes("chkr_res", "ptTESTPASS") & "</input>", "10%", "center", "noWrap")
          Call listlib.WGAddColumn("chkSel", "callb", "", "<input type=checkbox id='chkselall' name='chkselall' onclick='changechksel();'  checked>" & ptSEL & "</input>", "10%", "center", "noWrap")
@@ -228,7 +234,7 @@ Public Class chkr_list_test_nw : Inherits seldenix.business.CheckFormSetup   ' �
                sTdHtml = sTdHtml & listlib.goWGRecordSet("tname").Value.ToString()
             Else
                sTdHtml = sTdHtml & "<a href=""javascript:showdetailplan(" & listlib.giWGTRCount & ", '" & CStr(listlib.goWGRecordSet("tiid").Value.ToString) & "');"" alt=" & ptMsgViewDetail & ">"
-               sTdHtml = sTdHtml & CStr(listlib.goWGRecordSet("tname").value.ToString) & "</a>"
+               sTdHtml = sTdHtml & utils.HtmlEncode(CStr(listlib.goWGRecordSet("tname").value.ToString)) & "</a>"
                if sPlanGuidListString = "" then
                else
                   sPlanGuidListString = sPlanGuidListString & ","
@@ -246,13 +252,15 @@ Public Class chkr_list_test_nw : Inherits seldenix.business.CheckFormSetup   ' �
             End If
          Case "chkrcd"
             Dim stAttatch As String
-            If listlib.gsWGShowType & "" <> "" Then
+            If listlib.gsWGShowType & "" = "CSV" Then
                sTdHtml = listlib.goWGRecordSet(sField).Value.ToString()
+            ElseIf listlib.gsWGShowType & "" <> "" Then
+               sTdHtml = utils.HtmlEncode(listlib.goWGRecordSet(sField).Value.ToString())
             Else
                stAttatch = WorkflowLibrary.WKSGetActionList(utils.getLastPCd(), "", listlib.goWGRecordSet("gguid").Value.ToString(), listlib.goWGRecordSet("state").Value.ToString(), listlib.goWGRecordSet("pausestate").Value.ToString(), listlib.goWGRecordSet("pauseuguid").Value.ToString(), listlib.goWGRecordSet("lockuguid").Value.ToString, False) '功能按钮
                sTdHtml = sTdHtml & "<a href=""javascript:showdetailchkr(" & listlib.giWGTRCount & ", '" & CStr(listlib.goWGRecordSet("gguid").Value.ToString) & "');"""
                sTdHtml = sTdHtml & writeOnContextEvent(listlib.giWGTRCount, "chkr", CStr(listlib.goWGRecordSet("gguid").value.ToString), CStr(listlib.goWGRecordSet("state").value.ToString), c_stWINDOW_SIZE, stAttatch) & " alt=""" & ptMsgViewDetail & """"
-               sTdHtml = sTdHtml & ">" & listlib.goWGRecordSet(sField).Value.ToString() & "</a>"
+               sTdHtml = sTdHtml & ">" & utils.HtmlEncode(listlib.goWGRecordSet(sField).Value.ToString()) & "</a>"
                '显示附件图片
                If listlib.goWGRecordSet("attachfiles0").Value > 0 Then
                   sTdHtml = sTdHtml & "<img src=../images/clip.gif>"
