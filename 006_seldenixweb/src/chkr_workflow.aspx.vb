@@ -204,13 +204,13 @@ Public Class chkr_workflow
                     sTmpContent = sTmpContent & "["
                     sTmpContent = sTmpContent & utils.getCollInfo("pTASKSTATE", objTmpRst("tstate").Value.ToString & "", "")
                     sTmpContent = sTmpContent & "]"
-                    sTmpContent = sTmpContent & objTmpRst("name").Value.ToString
+                    sTmpContent = sTmpContent & utils.HtmlEncode(objTmpRst("name").Value.ToString)
                 Else
                     sTmpContent = sTmpContent & "	<a href=""javascript:showdetailplan(" & (iCount + 1) & ", '" & objTmpRst("tguid").Value.ToString & "');"" alt=" & utils.getRes("plan_res", "ptMsgViewDetail") & ">" & vbCrLf
                     sTmpContent = sTmpContent & "["
                     sTmpContent = sTmpContent & utils.getCollInfo("pTASKSTATE", objTmpRst("tstate").Value.ToString & "", "")
                     sTmpContent = sTmpContent & "]"
-                    sTmpContent = sTmpContent & utils.GetBrief(objTmpRst("name").Value.ToString, 50) & "</a>" & vbCrLf
+                    sTmpContent = sTmpContent & utils.GetBrief(utils.HtmlEncode(objTmpRst("name").Value.ToString), 50) & "</a>" & vbCrLf
                     If sGuidListString <> "" Then
                         sGuidListString = sGuidListString & ","
                     End If
@@ -233,7 +233,7 @@ Public Class chkr_workflow
                 If objTmpRst("state").Value.ToString = "Y" Then
                     sTmpContent = sTmpContent & utils.FmtTime2(objTmpRst("finishdate").Value.ToString) & "</td>" & vbCrLf
                 Else
-                    sTmpContent = sTmpContent & "-"
+                    sTmpContent = sTmpContent & "-" & "</td>" & vbCrLf
                 End If
 
                 sTmpContent = sTmpContent & "<td align=center>"
@@ -268,6 +268,7 @@ Public Class chkr_workflow
             sTmpContent = sTmpContent & "<tr height=""20"">" & vbCrLf
             sTmpContent = sTmpContent & "<td align=""center"" colspan=10>" & vbCrLf
             sTmpContent = sTmpContent & utils.getRes("pub_res", "ptMsgNoResult") & "</td>" & vbCrLf
+            sTmpContent = sTmpContent & "</tr>" & vbCrLf
         End If
 
         GetTestList = sTmpContent
