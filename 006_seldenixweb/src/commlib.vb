@@ -212,7 +212,7 @@ Public Class commlib
 
             If oValue = strGguid Then
                 ListItem.Value = strGguid
-                ListItem.Text = "*" & strtmp & ")*"
+                ListItem.Text = "*" & strtmp & "*"
                 ListItem.Selected = True
                 ddlInput.Items.Add(ListItem)
                 ListItem = New System.Web.UI.WebControls.ListItem
@@ -277,14 +277,14 @@ Public Class commlib
         ' The list binds by the result column name, so a table prefix or an alias is stripped. For
         ' example, "t.uid as id" binds "id", and "t.name" binds "name".
         sValueField = LCase(sValueField)
-        If InStr(sValueField, "as") > 0 Then
-            sValueField = Trim(Mid(sValueField, InStr(sValueField, "as") + 2))
+        If InStr(sValueField, " as ") > 0 Then
+            sValueField = Trim(Mid(sValueField, InStr(sValueField, " as ") + 4))
         ElseIf InStr(sValueField, ".") > 0 Then
             sValueField = Trim(Mid(sValueField, InStr(sValueField, ".") + 1))
         End If
         sTextField = LCase(sTextField)
-        If InStr(sTextField, "as") > 0 Then
-            sTextField = Trim(Mid(sTextField, InStr(sTextField, "as") + 2))
+        If InStr(sTextField, " as ") > 0 Then
+            sTextField = Trim(Mid(sTextField, InStr(sTextField, " as ") + 4))
         ElseIf InStr(sTextField, ".") > 0 Then
             sTextField = Trim(Mid(sTextField, InStr(sTextField, ".") + 1))
         End If
@@ -383,8 +383,8 @@ Public Class commlib
                     Select Case CType(ctl, System.Web.UI.WebControls.TextBox).AccessKey
                         Case "M"
                             ' Val reads only the leading number ("12abc" gives 12). Math.Round
-                            ' with no digits rounds half to even, so 2.5 gives 2 and 3.5 gives 4.
-                            sValueList = sValueList & seldenix.common.utils.IIf((Trim(CType(ctl, System.Web.UI.WebControls.TextBox).Text).ToString() = ""), "null", Math.Round(Val(Trim(CType(ctl, System.Web.UI.WebControls.TextBox).Text)))) & ","
+                            ' keeps two decimals and rounds half to even.
+                            sValueList = sValueList & seldenix.common.utils.IIf((Trim(CType(ctl, System.Web.UI.WebControls.TextBox).Text).ToString() = ""), "null", Math.Round(Val(Trim(CType(ctl, System.Web.UI.WebControls.TextBox).Text)), 2)) & ","
                         Case "N"
                             ' The invariant culture keeps "." as the decimal point whatever the
                             ' thread culture is.
@@ -596,7 +596,7 @@ Public Class commlib
         Dim strEnc As String
         ' Backslashes are escaped first, so the ones added for quotes are not doubled. For
         ' example, a'b\c becomes a\'b\\c.
-        strEnc = Replace(Replace(Replace(str & "", "\", "\\"), "'", "\'"), Chr(34), "\" & Chr(34))
+        strEnc = Replace(Replace(Replace(Replace(Replace(str & "", "\", "\\"), "'", "\'"), Chr(34), "\" & Chr(34)), vbCr, "\r"), vbLf, "\n")
         JScriptEnc = strEnc
     End Function
 
