@@ -128,6 +128,7 @@ Public Class cust_edit
             End If
         Else
             oEdit.WEParseData()
+            If (sAction = "ADD" Or sAction = "EDIT") AndAlso Not getPerm("", "cust_custadmin") Then oEdit.WESetControlValue("ctraceuser", 12, getLoginInfo("gguid"))
             oEdit.WESaveDataToSession()
             oEdit.WEAnalyseData()
 
