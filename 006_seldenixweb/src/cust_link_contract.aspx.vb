@@ -96,7 +96,7 @@ Public Class cust_link_contract
                 If oList.gsWGShowType <> "" Then
                     retStr = oList.goWGRecordSet(sFldName).Value
                 Else
-                    retStr = oList.goWGRecordSet(sFldName).Value & ""
+                    retStr = Server.HtmlEncode(oList.goWGRecordSet(sFldName).Value & "")
                     If retStr & "" = "" Then retStr = "&nbsp;"
                     retStr = "<a href=""javascript:showdetailccontract('" & oList.goWGRecordSet("gguid").Value & "');"" >" & retStr & "</a>"
                     If sGuidListString <> "" Then sGuidListString = sGuidListString & ","
