@@ -102,7 +102,7 @@ Public Class cust_link_event
                 If oList.gsWGShowType <> "" Then
                     retStr = oList.goWGRecordSet(sFldName).Value.ToString
                 Else
-                    retStr = oList.goWGRecordSet(sFldName).Value.ToString
+                    retStr = Server.HtmlEncode(oList.goWGRecordSet(sFldName).Value.ToString)
                     If retStr & "" = "" Then retStr = "&nbsp;"
                     retStr = "<a href=""javascript:showdetailcevent('" & oList.goWGRecordSet("gguid").Value & "');"" >" & retStr & "</a>"
                     If sGuidListString <> "" Then sGuidListString = sGuidListString & ","
