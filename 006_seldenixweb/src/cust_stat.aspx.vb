@@ -101,8 +101,13 @@ Public Class cust_stat
 			othernums = rsnum2("sub_nums_other").value.toString
 			sumnums = rsnum3("sum_nums").value.toString
 
-			perc = math.Round(subnums / sumnums * 100, 2) & "%"
-			percother = math.Round(othernums / sumnums * 100, 2) & "%"
+			if CDbl(sumnums) = 0 then
+				perc = "0%"
+				percother = "0%"
+			else
+				perc = math.Round(subnums / sumnums * 100, 2) & "%"
+				percother = math.Round(othernums / sumnums * 100, 2) & "%"
+			end if
 
 			Response.Write("<tr><td width=120 height=30 align=center><span style=font-size: 9pt>" & vbcrlf)
 			Response.Write(i(1) & "</span></td>" & vbcrlf)
@@ -114,7 +119,7 @@ Public Class cust_stat
 
 		Response.Write("<tr><td width=120 height=30 align=center><span style=font-size: 9pt>" & vbcrlf)
 		Response.Write(utils.getRes("pcrm_res","pcrm_statistic_detail_3") & "</span></td><td width=650 height=30 valign=middle><div align=left><table border=0 cellspacing=0 width=100% cellpadding=0 height=27 style='margin-left: 5px' >" & vbcrlf)
-		Response.Write("<tr><td width=591><table border=0 cellPadding=0 cellSpacing=0 width=" & percother & "align=left><tr><td bgColor=#ff0000 width=100% height=18 ></td>" & vbcrlf)
+		Response.Write("<tr><td width=591><table border=0 cellPadding=0 cellSpacing=0 width=" & percother & " align=left><tr><td bgColor=#ff0000 width=100% height=18 ></td>" & vbcrlf)
 		Response.Write("</tr></table></td><td width=80 align=right><span style=font-size: 9pt><b>" & vbcrlf)
 		Response.Write(othernums & "</b><font color=red>(" & percother & ")</font></span></td>" & vbcrlf)
 		Response.Write("</tr></table></td></tr></table>")
