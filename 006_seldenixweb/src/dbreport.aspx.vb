@@ -65,11 +65,12 @@ Public Class dbreport
 		idx=1
 		Do Until rs.EOF
 			sDbDesc= me.GetDbDesc(conn, rs("TABLE_NAME").value,"")
+			sDbDesc= HtmlAttr(sDbDesc)
 			sRet= sRet & "<TR><TD>" & idx & _
-				".</TD><TD><A href='#" & rs("TABLE_NAME").value & "'><B>" & _
-				rs("TABLE_NAME").value & "</B></A></TD><TD colspan=4>" & sDbDesc & "</TD></TR>" & vbcrlf
-			sRet1= sRet1 & "<H2><A href='#top' name='" & rs("TABLE_NAME").value & "'>" & _
-				idx & "." & rs("TABLE_NAME").value & "</A></H2>" & vbcrlf
+				".</TD><TD><A href='#" & HtmlAttr(rs("TABLE_NAME").value) & "'><B>" & _
+				HtmlAttr(rs("TABLE_NAME").value) & "</B></A></TD><TD colspan=4>" & sDbDesc & "</TD></TR>" & vbcrlf
+			sRet1= sRet1 & "<H2><A href='#top' name='" & HtmlAttr(rs("TABLE_NAME").value) & "'>" & _
+				idx & "." & HtmlAttr(rs("TABLE_NAME").value) & "</A></H2>" & vbcrlf
 			If sDbDesc<>"" Then
 				sRet1= sRet1 & "备注：<B>" & sDbDesc & "</B><BR>" & vbcrlf
 			End If
@@ -83,15 +84,16 @@ Public Class dbreport
 				"<TH>数据类型</TH><TH>可为空</TH><TH>默认值</TH><TH>描述</TH></TR>" & vbcrlf
 			Do Until rsc.EOF
 				If UCase("" & rsc.fields("DATA_TYPE").Value)="NVARCHAR" Then
-					st= CInt("0" & rsc.Fields("CHARACTER_OCTET_LENGTH").Value)/2
+					st= CInt(Val("" & rsc.Fields("CHARACTER_OCTET_LENGTH").Value))
+					If st>0 Then st= st/2
 				Else
-					st= CInt("0" & rsc.Fields("CHARACTER_OCTET_LENGTH").Value)
+					st= CInt(Val("" & rsc.Fields("CHARACTER_OCTET_LENGTH").Value))
 				End If
 				sRet1= sRet1 & "<TR valign='top'><TD>" & rsc("ORDINAL_POSITION").value & _
-					"</TD><TD>" & rsc("COLUMN_NAME").value & _
-					"</TD><TD>" & rsc("DATA_TYPE").value & "(" & st & ")</TD><TD>" & _
-					rsc("IS_NULLABLE").value & "</TD><TD>" & rsc("COLUMN_DEFAULT").value & _
-					"</TD><TD>" & Me.GetDbDesc(conn, rsc("TABLE_NAME").value, rsc("COLUMN_NAME").value) & "</TD></TR>" & vbcrlf
+					"</TD><TD>" & HtmlAttr(rsc("COLUMN_NAME").value) & _
+					"</TD><TD>" & HtmlAttr(rsc("DATA_TYPE").value) & "(" & st & ")</TD><TD>" & _
+					rsc("IS_NULLABLE").value & "</TD><TD>" & HtmlAttr(rsc("COLUMN_DEFAULT").value) & _
+					"</TD><TD>" & HtmlAttr(Me.GetDbDesc(conn, rsc("TABLE_NAME").value, rsc("COLUMN_NAME").value)) & "</TD></TR>" & vbcrlf
 				rsc.MoveNext()
 			Loop
 			sRet1= sRet1 & "</TABLE>" & vbcrlf
@@ -102,6 +104,14 @@ Public Class dbreport
 		sRet1= "<H1><CENTER>Database Report [" & HtmlAttr(sDbName) & ":" & idx-1 & "]</CENTER></H1>" & vbcrlf & _
 			"<HR>" & sRet & "<HR>" & sRet1
 		Session("Report")=sRet1
+		If rsc.State = 1 Then
+			rsc.Close()
+		End If
+		rsc=Nothing
+		rs.Close()
+		rs=Nothing
+		conn.Close()
+		conn=Nothing
 	End Function
 	Public Function GetDbDesc(ByRef conn, sTable, sColumn) As String
 		Dim rs : rs= CreateObject("ADODB.Recordset")
@@ -125,7 +135,9 @@ Public Class dbreport
 		Else
 			GetDbDesc= ByteToString(rs.fields("value").value)
 		End If
-		rs.Close()
+		If rs.State = 1 Then
+			rs.Close()
+		End If
 		rs=Nothing	
 	End Function
 	Public Function ByteToString(arrByte) As String
@@ -276,10 +288,10 @@ Public Class dbreport
 		idx= 1
 		sRet= sRet & "<tr><td><input type='checkbox' name='chkAll' onclick='vbscript:checkAll("& rs.RecordCount &")'>全选</td><td>序号</td><td>表名称</td><td>描述</td></tr>" & vbcrlf
 		Do Until rs.EOF
-			sDbDesc= me.GetDbDesc(conn, rs("TABLE_NAME").value,"")
-			sRet= sRet & "<TR><td><input type='checkbox' name='chk_" & idx & "' value='" & rs("TABLE_NAME").value & "'></td><TD>" & idx & ".</TD><TD><A href='#" & _
-				rs("TABLE_NAME").value & "'><B>" & _
-				rs("TABLE_NAME").value & "</B></A></TD><TD colspan=4>" & sDbDesc & "</TD></TR>" & vbcrlf
+			sDbDesc= HtmlAttr(me.GetDbDesc(conn, rs("TABLE_NAME").value,""))
+			sRet= sRet & "<TR><td><input type='checkbox' name='chk_" & idx & "' value='" & HtmlAttr(rs("TABLE_NAME").value) & "'></td><TD>" & idx & ".</TD><TD><A href='#" & _
+				HtmlAttr(rs("TABLE_NAME").value) & "'><B>" & _
+				HtmlAttr(rs("TABLE_NAME").value) & "</B></A></TD><TD colspan=4>" & sDbDesc & "</TD></TR>" & vbcrlf
 			rs.MoveNext()
 			idx= idx+1				
 		Loop
@@ -288,6 +300,11 @@ Public Class dbreport
 			"<HR>" & sRet & "<HR>" & sRet1
 		Session("Report")=sRet1 & vbcrlf & SelectedTable(idx-1)
 		Session("AllTablesCount")=idx-1
+		rsc=Nothing
+		rs.Close()
+		rs=Nothing
+		conn.Close()
+		conn=Nothing
 	END Function
 	Public Function SelectedTable(TabCount As Integer) As String
 		dim ss As String
@@ -327,7 +344,7 @@ Public Class dbreport
 		aTables = Split(Request.Form("selectedtables"), "|")
 		Dim i As Integer
 		for i = 0 to UBound(aTables)
-			sDbDesc= GetDbDesc(conn, aTables(i),"")
+			sDbDesc= HtmlAttr(GetDbDesc(conn, aTables(i),""))
 			sRet = sRet & "<TR><TD>" & idx & ".</TD><TD><A href='#" & _
 			HtmlAttr(aTables(i)) & "'><B>" & HtmlAttr(aTables(i)) & "</B></A></TD><TD colspan=4>" & sDbDesc & _
 			"</TD></TR>" & vbcrlf
@@ -349,15 +366,16 @@ Public Class dbreport
 				"<TH>数据类型</TH><TH>可为空</TH><TH>默认值</TH><TH>描述</TH></TR>" & vbcrlf
 			Do Until rs.EOF
 				If UCase("" & rs.fields("DATA_TYPE").Value) = "NVARCHAR" Then
-					st = CInt("0" & rs.Fields("CHARACTER_OCTET_LENGTH").Value) / 2
+					st = CInt(Val("" & rs.Fields("CHARACTER_OCTET_LENGTH").Value))
+					If st > 0 Then st = st / 2
 				Else
-					st = CInt("0" & rs.Fields("CHARACTER_OCTET_LENGTH").Value)
+					st = CInt(Val("" & rs.Fields("CHARACTER_OCTET_LENGTH").Value))
 				End If
 				sRet1 = sRet1 & "<TR valign='top'><TD>" & rs("ORDINAL_POSITION").value & _
-					"</TD><TD>" & rs("COLUMN_NAME").value & _
-					"</TD><TD>" & rs("DATA_TYPE").value & "(" & st & ")</TD><TD>" & _
-					rs("IS_NULLABLE").value & "</TD><TD>" & rs("COLUMN_DEFAULT").value & _
-					"</TD><TD>" & Me.GetDbDesc(conn, rs("TABLE_NAME").value, rs("COLUMN_NAME").value) & "</TD></TR>" & vbcrlf
+					"</TD><TD>" & HtmlAttr(rs("COLUMN_NAME").value) & _
+					"</TD><TD>" & HtmlAttr(rs("DATA_TYPE").value) & "(" & st & ")</TD><TD>" & _
+					rs("IS_NULLABLE").value & "</TD><TD>" & HtmlAttr(rs("COLUMN_DEFAULT").value) & _
+					"</TD><TD>" & HtmlAttr(Me.GetDbDesc(conn, rs("TABLE_NAME").value, rs("COLUMN_NAME").value)) & "</TD></TR>" & vbcrlf
 				rs.MoveNext()
 			loop
 			sRet1 = sRet1 & "</TABLE>" & vbcrlf
@@ -368,5 +386,11 @@ Public Class dbreport
 		sRet1= "<H1><CENTER>Database Report [" & HtmlAttr(Session("sDbName")) & ":" & idx-1 & " Of " & Session("AllTablesCount") & "]</CENTER></H1>" & vbcrlf & _
 			"<HR>" & sRet & "<HR>" & sRet1
 		Session("Report")=sRet1
+		If rs.State = 1 Then
+			rs.Close()
+		End If
+		rs=Nothing
+		conn.Close()
+		conn=Nothing
 	End Function
 End Class
