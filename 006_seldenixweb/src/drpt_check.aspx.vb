@@ -194,6 +194,7 @@ Public Class drpt_check : Inherits System.Web.UI.Page
                 '显示
                 If fullpath = "" Then fullpath = "&nbsp;"
 
+                lprocess = ""
                 Try
                     lprocess = CDbl(objRst("daily_progress").Value.ToString) / 10000
                 Catch ex As Exception
