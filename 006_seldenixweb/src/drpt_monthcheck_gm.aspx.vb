@@ -106,7 +106,7 @@ Public Class drpt_monthcheck_gm
                 smonthfix = Replaceintnull(getTechLevelValue(stechlevel, "tlmonthfix"), 0) '每月固定系数金额
                 shlallowance = Replaceintnull(getHeadShipValue(shdlevel, "hlallowance"), 0) '每月头衔津贴
 
-                squotiety = Request.Form.Item("txtQuo" & k & "")
+                squotiety = Replaceintnull(Request.Form.Item("txtQuo" & k & ""), "")
 
                 sworkbonus = Replaceintnull(sbasebonus * squotiety, 0) '每月工作奖
                 sfinishmoney = Replaceintnull(smonthfix * squotiety, 0) '每月完成金额
@@ -121,7 +121,8 @@ Public Class drpt_monthcheck_gm
                 getUserProjDailyWorkTime(uguid, "", sdate1, sdate2, swtfact, "", swtover, "", swtweekend, "", swtspecail, "", swtcalculate, swtaffairrest, swtrest)
 
                 If Request.Form.Item("txtDisabled" & k) <> "Y" Then
-                    msMsg = updateCheck(uguid, syearmonth, scheck, getLoginInfo("gguid"), Date.Now())
+                    result = updateCheck(uguid, syearmonth, scheck, getLoginInfo("gguid"), Date.Now())
+                    If result & "" <> "" Then msMsg = result
                 End If
 
             Next
@@ -383,7 +384,10 @@ Public Class drpt_monthcheck_gm
                  SqlEncode(uguid) & " AND yearmonth=" & SqlEncodeUnicode(syearmonth) & "" & _
                  " AND uguid IN (SELECT c.gguid FROM sys_user AS c WHERE " & sScope & ")"
 
-        ExecuteSQL("", strSql)
+        updateCheck = ""
+        If ExecuteSQL("", strSql) <> 0 Then
+            updateCheck = getRes("pub_res", "gsDataBaseError")
+        End If
     End Function
 
     Function FormatToDbl(ByVal sValue As String) As Double
