@@ -54,8 +54,21 @@ Public Class drpt_monthconfirm
             i = CInt(Request.QueryString("i"))
             For k = 1 To i
                 uguid = Request.Form.Item("uguid" & k & "")
-                stechlevel = Replaceintnull(Request.Form.Item("techlevel" & k & ""), 0)
-                shdlevel = Replaceintnull(Request.Form.Item("hdlevel" & k & ""), 0)
+                Dim sgmchecked As String = "N"
+                stechlevel = 0
+                shdlevel = 0
+                squotiety = 0
+                strSql = "select b.teclevel,b.headshiplevel,a.quotiety,a.gm_checked from sys_user as b inner join month_score as a on a.uguid=b.gguid where b.isvalid='Y' and b.gguid='" & Replace(uguid & "", "'", "''") & "' and a.yearmonth=" & SqlEncodeUnicode(syearmonth) & ""
+                If OpenDbRst("", strSql, objRst1, True) <> 0 Then
+                    Response.Write(getRes("pub_res", "gsDataBaseError"))
+                    Response.End()
+                End If
+                If Not objRst1.Eof Then
+                    sgmchecked = objRst1("gm_checked").Value.ToString
+                    stechlevel = Replaceintnull(objRst1("teclevel").Value.ToString, 0)
+                    shdlevel = Replaceintnull(objRst1("headshiplevel").Value.ToString, 0)
+                    squotiety = Replaceintnull(objRst1("quotiety").Value.ToString, "")
+                End If
                 stelephone = Replaceintnull(Request.Form.Item("txtTel" & k & ""), 0)
                 straffic = Replaceintnull(Request.Form.Item("txtTra" & k & ""), 0)
                 sbasebonus = Replaceintnull(getHeadShipValue(shdlevel, "hlbasebonus"), 0)
@@ -63,7 +76,6 @@ Public Class drpt_monthconfirm
                 stlallowance = Replaceintnull(getTechLevelValue(stechlevel, "tlallowance"), 0)
                 smonthfix = Replaceintnull(getTechLevelValue(stechlevel, "tlmonthfix"), 0)
                 shlallowance = Replaceintnull(getHeadShipValue(shdlevel, "hlallowance"), 0)
-                squotiety = Request.Form.Item("txtQuo" & k & "")
                 sworkbonus = Replaceintnull(sbasebonus * squotiety, 0)
                 sfinishmoney = Replaceintnull(smonthfix * squotiety, 0)
                 sfactpay = Replaceintnull(sbasebonus * squotiety + stlallowance + shlallowance - stelephone - straffic, 0)
@@ -75,8 +87,9 @@ Public Class drpt_monthconfirm
                     scheck = "N"
                 End If
                 getUserProjDailyWorkTime(uguid, "", sdate1, sdate2, swtfact, "", swtover, "", swtweekend, "", swtspecail, "", swtcalculate, swtaffairrest, swtrest)
-                If Request.Form.Item("txtDisabled" & k) <> "Y" Then
-                    msMsg = updateCheck(uguid, syearmonth, scheck, sbasebonus, stechlevel, stlallowance, shdlevel, shlallowance, smonthfix, sworkbonus, sfinishmoney, sfactpay, stelephone, straffic)
+                If sgmchecked = "Y" Then
+                    Dim sResult = updateCheck(uguid, syearmonth, scheck, sbasebonus, stechlevel, stlallowance, shdlevel, shlallowance, smonthfix, sworkbonus, sfinishmoney, sfactpay, stelephone, straffic)
+                    If sResult & "" <> "" Then msMsg = sResult
                 End If
             Next
             If msMsg = "" Then
@@ -261,7 +274,10 @@ Public Class drpt_monthconfirm
         ",telephonefee=" & stelephone & _
         ",trafficfee=" & straffic & _
         "  where uguid='" & Replace(uguid & "", "'", "''") & "' and yearmonth=" & SqlEncodeUnicode(syearmonth) & ""
-        ExecuteSQL("", strSql)
+        updateCheck = ""
+        If ExecuteSQL("", strSql) <> 0 Then
+            updateCheck = getRes("pub_res", "gsDataBaseError")
+        End If
     End Function
     Public Function FormatToDbl(ByVal sValue As String) As Double
         If UCase(sValue) = "" Then
