@@ -296,6 +296,7 @@ Public Class drpt_showtask
             t_content = ""
             rs.MoveNext()
         End While
+        rs.Close()
         GetTaskListByProjectHtml = t_content
     End Function
 
@@ -441,7 +442,7 @@ Public Class drpt_showtask
         otherotime = Math.Round(otherotime, 2)
 
 
-        sDetailTaskRes = "uguid=" & uguid & "&pguid=" & pguid & "&tguid=" & TaskGUID & "&parenttguid=" & filldteam & "&tcguid=" & tcguid & "&thedate=" & dtmDate & "&fOtherTime=" & utils.SFormatNumber(otherttime) & "&fOtherOverTime=" & utils.SFormatNumber(otherotime) & "&caltype=" & tc_caltype
+        sDetailTaskRes = "uguid=" & Server.UrlEncode(uguid & "") & "&pguid=" & pguid & "&tguid=" & TaskGUID & "&parenttguid=" & filldteam & "&tcguid=" & tcguid & "&thedate=" & dtmDate & "&fOtherTime=" & utils.SFormatNumber(otherttime) & "&fOtherOverTime=" & utils.SFormatNumber(otherotime) & "&caltype=" & tc_caltype
         If bIsTask Then
             If action = "add" Then
                 If checkstate = "Y" Then
@@ -627,8 +628,8 @@ Public Class drpt_showtask
 			utils.GetUserNm(uguid, ucode, uname)
 		Else
 			uguid = utils.getLoginInfo("gguid")
-			ucode = utils.getLoginInfo("uname")
-			uname = utils.getLoginInfo("ucd")
+			ucode = utils.getLoginInfo("ucd")
+			uname = utils.getLoginInfo("uname")
 		End If
 
 		curpguid = Request.QueryString("curpguid")
