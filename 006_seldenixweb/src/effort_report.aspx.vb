@@ -87,7 +87,7 @@ Public Class effort_report
         sAdminProjListString = oProjList.getUadminProjList(msUGuid,"",True)
         ' A posted or remembered project that is not among the user's admin projects falls back to
         ' "all" of them. InStr matches any substring of the list string.
-        If InStr(sAdminProjListString,msPGuid) = 0 Then msPGuid = "all"
+        If msPGuid = "" OrElse InStr(sAdminProjListString,msPGuid) = 0 Then msPGuid = "all"
         listlib.WGInit()
         listlib.WGParamParse()
         listlib.WGResetSearchArray(1)
@@ -300,9 +300,9 @@ Public Class effort_report
                 If IsNumeric(arrPhase(3)) = True And arrPhase(3) & "" <> "0" And arrValue(iTblPhaseTr - 1) <> 0 And lTotalDevWorktime <> 0 Then
                     ' Deviation is relative to the standard share, in percent. Example: actual 30%
                     ' and a stored standard of 2500 (25%) give |30 - 25| / 0.25 = 20%. The divisor
-                    ' is itself rounded to two places, so a standard of 1234 divides by 0.12, not
+                    ' is not rounded, so a standard of 1234 divides by
                     ' 0.1234.
-                    dWarp =  math.Round(math.Abs(math.Round(arrValue(iTblPhaseTr - 1) * 100 / lTotalDevWorktime,2) - math.Round(arrPhase(3) / 100,2)) / math.Round(arrPhase(3) / 10000,2),2)
+                    dWarp =  math.Round(math.Abs(math.Round(arrValue(iTblPhaseTr - 1) * 100 / lTotalDevWorktime,2) - math.Round(arrPhase(3) / 100,2)) / (arrPhase(3) / 10000),2)
                     strTblItems2 = strTblItems2 & Tab(4) & "<td align=center>" & dWarp & "%</td>" & Chr(13) & Chr(10)
                 Else
                     strTblItems2 = strTblItems2 & Tab(4) & "<td>&nbsp;</td>" & Chr(13) & Chr(10)
@@ -321,7 +321,7 @@ Public Class effort_report
             strTblItems2 = strTblItems2 & Tab(4) & "<td nowrap align=center>&nbsp;</td></tr>" & Chr(13) & Chr(10)
 
             strTblItems3 = strTblItems3 & Tab(4) & "<td bgcolor=""#96BAE6"" nowrap align=center>" & common.utils.getRes("infolist_res","TASKTYPEGROUP_DEVELOP") & "</td><td bgcolor=""#96BAE6"">&nbsp;</td><td bgcolor=""#96BAE6"">&nbsp;</td>" & Chr(13) & Chr(10)
-            For iLoop = 0 to ubound(arrDevName,1)
+            For iLoop = 0 to iDev - 1
                 If arrTaskTypeTotal(iLoop) = 0 Then
                     strTblItems3 = strTblItems3 & Tab(3) & "<tr><td nowrap align=center>" & arrDevName(iLoop) & "</td><td>&nbsp;</td><td>&nbsp;</td></tr>" & Chr(13) & Chr(10)
                 Else
@@ -332,7 +332,7 @@ Public Class effort_report
             Next
 
             strTblItems3 = strTblItems3 & Tab(4) & "<td bgcolor=""#96BAE6"" nowrap align=center>" & common.utils.getRes("infolist_res","TASKTYPEGROUP_MANAGE") & "</td><td bgcolor=""#96BAE6"">&nbsp;</td><td bgcolor=""#96BAE6"">&nbsp;</td>" & Chr(13) & Chr(10)
-            For iLoop = 0 to ubound(arrManName,1)
+            For iLoop = 0 to iMan - 1
                 ' MANAGE types sit after the iDev development types in arrTaskTypeTotal. Each
                 ' later group adds the counts of every group before it.
                 If arrTaskTypeTotal(iLoop + iDev) = 0 Then
@@ -343,7 +343,7 @@ Public Class effort_report
             Next
 
             strTblItems3 = strTblItems3 & Tab(4) & "<td bgcolor=""#96BAE6"" nowrap align=center>" & common.utils.getRes("infolist_res","TASKTYPEGROUP_SQA") & "</td><td bgcolor=""#96BAE6"">&nbsp;</td><td bgcolor=""#96BAE6"">&nbsp;</td>" & Chr(13) & Chr(10)
-            For iLoop = 0 to ubound(arrSqaName,1)
+            For iLoop = 0 to iSqa - 1
                 If arrTaskTypeTotal(iLoop + iDev + iMan) = 0 Then
                     strTblItems3 = strTblItems3 & Tab(3) & "<tr><td nowrap align=center>" & arrSqaName(iLoop) & "</td><td>&nbsp;</td><td>&nbsp;</td></tr>" & Chr(13) & Chr(10)
                 Else
@@ -352,7 +352,7 @@ Public Class effort_report
             Next
 
             strTblItems3 = strTblItems3 & Tab(4) & "<td bgcolor=""#96BAE6"" nowrap align=center>" & common.utils.getRes("infolist_res","TASKTYPEGROUP_OTHER") & "</td><td bgcolor=""#96BAE6"">&nbsp;</td><td bgcolor=""#96BAE6"">&nbsp;</td>" & Chr(13) & Chr(10)
-            For iLoop = 0 to ubound(arrOtherName,1)
+            For iLoop = 0 to iOther - 1
                 If arrTaskTypeTotal(iLoop + iDev + iMan + iSqa) = 0 Then
                     strTblItems3 = strTblItems3 & Tab(3) & "<tr><td nowrap align=center>" & arrOtherName(iLoop) & "</td><td>&nbsp;</td><td>&nbsp;</td></tr>" & Chr(13) & Chr(10)
                 Else
