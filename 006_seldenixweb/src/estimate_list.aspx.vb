@@ -46,7 +46,7 @@ Public Class estimate_list : Inherits business.EstimateService
         sAdminProjListString = getUadminProjList(msUGuid, "", True)
         ' A project not found in the user's admin project list falls back to "all", which limits
         ' the search to that whole list instead of one project.
-        If InStr(sAdminProjListString, msPGuid) = 0 Then
+        If msPGuid = "" OrElse InStr(sAdminProjListString, msPGuid) = 0 Then
             msPGuid = "all"
         End If
 
