@@ -62,7 +62,7 @@ Public Class home_all
     ''' </summary>
     Function SFormatSize(ByVal num)
         Dim tmp, str
-        tmp = CInt(num) / (1024 * 1024)
+        tmp = CLng(num) / (1024 * 1024)
         If SFormatDouble(tmp) & "" = "0.00" Then
             str = "0"
         Else
@@ -125,6 +125,7 @@ Public Class home_all
             Response.Write("</tr>")
             rs.MoveNext()
         End While
+        rs.Close()
     End Function
 
 
