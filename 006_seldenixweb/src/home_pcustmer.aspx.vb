@@ -57,7 +57,7 @@ Public Class home_pcustmer
     ''' </summary>
     Function SFormatSize(ByVal num)
         Dim tmp, str
-        tmp = CInt(num) / (1024 * 1024)
+        tmp = CLng(num) / (1024 * 1024)
         If SFormatDouble(tmp) & "" = "0.00" Then
             str = "0"
         Else
