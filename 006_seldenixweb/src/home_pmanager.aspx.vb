@@ -64,8 +64,8 @@ Public Class home_pmanager
     '判断附件大小
     Function SFormatSize(ByVal num)
         Dim nSize, sSize
-        ' CInt limits num to the Int32 range and rounds it. 1048576 bytes gives 1.
-        nSize = CInt(num) / (1024 * 1024) '将文件大小换算成M
+        ' CLng limits num to the Int64 range and rounds it. 1048576 bytes gives 1.
+        nSize = CLng(num) / (1024 * 1024) '将文件大小换算成M
         ' Sizes that format as "0.00", such as 4096 bytes, show as "0M".
         If common.utils.SFormatDouble(nSize) & "" = "0.00" Then
             sSize = "0"
@@ -327,10 +327,11 @@ Public Class home_pmanager
                 New_worktime_warp = Round(sspa5("new_worktime_warp").Value.ToString() / 100, 2)
                 New_span_warp = Round(sspa5("new_span_warp").Value.ToString() / 100, 2)
                 Estimate_time = common.utils.FmtTime100(CDate(sspa5("estimate_time").Value.ToString()).Date)
-                ' When either date fails IsDate, Plan_span is not assigned in this row. Because it
-                ' is declared outside the loop, it keeps the value from the previous row.
+                ' When either date fails IsDate, Plan_span is "--" for this row.
                 If IsDate(sStartTime) AndAlso IsDate(Estimate_finishdate) Then
                     Plan_span = common.utils.getWorkDaysBetweenDate("", sStartTime, Estimate_finishdate)
+                Else
+                    Plan_span = "--"
                 End If
             Else
                 Estimate_finishdate = "--"
@@ -475,7 +476,7 @@ Public Class home_pmanager
                 ' lower bar is finished worktime. Example: used 20 and finished 40 make the upper
                 ' bar 50% and the lower bar 100%.
                 If Finished_worktime <> 0 AndAlso used_worktime / Finished_worktime < 1 Then
-                    Response.Write("<table border=0 cellpadding=0 width=" & used_worktime * 100 / Finished_worktime & " % cellspacing=0 >")
+                    Response.Write("<table border=0 cellpadding=0 width=" & used_worktime * 100 / Finished_worktime & "% cellspacing=0 >")
                 Else
                     Response.Write("<table border=0 cellpadding=0 width=100% cellspacing=0 >")
                 End If
