@@ -62,7 +62,7 @@ Public Class info_list
 
         ' Labels are joined to entries by rescode = infocode + '_' + infovalue, and rows come back
         ' in infosort order, which FindAdjacent relies on.
-        strSql = "select list.infocode,list.infosort,list.infovalue,list.isvalid,list.canedit,res.rescode,res." & gLang() & " as SubCateName from sys_resource res, sys_infolist list  where res.rescode like '" & Replace("" & InfoCD, "'", "''") & "%' and res.resgroup='infolist_res' and list.infocode+'_'+list.infovalue=res.rescode order by list.infosort"
+        strSql = "select list.infocode,list.infosort,list.infovalue,list.isvalid,list.canedit,res.rescode,res." & gLang() & " as SubCateName from sys_resource res, sys_infolist list  where res.rescode like '" & Replace("" & InfoCD, "'", "''") & "%' and res.resgroup='infolist_res' and list.infocode+'_'+list.infovalue=res.rescode and list.infocode=" & SqlEncodeUnicode(InfoCD) & " order by list.infosort"
         OpenDbRst("", strSql, ObjRst, True)
         If Not ObjRst.eof Then
             ' GetRows copies the rows into a two-dimensional array indexed as (field, row). Field
@@ -169,7 +169,7 @@ Public Class info_list
             ' sys_resource column holding that language's text.
             If aCValue(2) = "Y" Then
                 strResource = strResource & "<td " & tdclass & " width=190 height=22 align=center><span style=font-size: 9pt>" & vbNewLine
-                strSql = "select list.infovalue,res.rescode,res." & aCValue(0) & " as SubCateName from sys_resource res, sys_infolist list  where res.rescode like '" & Replace("" & InfoCD, "'", "''") & "%' and res.resgroup='infolist_res' and list.infocode+'_'+list.infovalue=res.rescode and list.infovalue=" & SqlEncodeUnicode(sInfoVL) & " order by list.infosort"
+                strSql = "select list.infovalue,res.rescode,res." & aCValue(0) & " as SubCateName from sys_resource res, sys_infolist list  where res.rescode like '" & Replace("" & InfoCD, "'", "''") & "%' and res.resgroup='infolist_res' and list.infocode+'_'+list.infovalue=res.rescode and list.infovalue=" & SqlEncodeUnicode(sInfoVL) & " and list.infocode=" & SqlEncodeUnicode(InfoCD) & " order by list.infosort"
                 OpenDbRst("", strSql, tmpRs, True)
                 If Not tmpRs.Eof Then
                     ' An empty label becomes &nbsp; so the cell is not left blank. When no
@@ -230,7 +230,7 @@ Public Class log_clean
             strEdate = Trim(Request.Form("txtdtend"))
             ' The end date moves forward one day so records logged during the chosen end day fall
             ' inside the range.
-            strEdate = DateAdd("d", 1, strEdate)
+            If strflagE = "1" Then strEdate = DateAdd("d", 1, strEdate)
             strcond = ""
             If stropu <> "" Then
                 If strcond <> "" Then strcond = strcond & "and"
