@@ -46,7 +46,7 @@ Public Class Job04_PersonalTests
             .SetField("sel_ver", p(1)).SetField("sel_state", "P").SetField("txt_dur", "8").SetField("sel_user_wk", sGuid).SetField("sel_user_cn", sGuid).Submit(b)
         Assert.Contains("J4 task", u.GetPage("pprm/mytasks.aspx", "pguid=" & sPguid))
         Assert.Contains("J4WORK name(J4WORK)", b.GetPage("pprm/alltasks.aspx", "pguid=" & sPguid))
-        Assert.Contains("J4 Proj==>", u.GetPage("personal/message_list.aspx"))
+        Assert.Contains("J4 Proj==&gt;", u.GetPage("personal/message_list.aspx"))
         UserProbe.SignOut(u)
     End Sub
 End Class

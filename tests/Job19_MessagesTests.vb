@@ -35,7 +35,7 @@ Public Class Job19_MessagesTests
         b.GetPage("lib/comment_add.aspx", "act=add&objguid=" & sPguid & "&objtp=PROJ")
         b.PostPage("lib/comment_add.aspx", "txt_title=J19+note&ta_Desc=J19+comment&chkDefaultReceiver=on&uname=" & sGuid2, "act=add&upd=1&objguid=" & sPguid & "&objtp=PROJ")
         Assert.Contains("J19 comment", u1.GetPage("lib/comment_detail.aspx", "objguid=" & sPguid & "&objtp=PROJ"))
-        Assert.Contains("J19 Proj==>", u2.GetPage("personal/message_list.aspx"))
+        Assert.Contains("J19 Proj==&gt;", u2.GetPage("personal/message_list.aspx"))
         UserProbe.SignOut(u1, u2)
     End Sub
 
@@ -86,7 +86,7 @@ Public Class Job19_MessagesTests
         Dim sBug As String = J09Steps.NewBug(b, p(1), "J19 crash", "On save")
         J09Steps.Form(b, "pprm/bugr_edit.aspx", "bguid=" & J09Steps.Q(sBug) & "&state=N&acttype=MODIFY&act=B_N_Y", "frmbgadd") _
             .SetField("checkresult", "Confirmed").SetField("bugroccurphase", "TPCODING").SetField("sel_user_wk", sGuid).Submit(b)
-        Assert.Contains("J19 Bugs==>", u.GetPage("personal/message_list.aspx"))
+        Assert.Contains("J19 Bugs==&gt;", u.GetPage("personal/message_list.aspx"))
         Assert.Contains("J19 crash", u.GetPage("pprm/myworks.aspx", "pguid=" & J09Steps.Q(p(0))))
         UserProbe.SignOut(u)
     End Sub

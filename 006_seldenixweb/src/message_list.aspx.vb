@@ -177,9 +177,9 @@ Public Class message_list
                     getTdFieldValue = oList.goWGRecordSet(nfield).Value.ToString
                 Else
                     If Len(oList.goWGRecordSet("content").Value.ToString) = 0 Then
-                        sProcDesc = oList.goWGRecordSet(nfield).Value.ToString
+                        sProcDesc = HtmlEncode(oList.goWGRecordSet(nfield).Value.ToString)
                     Else
-                        sProcDesc = oList.goWGRecordSet(nfield).Value.ToString() & "[" & Len(oList.goWGRecordSet("content").Value.ToString) & "]"
+                        sProcDesc = HtmlEncode(oList.goWGRecordSet(nfield).Value.ToString()) & "[" & Len(oList.goWGRecordSet("content").Value.ToString) & "]"
                     End If
                     sProcName = "" & oList.goWGRecordSet("link").Value.ToString
                     If sProcName <> "" Then
