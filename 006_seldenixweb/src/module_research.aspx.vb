@@ -78,7 +78,10 @@ Public Class module_research
                         sql = "insert into _research(gguid,uguid,menucd,thelevel,satisfaction,memo) values (" & utils.SqlEncode(uguid) & "," & utils.SqlEncode(sUguid) & "," & utils.SqlEncodeUnicode(i) & "," & utils.SqlEncodeUnicode(Request.Form(i) & "") & "," & utils.SqlEncodeUnicode(Request.Form(i & "_satisfaction") & "") & "," & utils.SqlEncodeUnicode(Request.Form("memo") & "") & ")"
                     End If
                     findone = ""
-                    db.ExecuteSQL(findone, sql)
+                    If db.ExecuteSQL(findone, sql) <> 0 Then
+                        HttpContext.Current.Response.Write(utils.getRes("pub_res", "gsDataBaseError"))
+                        HttpContext.Current.Response.End()
+                    End If
                 Next
                 sMsg = Success
             End If
