@@ -75,6 +75,9 @@ Public Class pfiles_edit
 			sActionType = "VIEW"
 			sAction = "VIEW"
 		End If
+		If sAction <> "VIEW" AndAlso Not (utils.getPerm("", "sys_padmin") Or utils.getPerm(pguid, "padmin") Or utils.getPerm(pguid, "tadmin") Or utils.getPerm(pguid, "proj_files_admin")) Then
+			utils.NoPermEnd("", "sys_padmin")
+		End If
 		If UCase(Request.QueryString("submit")) = "Y" Then
 			bSubmit = True
 		Else
@@ -167,6 +170,17 @@ Public Class pfiles_edit
 			strSql = "update proj_files set " & oedit.WEBuildUpdateSQL() & " where gguid='" & Replace(fguid, "'", "''") & "'"
 			db.ExecuteSQL("", strSql)
 			utils.WriteLog2(utils.getRes("pman_res", "LOGTP_PROJFILES"), utils.getRes("pman_res", "straddprojfile"), 3, fguid)
+		End If
+
+		If (sAction = "EDIT" And bSubmit) Or sAction = "DELETE" Then
+			strSql = "select gguid from proj_files where gguid='" & Replace(fguid, "'", "''") & "' and pguid='" & Replace(pguid, "'", "''") & "'"
+			If db.OpenDbRst("", strSql, objRst, False) <> 0 Then
+				Response.Write("DataBase Error!")
+				Response.End()
+			End If
+			If objRst.eof Then
+				utils.NoPermEnd("", "sys_padmin")
+			End If
 		End If
 
 		If sAction = "EDIT" And bSubmit Then
