@@ -191,7 +191,10 @@ Public Class plan_add
             pspandate & ",3," & _
             ptaskoverload & ",0,0)"
 
-            ExecuteSQL("", strSql)
+            If ExecuteSQL("", strSql) <> 0 Then
+                Response.Write(getRes("pub_res", "gsDataBaseError"))
+                Response.End()
+            End If
 
             Call objTask.UpdateTaskRealWorkTime(sNewGuid)
             Call objTask.DeleteRelationAndInsertSelf(gPguid, sNewGuid)
@@ -236,6 +239,7 @@ Public Class plan_add
                     sDtend = objRst("pfinishdate").Value.ToString
                     sMemo = objRst("taskmemo").Value.ToString
                 End If
+                objRst.Close()
             Else
                 If sTiidp = "" Then sTiidp = getSessionInfo("PROJPLAN", "sTiidp")
                 sTiid = Request.QueryString("tiid")
