@@ -46,7 +46,7 @@ Public Class plan_detail
             states = Request.QueryString("states")
         End If
         snowdate = Date.Now.Date
-        If Request.QueryString("act") = "del" Then
+        If Request.QueryString("act") = "del" AndAlso (utils.getPerm(gPguid, "task_tadmin") Or utils.getProjTaskValue(gPguid, utils.getProjTaskValue(gPguid, sTiid & "", "gguidp") & "", "checkuguid") = utils.getLoginInfo("gguid")) Then
             sMsg = DeleteTask(Request.QueryString("pguid"), Request.QueryString("tiid"))
             If sMsg = "" Then msMsg = utils.getRes("pub_res", "ptMsgDelSuccess")
         End If
@@ -112,7 +112,7 @@ Public Class plan_detail
                     sProgress = CDbl(sProgress) / 100
                 End If
                 lscheduleprocess = CDbl(utils.getScheduleProcess2(pspandate, sCalType, sDtbegin_act, sDtend_act, snowdate)) * 100
-                If lscheduleprocess > sProgress And (objRst("iftrace").Value.ToString & "") = "Y" Then
+                If lscheduleprocess > IIf(Trim(sProgress & "") = "", 0, sProgress) And (objRst("iftrace").Value.ToString & "") = "Y" Then
                     sProgressBarColor = "red"
                 Else
                     sProgressBarColor = "blue"
@@ -140,6 +140,13 @@ Public Class plan_detail
             delmsg = utils.getRes("plan_res", "ptTaskDelAlertTask")
         End If
         If isExist = 0 Then
+            strSql = "select count(*) from prm_task where gguid='" & Replace(CStr(tguid), "'", "''") & "' and pguid='" & Replace(CStr(pguid), "'", "''") & "'"
+            If db.getSQLCount2("", strSql) = 0 Then
+                isExist = 1
+                delmsg = utils.getRes("pub_res", "ptMsgNoResult")
+            End If
+        End If
+        If isExist = 0 Then
             strSql = "select count(*) from prm_works where tguid='" & Replace(CStr(tguid), "'", "''") & "'"
             If db.getSQLCount2("", strSql) > 0 Then
                 isExist = 1
@@ -157,9 +164,9 @@ Public Class plan_detail
 
         If isExist = 0 Then
             vArray = utils.getTaskArray(pguid, tguid)
-            strSql = "delete from prm_task_relation where parentguid='" & Replace(CStr(tguid), "'", "''") & "' or childguid='" & Replace(CStr(tguid), "'", "''") & "'"
+            strSql = "delete from prm_task_relation where pguid='" & Replace(CStr(pguid), "'", "''") & "' and (parentguid='" & Replace(CStr(tguid), "'", "''") & "' or childguid='" & Replace(CStr(tguid), "'", "''") & "')"
             db.ExecuteSQL("", strSql)
-            strSql = "delete from prm_task where gguid='" & Replace(CStr(tguid), "'", "''") & "'"
+            strSql = "delete from prm_task where gguid='" & Replace(CStr(tguid), "'", "''") & "' and pguid='" & Replace(CStr(pguid), "'", "''") & "'"
             db.ExecuteSQL("", strSql)
             If IsArray(vArray) Then
                 t.updateParentSchedule2(pguid, vArray(1) & "")
