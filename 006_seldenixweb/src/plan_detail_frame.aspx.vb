@@ -52,7 +52,7 @@ Public Class plan_detail_frame
         '遍差并写入任务数组
         If Request.Form.Count <> 0 Then
             sRecNum = Request.Form("recnum")
-            Dim strArray() As String = Request.Form("guidlist").Split(",")
+            Dim strArray() As String = (Request.Form("guidlist") & "").Split(",")
             For lRecGuid = 0 To strArray.Length - 1
                 ' An entry written as "task|project" carries its own project, while a bare entry
                 ' takes the page's project. Entry i always lands at index i in both arrays, so
