@@ -127,7 +127,7 @@ Public Class plan_detail_top
         strTemp = strTemp & "<tr>" & vbCrLf
         ' Each tab is made of three cells: a left cap, the caption and a right cap. Their ids are
         ' numbered by k so that page script can address each tab.
-        For k = 0 To 4
+        For k = 0 To 5
             strTemp = strTemp & "<td width=12>"
             strTemp = strTemp & "<img width=12 id=left" & k & " src='../images/tabblueleft.gif'></td>" & vbCrLf
             strTemp = strTemp & "<td id=td" & k & " background='../images/tabbluecenter.gif' align=center valign=bottom nowrap>"

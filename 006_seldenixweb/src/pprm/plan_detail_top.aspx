@@ -5,7 +5,7 @@
 <meta http-equiv="Content-Type" content="text/html; charset=utf-8">
 <link rel="stylesheet" href="../main.css">
 <script language="javascript">
-function SetStyle(i,u){for(var k=0;k<5;k++){var f=document.getElementById('font'+k);if(f)f.style.fontWeight=(k==i)?'bold':'normal';}try{parent.curM=i;}catch(e){}return true;}
+function SetStyle(i,u){for(var k=0;k<6;k++){var f=document.getElementById('font'+k);if(f)f.style.fontWeight=(k==i)?'bold':'normal';}try{parent.curM=i;}catch(e){}return true;}
 function init(){
  SetStyle('<%= utils.SJScriptStrEnc(defM) %>','<%= utils.SJScriptStrEnc(defUrl) %>');
  if('<%= utils.SJScriptStrEnc(sTiid) %>'!='')parent.frames['fdown'].location.href='<%= utils.SJScriptStrEnc(defUrl & "tiid=" & Server.UrlEncode(sTiid & "") & "&.t=" & Server.UrlEncode(Request.QueryString(".t") & "")) %>';
