@@ -562,7 +562,7 @@ Public Class plan_import
 
         Dim arrCheckResult
 
-        If lLine > mlIndexBase And lLine < UBound(aColumnData) Then
+        If lLine > mlIndexBase Then
             If Not checkDataValid(aColumnData, arrCheckResult) Then
                 mstrErrMsg = utils.SFormat2(utils.getRes("plan_res", "ErrMsg_planImport"), lLine, arrCheckResult)
                 RowDataToArray = False
@@ -698,7 +698,7 @@ Public Class plan_import
         Dim sTempRow
         Dim sTempFirst
         sTempOut = "<TABLE border=1 cellpadding=0 cellspacing=0>" & vbCrLf
-        For l = 1 To UBound(arrTaskData)
+        For l = mlIndexBase To UBound(arrTaskData)
             sTempRow = arrTaskData(l)
             If IsArray(sTempRow) Then
                 sTempOut = sTempOut & "<TR>" & vbCrLf
