@@ -43,7 +43,7 @@ Public Class plan_list
         Call WriteAspHeader()
         Call LoginCheck()
         msHOUR = getRes("pdaily_res", "msHOUR")
-        If Request.QueryString("act") = "del" Then
+        If Request.QueryString("act") = "del" And getPerm(Request.QueryString("pguid"), "task_tadmin") Then
             sMsg = DeleteTask(Request.QueryString("pguid"), Request.QueryString("tiid"))
             If sMsg = "" Then
                 '提示变更成功
@@ -168,7 +168,11 @@ Public Class plan_list
 
                 scaltype = caltype
                 lscheduleprocess = getScheduleProcess(scaltype, CDate(startdate), CDate(finishdate), snowdate)
-                lprocess = CDbl(progress / 10000)
+                If Trim(progress & "") = "" Then
+                    lprocess = 0
+                Else
+                    lprocess = CDbl(progress) / 10000
+                End If
                 sscheduleprocess = FmtPercent(lscheduleprocess)
                 sprocess = FmtPercent(lprocess)
                 If Trim(progress & "") <> "" Then
@@ -340,6 +344,14 @@ Public Class plan_list
         If getSQLCount2("", sSQL) > 0 Then
             iChldCount = 1
             rMsg = getRes("plan_res", "ptTaskDelAlertTask")
+        End If
+
+        If iChldCount = 0 Then
+            sSQL = "select count(*) from prm_task where gguid='" & Replace(tguid & "", "'", "''") & "' and pguid='" & Replace(pguid & "", "'", "''") & "'"
+            If getSQLCount2("", sSQL) = 0 Then
+                iChldCount = 1
+                rMsg = getRes("pub_res", "ptMsgNoResult")
+            End If
         End If
 
         If iChldCount = 0 Then
