@@ -74,7 +74,7 @@ Public Class plan_list_workdetail
         utils.LoginCheck()
         Server.ScriptTimeout = 300
 
-        If Request.QueryString("act") = "del" Then
+        If Request.QueryString("act") = "del" And utils.getPerm(Request.QueryString("pguid"), "task_tadmin") Then
             sMsg = DeleteTask(Request.QueryString("pguid"), Request.QueryString("tiid"))
             If sMsg = "" Then
                 msMsg = utils.getRes("pub_res", "ptMsgDelSuccess")
@@ -195,7 +195,7 @@ Public Class plan_list_workdetail
                 scaltype = caltype
 
                 lscheduleprocess = utils.getScheduleProcess(scaltype, CDate(startdate), CDate(finishdate), snowdate)
-                lprocess = CDbl(progress / 10000) '值为万分比
+                lprocess = CDbl(Val(progress) / 10000) '值为万分比
 
                 sscheduleprocess = utils.FmtPercent(lscheduleprocess)
                 sprocess = utils.FmtPercent(lprocess)
@@ -345,10 +345,10 @@ Public Class plan_list_workdetail
             '父Guid 2003.10.10
             arrTask = utils.getTaskArray(pguid, tguid)
 
-            sSQL = "delete from prm_task_relation where parentguid='" & sTguidSql & "' or childguid='" & sTguidSql & "'"
+            sSQL = "delete from prm_task_relation where pguid='" & Replace("" & pguid, "'", "''") & "' and (parentguid='" & sTguidSql & "' or childguid='" & sTguidSql & "')"
             db.ExecuteSQL("", sSQL)
 
-            sSQL = "delete from prm_task where gguid='" & sTguidSql & "'"
+            sSQL = "delete from prm_task where gguid='" & sTguidSql & "' and pguid='" & Replace("" & pguid, "'", "''") & "'"
             db.ExecuteSQL("", sSQL)
 
             If IsArray(arrTask) Then
