@@ -204,7 +204,10 @@ Public Class pmod_edit
             utils.WriteLog2(utils.getRes("sysconfig_res", "LOGTP_MODMANAGES"), utils.getRes("pman_res", "LOGTP_PMODADD"), 3, mguid)
         End If
 
+        Dim sOldParent = ""
         If sAction = "EDIT" And bSubmit Then
+            sOldParent = utils.getProjModValue(pguid, mguid, "mparent") & ""
+            If IsInSubtree(mguid, sMParent) Then sMParent = sOldParent
             strSql = "update sys_pmodule set " & oedit.WEBuildUpdateSQL & _
                     " where gguid=" & utils.SqlEncode(mguid) & " and pguid=" & utils.SqlEncode(pguid)
             db.ExecuteSQL("", strSql)
@@ -242,12 +245,18 @@ Public Class pmod_edit
             UpdateTree(mguid)
 
             'update parent node child count
-            If sMParent <> "" Then
-                ' Any add or edit submit with a parent raises that parent's child count by one.
+            If sMParent <> "" And sMParent <> sOldParent Then
+                ' When the parent changes, the new parent's count rises by one and the old one's falls by one.
                 strSql = "update sys_pmodule set childnumber=childnumber+1 " & _
                     "where gguid=" & utils.SqlEncode(sMParent) & " and pguid=" & utils.SqlEncode(pguid)
                 db.ExecuteSQL("", strSql)
                 utils.resetProjModInfo(pguid, sMParent)
+            End If
+            If sOldParent <> "" And sOldParent <> sMParent Then
+                strSql = "update sys_pmodule set childnumber=childnumber-1 " & _
+                    "where gguid=" & utils.SqlEncode(sOldParent) & " and pguid=" & utils.SqlEncode(pguid)
+                db.ExecuteSQL("", strSql)
+                utils.resetProjModInfo(pguid, sOldParent)
             End If
 
         End If
@@ -341,6 +350,15 @@ Public Class pmod_edit
         IfHasChild = nCount > 0
     End Function
 
+    Private Function IsInSubtree(ByVal sRoot, ByVal sNode) As Boolean
+        Dim sCur = sNode & ""
+        Do While sCur <> ""
+            If sCur = sRoot & "" Then Return True
+            sCur = utils.getProjModValue(pguid, sCur, "mparent") & ""
+        Loop
+        Return False
+    End Function
+
     ''' <summary>
     ''' Walks the subtree depth-first. Each child gets its parent's stored level plus one, and the
     ''' child is updated before recursing so its own children read the new value. Level lookups use
@@ -371,6 +389,7 @@ Public Class pmod_edit
             UpdateTree(pg)
             rs.MoveNext()
         Loop
+        rs.Close()
 
     End Function
 
@@ -404,6 +423,7 @@ Public Class pmod_edit
 
             rs.MoveNext()
         Loop
+        rs.Close()
         ' strFinal is class-level and keeps growing across the recursion, so only the outermost
         ' call returns the complete script.
         strFinal = strFinal & outstr
