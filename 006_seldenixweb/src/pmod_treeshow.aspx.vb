@@ -123,7 +123,7 @@ Public Class pmod_treeshow
 
                 recNum = GetNum("gguid", sType, "mguid=" & utils.SqlEncode(elem(2)) & " and pguid=" & utils.SqlEncode(mPguid) & " ")
 
-                retValue = retValue & vbTab & "<td nowrap align=""left"" title=""" & Replace(utils.getProjModFullName(pguid, elem(2)), """", """""") & """>" & vbCrLf
+                retValue = retValue & vbTab & "<td nowrap align=""left"" title=""" & Server.HtmlEncode(utils.getProjModFullName(pguid, elem(2)) & "") & """>" & vbCrLf
                 ' Links open the module's list page in the listmodule frame, with the record count
                 ' in brackets.
                 retValue = retValue & vbTab & vbTab & sTitle & "<a target=listmodule href='../pprm/" & sType & "_list.aspx?pguid=" & Replace(Server.UrlEncode(mPguid & ""), "'", "%27") & "&mguid=" & Replace(Server.UrlEncode(elem(2) & ""), "'", "%27") & "'>" & utils.GetBrief(elem(4), 20) & " (" & recNum & ")</a></td>" & vbCrLf
