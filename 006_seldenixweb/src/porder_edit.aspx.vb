@@ -38,6 +38,9 @@ Public Class porder_edit
             sActionType = "VIEW"
             sAction = "VIEW"
         End If
+        If sAction <> "VIEW" And Not utils.getPerm("", "sys_order_admin") Then
+            Call utils.NoPermEnd("", "sys_order_admin")
+        End If
         If UCase(Request.QueryString("submit")) = "Y" Then
             bSubmit = True
         Else
