@@ -212,7 +212,7 @@ Public Class porder_report
 				Case "orderenddate"
 					sCaption = FmtTime100(olist.goWGRecordSet(sField).Value.ToString)
 				Case "cguid"
-					sCaption = getCustValue(olist.goWGRecordSet(sField).Value.ToString, "custname")
+					sCaption = HttpUtility.HtmlEncode(getCustValue(olist.goWGRecordSet(sField).Value.ToString, "custname") & "")
 				Case Else
 					sCaption = ""
 			End Select
