@@ -66,6 +66,7 @@ Public Class porder_worktime
         Else
             totalTime = "0"
         End If
+        ors.Close()
         ors = Nothing
         
         getDevelopWorkTime = totalTime
