@@ -225,6 +225,8 @@ Public Class prm_menu_btn
                             m1 = "" & menuvalue(3)
                             If ("" & menuvalue(8)) = "Y" Then
                                 m1project = "true"
+                            Else
+                                m1project = "false"
                             End If
 
                             m1name = seldenix.common.utils.getRes("menu_res", menuvalue(4))
@@ -240,6 +242,8 @@ Public Class prm_menu_btn
                                 m2 = "" & menuvalue(3)
                                 If ("" & menuvalue(8)) = "Y" Then
                                     m2project = "true"
+                                Else
+                                    m2project = "false"
                                 End If
 
                                 m2name = seldenix.common.utils.getRes("menu_res", menuvalue(4))
@@ -257,6 +261,8 @@ Public Class prm_menu_btn
                                     m3 = "" & menuvalue(3)
                                     If ("" & menuvalue(8)) = "Y" Then
                                         phasdown = "true"
+                                    Else
+                                        phasdown = "false"
                                     End If
                                     ph1res = seldenix.common.utils.getRes("menu_res", menuvalue(4))
                                     ph1desc = seldenix.common.utils.getRes("menu_res", menuvalue(5))
@@ -296,9 +302,9 @@ Public Class prm_menu_btn
                               seldenix.common.utils.SJScriptStrEnc(ph1desc) & "'," & _
                               phasdown & "," & lastm & ")"" " & _
                               "class=menubtn " & _
-                              "value=" & _
-                               seldenix.common.utils.getRes("menu_res", menuvalue(4)) & _
-                              "></input>" & _
+                              "value=""" & _
+                               HttpUtility.HtmlEncode("" & seldenix.common.utils.getRes("menu_res", menuvalue(4))) & _
+                              """></input>" & _
                               "</td></tr>" & vbCrLf
                     End If
                 End If
