@@ -523,6 +523,7 @@ Public Class prm_task_overload
                 Response.Write(strTr)
                 strTr = ""
                 For iX = iMaxR - 1 To 0 Step -1
+                    iR = iX * iMaxX
                     strTr = strTr & "<tr align=center>"
                     strTr = strTr & "<td rowspan=" & iMaxX & ">" & objVML.garrVMLLabel(iX) & "</td>" & vbCrLf
                     Response.Write(strTr)
