@@ -124,11 +124,6 @@ Public Class prm_topframe_btn : Inherits System.Web.UI.Page
                     sReturn = sReturn & "<span align=""left"" id=""m2"">&nbsp;&nbsp;<font color=""white"">&gt;<font>&nbsp;&nbsp;<font color=""white""><a href=""#"" id=a2  title=" & utils.SJScriptStrEnc(utils.getRes("menu_res", i(5))) & "onclick=""m1project=" & m1project & ";m2project=" & m2project & ";m3project=" & m3project & ";setMenu('" & e1 & "','" & e2 & "','','prm_menu_btn.aspx?m1=" & e1 & "&m2=" & e2 & "',2); return false;"" style='color:white'>" & utils.getRes("menu_res", i(4)) & "</a></font></span>" & vbCrLf
                     sReturn = sReturn & "</td>" & vbCrLf
                 End If
-                ' A hidden empty m3 cell with an a3 anchor is still written, so page script
-                ' that looks up m3 or a3 finds an element.
-                sReturn = sReturn & "<td align=""left"" noWrap style='display:none'>" & vbCrLf
-                sReturn = sReturn & "<span align=""left"" id=""m3""><a href=""#"" id=a3></a></span>" & vbCrLf
-                sReturn = sReturn & "</td>" & vbCrLf
             ElseIf (sMenucdSelected1 & "") <> "" Then
                 'level one selected
                 If (i(3) & "") = (sMenucdSelected1 & "") Then
@@ -139,24 +134,34 @@ Public Class prm_topframe_btn : Inherits System.Web.UI.Page
                     sReturn = sReturn & "<span align=""left"" id=""m1"">&nbsp;&nbsp;<font color=""white"">&gt;</font>&nbsp;&nbsp;<font color=""white""><a href=""#"" id=a1  title=" & utils.SJScriptStrEnc(utils.getRes("menu_res", i(5))) & "onclick=""m1project=" & m1project & ";m2project=" & m2project & ";m3project=" & m3project & ";setMenu('" & e1 & "','','','prm_menu_btn.aspx?m1=" & e1 & "',1); return false;"" style='color:white'>" & utils.getRes("menu_res", i(4)) & "</a></font></span>" & vbCrLf
                     sReturn = sReturn & "</td>" & vbCrLf
                 End If
-                sReturn = sReturn & "<td align=""left"" noWrap>" & vbCrLf
-                sReturn = sReturn & "<span align=""left"" id=""m2""><a href=""#"" id=a2></a></span>" & vbCrLf
-                sReturn = sReturn & "</td>" & vbCrLf
-                sReturn = sReturn & "<td align=""left"" noWrap style='display:none'>" & vbCrLf
-                sReturn = sReturn & "<span align=""left"" id=""m3""><a href=""#"" id=a3></a></span>" & vbCrLf
-                sReturn = sReturn & "</td>" & vbCrLf
-            Else
-                sReturn = sReturn & "<td align=""left"" noWrap>" & vbCrLf
-                sReturn = sReturn & "<span align=""left"" id=""m1""><a href=""#"" id=a1></a></span>" & vbCrLf
-                sReturn = sReturn & "</td>" & vbCrLf
-                sReturn = sReturn & "<td align=""left"" noWrap>" & vbCrLf
-                sReturn = sReturn & "<span align=""left"" id=""m2""><a href=""#"" id=a2></a></span>" & vbCrLf
-                sReturn = sReturn & "</td>" & vbCrLf
-                sReturn = sReturn & "<td align=""left"" noWrap style='display:none'>" & vbCrLf
-                sReturn = sReturn & "<span align=""left"" id=""m3""><a href=""#"" id=a3></a></span>" & vbCrLf
-                sReturn = sReturn & "</td>" & vbCrLf
             End If
         Next
+        If (sMenucdSelected3 & "") <> "" Then
+            'level three selected: all real cells are already written
+        ElseIf (sMenucdSelected2 & "") <> "" Then
+            ' A hidden empty m3 cell with an a3 anchor is still written, so page script
+            ' that looks up m3 or a3 finds an element.
+            sReturn = sReturn & "<td align=""left"" noWrap style='display:none'>" & vbCrLf
+            sReturn = sReturn & "<span align=""left"" id=""m3""><a href=""#"" id=a3></a></span>" & vbCrLf
+            sReturn = sReturn & "</td>" & vbCrLf
+        ElseIf (sMenucdSelected1 & "") <> "" Then
+            sReturn = sReturn & "<td align=""left"" noWrap>" & vbCrLf
+            sReturn = sReturn & "<span align=""left"" id=""m2""><a href=""#"" id=a2></a></span>" & vbCrLf
+            sReturn = sReturn & "</td>" & vbCrLf
+            sReturn = sReturn & "<td align=""left"" noWrap style='display:none'>" & vbCrLf
+            sReturn = sReturn & "<span align=""left"" id=""m3""><a href=""#"" id=a3></a></span>" & vbCrLf
+            sReturn = sReturn & "</td>" & vbCrLf
+        Else
+            sReturn = sReturn & "<td align=""left"" noWrap>" & vbCrLf
+            sReturn = sReturn & "<span align=""left"" id=""m1""><a href=""#"" id=a1></a></span>" & vbCrLf
+            sReturn = sReturn & "</td>" & vbCrLf
+            sReturn = sReturn & "<td align=""left"" noWrap>" & vbCrLf
+            sReturn = sReturn & "<span align=""left"" id=""m2""><a href=""#"" id=a2></a></span>" & vbCrLf
+            sReturn = sReturn & "</td>" & vbCrLf
+            sReturn = sReturn & "<td align=""left"" noWrap style='display:none'>" & vbCrLf
+            sReturn = sReturn & "<span align=""left"" id=""m3""><a href=""#"" id=a3></a></span>" & vbCrLf
+            sReturn = sReturn & "</td>" & vbCrLf
+        End If
         GetMenu = k & sReturn
     End Function
 
