@@ -314,7 +314,7 @@ Partial Class progressbar
 
                     ' The stored progress is scaled down by 10000, e.g. 2500 becomes 0.25.
                     i = CDbl(progress / 10000)
-                    schprs = utils.getScheduleProcess(caltype, CDate(task_startdate), CDate(task_finishdate), DateTime.Now.Date)
+                    schprs = utils.getScheduleProcess(caltype, CDate(tmpdate), CDate(tmpfinishdate), DateTime.Now.Date)
                     ' 构造提示信息
                     strTip = utils.getTaskTitleByRst2(objRst, gsColonTip, msTASK_STATE, ptDirTask, ptPlanDur, msWork_WorkTime, ptHOUR, ptMONTHRPT_TIME, ptTASK_LIST_WORK_MAN, ptTASK_LIST_CONF_MAN, ptTaskProgress) & ""
 
