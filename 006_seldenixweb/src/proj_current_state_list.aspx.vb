@@ -242,6 +242,7 @@ Public Class proj_current_state_list
                 str_Estimate_span_warp = Math.Round(objRst1("new_span_warp").value.tostring / 100, 2)
                 sEstimate_finishdate1 = CDate(objRst1("estimate_time").value.tostring)
                 str_Estimate_time = common.utils.FmtTime100(sEstimate_finishdate1.Date)
+                str_assigned_worktime = "--"
                 ' Working days from plan start to estimated finish fill the old estimated span in
                 ' the tooltips. They are counted only when both values are dates.
                 If (IsDate(iPlanStartDate) AndAlso IsDate(Estimate_finishdate)) Then
@@ -367,6 +368,8 @@ Public Class proj_current_state_list
             If str_state <> "--" Then
                 If num_plan_use_worktime_progress <> 0 AndAlso num_finished_worktime_progress / num_plan_use_worktime_progress < 1 Then
                     Response.Write("<table border=0 cellpadding=0 width=100% cellspacing=0 >")
+                ElseIf num_finished_worktime_progress = 0 Then
+                    Response.Write("<table border=0 cellpadding=0 width=0% cellspacing=0 >")
                 Else
                     ' Finished is at least planned here, so the planned bar shrinks to
                     ' planned*100/finished. Planned 40 with finished 50 gives 80%.
@@ -398,7 +401,7 @@ Public Class proj_current_state_list
                 ' Same two-bar scheme for effort, with used hours against finished hours. Used 12
                 ' with finished 16 draws the used bar at 75%.
                 If num_finished_worktime <> 0 AndAlso num_used_worktime / num_finished_worktime < 1 Then
-                    Response.Write("<table border=0 cellpadding=0 width=" & num_used_worktime * 100 / num_finished_worktime & " % cellspacing=0 >")
+                    Response.Write("<table border=0 cellpadding=0 width=" & num_used_worktime * 100 / num_finished_worktime & "% cellspacing=0 >")
                 Else
                     Response.Write("<table border=0 cellpadding=0 width=100% cellspacing=0 >")
                 End If
@@ -428,6 +431,8 @@ Public Class proj_current_state_list
             If str_state <> "--" Then
                 If num_finished_worktime <> 0 AndAlso num_used_worktime / num_finished_worktime < 1 Then
                     Response.Write("<table border=0 cellpadding=0 width=100% cellspacing=0 >")
+                ElseIf num_used_worktime = 0 Then
+                    Response.Write("<table border=0 cellpadding=0 width=0% cellspacing=0 >")
                 Else
                     Response.Write("<table border=0 cellpadding=0 width=" & num_finished_worktime * 100 / num_used_worktime & "% cellspacing=0 >")
                 End If
