@@ -46,6 +46,14 @@ Public Class proj_edit
             sAction = "VIEW"
         End If
 
+        '-- 修改、删除需管理员权限；新建需新建权
+        If (sAction = "EDIT" Or sAction = "DELETE") And Not (common.utils.getPerm("", "g_pcheck") Or common.utils.getPerm("", "sys_padmin") Or common.utils.getPerm(pguid, "padmin") Or common.utils.getPerm(pguid, "tadmin")) Then
+            common.utils.NoPermEnd("", "sys_padmin")
+        End If
+        If sAction = "ADD" And Not (common.utils.getPerm("", "g_pcheck") Or common.utils.getPerm("", "sys_padmin") Or common.utils.getPerm("", "sys_paddnew")) Then
+            common.utils.NoPermEnd("", "sys_paddnew")
+        End If
+
         '-- 检测提交
         If UCase(Request.QueryString("submit")) = "Y" Then
             bSubmit = True
