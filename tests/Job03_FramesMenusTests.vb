@@ -91,6 +91,7 @@ Public Class Job03_MenuWalkTests
         Dim sGuid As String = Nothing
         Dim u As Site = UserProbe.SignIn("J3WALK", "pw", sGuid)
         Assert.Contains("pman/proj_list.aspx", u.GetPage("prm_menu.aspx", "m1=PROJECT"))
+        Assert.DoesNotContain("Database error.", u.GetPage("pman/proj_list.aspx"))
         UserProbe.SignOut(u)
 
         Dim b As Site = Site.Admin()

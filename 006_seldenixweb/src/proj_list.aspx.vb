@@ -78,7 +78,7 @@ Public Class proj_list
             strWhere = strWhere & " or (sys_project.adduguid='" & msUGuid & "')"
             strWhere = strWhere & " or (sys_project.tadmin='" & msUGuid & "')"
             strWhere = strWhere & " or (sys_project.gguid"
-            strWhere = strWhere & " in (select sys_pmember.pguid from sys_pmember where sys_pmember.uguid='" & msUGuid & "')) "
+            strWhere = strWhere & " in (select sys_pmember.pguid from sys_pmember where sys_pmember.uguid='" & msUGuid & "') "
             strWhere = strWhere & " and  sys_project.pstatus in ('D','T')))"
         End If
 
