@@ -86,10 +86,10 @@ Public Class proj_monitor
         sAdminProjListString = getUadminProjList(msUGuid, "", True)
         ' A project outside the user's admin list is replaced by one taken from that list, or by
         ' an empty string when the list is empty.
-        If InStr(sAdminProjListString, strPguid) = 0 Then
+        If strPguid = "" Or InStr(sAdminProjListString, strPguid) = 0 Then
             If sAdminProjListString <> "" Then
                 If InStr(sAdminProjListString, ",") > 0 Then
-                    strPguid = sAdminProjListString.Substring(InStr(sAdminProjListString, ",") - 1)
+                    strPguid = sAdminProjListString.Substring(0, InStr(sAdminProjListString, ",") - 1)
                 Else
                     strPguid = sAdminProjListString
                 End If
@@ -229,7 +229,7 @@ Public Class proj_monitor
 
                 sValue = objRst("new_worktime_warp").value.ToString() & ""
                 If IsNumeric(sValue) Then
-                    ' Tolerances are stored as fractions, so "15" becomes 0.15. A non-numeric
+                    ' Tolerances are stored multiplied by 100, so 1500 becomes 15 percent. A non-numeric
                     ' value gives 0, and then any nonzero deviation shows red.
                     threshold = Math.Round(CDbl(sValue) / 100, 2)
                 Else
@@ -451,10 +451,10 @@ Public Class proj_monitor
                 Me.Response.Write("<td align=center>")
                 ' The day tolerance is a whole number of days, and the red or green test below
                 ' compares the absolute day deviation against it.
-                If thresholdSpan * actualFinishDate - CInt(thresholdSpan * actualFinishDate) > 0 Then
-                    spanThreshold = CInt(thresholdSpan / 100 * actualFinishDate) + 1
+                If thresholdSpan * actualFinishDate / 100 - CInt(thresholdSpan * actualFinishDate / 100) > 0 Then
+                    spanThreshold = CInt(thresholdSpan * actualFinishDate / 100) + 1
                 Else
-                    spanThreshold = CInt(thresholdSpan / 100 * actualFinishDate)
+                    spanThreshold = CInt(thresholdSpan * actualFinishDate / 100)
                 End If
                 If IsNumeric(deviation4) Then
                     If Math.Abs(deviation4) > spanThreshold Then
