@@ -61,8 +61,8 @@ Public Class proj_state_detail_frame
             For lRecGuid = 0 To aGuidArray.Length - 1
                 sGuidArray = sGuidArray & "aGuidArray[" & lRecGuid & "] = '" & JsStringEncode(aGuidArray(lRecGuid)) & "';" & vbNewLine
             Next
-            ' The loop leaves the counter at the array length. Three ids end here as 4.
-            lRecGuid = lRecGuid + 1
+            ' The loop leaves the counter at the array length. Three ids end here as 3.
+            lRecGuid = aGuidArray.Length
         Else
             lRecGuid = 0
             sRecNum = "0"
