@@ -52,9 +52,9 @@ Public Class proj_state_list
         sAdminProjListString = getUadminProjList(msUGuid, "", True)
 
         ' A project the user does not administer is replaced by "all", which limits the list to
-        ' the administered projects below. An empty msPGuid stays empty when the admin list is
-        ' non-empty, because InStr of an empty search string returns 1.
-        If InStr(sAdminProjListString, msPGuid) = 0 Then msPGuid = "all"
+        ' the administered projects below. An empty msPGuid is also replaced by "all", because
+        ' InStr of an empty search string returns 1.
+        If msPGuid = "" OrElse InStr(sAdminProjListString, msPGuid) = 0 Then msPGuid = "all"
 
         listlib.WGInit()
         listlib.WGParamParse()
@@ -263,9 +263,9 @@ Public Class proj_state_list
                 ' The top bar is finished progress as a share of planned progress when finished is
                 ' the smaller, else it fills the cell. The bottom bar at 245 does the reverse, so
                 ' the larger value always spans the full width. Example: finished 3000, planned
-                ' 6000 gives a top bar at 50% and a bottom bar at 100%. VB And evaluates both
-                ' sides, so the division runs even when the planned value is zero.
-                If listlib.goWGRecordSet("Plan_use_worktime_progress").Value <> 0 And (listlib.goWGRecordSet("Finished_worktime_progress").Value / listlib.goWGRecordSet("Plan_use_worktime_progress").Value) < 1 Then
+                ' 6000 gives a top bar at 50% and a bottom bar at 100%. AndAlso skips the
+                ' division when the planned value is zero.
+                If listlib.goWGRecordSet("Plan_use_worktime_progress").Value <> 0 AndAlso (listlib.goWGRecordSet("Finished_worktime_progress").Value / listlib.goWGRecordSet("Plan_use_worktime_progress").Value) < 1 Then
                     strTemp = strTemp & "<table border=0 cellpadding=0 width=" & (listlib.goWGRecordSet("Finished_worktime_progress").Value * 100) / listlib.goWGRecordSet("Plan_use_worktime_progress").Value & "% cellspacing=0 ><tr>" & vbTab
                 Else
                     strTemp = strTemp & "<table border=0 cellpadding=0 width=100% cellspacing=0 ><tr>" & vbTab
@@ -293,8 +293,10 @@ Public Class proj_state_list
                 strTemp = strTemp & "<tr><td align=left width=65% style='border:none' noWrap>"
                 ' This test must stay identical to the one for the top bar, or both bars could end
                 ' up shorter than full width.
-                If listlib.goWGRecordSet("Plan_use_worktime_progress").Value <> 0 And (listlib.goWGRecordSet("Finished_worktime_progress").Value / listlib.goWGRecordSet("Plan_use_worktime_progress").Value) < 1 Then
+                If listlib.goWGRecordSet("Plan_use_worktime_progress").Value <> 0 AndAlso (listlib.goWGRecordSet("Finished_worktime_progress").Value / listlib.goWGRecordSet("Plan_use_worktime_progress").Value) < 1 Then
                     strTemp = strTemp & "<table border=0 cellpadding=0 width=100% cellspacing=0 >" & vbTab
+                ElseIf listlib.goWGRecordSet("Finished_worktime_progress").Value = 0 Then
+                    strTemp = strTemp & "<table border=0 cellpadding=0 width=0% cellspacing=0 >"
                 Else
                     strTemp = strTemp & "<table border=0 cellpadding=0 width=" & (listlib.goWGRecordSet("Plan_use_worktime_progress").Value * 100) / listlib.goWGRecordSet("Finished_worktime_progress").Value & "% cellspacing=0 >"
                 End If
@@ -312,7 +314,7 @@ Public Class proj_state_list
                         vbTab & "<td noWrap align=left width=65%  style='border:none;border-bottom:solid windowtext .5pt;'>"
                 ' This uses the same bar scheme as the progress column, with used work time
                 ' measured against finished work time.
-                If listlib.goWGRecordSet("Finished_worktime").Value <> 0 And (listlib.goWGRecordSet("Used_worktime").Value / listlib.goWGRecordSet("Finished_worktime").Value) < 1 Then
+                If listlib.goWGRecordSet("Finished_worktime").Value <> 0 AndAlso (listlib.goWGRecordSet("Used_worktime").Value / listlib.goWGRecordSet("Finished_worktime").Value) < 1 Then
                     strTemp = strTemp & vbTab & "<table border=0 cellpadding=0 width=" & (listlib.goWGRecordSet("Used_worktime").Value * 100) / listlib.goWGRecordSet("Finished_worktime").Value & "% cellspacing=0 ><tr>" & vbTab
                 Else
                     strTemp = strTemp & "<table border=0 cellpadding=0 width=100% cellspacing=0 ><tr>"
@@ -336,10 +338,12 @@ Public Class proj_state_list
                 End If
                 strTemp = strTemp & "</td></tr>"
                 strTemp = strTemp & "<tr>" & vbTab & "<td align=left width=65% style='border:none' noWrap>"
-                If listlib.goWGRecordSet("Finished_worktime").Value <> 0 And (listlib.goWGRecordSet("Used_worktime").Value / listlib.goWGRecordSet("Finished_worktime").Value) < 1 Then
+                If listlib.goWGRecordSet("Finished_worktime").Value <> 0 AndAlso (listlib.goWGRecordSet("Used_worktime").Value / listlib.goWGRecordSet("Finished_worktime").Value) < 1 Then
                     strTemp = strTemp & "<table border=0 cellpadding=0 width=100% cellspacing=0 >"
+                ElseIf listlib.goWGRecordSet("Used_worktime").Value = 0 Then
+                    strTemp = strTemp & "<table border=0 cellpadding=0 width=0% cellspacing=0 >"
                 Else
-                    strTemp = strTemp & "<table border=0 cellpadding=0 width=" & (listlib.goWGRecordSet("Finished_worktime").Value * 100) / listlib.goWGRecordSet("Used_worktime").Value & " % cellspacing=0 >"
+                    strTemp = strTemp & "<table border=0 cellpadding=0 width=" & (listlib.goWGRecordSet("Finished_worktime").Value * 100) / listlib.goWGRecordSet("Used_worktime").Value & "% cellspacing=0 >"
                 End If
                 strTemp = strTemp & "<tr><td bgcolor=blue width=100% height=8 noWrap></td></tr></table></td>" & vbTab
                 strTemp = strTemp & vbTab & " <td align=right width=35% style='border:none' noWrap>" & vbTab
