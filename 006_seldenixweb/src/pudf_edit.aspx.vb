@@ -90,6 +90,7 @@ Public Class pudf_edit
                 Else
                     sMsg = utils.getRes("pub_res", "gsMSG_ComNoRecord")
                 End If
+                objRst.close()
             End If
         Else
             oupload.doRequest()
@@ -110,11 +111,12 @@ Public Class pudf_edit
                 Response.Write("DataBase Error!") : Response.End()
             End If
 
-            objRst.movefirst()
+            If Not objRst.eof Then objRst.movefirst()
             Do While Not objRst.eof
                 ImportDefaultValue(objRst)
                 objRst.movenext()
             Loop
+            objRst.close()
 
             sMsgImportSuccess = getRes("pub_res", "gsMSG_ImportSuccess")
         End If
@@ -165,6 +167,7 @@ Public Class pudf_edit
         Else
             udfFieldExsit = True
         End If
+        rst.close() : rst = Nothing
     End Function
 
     Function getObjtpDesc(ByVal sObjTp) As Object
