@@ -318,9 +318,9 @@ Public Class pver_edit
 
             If sAction = "DELETE" Then
                 sMsg = DeleteVersion(pguid, vguid)
-                ' Attachments are removed even when DeleteVersion returned a blocking message.
-                oupload.delAllFile("PVFILES", vguid)
                 If (sMsg = "") Then
+                    ' Attachments are removed only when DeleteVersion returned no blocking message.
+                    oupload.delAllFile("PVFILES", vguid)
                     bDeleteFlag = True
                     sNoRecordMsg = utils.getRes("pub_res", "gsMSG_ComNoRecord")
                 End If
@@ -661,7 +661,7 @@ Public Class pver_edit
                 assigned_span = oCol("assigned_span")
                 old_estimate_span = oCol("old_estimate_span")
                 used_span = oCol("used_span")
-                old_estimate_worktime = oCol("old_estimate_size")
+                old_estimate_worktime = oCol("forcast_worktime")
                 forcast_span = oCol("forcast_span")
                 uncheck_worktime = oCol("uncheck_worktime")
                 old_confirm_uguid = oCol("old_confirm_uguid")
