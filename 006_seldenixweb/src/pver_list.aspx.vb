@@ -44,10 +44,10 @@ Public Class pver_list
             end if
         end if
         
-        if request.QueryString("type")="up" then
+        if request.QueryString("type")="up" and (utils.getPerm(msPGuid,"padmin") or utils.getPerm(msPGuid,"proj_ver_admin")) then
             movevent(request.QueryString("pguid"),Request.QueryString("vguid"),"up")
             
-        elseif request.QueryString("type")="down" then
+        elseif request.QueryString("type")="down" and (utils.getPerm(msPGuid,"padmin") or utils.getPerm(msPGuid,"proj_ver_admin")) then
             movevent(request.QueryString("pguid"),Request.QueryString("vguid"),"down")
         end if
 
@@ -144,13 +144,13 @@ Public Class pver_list
             if olist.gsWGShowType <> "" then
                 sTmpHTMLCode = olist.goWGRecordSet(sFieldName).Value.ToString
             else    
-                sTmpStr = olist.goWGRecordSet(sFieldName).Value.ToString
+                sTmpStr = HttpUtility.HtmlEncode(olist.goWGRecordSet(sFieldName).Value.ToString)
                 if sTmpStr & "" = "" then
                     sTmpStr = "&nbsp;"
                 end if
                 sTmpHTMLCode =  "<a href=""javascript:showdetailvguid('" & _
                             olist.goWGRecordSet("gguid").Value.ToString() _
-                            & "');"" >" & olist.goWGRecordSet(sFieldName).Value.ToString & "</a>"
+                            & "');"" >" & sTmpStr & "</a>"
                 if sGuidListString <> "" then
                     sGuidListString = sGuidListString & ","
                 end if
@@ -161,6 +161,7 @@ Public Class pver_list
            sTmpHTMLCode =  utils.getProjVerValue( msPGuid, _
                 olist.goWGRecordSet(sFieldName).Value.ToString, _
                 "pvname")
+           if olist.gsWGShowType <> "CSV" then sTmpHTMLCode = HttpUtility.HtmlEncode(sTmpHTMLCode & "")
         case "pvmasteruguid"
             sTmpHTMLCode =  utils.getUserValue( olist.goWGRecordSet( "pvmasteruguid").Value.ToString, _
                 "uname")
