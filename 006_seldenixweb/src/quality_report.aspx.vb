@@ -96,7 +96,7 @@ Public Class quality_report
         sAdminProjListString = oProjList.getUadminProjList(msUGuid, "", True)
         ' A project not found in the user's administered list is replaced by "all". The test is a
         ' substring match on the list string.
-        If InStr(sAdminProjListString, msPGuid) = 0 Then
+        If msPGuid = "" OrElse InStr(sAdminProjListString, msPGuid) = 0 Then
             msPGuid = "all"
         End If
 
@@ -184,7 +184,7 @@ Public Class quality_report
             Dim lPhaseEndTotal2 As Long
             For iLoop = 1 To iTaskPhase
                 For iInLoop = 1 To iTaskPhase
-                    If arrData(iLoop - 1, iInLoop - 1) <> "" And arrData(iLoop - 1, iInLoop - 1) <> "0" Then lPhaseEndTotal2 = lPhaseEndTotal2 + CLng(arrData(iLoop - 1, iInLoop - 1))
+                    If arrData(iLoop - 1, iInLoop) <> "" And arrData(iLoop - 1, iInLoop) <> "0" Then lPhaseEndTotal2 = lPhaseEndTotal2 + CLng(arrData(iLoop - 1, iInLoop))
                 Next
                 arrPhaseEndTotal2(iLoop) = lPhaseEndTotal2
             Next
@@ -253,9 +253,9 @@ Public Class quality_report
                     strTblItems = strTblItems & "<td align=center nowrap>" & "0" & "</td>" & vbCrLf
                     strTblItems = strTblItems & "<td align=center nowrap>" & FormatPercent(0) & "</td>" & vbCrLf
                 End If
-                ' arrPhase(4) must convert with CLng, or an exception is raised. It is read as
+                ' A non-numeric arrPhase(4) counts as no target. It is read as
                 ' hundredths of a percent: 8500 / 10000 displays as 85%.
-                If IsNumeric(CLng(arrPhase(4))) And CLng(arrPhase(4)) > 0 Then
+                If IsNumeric(arrPhase(4)) AndAlso CLng(arrPhase(4)) > 0 Then
                     strTblItems = strTblItems & "<td align=center nowrap>" & FormatPercent(CLng(arrPhase(4)) / 10000) & "</td>" & vbCrLf
                 Else
                     strTblItems = strTblItems & "<td align=center nowrap>" & FormatPercent(0) & "</td>" & vbCrLf
@@ -263,7 +263,7 @@ Public Class quality_report
                 ' Relative deviation from target is |target - efficiency| / target. For example, a
                 ' target of 0.8 and an efficiency of 0.6 give 25%. This runs only when the target
                 ' is positive and the remaining count is nonzero.
-                If IsNumeric(CLng(arrPhase(4))) And CLng(arrPhase(4)) > 0 And arrPhaseEndTotal(iLoop) <> arrPhaseEndTotal2(iLoop) Then
+                If IsNumeric(arrPhase(4)) AndAlso CLng(arrPhase(4)) > 0 AndAlso arrPhaseEndTotal(iLoop) <> arrPhaseEndTotal2(iLoop) Then
                     strTblItems = strTblItems & "<td align=center nowrap>" & FormatPercent(Math.Abs(CLng(arrPhase(4)) / 10000 - lTotalTemp2 / (arrPhaseEndTotal(iLoop) - arrPhaseEndTotal2(iLoop))) / (CLng(arrPhase(4)) / 10000)) & "</td>" & vbCrLf
                 Else
                     strTblItems = strTblItems & "<td align=center nowrap>" & FormatPercent(0) & "</td>" & vbCrLf
@@ -482,9 +482,9 @@ Public Class quality_report
                 Response.End()
                 Exit Sub
             End If
-            ' This needs at least one prm_errtype row. The row bound is count - 1, while the loop
-            ' below always visits row 0.
-            Dim arrData4(itemp4 - 1, iTaskPhase - 1)
+            ' The row bound follows arrErrType, which always has row 0 that the loop below
+            ' visits.
+            Dim arrData4(UBound(arrErrType), iTaskPhase - 1)
             Dim arrErrTypeDp(UBound(arrErrType))
             For itemp4 = 0 To UBound(arrErrType)
                 dErrTypeTotal = 0
@@ -567,8 +567,8 @@ Public Class quality_report
                 Response.End()
                 Exit Sub
             End If
-            ' This needs at least one pBUGSTYLE row, for the same reason as arrData4.
-            Dim arrData5(itemp5 - 1, iTaskPhase - 1)
+            ' The row bound follows arrErrStyle, for the same reason as arrData4.
+            Dim arrData5(UBound(arrErrStyle), iTaskPhase - 1)
             Dim arrErrStyleDp(UBound(arrErrStyle))
             For itemp5 = 0 To UBound(arrErrStyle)
                 dErrStyleTotal = 0
