@@ -150,6 +150,7 @@ Public Class proj_monitor
         For Each s In vv
             op = s(0)
             bwrite = True
+            If bonlyvalid And s(6) & "" <> "Y" Then bwrite = False
             If s(6) & "" = "Y" Then '增加对 tuser表中valid列的判断
                 oobvalid = getRes("infolist_res", "VALID_Y")
             Else
