@@ -235,7 +235,11 @@ Public Class reqr_edit_back
 	End Sub
 
 	Private Function SqlNumber(ByVal value As String) As String
-		Return Decimal.Parse(value, NumberStyles.Float, CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture)
+		Dim number As Decimal
+		If Decimal.TryParse(value, NumberStyles.Float, CultureInfo.InvariantCulture, number) Then
+			Return number.ToString(CultureInfo.InvariantCulture)
+		End If
+		Return "1"
 	End Function
 
 	Function ReqrDel(ByVal strRguid)
