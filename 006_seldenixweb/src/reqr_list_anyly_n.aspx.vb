@@ -147,10 +147,10 @@ Public Class reqr_list_anyly_n
 		listlib.WGAddColumn("severity", 			        "info:SEVERITY", 		                                              "reqr.severity", 	                                  utils.getRes("ptest_res","ptALL_SEVERITY"), 	"10%","center","noWrap")
 		listlib.WGAddColumn("chkrcount", 			      "callb", 		                                                  "chkrcount", 	                                                     utils.getRes("reqr_res","RELATECHKR"), 	      "5%","center","noWrap")
 		listlib.WGAddColumn("reqrcount", 			      "callb", 		                                                  "reqrcount", 	                                                     utils.getRes("reqr_res","RELATEREQR"), 	      "5%","center","noWrap")
-		listlib.WGAddColumn("masteruguid", 			    "msguser",                                                      "prm_task.masteruguid",                      	              ptREQR_ACT_MAN,       "10%","center","noWrap")
-		listlib.WGAddColumn("testuguid", 			      "msguser",  	                                                  "prm_task.testuguid",                                       ptREQR_TEST_MAN,       "10%","center","noWrap")
-		listlib.WGAddColumn("checkuguid", 			    "msguser",  	                                                  "prm_task.checkuguid",                                       ptREQR_CONF_MAN,       "10%","center","noWrap")
-		listlib.WGAddColumn("pfinishdate", 		      "callb", 		                                                  "prm_task.pfinishdate", 	                                          ptDTEND, 	            "10%","center","noWrap")
+		listlib.WGAddColumn("masteruguid", 			    "msguser",                                                      "t.masteruguid",                      	              ptREQR_ACT_MAN,       "10%","center","noWrap")
+		listlib.WGAddColumn("testuguid", 			      "msguser",  	                                                  "t.testuguid",                                       ptREQR_TEST_MAN,       "10%","center","noWrap")
+		listlib.WGAddColumn("checkuguid", 			    "msguser",  	                                                  "t.checkuguid",                                       ptREQR_CONF_MAN,       "10%","center","noWrap")
+		listlib.WGAddColumn("pfinishdate", 		      "callb", 		                                                  "t.pfinishdate", 	                                          ptDTEND, 	            "10%","center","noWrap")
 
 		call listlib.WGBindRecordSet(objRst,"objRst","frmSearch","../",mlngTotalRds,me)
 
