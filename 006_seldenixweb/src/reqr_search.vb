@@ -176,17 +176,17 @@ Public Class reqr_search
 		' the lower bound and index 13 the upper bound.
 		if editlib.WEGetControlValue("txtdtanaly", 16) = "Y" then 
 	        listlib.WGAddSearch("analytime", "mindate", editlib.WEGetControlValue("txtdtanaly", 12), "")
-			listlib.WGAddSearch("analytime", "maxdate", editlib.WEGetControlValue("txtdtanaly", 13), "")
+			listlib.WGAddSearch("analytime", "maxdate", GetMaxTime(editlib.WEGetControlValue("txtdtanaly", 13)), "")
 		end if
 		
 		if editlib.WEGetControlValue("txtdtapproval", 16) = "Y" then 
 	        listlib.WGAddSearch("approvaltime", "mindate", editlib.WEGetControlValue("txtdtapproval", 12), "")
-			listlib.WGAddSearch("approvaltime", "maxdate", editlib.WEGetControlValue("txtdtapproval", 13), "")
+			listlib.WGAddSearch("approvaltime", "maxdate", GetMaxTime(editlib.WEGetControlValue("txtdtapproval", 13)), "")
 		end if
 		
 		if editlib.WEGetControlValue("txtdtdesign", 16) = "Y" then 
 	        listlib.WGAddSearch("designtime", "mindate", editlib.WEGetControlValue("txtdtdesign", 12), "")
-			listlib.WGAddSearch("designtime", "maxdate", editlib.WEGetControlValue("txtdtdesign", 13), "")
+			listlib.WGAddSearch("designtime", "maxdate", GetMaxTime(editlib.WEGetControlValue("txtdtdesign", 13)), "")
 		end if
 		
         listlib.WGAddSearch("requestuser", "nlike", editlib.WEGetControlValue("requestuser", 12), "")
@@ -195,7 +195,7 @@ Public Class reqr_search
         listlib.WGAddSearch("closeuguid", "instrc", editlib.WEGetControlValue("closeuguid", 12), "")
 		if editlib.WEGetControlValue("txtdtadd", 16) = "Y" then 
 	        listlib.WGAddSearch("reqr.btime", "mindate", editlib.WEGetControlValue("txtdtadd", 12), "")
-            ' From here on, each upper date bound is passed through GetMaxTime before it is added.
+            ' Each upper date bound is passed through GetMaxTime before it is added.
             listlib.WGAddSearch("reqr.btime", "maxdate", GetMaxTime(editlib.WEGetControlValue("txtdtadd", 13)), "")
 		end if
 		
@@ -389,8 +389,10 @@ Public Function getTdFieldValue( aField )
              End If
 
            Case "reqroutline"
-             If listlib.gsWGShowType <> "" Then
+             If listlib.gsWGShowType = "CSV" Then
                getTdFieldValue = listlib.goWGRecordSet(sFieldValue).Value.tostring
+             ElseIf listlib.gsWGShowType <> "" Then
+               getTdFieldValue = HtmlEncode(listlib.goWGRecordSet(sFieldValue).Value.tostring)
              Else
                ' The title attribute carries the full encoded text. The visible text is GetBrief's
                ' 50-length cut of that same encoded text.
@@ -401,13 +403,21 @@ Public Function getTdFieldValue( aField )
            Case "chkrcount"
               ' giWGTRCount passes the row number, and the gguid passes the record, to the
               ' client-side script.
-              getTdFieldValue = "<a href=""javascript:showdetailreqr2(" &  listlib.giWGTRCount & ",'" & listlib.goWGRecordSet("gguid").value.tostring & "');"" "
-              getTdFieldValue = getTdFieldValue & "title=""" & getRes("reqr_res","RELATECHKR_tips") & """>" 
-              getTdFieldValue = getTdFieldValue & listlib.goWGRecordSet(sFieldValue).Value.tostring & "</a>"
+              If listlib.gsWGShowType <> "" Then
+                getTdFieldValue = listlib.goWGRecordSet(sFieldValue).Value.tostring
+              Else
+                getTdFieldValue = "<a href=""javascript:showdetailreqr2(" &  listlib.giWGTRCount & ",'" & listlib.goWGRecordSet("gguid").value.tostring & "');"" "
+                getTdFieldValue = getTdFieldValue & "title=""" & getRes("reqr_res","RELATECHKR_tips") & """>" 
+                getTdFieldValue = getTdFieldValue & listlib.goWGRecordSet(sFieldValue).Value.tostring & "</a>"
+              End If
 		   Case "reqrcount"
-              getTdFieldValue = "<a href=""javascript:showdetailreqr3(" &  listlib.giWGTRCount & ",'" & listlib.goWGRecordSet("gguid").value.tostring & "');"" "
-              getTdFieldValue = getTdFieldValue & "title=""" & getRes("reqr_res","RELATEREQR_tips") & """>" 
-              getTdFieldValue = getTdFieldValue & listlib.goWGRecordSet(sFieldValue).Value.tostring & "</a>"
+              If listlib.gsWGShowType <> "" Then
+                getTdFieldValue = listlib.goWGRecordSet(sFieldValue).Value.tostring
+              Else
+                getTdFieldValue = "<a href=""javascript:showdetailreqr3(" &  listlib.giWGTRCount & ",'" & listlib.goWGRecordSet("gguid").value.tostring & "');"" "
+                getTdFieldValue = getTdFieldValue & "title=""" & getRes("reqr_res","RELATEREQR_tips") & """>" 
+                getTdFieldValue = getTdFieldValue & listlib.goWGRecordSet(sFieldValue).Value.tostring & "</a>"
+              End If
            Case   Else
            getTdFieldValue = ""
        End Select
