@@ -179,10 +179,10 @@ Public Class reqr_workflow
 
                 '任务权限
                 If Not utils.getPerm(gPguid, "task_tbrow") Then
-                    strHTML = strHTML & "[" & utils.getCollInfo("pTASKSTATE", rstTemp("tstate").Value.ToString & "", "") & "]" & rstTemp("name").Value.ToString
+                    strHTML = strHTML & "[" & utils.getCollInfo("pTASKSTATE", rstTemp("tstate").Value.ToString & "", "") & "]" & utils.HtmlEncode(rstTemp("name").Value.ToString)
                 Else
                     strHTML = strHTML & vbTab & "<a href=""javascript:showdetailplan(" & index + 1 & ", '" & rstTemp("tguid").Value.ToString & "');"" alt=" & utils.getRes("plan_res", "ptMsgViewDetail") & ">" & vbCrLf
-                    strHTML = strHTML & "[" & utils.getCollInfo("pTASKSTATE", rstTemp("tstate").Value.ToString & "", "") & "]" & utils.GetBrief(rstTemp("name").Value.ToString, 50) & "</a>" & vbCrLf
+                    strHTML = strHTML & "[" & utils.getCollInfo("pTASKSTATE", rstTemp("tstate").Value.ToString & "", "") & "]" & utils.GetBrief(utils.HtmlEncode(rstTemp("name").Value.ToString), 50) & "</a>" & vbCrLf
                     If sGuidListString <> "" Then
                         sGuidListString = sGuidListString & ","
                     End If
@@ -205,7 +205,7 @@ Public Class reqr_workflow
                 If rstTemp("state").Value.ToString = "Y" Then
                     strHTML = strHTML & utils.FmtTime2(rstTemp("finishdate").Value.ToString) & "</td>" & vbCrLf
                 Else
-                    strHTML = strHTML & "-"
+                    strHTML = strHTML & "-" & "</td>" & vbCrLf
                 End If
 
                 strHTML = strHTML & vbTab & "<td  align=middle nowrap>" & vbCrLf
@@ -230,6 +230,7 @@ Public Class reqr_workflow
             strHTML = strHTML & "<tr height=""20"">" & vbCrLf
             strHTML = strHTML & "<td align=""center"" colspan=9>" & vbCrLf
             strHTML = strHTML & utils.getRes("pub_res", "ptMsgNoResult") & "</td>" & vbCrLf
+            strHTML = strHTML & "</tr>" & vbCrLf
         End If
         GetTestList = strHTML
         rstTemp = Nothing
