@@ -39,6 +39,7 @@ Partial Public Class resbuild
         Next
 
         adoRecordSet.Update()
+        adoRecordSet.Close()
         adoRecordSet = Nothing
     End Function
 End Class
