@@ -73,21 +73,22 @@ Partial Public Class resbuild
 	End Sub
 
 	Function init_list()
+		Dim sCurPage, sExportRecordNumber
 		' POST requests read the form, all others the query string.
 		If Request.ServerVariables("REQUEST_METHOD") = "POST" Then
-			giCurPage = Request.Form("pn")
-			giExportRecordNumber = Request.Form("recordnumber")
+			sCurPage = Request.Form("pn")
+			sExportRecordNumber = Request.Form("recordnumber")
 			gsIsExport = Request.Form("isexport") & ""
 			gsExportType = UCase(Request.Form("exporttype") & "")
 		Else
-			giCurPage = Request.QueryString("pn")
-			giExportRecordNumber = Request.QueryString("recordnumber")
+			sCurPage = Request.QueryString("pn")
+			sExportRecordNumber = Request.QueryString("recordnumber")
 			gsIsExport = Request.QueryString("isexport") & ""
 			gsExportType = UCase(Request.QueryString("exporttype") & "")
 		End If
 
-		If IsNumeric(giCurPage) Then
-			giCurPage = CLng(giCurPage)
+		If IsNumeric(sCurPage) Then
+			giCurPage = CLng(sCurPage)
 
 			' Pages below 1 are raised to 1, so "0" or "-3" shows page 1.
 			If giCurPage < 1 Then
@@ -96,8 +97,8 @@ Partial Public Class resbuild
 		Else
 			giCurPage = 1
 		End If
-		If IsNumeric(giExportRecordNumber) Then
-			giExportRecordNumber = CLng(giExportRecordNumber)
+		If IsNumeric(sExportRecordNumber) Then
+			giExportRecordNumber = CLng(sExportRecordNumber)
 		Else
 			' -1 marks a record number that is not numeric.
 			giExportRecordNumber = -1
