@@ -15,7 +15,9 @@ Partial Public Class resbuild
         Dim sSQL = "select * from sys_resource where resgroup=" & utils.SqlEncode(sGroup) & " and rescode=" & utils.SqlEncode(sCode) & ""
         ' The recordset is only checked for EOF to pick insert or update.
         R.Open(sSQL, db.getDbDsn(), 1, 3)
-        If R.EOF Then
+        Dim bEOF = R.EOF
+        R.Close()
+        If bEOF Then
             sSQL = "insert into sys_resource(resgroup,rescode"
             For i = 0 To UBound(arrRES)
                 If sFieldName = "" Then
