@@ -284,6 +284,7 @@ Public Class rpt_mreview_person
 			End If
 			sncheck = seldenix.common.utils.WorkTimeConvert(objRst1("totaltime").Value.ToString(),1,2)
 			sncheckfmt = seldenix.common.utils.WorkTimeConvertFmt(objRst1("totaltime").Value.ToString(),1,2)	
+			objRst1.Close()
 			str1 = str1 & "<td align=""right"" nowrap title='" & seldenix.common.utils.getRes("pdaily_res", "ptACTUALWORKTIME") & seldenix.common.utils.WorkTimeConvertFmt(swtcalculate2,1,2) & " " & seldenix.common.utils.getRes("pdaily_res", "ptEVALWORKTIME") & seldenix.common.utils.WorkTimeConvertFmt(Replaceintnull(objRst("wtcalculate").Value.ToString(),""),1,2)
 		
             If sncheck > 0 Then
@@ -340,6 +341,7 @@ Public Class rpt_mreview_person
 
 			objRst.MoveNext()
 		End While
+		objRst.Close()
 		' i counts result rows, not distinct employees, so in single-month mode one person with
 		' several checker groups is counted more than once. Quotiety becomes an average over those
 		' rows while the other sums stay totals. The guard avoids dividing by zero when nothing
