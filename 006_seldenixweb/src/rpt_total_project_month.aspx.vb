@@ -118,6 +118,7 @@ Public Class rpt_total_project_month
             aValueList(i) = aValueTemp.Clone
             rs.MoveNext()
         Next
+        rs.Close()
         rs = Nothing
         getProjWorkTimeList = aValueList
     End Function
