@@ -181,12 +181,12 @@ Public Class selfcheck
                     msgtitle = replace(msgtitle,"$PNAME$","")
                     msgtitle = replace(msgtitle,"$DATE$",Date.Now.Date)
                     prolist = utils.getUProjList(userrow(0))
-                    if import mod 2 = 0 then
-                        html = html & vbtab & "<TR  bgcolor=#e3ecf8 align=middle>" & vbcrlf
-                    else
-                        html = html & vbtab & "<TR align=middle>" & vbcrlf
-                    end if
                     if not isnothing(prolist) then
+                        if import mod 2 = 0 then
+                            html = html & vbtab & "<TR  bgcolor=#e3ecf8 align=middle>" & vbcrlf
+                        else
+                            html = html & vbtab & "<TR align=middle>" & vbcrlf
+                        end if
                         for each projrow in prolist
                             if (ucase(utils.getProjValue(projrow(0),"isvalid"))="Y") and (ucase(projrow(1))="Y") then
                                 call selfchecklib.SendMyWorkAndReport(projrow(0),userrow,jobnum,jobtitle,userlang)
