@@ -37,6 +37,7 @@ Public Class sql2insert
 
         rs = CreateObject("ADODB.RECORDSET")
         rs.Open(sSQL, common.db.getDbDsn(), 0, 1)
+        Try
 
         Do While Not rs.EOF
             bCountinue = True
@@ -70,7 +71,7 @@ Public Class sql2insert
                         If sType = 7 Or sType = 133 Or sType = 134 Or sType = 135 Or sType = 64 Then 'adDate, adDBDate, adDBTime, adDBTimeStamp, adFileTime
                             sVal = "'" & common.utils.FmtTime100(sVal) & "'"
                         ElseIf sType = 205 Then '205 = adlongvarbinary
-                            sVal = rs.Fields(i).GetChunk
+                            sVal = "0x" & BitConverter.ToString(CType(sVal, Byte())).Replace("-", "")
                         Else
                             If sType = 130 Or sType = 202 Or sType = 203 Then 'adWChar, adVarWChar, adLongVarWChar
                                 sVal = common.utils.SqlEncodeUnicode(sVal)
@@ -122,6 +123,9 @@ Public Class sql2insert
         If sChkGO = "" Then
             Response.Write("GO" & vbCrLf)
         End If
+        Finally
+            rs.Close()
+        End Try
 
         rs = Nothing
     End Function
