@@ -98,6 +98,10 @@ Public Class task_bugrdetail
 
 
         If sAction = "DelWk" Then
+            '没有删除权限时不执行
+            If Not (IsArray(arrTask) AndAlso Not (arrTask(3) = "") AndAlso Not (arrTask(10) = "") AndAlso ((getPerm(msPguid, "padmin") Or getPerm(msPguid, "bugr_bconfirm")) Or msUguid = arrTask(9))) Then
+                Response.Redirect("task_view_work.aspx?" & getLastPCdUrl() & "&pguid=" & msPguid & "&tiid=" & sTaskGuid)
+            End If
             objWks.WKSInit(msPguid, "form_Data", "../")
             objWks.WKSResetActionsArray(13)
             objWks.WKSAddAction("REPORT_DELETE", "", "W_DELETE_D", "", getRes("infolist_res", "REPORT_ACTION_W_DELETE_D"), "", "", "", "", "")
@@ -238,7 +242,7 @@ Public Class task_bugrdetail
                     getTdFieldValue = objList.goWGRecordSet(aField(0)).Value.ToString
                 Else
                     getTdFieldValue = "<a href=""javascript:showdetailbugr(" & objList.giWGTRCount & ", '" & objList.goWGRecordSet("gguid").Value.ToString & "');"" alt=" & getRes("bugr_res", "ptMsgViewDetail") & ">"
-                    getTdFieldValue = getTdFieldValue & objList.goWGRecordSet(aField(0)).Value.ToString & "</a>"
+                    getTdFieldValue = getTdFieldValue & HtmlEncode(objList.goWGRecordSet(aField(0)).Value.ToString & "") & "</a>"
                     '获得所有id的GuidList字符串，用于"一键关闭"功能
                     If sGuidListString <> "" Then
                         sGuidListString = sGuidListString & ","
@@ -246,8 +250,10 @@ Public Class task_bugrdetail
                     sGuidListString = sGuidListString & objList.goWGRecordSet("gguid").Value.ToString & ""
                 End If
             Case "bugroutline"
-                If objList.gsWGShowType <> "" Then
+                If objList.gsWGShowType = "CSV" Then
                     getTdFieldValue = objList.goWGRecordSet(aField(0)).Value.ToString
+                ElseIf objList.gsWGShowType <> "" Then
+                    getTdFieldValue = HtmlEncode(objList.goWGRecordSet(aField(0)).Value.ToString & "")
                 Else
                     getTdFieldValue = "<font title=""" & HtmlEncode(objList.goWGRecordSet(aField(0)).Value.ToString()) & """>"
                     getTdFieldValue = getTdFieldValue & GetBrief(HtmlEncode(objList.goWGRecordSet(aField(0)).Value.ToString() & ""), 30) & "</font>"
