@@ -78,7 +78,7 @@ Public Class task_chkrdetail
             objWks.WKSAddAction("MODIFY", "V", "C_Y_T", "T", getRes("infolist_res", "CHKRACTION_C_Y_T"), "", "", "", "", "")
             arrWorkGuid = Split(Request.Form("chkrlist"), ",")
 
-            If IsArray(arrWorkGuid) Then
+            If IsArray(arrWorkGuid) AndAlso (getPerm(msPguid, "padmin") Or getPerm(msPguid, "chkr_cconfirm") Or msUguid = arrTask(9)) Then
                 For i = 0 To UBound(arrWorkGuid) - 1
                     strSql = "select mainguid from prm_works where gguid='" & Replace(arrWorkGuid(i) & "", "'", "''") & "'"
                     Call OpenDbRst("", strSql, objRst, False)
