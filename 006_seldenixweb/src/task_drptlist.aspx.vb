@@ -217,11 +217,11 @@ Public Class task_drptlist
                 sparent = objRst("gguidp").Value.ToString
                 ' Progress is stored multiplied by 10000. For example, 5000 becomes 0.5 before
                 ' percent formatting.
-                lprocess = CDbl(objRst("daily_progress").Value.ToString) / 10000
+                lprocess = objRst("daily_progress").Value.ToString
                 If lprocess & "" = "" Then
                     lprocess = "&nbsp;"
                 Else
-                    lprocess = FmtPercent(lprocess)
+                    lprocess = FmtPercent(CDbl(lprocess) / 10000)
                 End If
                 sCaltype = getCollInfo("caltype", objRst("caltype").Value.ToString, "")
                 If sCaltype & "" = "" Then sCaltype = "&nbsp;"
