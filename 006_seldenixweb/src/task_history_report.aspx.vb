@@ -192,7 +192,7 @@ Partial Public Class prm_task_history_report
                 If vguid & "" = "" Then
                     sVersion = blank
                 Else
-                    sVersion = utils.getProjVerValue(pguid, vguid, "pvname")
+                    sVersion = Server.HtmlEncode(utils.getProjVerValue(pguid, vguid, "pvname") & "")
                 End If
                 If sVersion & "" = "" Then
                     sVersion = blank
