@@ -146,9 +146,10 @@ public class task_process : inherits System.Web.UI.Page
         a_sWorktime = ""
         OpenDbRst(a_sWorktime, sSql, rst, False)
         While Not rst.Eof
+            progress = ""
             If Trim(rst("progress").Value.ToString & "") <> "" Then
-                ' progress is a page field, so a row with an empty progress keeps the previous
-                ' row's value. A stored 50 becomes 0.5.
+                ' progress is a page field, so it is cleared for each row and a row with an empty
+                ' progress shows no value. A stored 50 becomes 0.5.
                 progress = CDbl(rst("progress").Value.ToString & "") / 100
              End If
 
