@@ -78,13 +78,13 @@ Public Class task_reqrdetail
         strOrderBy = objList.WGBuildOrderBySQL("reqr.btime desc", "reqr.btime desc")
 
         '执行归档,改变状态
-        If sAction = "DelWk" Then
+        If sAction = "DelWk" AndAlso IsArray(arrTask) AndAlso (utils.getPerm(msPguid, "padmin") Or utils.getPerm(msPguid, "reqr_rconfirm") Or msUguid = arrTask(9)) Then
             objWks.WKSInit(msPguid, "form_Data", "../")
             objWks.WKSResetActionsArray(7)
 
             objWks.WKSAddAction("REPORT_DELETE", "", "W_DELETE_D", "", utils.getRes("infolist_res", "REPORT_ACTION_W_DELETE_D"), "", "", "", "", "")
 
-            objWks.WKSAddAction("MODIFY", "Y", "R_Y_A", "A", utils.getCollInfo("REQRACTION", "R_A_Y", ""), "", "", "", "", "")
+            objWks.WKSAddAction("MODIFY", "Y", "R_Y_A", "A", utils.getCollInfo("REQRACTION", "R_Y_A", ""), "", "", "", "", "")
             objWks.WKSAddAction("MODIFY", "Y", "R_Y_V", "V", utils.getCollInfo("REQRACTION", "R_Y_V", ""), "", "", "", "", "")
 
             objWks.WKSAddAction("MODIFY", "A", "R_A_Y", "Y", utils.getCollInfo("REQRACTION", "R_A_Y", ""), "", "", "", "", "")
@@ -210,7 +210,7 @@ Public Class task_reqrdetail
                 If objList.gsWGShowType <> "" Then
                     getTdFieldValue = objList.goWGRecordSet(aField(0)).Value.ToString()
                 Else
-                    getTdFieldValue = "<a href=""javascript:showdetailreqr(" & objList.giWGTRCount & ", '" & objList.goWGRecordSet("gguid").Value.ToString() & "');"" alt=" & utils.getRes("reqr_res", "ptMsgViewDetail") & ">" & objList.goWGRecordSet(aField(0)).Value.ToString() & "</a>"
+                    getTdFieldValue = "<a href=""javascript:showdetailreqr(" & objList.giWGTRCount & ", '" & objList.goWGRecordSet("gguid").Value.ToString() & "');"" alt=" & utils.getRes("reqr_res", "ptMsgViewDetail") & ">" & utils.HtmlEncode(objList.goWGRecordSet(aField(0)).Value.ToString() & "") & "</a>"
                     If sGuidListString <> "" Then
                         sGuidListString = sGuidListString & ","
                     End If
