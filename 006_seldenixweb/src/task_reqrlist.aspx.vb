@@ -160,7 +160,7 @@ Public Class task_reqrlist
             Call objWks.WKSResetActionsArray(7)
             Call objWks.WKSAddAction("REPORT_SUBMIT", "", "W__P", "P", utils.getRes("infolist_res", "REPORT_ACTION_W__P"), "", "", "", "", "")
 
-            Call objWks.WKSAddAction("MODIFY", "Y", "R_Y_A", "A", utils.getCollInfo("REQRACTION", "R_A_Y", ""), "", "", "", "", "")
+            Call objWks.WKSAddAction("MODIFY", "Y", "R_Y_A", "A", utils.getCollInfo("REQRACTION", "R_Y_A", ""), "", "", "", "", "")
             Call objWks.WKSAddAction("MODIFY", "Y", "R_Y_V", "V", utils.getCollInfo("REQRACTION", "R_Y_V", ""), "", "", "", "", "")
             Call objWks.WKSAddAction("MODIFY", "A", "R_A_Y", "Y", utils.getCollInfo("REQRACTION", "R_A_Y", ""), "", "", "", "", "")
             Call objWks.WKSAddAction("MODIFY", "A", "R_A_V", "V", utils.getCollInfo("REQRACTION", "R_A_V", ""), "", "", "", "", "")
