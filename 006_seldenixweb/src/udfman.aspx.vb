@@ -135,7 +135,7 @@ Partial Public Class pudf_list
                 If olist.gsWGShowType <> "" Then
                     strValue = olist.goWGRecordSet(objOT).Value.ToString
                 Else
-                    tmpValue = olist.goWGRecordSet(objOT).Value.ToString
+                    tmpValue = Server.HtmlEncode(olist.goWGRecordSet(objOT).Value.ToString)
                     If tmpValue & "" = "" Then tmpValue = "&nbsp;"
                     strValue = "<a href=""pudf_edit.aspx?objtp=" & Server.UrlEncode(objtp & "") & "&pguid=" _
                         & Server.UrlEncode(msPGuid & "") & "&udfguid=" _
@@ -150,7 +150,7 @@ Partial Public Class pudf_list
                 If olist.gsWGShowType <> "" Then
                     strValue = olist.goWGRecordSet(objOT).Value.ToString
                 Else
-                    strValue = GetBrief(olist.goWGRecordSet(objOT).Value.ToString, 30)
+                    strValue = GetBrief(Server.HtmlEncode(olist.goWGRecordSet(objOT).Value.ToString), 30)
                 End If
             Case Else
                 strValue = ""
