@@ -97,7 +97,9 @@ Public Class user_addtext
         aCase = Split(sUserList, vbcrlf, -1, 0)
         sMsgConfirm2 = ""
         conn = ConnectDb("")
+        Try
         conn.BeginTrans()
+        Try
         errflag2 = False
         ' The reported row number is i + 1, and blank lines are counted, so numbers match the
         ' pasted lines.
@@ -257,6 +259,13 @@ Public Class user_addtext
         Else
             conn.CommitTrans()
         End If
+        Catch
+            conn.RollbackTrans()
+            Throw
+        End Try
+        Finally
+            conn.Close()
+        End Try
 
         addm = sMsgConfirm2
     End Function
