@@ -82,11 +82,11 @@ Public Class user_detail_top
 
             strMenuDetl = strMenuDetl & "<A href='" & arrTempMenu(i)(2)
             If i = 5 Then
-                strMenuDetl = strMenuDetl & "txtuguid=" & sUguid
+                strMenuDetl = strMenuDetl & "txtuguid=" & HttpUtility.UrlEncode(sUguid & "")
             ElseIf i = 6 Then
-                strMenuDetl = strMenuDetl & "seluguid=" & sUguid
+                strMenuDetl = strMenuDetl & "seluguid=" & HttpUtility.UrlEncode(sUguid & "")
             Else
-                strMenuDetl = strMenuDetl & "uguid=" & sUguid
+                strMenuDetl = strMenuDetl & "uguid=" & HttpUtility.UrlEncode(sUguid & "")
             End If
             strMenuDetl = strMenuDetl & "' target=fdown onclick=""return SetStyle('" & i & "','" & arrTempMenu(i)(2) & "');"" id=font" & i & ">" & vbCrLf
 
