@@ -46,7 +46,7 @@ Public Class user_edit
         sActionType = UCase(Request.QueryString("acttype") & "")
         sAction = UCase(Request.QueryString("act") & "")
         sUguid = Request.QueryString("uguid") & ""
-        If sAction <> "UPDATE" Then
+        If sAction <> "UPDATE" Or LCase(sUguid) <> LCase(gUguid & "") Then
             utils.NoPermEnd("", "sys_ubrow")
         End If
         If sAction = "ADD" Then
