@@ -115,21 +115,21 @@ Function getTdFieldValue(ByVal aField)
                     '判断该用户是否已经登陆
                     If getOnlineInfobyUserGuid(olist.goWGRecordSet("gguid").Value & "") Is Nothing Then
                         getTdFieldValue = getTdFieldValue & "<span title=""" & getRes("sysconfig_res", "strUserOffline") & """><a href=""javascript:showdetailuser(" & olist.giWGTRCount & ", '" & olist.goWGRecordSet("gguid").Value & "',0);""   onContextMenu=""goContext('" & olist.goWGRecordSet("gguid").Value & "'," & olist.giWGTRCount & ",206);return false;"">" _
-                                                    & olist.goWGRecordSet(stemp).Value _
+                                                    & Server.HtmlEncode(olist.goWGRecordSet(stemp).Value & "") _
                                             & "</a></span>" & vbCrLf
                     Else
                         getTdFieldValue = getTdFieldValue & "<span title=""" & getRes("sysconfig_res", "strUserOnline") & """><b><a href=""javascript:showdetailuser(" & olist.giWGTRCount & ", '" & olist.goWGRecordSet("gguid").Value & "',0);""  onContextMenu=""goContext('" & olist.goWGRecordSet("gguid").Value & "'," & olist.giWGTRCount & ",206);return false;""><font color=red>" _
-                                                    & olist.goWGRecordSet(stemp).Value _
+                                                    & Server.HtmlEncode(olist.goWGRecordSet(stemp).Value & "") _
                                             & "</font></a></b></span>" & vbCrLf
                     End If
                 Else
                     If getOnlineInfobyUserGuid(olist.goWGRecordSet("gguid").Value & "") Is Nothing Then
                         getTdFieldValue = getTdFieldValue & "<span title=""" & getRes("sysconfig_res", "strUserOffline") & """><a href=""javascript:showdetailuser(" & olist.giWGTRCount & ", '" & olist.goWGRecordSet("gguid").Value & "',0);"" >" _
-                                                    & olist.goWGRecordSet(stemp).Value _
+                                                    & Server.HtmlEncode(olist.goWGRecordSet(stemp).Value & "") _
                                             & "</a></span>" & vbCrLf
                     Else
                         getTdFieldValue = getTdFieldValue & "<span title=""" & getRes("sysconfig_res", "strUserOnline") & """><b><a href=""javascript:showdetailuser(" & olist.giWGTRCount & ", '" & olist.goWGRecordSet("gguid").Value & "',0);"" ><font color=red>" _
-                                                    & olist.goWGRecordSet(stemp).Value _
+                                                    & Server.HtmlEncode(olist.goWGRecordSet(stemp).Value & "") _
                                             & "</font></a></b></span>" & vbCrLf
                     End If
 
