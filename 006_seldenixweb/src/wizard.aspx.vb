@@ -61,6 +61,7 @@ Public Class proj_wizard
         For Each prow In projlist
             pguid = prow(0)
             bvalid = True
+            If bonlyvalid And prow(6) & "" <> "Y" Then bvalid = False
             ' Any value in column 6 other than "Y", including null, gets the VALID_N label.
             If prow(6) & "" = "Y" Then svalid = getRes("infolist_res", "VALID_Y") Else svalid = getRes("infolist_res", "VALID_N")
             If bvalid Then
