@@ -123,7 +123,7 @@ Public Class ProjectParamsPage
         Dim sHtml
         sHtml = vbTab & "<select name='" & selNm & "' id='" & selID & "' class='" & strClsNm & "'  style='" & strStyle & "'>" & vbCrLf
         If ifAll <> "" Then
-            sHtml = sHtml & vbTab & "<option value=''><" & ifAll & "></option>" & vbCrLf
+            sHtml = sHtml & vbTab & "<option value=''>&lt;" & ifAll & "&gt;</option>" & vbCrLf
         End If
         sHtml = sHtml & getCollListHtmlOptions(infocode, defVal, "", True)
         sHtml = sHtml & vbTab & "</select>" & vbCrLf
