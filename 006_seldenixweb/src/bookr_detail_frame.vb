@@ -36,7 +36,7 @@ Public Class bookr_detail_frame
         If Request.Form.Count <> 0 Then
             sRecNum = Request.Form("recnum")
             Dim aGuidArray() As String
-            aGuidArray = Request.Form("guidlist").Split(","c)
+            aGuidArray = (Request.Form("guidlist") & "").Split(","c)
             For lRecGuid = 0 To aGuidArray.Length - 1
                 sGuidArray = sGuidArray & "aGuidArray[" & lRecGuid & "] = '" & JsStringEncode(aGuidArray(lRecGuid)) & "';" & vbCrLf
             Next
