@@ -47,7 +47,7 @@ Public Class cust_detail_frame
         If Request.Form.Count Then
             sRecNum = Request.Form("recnum")
 
-            arrayGuid = Request.Form("guidlist").Split(",")	' ,已使客户名不可为逗号，分隔符若和用户名相同的话就传不到客户列表页面。
+            arrayGuid = (Request.Form("guidlist") & "").Split(",")	' ,已使客户名不可为逗号，分隔符若和用户名相同的话就传不到客户列表页面。
             For lRecGuid = 0 To arrayGuid.Length - 1
                 If InStr(arrayGuid(lRecGuid), "|") > 0 Then
                     arrGuids = Split(arrayGuid(lRecGuid), "|")
