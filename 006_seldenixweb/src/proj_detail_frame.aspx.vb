@@ -35,8 +35,8 @@ Protected lRecGuid,sPguid,arrayGuid,arrGuids
         If Request.Form.Count <> 0 Then
             sRecNum = Request.Form("recnum")
             ' Each comma-separated entry becomes one aGuidArray slot, in posted order. An empty
-            ' "guidlist" still yields one empty entry, written as aGuidArray[0] = ''.
-            arrayGuid = Request.Form("guidlist").Split(","c)
+            ' or missing "guidlist" still yields one empty entry, written as aGuidArray[0] = ''.
+            arrayGuid = (Request.Form("guidlist") & "").Split(","c)
             For lRecGuid = 0 To arrayGuid.Length - 1
                 ' Entries may carry extra data after "|"; only the part before the first "|" is
                 ' kept. For example, "a1|x,b2" gives aGuidArray[0]='a1' and aGuidArray[1]='b2'.
