@@ -227,18 +227,26 @@ Public Class bugr_link_reqr
                     utils.GetBrief(utils.HtmlEncode(listlib.goWGRecordSet(aField(0)).Value.ToString & ""), 50) & _
                     "</font>"
                 End If
-            ' Unlike the columns above, the count links are built in both show modes.
+            ' Like the columns above, the count cells are plain values when a show type is set.
             Case "chkrcount"
-                getTdFieldValue = "<a href=""javascript:showdetailreqr2(" & listlib.giWGTRCount & ",'" & listlib.goWGRecordSet("gguid").value.ToString & "');"" "
-                getTdFieldValue = getTdFieldValue & "title=""" & utils.getRes("reqr_res", "RELATECHKR_tips") & """>"
-                getTdFieldValue = getTdFieldValue & listlib.goWGRecordSet(aField(0)).Value.ToString
-                getTdFieldValue = getTdFieldValue & "</a>"
+                If listlib.gsWGShowType <> "" Then
+                    getTdFieldValue = listlib.goWGRecordSet(aField(0)).Value.ToString
+                Else
+                    getTdFieldValue = "<a href=""javascript:showdetailreqr2(" & listlib.giWGTRCount & ",'" & listlib.goWGRecordSet("gguid").value.ToString & "');"" "
+                    getTdFieldValue = getTdFieldValue & "title=""" & utils.getRes("reqr_res", "RELATECHKR_tips") & """>"
+                    getTdFieldValue = getTdFieldValue & listlib.goWGRecordSet(aField(0)).Value.ToString
+                    getTdFieldValue = getTdFieldValue & "</a>"
+                End If
 
             Case "reqrcount"
-                getTdFieldValue = "<a href=""javascript:showdetailreqr3(" & listlib.giWGTRCount & ",'" & listlib.goWGRecordSet("gguid").value.ToString & "');"" "
-                getTdFieldValue = getTdFieldValue & "title=""" & utils.getRes("reqr_res", "RELATEREQR_tips") & """>"
-                getTdFieldValue = getTdFieldValue & listlib.goWGRecordSet(aField(0)).Value.ToString
-                getTdFieldValue = getTdFieldValue & "</a>"
+                If listlib.gsWGShowType <> "" Then
+                    getTdFieldValue = listlib.goWGRecordSet(aField(0)).Value.ToString
+                Else
+                    getTdFieldValue = "<a href=""javascript:showdetailreqr3(" & listlib.giWGTRCount & ",'" & listlib.goWGRecordSet("gguid").value.ToString & "');"" "
+                    getTdFieldValue = getTdFieldValue & "title=""" & utils.getRes("reqr_res", "RELATEREQR_tips") & """>"
+                    getTdFieldValue = getTdFieldValue & listlib.goWGRecordSet(aField(0)).Value.ToString
+                    getTdFieldValue = getTdFieldValue & "</a>"
+                End If
             Case Else
                 getTdFieldValue = ""
         End Select
