@@ -59,7 +59,7 @@ Public Class bugr_list_ny
 
         Call listlib.WGInit()
         Call listlib.WGParamParse()
-        Call bugr_edit_init(getLastPCd(), getLoginInfo("gguid"), "frmsearch", "../", Me)
+        Call bugr_edit_init(msPGuid, getLoginInfo("gguid"), "frmsearch", "../", Me)
 
 
         ' Seven slots cover the five fixed filters, the state filter and the optional reporter
@@ -223,7 +223,7 @@ Public Class bugr_list_ny
             Case "bugrcd"
                 ' The action list depends on the row's state, pause and lock values. It feeds the
                 ' context menu attached to the code link.
-                sWGImgState = wkslib.WKSGetActionList(getLastPCd, "", listlib.goWGRecordSet("gguid").Value, listlib.goWGRecordSet("state").Value, listlib.goWGRecordSet("pausestate").Value, listlib.goWGRecordSet("pauseuguid").Value, listlib.goWGRecordSet("lockuguid").Value, False)
+                sWGImgState = wkslib.WKSGetActionList(msPGuid, "", listlib.goWGRecordSet("gguid").Value, listlib.goWGRecordSet("state").Value, listlib.goWGRecordSet("pausestate").Value, listlib.goWGRecordSet("pauseuguid").Value, listlib.goWGRecordSet("lockuguid").Value, False)
                 '添加一个查看明细的imgae button
                 If listlib.gsWGShowType <> "" Then
                     strValue = listlib.goWGRecordSet(fTmpVal).Value
@@ -231,7 +231,7 @@ Public Class bugr_list_ny
                     ' giWGTRCount is the current row index. It ties the detail link and context
                     ' menu to their table row.
                     sTmp = "<a href=""javascript:showdetailbugr(" & listlib.giWGTRCount & ", '" & listlib.goWGRecordSet("gguid").Value & "');"""
-                    strValue = sTmp & writeOnContextEvent(listlib.giWGTRCount, "bugr", listlib.goWGRecordSet("gguid").Value, listlib.goWGRecordSet("state").Value, 228, sWGImgState) & " alt=""" & getRes("bugr_res", "ptMsgViewDetail") & """>" & listlib.goWGRecordSet(fTmpVal).Value & "</a>"
+                    strValue = sTmp & writeOnContextEvent(listlib.giWGTRCount, "bugr", listlib.goWGRecordSet("gguid").Value, listlib.goWGRecordSet("state").Value, 228, sWGImgState) & " alt=""" & getRes("bugr_res", "ptMsgViewDetail") & """>" & HtmlEncode(listlib.goWGRecordSet(fTmpVal).Value & "") & "</a>"
                     If listlib.goWGRecordSet("attachfiles0").Value > 0 Then strValue = strValue & "<img src=../images/clip.gif>"
                     ' This collects the ids of rendered rows, comma separated, for example
                     ' "a,b,c". It only happens in the normal view.
@@ -239,8 +239,10 @@ Public Class bugr_list_ny
                     sGuidListString = sGuidListString & listlib.goWGRecordSet("gguid").Value & ""
                 End If
             Case "bugroutline"
-                If listlib.gsWGShowType <> "" Then
+                If listlib.gsWGShowType = "CSV" Then
                     strValue = listlib.goWGRecordSet(fTmpVal).Value
+                ElseIf listlib.gsWGShowType <> "" Then
+                    strValue = HtmlEncode(listlib.goWGRecordSet(fTmpVal).Value & "")
                 Else
                     ' The visible text is cut to 50 by GetBrief and the full outline goes in the
                     ' tooltip. Both are HTML encoded.
@@ -249,13 +251,21 @@ Public Class bugr_list_ny
             Case "weight"
                 strValue = listlib.goWGRecordSet(fTmpVal).value & ""
             Case "chkrcount"
-                strValue = "<a href=""javascript:showdetailbugr2(" & listlib.giWGTRCount & ",'" & listlib.goWGRecordSet("gguid").Value & "');"" "
-                strValue = strValue & "title=""" & getRes("reqr_res", "RELATECHKR_tips") & """>"
-                strValue = strValue & listlib.goWGRecordSet(fTmpVal).value & "</a>"
+                If listlib.gsWGShowType <> "" Then
+                    strValue = listlib.goWGRecordSet(fTmpVal).value & ""
+                Else
+                    strValue = "<a href=""javascript:showdetailbugr2(" & listlib.giWGTRCount & ",'" & listlib.goWGRecordSet("gguid").Value & "');"" "
+                    strValue = strValue & "title=""" & getRes("reqr_res", "RELATECHKR_tips") & """>"
+                    strValue = strValue & listlib.goWGRecordSet(fTmpVal).value & "</a>"
+                End If
             Case "reqrcount"
-                strValue = "<a href=""javascript:showdetailbugr3(" & listlib.giWGTRCount & ",'" & listlib.goWGRecordSet("gguid").Value & "');"" "
-                strValue = strValue & "title=""" & getRes("reqr_res", "RELATEREQR_tips") & """>"
-                strValue = strValue & listlib.goWGRecordSet(fTmpVal).value & "</a>"
+                If listlib.gsWGShowType <> "" Then
+                    strValue = listlib.goWGRecordSet(fTmpVal).value & ""
+                Else
+                    strValue = "<a href=""javascript:showdetailbugr3(" & listlib.giWGTRCount & ",'" & listlib.goWGRecordSet("gguid").Value & "');"" "
+                    strValue = strValue & "title=""" & getRes("reqr_res", "RELATEREQR_tips") & """>"
+                    strValue = strValue & listlib.goWGRecordSet(fTmpVal).value & "</a>"
+                End If
             Case Else
                 strValue = space
         End Select
