@@ -241,7 +241,7 @@ Public Class chkr_link_bugr
                 ' giWGTRCount and the row gguid are passed to the script, so each link opens the
                 ' detail for its own row.
                 hlink = "<a href=""javascript:showdetailbugr(" & listlib.giWGTRCount & ", '" & listlib.goWGRecordSet("gguid").Value.ToString & "');"" alt=" & ptMsgViewDetail & ">"
-                txt = hlink & listlib.goWGRecordSet(sFieldName).Value.ToString & "</a>"
+                txt = hlink & seldenix.common.utils.HtmlEncode(listlib.goWGRecordSet(sFieldName).Value.ToString) & "</a>"
 
                 If listlib.goWGRecordSet("attachfiles0").Value > 0 Then
                     txt = txt & "<img src=../images/clip.gif>"
@@ -260,8 +260,10 @@ Public Class chkr_link_bugr
 
         Case "bugroutline"
             '题目
-            If listlib.gsWGShowType <> "" Then
+            If listlib.gsWGShowType = "CSV" Then
                 txt = listlib.goWGRecordSet(sFieldName).Value.ToString
+            ElseIf listlib.gsWGShowType <> "" Then
+                txt = seldenix.common.utils.HtmlEncode(listlib.goWGRecordSet(sFieldName).Value.ToString)
             Else
                 txt = "<font title=""" & seldenix.common.utils.HtmlEncode(listlib.goWGRecordSet(sFieldName).Value.ToString) & """>"
                 ' The outline is cut to 50 characters by GetBrief, and the full encoded text stays
@@ -273,24 +275,32 @@ Public Class chkr_link_bugr
         Case "chkrcount"
             '相关的任务数量
 
-            txt = "<a href=""javascript:showdetailbugr2(" & listlib.giWGTRCount & ",'"
-            txt = txt & listlib.goWGRecordSet("gguid").value.ToString
-            txt = txt & "');"" "
-            txt = txt & "title=""" & seldenix.common.utils.getRes("reqr_res", "RELATECHKR_tips") & """>"
-            txt = txt & listlib.goWGRecordSet(sFieldName).Value.ToString
-            txt = txt & "</a>"
+            If listlib.gsWGShowType <> "" Then
+                txt = listlib.goWGRecordSet(sFieldName).Value.ToString
+            Else
+                txt = "<a href=""javascript:showdetailbugr2(" & listlib.giWGTRCount & ",'"
+                txt = txt & listlib.goWGRecordSet("gguid").value.ToString
+                txt = txt & "');"" "
+                txt = txt & "title=""" & seldenix.common.utils.getRes("reqr_res", "RELATECHKR_tips") & """>"
+                txt = txt & listlib.goWGRecordSet(sFieldName).Value.ToString
+                txt = txt & "</a>"
+            End If
 
             sReturnValue = sReturnValue & txt
 
         Case "reqrcount"
             '相关的需求数量
 
-            txt = "<a href=""javascript:showdetailbugr3(" & listlib.giWGTRCount & ",'"
-            txt = txt & listlib.goWGRecordSet("gguid").value.ToString
-            txt = txt & "');"" "
-            txt = txt & "title=""" & seldenix.common.utils.getRes("reqr_res", "RELATEREQR_tips") & """>"
-            txt = txt & listlib.goWGRecordSet(sFieldName).Value.ToString
-            txt = txt & "</a>"
+            If listlib.gsWGShowType <> "" Then
+                txt = listlib.goWGRecordSet(sFieldName).Value.ToString
+            Else
+                txt = "<a href=""javascript:showdetailbugr3(" & listlib.giWGTRCount & ",'"
+                txt = txt & listlib.goWGRecordSet("gguid").value.ToString
+                txt = txt & "');"" "
+                txt = txt & "title=""" & seldenix.common.utils.getRes("reqr_res", "RELATEREQR_tips") & """>"
+                txt = txt & listlib.goWGRecordSet(sFieldName).Value.ToString
+                txt = txt & "</a>"
+            End If
 
             sReturnValue = sReturnValue & txt
 
