@@ -302,8 +302,11 @@ Public Class cmm_research
             sSQL = sSQL & ",'Y')"
         End If
         o = ""
-        ExecuteSQL(o, sSQL)
-        ' The thank-you message is set only after ExecuteSQL returns.
+        If ExecuteSQL(o, sSQL) <> 0 Then
+            Response.Write(getRes("pub_res", "gsDataBaseError"))
+            Response.End()
+        End If
+        ' The thank-you message is set only after the insert or update succeeds.
         sMsg = "提交成功，谢谢您的配合！祝您工作顺利，万事如意！"
     End Sub
 
