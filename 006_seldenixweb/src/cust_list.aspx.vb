@@ -88,8 +88,10 @@ Public Class cust_list
         sColumnKey = aField(0)
         Select Case sColumnKey
             Case "custcd"
-                If oList.gsWGShowType <> "" Then
+                If oList.gsWGShowType = "CSV" Then
                     sCT = oList.goWGRecordSet(sColumnKey).Value.ToString
+                ElseIf oList.gsWGShowType <> "" Then
+                    sCT = Server.HtmlEncode(oList.goWGRecordSet(sColumnKey).Value.ToString)
                 Else
                     sValue = Server.HtmlEncode(oList.goWGRecordSet(sColumnKey).Value.ToString)
                     If sValue & "" = "" Then sValue = "&nbsp;"
@@ -103,10 +105,12 @@ Public Class cust_list
                     sGuidListString = sGuidListString & oList.goWGRecordSet("gguid").value.ToString
                 End If
             Case "custname"
-                If oList.gsWGShowType <> "" Then
+                If oList.gsWGShowType = "CSV" Then
                     sCT = oList.goWGRecordSet(sColumnKey).Value.ToString
+                ElseIf oList.gsWGShowType <> "" Then
+                    sCT = Server.HtmlEncode(oList.goWGRecordSet(sColumnKey).Value.ToString)
                 Else
-                    sCT = GetBrief(oList.goWGRecordSet(sColumnKey).Value.ToString, 30)
+                    sCT = GetBrief(Server.HtmlEncode(oList.goWGRecordSet(sColumnKey).Value.ToString), 30)
                 End If
             Case Else
                 sCT = ""
