@@ -348,7 +348,7 @@ Public Class plan_edit
                 lscheduleprocess = CDbl(util.getScheduleProcess(sCalType, sDtbegin_act, sDtend_act, snowdate)) * 100
 
                 ' Red is shown only when tracking is on for this task.
-                If lscheduleprocess > sProgress And (objRst("iftrace").Value.ToString & "" = "Y") Then
+                If lscheduleprocess > IIf(Trim(sProgress & "") = "", 0, sProgress) And (objRst("iftrace").Value.ToString & "" = "Y") Then
                     sProgressBarColor = "red"
                 Else
                     sProgressBarColor = "blue"
