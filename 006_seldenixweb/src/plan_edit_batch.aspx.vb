@@ -313,7 +313,11 @@ Public Class plan_edit_batch
                 If scheckuname = "" Then scheckuname = " &nbsp;"
                 scaltype = caltype
                 lscheduleprocess = utils.getScheduleProcess(scaltype, CDate(startdate), CDate(finishdate), snowdate)
-                lprocess = CDbl(progress / 10000)
+                If Trim(progress & "") = "" Then
+                    lprocess = 0
+                Else
+                    lprocess = CDbl(progress) / 10000
+                End If
                 sscheduleprocess = utils.FmtPercent(lscheduleprocess)
                 sprocess = utils.FmtPercent(lprocess)
                 If Trim(progress & "") <> "" Then
