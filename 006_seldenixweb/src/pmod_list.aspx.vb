@@ -41,9 +41,9 @@ Public Class pmod_list
 				Call NoPermEnd(mPguid,"proj_mod_admin")
 			end if
 		End If
-		if Request.QueryString("type") = "up" then
+		if Request.QueryString("type") = "up" and (getPerm(mPguid,"padmin") or getPerm(mPguid,"proj_mod_admin")) then
 			Call movevent(Request.QueryString("pguid"),Request.QueryString("mguid"),"up")
-		Elseif Request.QueryString("type") = "down" then
+		Elseif Request.QueryString("type") = "down" and (getPerm(mPguid,"padmin") or getPerm(mPguid,"proj_mod_admin")) then
 			Call movevent(Request.QueryString("pguid"),Request.QueryString("mguid"),"down")
 		Elseif Request.QueryString("type") = "delete" then
 			Call NoPermEnd(Request.QueryString("pguid"),"padmin")
@@ -195,7 +195,7 @@ Public Class pmod_list
 				uprogrammer = getProjModValue(pguid,mitem(2),"uprogrammer")
 				utestor = getProjModValue(pguid,mitem(2),"utestor")
 
-				chtml = chtml & vbtab & "<td nowrap align=""left"" title=""" & replace(getProjModFullName(pguid,mitem(2)),"""","""""") & """>" & vbcrlf
+				chtml = chtml & vbtab & "<td nowrap align=""left"" title=""" & Server.HtmlEncode(getProjModFullName(pguid,mitem(2)) & "") & """>" & vbcrlf
 				chtml = chtml & vbtab & vbtab & mLeftWord & "<a href=""pmod_edit.aspx?pguid=" & Server.UrlEncode(mPguid & "") & "&mguid=" & Server.UrlEncode(mitem(2) & "") & """>" & GetBrief(mitem(4),20) & "</a></td>" & vbcrlf
 
 				chtml = chtml & vbtab & "<td nowrap align=""center"">" & mstate & "</td>" & vbcrlf
