@@ -120,9 +120,10 @@ Public Class porder_view
         Case "orderfee"
             revalue = utils.SFormatMoney(utils.SFormatCurrency(olist.goWGRecordSet(v).Value.ToString()))
         Case "contactman"
-            revalue = "<font title='" & getCustValue(olist.goWGRecordSet("cguid").Value.ToString(), "custname") & "'>" & olist.goWGRecordSet(v).Value.ToString() & "&nbsp;</font>"
+            revalue = "<font title='" & Server.HtmlEncode(getCustValue(olist.goWGRecordSet("cguid").Value.ToString(), "custname") & "") & "'>" & Server.HtmlEncode(olist.goWGRecordSet(v).Value.ToString()) & "&nbsp;</font>"
         Case "cguid"
             revalue = getCustValue(olist.goWGRecordSet(v).Value.ToString(), "custname")
+            If olist.gsWGShowType <> "CSV" Then revalue = Server.HtmlEncode(revalue & "")
 		Case Else
 			revalue = ""
         End Select
