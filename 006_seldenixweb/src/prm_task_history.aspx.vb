@@ -86,7 +86,7 @@ Public Class prm_task_history
         ' change times are listed.
         If sChecked = "Y" Then
             objList.WGAddSearch("mtime", "mindate", sFromDate, "")
-            objList.WGAddSearch("mtime", "maxdate", sToDate, "")
+            objList.WGAddSearch("mtime", "maxdate", GetMaxTime(sToDate), "")
         End If
         objList.WGAddSearch("uguid", "text", sUGuid, "")
         ' With "key", only work-time, assignee and task-creation changes are listed. This prebuilt
