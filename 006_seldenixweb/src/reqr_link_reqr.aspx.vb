@@ -221,8 +221,10 @@ Public Class reqr_link_reqr
                     sGuidListString = sGuidListString & listlib.goWGRecordSet("gguid").Value.ToString() & ""
                 End If
             Case "reqroutline"            '功能描述
-                If (listlib.gsWGShowType <> "") Then
+                If listlib.gsWGShowType = "CSV" Then
                     sRtnStr = listlib.goWGRecordSet(sField).Value.ToString()
+                ElseIf (listlib.gsWGShowType <> "") Then
+                    sRtnStr = utils.HtmlEncode(listlib.goWGRecordSet(sField).Value.ToString())
                 Else
                     ' The full encoded outline goes in the tooltip, and the cell shows a brief of
                     ' 50 from GetBrief. The text is encoded before it is shortened.
@@ -231,17 +233,25 @@ Public Class reqr_link_reqr
                     sRtnStr = sRtnStr & "</font>"
                 End If
             Case "chkrcount"'引用检点表
-                sRtnStr = "<a href=""javascript:showdetailreqr2(" & listlib.giWGTRCount & ",'"
-                sRtnStr = sRtnStr & listlib.goWGRecordSet("gguid").value.ToString() & "');"" "
-                sRtnStr = sRtnStr & "title=""" & utils.getRes("reqr_res", "RELATECHKR_tips") & """>"
-                sRtnStr = sRtnStr & listlib.goWGRecordSet(sField).Value.ToString()
-                sRtnStr = sRtnStr & "</a>"
+                If listlib.gsWGShowType <> "" Then
+                    sRtnStr = listlib.goWGRecordSet(sField).Value.ToString()
+                Else
+                    sRtnStr = "<a href=""javascript:showdetailreqr2(" & listlib.giWGTRCount & ",'"
+                    sRtnStr = sRtnStr & listlib.goWGRecordSet("gguid").value.ToString() & "');"" "
+                    sRtnStr = sRtnStr & "title=""" & utils.getRes("reqr_res", "RELATECHKR_tips") & """>"
+                    sRtnStr = sRtnStr & listlib.goWGRecordSet(sField).Value.ToString()
+                    sRtnStr = sRtnStr & "</a>"
+                End If
             Case "reqrcount"'引用需求
-                sRtnStr = "<a href=""javascript:showdetailreqr3(" & listlib.giWGTRCount & ",'"
-                sRtnStr = sRtnStr & listlib.goWGRecordSet("gguid").value.ToString() & "');"" "
-                sRtnStr = sRtnStr & "title=""" & utils.getRes("reqr_res", "RELATEREQR_tips") & """>"
-                sRtnStr = sRtnStr & listlib.goWGRecordSet(sField).Value.ToString()
-                sRtnStr = sRtnStr & "</a>"
+                If listlib.gsWGShowType <> "" Then
+                    sRtnStr = listlib.goWGRecordSet(sField).Value.ToString()
+                Else
+                    sRtnStr = "<a href=""javascript:showdetailreqr3(" & listlib.giWGTRCount & ",'"
+                    sRtnStr = sRtnStr & listlib.goWGRecordSet("gguid").value.ToString() & "');"" "
+                    sRtnStr = sRtnStr & "title=""" & utils.getRes("reqr_res", "RELATEREQR_tips") & """>"
+                    sRtnStr = sRtnStr & listlib.goWGRecordSet(sField).Value.ToString()
+                    sRtnStr = sRtnStr & "</a>"
+                End If
             Case Else
                 sRtnStr = ""
         End Select
