@@ -339,8 +339,10 @@ Public Class reqr_list_ny
 
             Case "reqroutline"
                 '是否是显式类型
-                If listlib.gsWGShowType <> "" Then
+                If listlib.gsWGShowType = "CSV" Then
                     retValue = listlib.goWGRecordSet(sField).Value.ToString
+                ElseIf listlib.gsWGShowType <> "" Then
+                    retValue = HtmlEncode(listlib.goWGRecordSet(sField).Value.ToString)
                 Else
                     ' The title holds the full encoded outline, while the cell shows GetBrief
                     ' of it with a length of 50.
@@ -352,14 +354,22 @@ Public Class reqr_list_ny
                 retValue = listlib.goWGRecordSet(sField).value.ToString
 
             Case "chkrcount" '是否有分支
-                ' The link text is the chkrcount subquery result, so a row with no branches
-                ' still shows a link reading 0.
-                retValue = "<a href=""javascript:showdetailreqr2(" & listlib.giWGTRCount & ",'" & listlib.goWGRecordSet("gguid").value.ToString & "');"" "
-                retValue = retValue & "title=""" & getRes("reqr_res", "RELATECHKR_tips") & """>" & listlib.goWGRecordSet(sField).Value.ToString & "</a>"
+                ' The cell text is the chkrcount subquery result, so a row with no branches
+                ' still shows 0 (as a link on screen).
+                If listlib.gsWGShowType <> "" Then
+                    retValue = listlib.goWGRecordSet(sField).Value.ToString
+                Else
+                    retValue = "<a href=""javascript:showdetailreqr2(" & listlib.giWGTRCount & ",'" & listlib.goWGRecordSet("gguid").value.ToString & "');"" "
+                    retValue = retValue & "title=""" & getRes("reqr_res", "RELATECHKR_tips") & """>" & listlib.goWGRecordSet(sField).Value.ToString & "</a>"
+                End If
 
             Case "reqrcount" '是否有关联的reqr
-                retValue = "<a href=""javascript:showdetailreqr3(" & listlib.giWGTRCount & ",'" & listlib.goWGRecordSet("gguid").value.ToString & "');"" "
-                retValue = retValue & "title=""" & getRes("reqr_res", "RELATEREQR_tips") & """>" & listlib.goWGRecordSet(sField).Value.ToString & "</a>"
+                If listlib.gsWGShowType <> "" Then
+                    retValue = listlib.goWGRecordSet(sField).Value.ToString
+                Else
+                    retValue = "<a href=""javascript:showdetailreqr3(" & listlib.giWGTRCount & ",'" & listlib.goWGRecordSet("gguid").value.ToString & "');"" "
+                    retValue = retValue & "title=""" & getRes("reqr_res", "RELATEREQR_tips") & """>" & listlib.goWGRecordSet(sField).Value.ToString & "</a>"
+                End If
             Case Else
                 retValue = ""
         End Select
