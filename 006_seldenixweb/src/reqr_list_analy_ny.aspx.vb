@@ -163,11 +163,11 @@ Public Class reqr_list_analy_ny
         listlib.WGAddColumn("chkrcount", "callb", "chkrcount", getRes("reqr_res", "RELATECHKR"), "5%", "center", "noWrap")
         listlib.WGAddColumn("reqrcount", "callb", "reqrcount", getRes("reqr_res", "RELATEREQR"), "5%", "center", "noWrap")
 
-        listlib.WGAddColumn("masteruguid", "msguser", "prm_task.masteruguid", ptREQR_ACT_MAN(), "10%", "center", "noWrap")
-        listlib.WGAddColumn("testuguid", "msguser", "prm_task.testuguid", ptREQR_TEST_MAN(), "10%", "center", "noWrap")
-        listlib.WGAddColumn("checkuguid", "msguser", "prm_task.checkuguid", ptREQR_CONF_MAN(), "10%", "center", "noWrap")
+        listlib.WGAddColumn("masteruguid", "msguser", "t.masteruguid", ptREQR_ACT_MAN(), "10%", "center", "noWrap")
+        listlib.WGAddColumn("testuguid", "msguser", "t.testuguid", ptREQR_TEST_MAN(), "10%", "center", "noWrap")
+        listlib.WGAddColumn("checkuguid", "msguser", "t.checkuguid", ptREQR_CONF_MAN(), "10%", "center", "noWrap")
 
-        listlib.WGAddColumn("pfinishdate", "callb", "prm_task.pfinishdate", ptDTEND(), "10%", "center", "noWrap")
+        listlib.WGAddColumn("pfinishdate", "callb", "t.pfinishdate", ptDTEND(), "10%", "center", "noWrap")
         '绑定记录集
         Call listlib.WGBindRecordSet(objRst, "objRst", "frmSearch", "../", mlngTotalRds, Me)
 
@@ -253,23 +253,33 @@ Public Class reqr_list_analy_ny
                     sGuidListString = sGuidListString & listlib.goWGRecordSet("rguid").Value.ToString & ""
                 End If
             Case "reqroutline"
-                If listlib.gsWGShowType <> "" Then
+                If listlib.gsWGShowType = "CSV" Then
                     getTdFieldValue = listlib.goWGRecordSet(sResult).Value.ToString
+                ElseIf listlib.gsWGShowType <> "" Then
+                    getTdFieldValue = HtmlEncode(listlib.goWGRecordSet(sResult).Value.ToString)
                 Else
                     '截取50个字符
                     getTdFieldValue = "<font title=""" & HtmlEncode(listlib.goWGRecordSet(sResult).Value.ToString) & """>" & GetBrief(HtmlEncode(listlib.goWGRecordSet(sResult).Value.ToString & ""), 50) & "</font>"
                 End If
             Case "chkrcount"
-                getTdFieldValue = "<a href=""javascript:showdetailreqr2(" & listlib.giWGTRCount & ",'" & _
-                                    listlib.goWGRecordSet("gguid").value.ToString & "');"" "
-                getTdFieldValue = getTdFieldValue & "title=""" & getRes("reqr_res", "RELATECHKR_tips") & """>"
-                getTdFieldValue = getTdFieldValue & listlib.goWGRecordSet(sResult).Value.ToString & "</a>"
+                If listlib.gsWGShowType <> "" Then
+                    getTdFieldValue = listlib.goWGRecordSet(sResult).Value.ToString
+                Else
+                    getTdFieldValue = "<a href=""javascript:showdetailreqr2(" & listlib.giWGTRCount & ",'" & _
+                                        listlib.goWGRecordSet("gguid").value.ToString & "');"" "
+                    getTdFieldValue = getTdFieldValue & "title=""" & getRes("reqr_res", "RELATECHKR_tips") & """>"
+                    getTdFieldValue = getTdFieldValue & listlib.goWGRecordSet(sResult).Value.ToString & "</a>"
+                End If
 
             Case "reqrcount"
-                getTdFieldValue = "<a href=""javascript:showdetailreqr3(" & listlib.giWGTRCount & ",'" & _
-                                    listlib.goWGRecordSet("gguid").value.ToString & "');"" "
-                getTdFieldValue = getTdFieldValue & "title=""" & getRes("reqr_res", "RELATEREQR_tips") & """>"
-                getTdFieldValue = getTdFieldValue & listlib.goWGRecordSet(sResult).Value.ToString & "</a>"
+                If listlib.gsWGShowType <> "" Then
+                    getTdFieldValue = listlib.goWGRecordSet(sResult).Value.ToString
+                Else
+                    getTdFieldValue = "<a href=""javascript:showdetailreqr3(" & listlib.giWGTRCount & ",'" & _
+                                        listlib.goWGRecordSet("gguid").value.ToString & "');"" "
+                    getTdFieldValue = getTdFieldValue & "title=""" & getRes("reqr_res", "RELATEREQR_tips") & """>"
+                    getTdFieldValue = getTdFieldValue & listlib.goWGRecordSet(sResult).Value.ToString & "</a>"
+                End If
 
             Case Else
                 getTdFieldValue = "&nbsp;"
