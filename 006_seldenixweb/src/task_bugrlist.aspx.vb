@@ -269,8 +269,10 @@ Partial Public Class task_bugrlist
 
                 End If
             Case "bugroutline"
-                If objList.gsWGShowType <> "" Then
+                If objList.gsWGShowType = "CSV" Then
                     getTdFieldValue = objList.goWGRecordSet(aField(0)).Value.ToString
+                ElseIf objList.gsWGShowType <> "" Then
+                    getTdFieldValue = Utils.HtmlEncode(objList.goWGRecordSet(aField(0)).Value.ToString & "")
                 Else
                     ' The full encoded outline goes in the tooltip, while the visible text is cut
                     ' to 30 by GetBrief.
