@@ -281,8 +281,10 @@ Public Class task_view_work
                     sGuidListString3=sGuidListString3 & objList3.goWGRecordSet("gguid").Value.tostring
                 End If
             Case "bugroutline"
-                If objList3.gsWGShowType <> "" Then
+                If objList3.gsWGShowType = "CSV" Then
                     tdValue = objList3.goWGRecordSet(Value).Value.tostring
+                ElseIf objList3.gsWGShowType <> "" Then
+                    tdValue = HtmlEncode(objList3.goWGRecordSet(Value).Value.tostring & "")
                 Else
                     tdValue = "<font title=""" & HtmlEncode(objList3.goWGRecordSet(Value).Value.tostring) & """>" & getBrief(HtmlEncode(objList3.goWGRecordSet(Value).Value.tostring & ""), 30) & "</font>"
                 End If
