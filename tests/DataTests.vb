@@ -45,7 +45,7 @@ Public Class DataTests
 
 End Class
 
-' Issue 4: list pages behind the licence check show the seeded rows.
+' List pages behind the licence check show the seeded rows.
 Public Class ListPageTests
     <Fact>
     Public Sub InfoListAndUserListShowSeededRows()
