@@ -11,19 +11,19 @@ Partial Public Class WorkflowPage
         ' A record with a null state passes whatever sState is given.
         sSQL = sSQL & " and (state='" & WKSSqlText(sState) & "' or state is null)"
 
-        Dim haupt_ok
+        Dim bForceLock
         ' Any action type containing EDITP or UNLOCK skips the lock and state check and takes
         ' the lock even if another user holds it.
-        haupt_ok = InStr(sActionType, "EDITP") > 0 Or InStr(sActionType, "UNLOCK") > 0
-        If haupt_ok Or Database.getSQLCount2(, sSQL) > 0 Then
+        bForceLock = InStr(sActionType, "EDITP") > 0 Or InStr(sActionType, "UNLOCK") > 0
+        If bForceLock Or Database.getSQLCount2(, sSQL) > 0 Then
             sSQL = "update " & sObjTable & " set lockuguid='" & WKSSqlText(getLoginInfo("gguid")) & "',locktime=" & SDateTimeEnc(Now)
             sSQL = sSQL & " where gguid='" & WKSSqlText(sObjGuid) & "'"
-            If Not haupt_ok Then
+            If Not bForceLock Then
                 sSQL = sSQL & " and (lockuguid is null or lockuguid='' or lockuguid='" & WKSSqlText(getLoginInfo("gguid")) & "')"
             End If
             Database.ExecuteSQL(, sSQL)
             sSQL = "select count(*) from " & sObjTable & " where gguid='" & WKSSqlText(sObjGuid) & "' and lockuguid='" & WKSSqlText(getLoginInfo("gguid")) & "'"
-            WKSLockObject = haupt_ok Or Database.getSQLCount2(, sSQL) > 0
+            WKSLockObject = bForceLock Or Database.getSQLCount2(, sSQL) > 0
         Else
             WKSLockObject = False
         End If
@@ -42,17 +42,17 @@ Partial Public Class WorkflowPage
         sSQL = sSQL & " and (prm_works.state='" & WKSSqlText(sState) & "' or prm_works.state is null)"
 
 
-        Dim haupt_ok
-        haupt_ok = InStr(sActionType, "EDITP") > 0 Or InStr(sActionType, "UNLOCK") > 0
-        If haupt_ok Or Database.getSQLCount2(, sSQL) > 0 Then
+        Dim bForceLock
+        bForceLock = InStr(sActionType, "EDITP") > 0 Or InStr(sActionType, "UNLOCK") > 0
+        If bForceLock Or Database.getSQLCount2(, sSQL) > 0 Then
             sSQL = "update " & sObjTable & " set lockuguid='" & WKSSqlText(getLoginInfo("gguid")) & "',locktime=" & SDateTimeEnc(Now)
             sSQL = sSQL & " where gguid='" & WKSSqlText(sObjGuid) & "'"
-            If Not haupt_ok Then
+            If Not bForceLock Then
                 sSQL = sSQL & " and (lockuguid is null or lockuguid='' or lockuguid='" & WKSSqlText(getLoginInfo("gguid")) & "')"
             End If
             Database.ExecuteSQL(, sSQL)
             sSQL = "select count(*) from " & sObjTable & " where gguid='" & WKSSqlText(sObjGuid) & "' and lockuguid='" & WKSSqlText(getLoginInfo("gguid")) & "'"
-            WKSLockObjectReport = haupt_ok Or Database.getSQLCount2(, sSQL) > 0
+            WKSLockObjectReport = bForceLock Or Database.getSQLCount2(, sSQL) > 0
         Else
             WKSLockObjectReport = False
         End If
@@ -63,9 +63,9 @@ Partial Public Class WorkflowPage
         Dim sSQL = "select count(*) from " & sObjTable
         sSQL = sSQL & " where gguid='" & WKSSqlText(sObjGuid) & "' and (lockuguid is null or lockuguid='' or lockuguid='" & WKSSqlText(getLoginInfo("gguid")) & "')"
 
-        Dim haupt_ok
-        haupt_ok = InStr(sActionType, "EDITP") > 0 Or InStr(sActionType, "UNLOCK") > 0
-        If haupt_ok Or Database.getSQLCount2(, sSQL) > 0 Then
+        Dim bForceLock
+        bForceLock = InStr(sActionType, "EDITP") > 0 Or InStr(sActionType, "UNLOCK") > 0
+        If bForceLock Or Database.getSQLCount2(, sSQL) > 0 Then
             ' The lock is cleared to an empty string, which the lock checks treat the same as
             ' null. locktime is kept.
             sSQL = "update " & sObjTable & " set lockuguid='' where gguid='" & WKSSqlText(sObjGuid) & "'"
