@@ -115,11 +115,11 @@ Partial Public Module utils
             lsEstimateStartDate = (rst2("startdate").value).ToString & ""
             lsEstimateFinishDate = (rst2("estimate_finishdate").value).ToString & ""
 
-            estimate_size = If(IsNumeric((rst2("estimate_size").value).ToString & ""), CLng((rst2("estimate_size").value).ToString & ""), 0L)
-            estimate_worktime = If(IsNumeric((rst2("estimate_worktime").value).ToString & ""), CLng((rst2("estimate_worktime").value).ToString & ""), 0L)
-            new_worktime_warp = If(IsNumeric((rst2("new_worktime_warp").value).ToString & ""), CLng((rst2("new_worktime_warp").value).ToString & ""), 0L)
-            new_span_warp = If(IsNumeric((rst2("new_span_warp").value).ToString & ""), CLng((rst2("new_span_warp").value).ToString & ""), 0L)
-            new_max_worktime = If(IsNumeric((rst2("new_max_worktime").value).ToString & ""), CLng((rst2("new_max_worktime").value).ToString & ""), 0L)
+            estimate_size = CLng(dealNulltoZeroGlobal((rst2("estimate_size").value).ToString & ""))
+            estimate_worktime = CLng(dealNulltoZeroGlobal((rst2("estimate_worktime").value).ToString & ""))
+            new_worktime_warp = CLng(dealNulltoZeroGlobal((rst2("new_worktime_warp").value).ToString & ""))
+            new_span_warp = CLng(dealNulltoZeroGlobal((rst2("new_span_warp").value).ToString & ""))
+            new_max_worktime = CLng(dealNulltoZeroGlobal((rst2("new_max_worktime").value).ToString & ""))
             iscontrol = (rst2("iscontrol").value).ToString & ""
         Else
             lsEstimateStartDate = getProjVerValue(pguid, vguid, "planstartdate") & ""
