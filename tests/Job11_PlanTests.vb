@@ -88,8 +88,41 @@ Public Class Job11_PlanTests
             "vguid="""" taskphase=""TPCODING"" tasktp=""workcate__DEV"" caltype="""" priority=""NORMAL"" severity=""AVERAGE"" isdirectory=""N"" ifupdate=""Y""/></planlist></request>"
         Assert.Contains("type=""LoginError""", b.PostPage("pprm/excelplan.aspx", x.Replace("{PWD}", "wrong")))
         Assert.DoesNotContain("J11 From excel", b.GetPage("pprm/plan_list.aspx", "lastpcd=" & p))
+        ' The refused call signs its browser in as no one.
+        Dim o As New Site
+        o.GetPage("login.aspx")
+        Site.PassLicence()
+        Assert.Contains("type=""LoginError""", o.PostPage("pprm/excelplan.aspx", x.Replace("{PWD}", "wrong")))
+        o.GetPage("pprm/plan_list.aspx", "lastpcd=" & p)
+        Assert.Contains("Location: /prm/login.aspx", o.Headers)
         Assert.Contains("type=""UpdateSuccess""", b.PostPage("pprm/excelplan.aspx", x.Replace("{PWD}", "admin")))
         Assert.Contains("J11 From excel", b.GetPage("pprm/plan_list.aspx", "lastpcd=" & p))
+    End Sub
+
+    <Fact>
+    Public Sub ExcelSavesKeepToTheCallersProjectAndRights()
+        Dim b As Site = Site.Admin()
+        Dim p As String = PageForm.AddProject(b, "J11 Excel rights")
+        ' Requests, test cases and defects are saved by whoever may add them in the project, and by no plain user.
+        CType(Site.Host().InSite(GetType(UserProbe)), UserProbe).AddUser("J11XLS", "pw11")
+        For Each a As String() In New String()() {New String() {"request", "reqr"}, New String() {"testcase", "chkr"}, New String() {"defect", "bugr"}}
+            Dim x As String = "<request ucd=""{UCD}"" lang=""res_1250"" action=""" & a(0) & "_save"" projguid=""" & p & """><" & a(0) & "_list><" & a(0) & " " & a(1) & "cd="""" " & a(1) & "tp="""" " & _
+                a(1) & "outline=""J11 row"" projphase=""TPCODING"" priority=""NORMAL"" severity=""AVERAGE"" version="""" module="""" reqrenv="""" testenv="""" softenv="""" hardenv="""" testlanguage="""" " & _
+                "reappear="""" willdate="""" reqrdesigndesc="""" reqrexpectation="""" chkrtestdesc="""" chkrexpectation="""" bugrdesc=""""/></" & a(0) & "_list></request>"
+            Assert.Contains("type=""SaveError""", b.PostPage("pprm/excelplan.aspx", x.Replace("{UCD}", "J11XLS"" pwd=""pw11")))
+            Assert.Contains("type=""UpdateSuccess""", b.PostPage("pprm/excelplan.aspx", x.Replace("{UCD}", "ADMIN"" pwd=""admin")))
+        Next
+        ' An old plan list that holds another project's tasks neither deletes nor changes them.
+        Dim p2 As String = PageForm.AddProject(b, "J11 Excel other")
+        Dim tA As String = AddTask(b, p2, "", "J11 Other kept", "workcate__DEV", "2026-05-04", "2026-05-08", "16")
+        Dim tB As String = AddTask(b, p2, "", "J11 Other named", "workcate__DEV", "2026-05-04", "2026-05-08", "16")
+        Assert.Contains("type=""UpdateSuccess""", b.PostPage("pprm/excelplan.aspx", "<request ucd=""ADMIN"" pwd=""admin"" lang=""res_1250"" action=""excelplan_save"" projguid=""" & p & """ selstate="""" planchangereason=""xls"">" & _
+            "<oldplanlist><plan gguid=""" & tA & """/><plan gguid=""" & tB & """/></oldplanlist><planlist><plan gguid=""" & tB & """ level=""1"" starttime=""2026-05-04"" endtime=""2026-05-08"" worktime=""16"" progress=""0"" taskmemo="""" " & _
+            "taskname=""J11 Renamed"" testuguid=""" & PlanAdmin & """ masteruguid=""" & PlanAdmin & """ checkuguid=""" & PlanAdmin & """ state=""P"" iftrace=""Y"" " & _
+            "vguid="""" taskphase=""TPCODING"" tasktp=""workcate__DEV"" caltype="""" priority=""NORMAL"" severity=""AVERAGE"" isdirectory="""" ifupdate=""Y""/></planlist></request>"))
+        Dim sOther As String = b.GetPage("pprm/plan_list.aspx", "lastpcd=" & p2)
+        Assert.Contains("J11 Other kept", sOther)
+        Assert.Contains("J11 Other named", sOther)
     End Sub
 
     <Fact>

@@ -32,12 +32,12 @@ Public Class excelplan
             '登陆信息存入cookie
             HttpContext.Current.Response.Cookies("USERLANG").Item("lang") = lang
             utils.setSessionInfo("USERLANG", "lang", lang)
-            HttpContext.Current.Response.Cookies("USERLOGIN").Item("guid") = uguid
-            utils.setSessionInfo("USERLOGIN", "guid", uguid)
             Dim sql As String = "select count(*) as count from sys_user where ucd='" & SQLStrEnc(ucd) & "' and pwd='" & SQLStrEnc(utils.DordatraEncode(pwd)) & "'"
             If db.getSQLCount2("", sql) <= 0 Then
                 Throw New seldenix.business.SeldenixException("LoginError", 999, "", utils.getRes("excelplan_res", "LOGINERROR"), 0, 0)
             End If
+            HttpContext.Current.Response.Cookies("USERLOGIN").Item("guid") = uguid
+            utils.setSessionInfo("USERLOGIN", "guid", uguid)
             '取得操作行为
             action = xElmRequest.GetAttribute("action")
             Select Case LCase(action)
@@ -314,6 +314,10 @@ old1:
                     Dim rCount As Integer
                     Dim Requestlist As XmlElement
                     pguid = xElmRequest.GetAttribute("projguid")
+                    VerifyProjectValid(pguid)
+                    If utils.getUPerm(uguid, pguid, "reqr_radmin") = False Then
+                        Throw New seldenix.business.SeldenixException("SaveError", 999, pguid, utils.getRes("excelplan_res", "ManInvalid"), 0, 0)
+                    End If
                     rCount = 0
                     For Each Requestlist In xDocRequest.GetElementsByTagName("request")
                         If LCase(Requestlist.ParentNode.Name) = "request_list" Then
@@ -328,6 +332,10 @@ old1:
                     Dim rCount As Integer
                     Dim Requestlist As XmlElement
                     pguid = xElmRequest.GetAttribute("projguid")
+                    VerifyProjectValid(pguid)
+                    If utils.getUPerm(uguid, pguid, "chkr_cadmin") = False Then
+                        Throw New seldenix.business.SeldenixException("SaveError", 999, pguid, utils.getRes("excelplan_res", "ManInvalid"), 0, 0)
+                    End If
                     rCount = 0
                     For Each Requestlist In xDocRequest.GetElementsByTagName("testcase")
                         If LCase(Requestlist.ParentNode.Name) = "testcase_list" Then
@@ -342,6 +350,10 @@ old1:
                     Dim rCount As Integer
                     Dim Requestlist As XmlElement
                     pguid = xElmRequest.GetAttribute("projguid")
+                    VerifyProjectValid(pguid)
+                    If utils.getUPerm(uguid, pguid, "bugr_badmin") = False Then
+                        Throw New seldenix.business.SeldenixException("SaveError", 999, pguid, utils.getRes("excelplan_res", "ManInvalid"), 0, 0)
+                    End If
                     rCount = 0
                     For Each Requestlist In xDocRequest.GetElementsByTagName("defect")
                         If LCase(Requestlist.ParentNode.Name) = "defect_list" Then
@@ -732,9 +744,9 @@ old1:
                         ",mtime=" & utils.SDateTimeEnc(utils.GetNowTime()) & _
                         ",pduration=" & Math.Round(CDbl(worktime), 1) & "*60,pdurationfmt=1" & "," & _
                         "iftrace='" & SQLStrEnc(iftrace) & _
-                        "',priority=" & utils.SqlEncodeUnicode(taskpriority) & ",severity=" & utils.SqlEncodeUnicode(taskseverity) & ",tlevel=" & iflevel & ",pspandate=" & sSpanDate & ",ptaskoverload=" & arrCAT & " where gguid='" & SQLStrEnc(tGGUID) & "'" & vbCrLf
+                        "',priority=" & utils.SqlEncodeUnicode(taskpriority) & ",severity=" & utils.SqlEncodeUnicode(taskseverity) & ",tlevel=" & iflevel & ",pspandate=" & sSpanDate & ",ptaskoverload=" & arrCAT & " where gguid='" & SQLStrEnc(tGGUID) & "' and pguid='" & SQLStrEnc(pguid) & "'" & vbCrLf
             Else    '如果相关信息木有改过则更新tlevel
-                SqlTotal = SqlTotal & "update prm_task set gguidp ='" & SQLStrEnc(tParentGguid) & "',tasktp ='" & SQLStrEnc(tasktp) & "',sortid ='" & sortid & "',tlevel=" & iflevel & " where gguid='" & SQLStrEnc(tGGUID) & "'" & vbCrLf
+                SqlTotal = SqlTotal & "update prm_task set gguidp ='" & SQLStrEnc(tParentGguid) & "',tasktp ='" & SQLStrEnc(tasktp) & "',sortid ='" & sortid & "',tlevel=" & iflevel & " where gguid='" & SQLStrEnc(tGGUID) & "' and pguid='" & SQLStrEnc(pguid) & "'" & vbCrLf
             End If
             ExecSQLCmd(SqlTotal)
             otask.DeleteRelationAndInsertSelf(pguid, tGGUID)
@@ -874,8 +886,8 @@ old1:
         End If
 
         SqlTotal = ""
-        SqlTotal = SqlTotal + "delete from prm_task_relation where parentguid='" & SQLStrEnc(tguid) & "' or childguid='" & SQLStrEnc(tguid) & "'" & vbCrLf
-        SqlTotal = SqlTotal & "delete from prm_task where gguid='" & SQLStrEnc(tguid) & "'" & vbCrLf
+        SqlTotal = SqlTotal + "delete from prm_task_relation where pguid='" & SQLStrEnc(pguid) & "' and (parentguid='" & SQLStrEnc(tguid) & "' or childguid='" & SQLStrEnc(tguid) & "')" & vbCrLf
+        SqlTotal = SqlTotal & "delete from prm_task where gguid='" & SQLStrEnc(tguid) & "' and pguid='" & SQLStrEnc(pguid) & "'" & vbCrLf
         ExecSQLCmd(SqlTotal)
     End Sub
 
