@@ -2,6 +2,15 @@ Imports Xunit
 Imports System.Collections.Generic
 Imports seldenix.common
 
+' Runs in the site's domain: an answer of the daily library that no page asks for.
+Public Class J13Daily
+    Inherits MarshalByRefObject
+
+    Public Function WorkTypeCanDel(ByVal sType As String) As Integer
+        Return CInt(New seldenix.business.daily().WorkTypeCanDel(sType))
+    End Function
+End Class
+
 ' Job 13: daily reports written and checked (drpt_edit, drpt_showtask, drpt_check, drpt_search,
 ' drpt_checkbydate, drpt_monthrpt, rpt_daily_review), levels, staff and work rates.
 Public Class Job13_DailyTests
@@ -127,6 +136,8 @@ Public Class Job13_DailyTests
         s = b.PostPage("pdaily/techlevel_list.aspx", ServerForm(s, "__EVENTTARGET=" & PageForm.Find(s, "J13 Senior[\s\S]*?__doPostBack\(&#39;([^&]*)&#39;,&#39;&#39;\)"">X<")))
         Assert.Contains(Res("pdaily_res", "mslevelDel"), s)
         Assert.Contains("J13 Senior", s)
+        ' A work type of the reference data (order 1) is not one that may be deleted.
+        Assert.Equal(2, CType(Site.Host().InSite(GetType(J13Daily)), J13Daily).WorkTypeCanDel("workcate__DEV"))
         ' The overtime rate of the default calendar (second work style) changes.
         Assert.Matches("<TD[^>]*>1\.75</TD>", b.GetPage("pdaily/workrate_config.aspx", "saction=mod&lstcalendar=CAL_DEFAULT&memo1=1.75"))
     End Sub

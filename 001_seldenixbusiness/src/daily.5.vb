@@ -145,7 +145,7 @@ Partial Public Class daily
         workFlag(5) = 1
         workFlag(6) = 4
 
-        If CDbl(rs.Fields("wcorder").Value.ToString) > 7 Then
+        If CDbl(getWorkCateValue(worktype, "wcorder")) > 7 Then
            WorkTypeCanDel = 1
         Else
            WorkTypeCanDel = 2
