@@ -162,7 +162,10 @@ Public Class Job13_DailyTests
         Dim sConfirm As String = b.PostPage("pdaily/drpt_monthconfirm.aspx", sMonth & "&sear=search")
         k = PageForm.Find(sConfirm, "name=uguid(\d+) id=uguid\d+ value='" & PlanAdmin)
         b.PostPage("pdaily/drpt_monthconfirm.aspx", PageForm.Fields(sConfirm, "frmConfirm", "submi=submit", "checkbox" & k & "=Y"), PageForm.Find(sConfirm, "drpt_monthconfirm\.aspx\?(i=\d+)"))
-        Assert.DoesNotContain("Administrator", b.PostPage("pdaily/drpt_monthreview.aspx", sMonth & "&sear=search"))
+        ' The review lists the user without the score until the manager has checked it.
+        Dim sReview As String = b.PostPage("pdaily/drpt_monthreview.aspx", sMonth & "&sear=search")
+        Assert.Contains("Administrator", sReview)
+        Assert.DoesNotMatch("Administrator[\s\S]*?9\.3", sReview)
         s = b.PostPage("pdaily/drpt_monthcheck_gm.aspx", sMonth & "&sear=search")
         k = PageForm.Find(s, "name=uguid(\d+) id=uguid\d+ value='" & PlanAdmin)
         b.PostPage("pdaily/drpt_monthcheck_gm.aspx", PageForm.Fields(s, "frmCheck", "submi=submit", "gmcheckbox" & k & "=Y"), PageForm.Find(s, "drpt_monthcheck_gm\.aspx\?(i=\d+)"))

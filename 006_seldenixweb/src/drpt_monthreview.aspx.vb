@@ -35,7 +35,7 @@ Inherits System.Web.UI.Page
 		uguid=utils.getLoginInfo("gguid")
 		call GetUserNm(uguid,ucode,uname)
 		PermEnd("","g_nodrbrow")
-	   ' Each filter ends in " AND " so it can sit directly before the month condition. An empty
+	   ' Each filter ends in " AND " so it can sit directly before the validity condition. An empty
 	   ' filter lists every valid user.
 	   IF utils.getPerm("", "sys_mreportview") then
 			   sWhere="" 
@@ -73,8 +73,8 @@ Inherits System.Web.UI.Page
 			call getReportDuration(sYear & "/" & sMonth & "/1", sdate1, sdate2)
 			syearmonth = sYear & Right("00" & sMonth, 2)
 		End if
-		strSql = "SELECT c.gguid,c.ucd,c.uname AS buname,c.worknumber AS bworknumber ,c.teclevel AS btechlevel,c.headshiplevel AS bheadshiplevel, c.status,a.* FROM sys_user AS c LEFT JOIN month_score AS a ON a.uguid=c.gguid " & _
-		"WHERE " & sWhere & " a.yearmonth=" & SqlEncodeUnicode(syearmonth) & " AND a.checked='Y' AND c.isvalid='Y'  ORDER BY c.worknumber,c.ucd "
+		strSql = "SELECT c.gguid,c.ucd,c.uname AS buname,c.worknumber AS bworknumber ,c.teclevel AS btechlevel,c.headshiplevel AS bheadshiplevel, c.status,a.* FROM sys_user AS c LEFT JOIN month_score AS a ON a.uguid=c.gguid AND a.yearmonth=" & SqlEncodeUnicode(syearmonth) & " AND a.checked='Y' " & _
+		"WHERE " & sWhere & " c.isvalid='Y'  ORDER BY c.worknumber,c.ucd "
 
 		' On a query failure the page writes the error text and stops.
 		if OpenDbRst("",strSql,objrst,true) <> 0 Then
@@ -150,7 +150,7 @@ Inherits System.Web.UI.Page
             
 		    strhtml = strhtml & "'><A href=javascript:openwin800('drpt_monthrpt.aspx?seluguid=" & Objrst("gguid").Value.ToString() & "&datStartDate=" & sdate1 & "&datFinishDate=" & sdate2 & "');>"
 '实际工时聚人员
-			if Not(Objrst("wtcalculate").Value.ToString() = "") and not(swtcalculate2 = Objrst("wtcalculate").Value.ToString()) then
+			if Not(Objrst("wtcalculate").Value.ToString() = "") AndAlso not(swtcalculate2 = Objrst("wtcalculate").Value.ToString()) then
 				strhtml = strhtml & "<font color=red>"
 			end if 
 			if sncheck>0  then
