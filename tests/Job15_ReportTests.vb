@@ -23,6 +23,18 @@ Public Class Job15Seed
         Exec("insert into daily_workcontent(gguid,tcguid,wcate,worktime,isovertime) values (?,?,?,?,'N')", "{" & Guid.NewGuid().ToString().ToUpper() & "}", sDGuid, sType, iMinutes)
         Exec("insert into bugr(gguid,pguid,vguid,bugroutline,projphase,bugroccurphase,weight,severity,bugrtp,bugrcausestyle) values (?,?,'',?,?,?,?,'SERIOUS','FUNC','CODE')", "{" & Guid.NewGuid().ToString().ToUpper() & "}", sPGuid, sTask, sPhase, sPhase, iBugWeight)
     End Sub
+
+    ' What a pie of one slice with this legend label writes.
+    Public Function Pie(ByVal sLabel As String) As String
+        Dim w As New IO.StringWriter
+        System.Web.HttpContext.Current = New System.Web.HttpContext(New System.Web.Hosting.SimpleWorkerRequest("login.aspx", "", w))
+        Dim o As New seldenix.common.vml3dpie
+        o.garrVMLData = New Object() {1}
+        o.garrVMLLegend = New Object() {sLabel}
+        o.VMLDraw3DPie()
+        System.Web.HttpContext.Current.Response.Flush()
+        Return w.ToString()
+    End Function
 End Class
 
 ' Job 15: the reports and charts, computed from a project's figures and from the research answers entered on cmm_research.
@@ -65,6 +77,10 @@ Public Class Job15_ReportTests
         Assert.Contains("Type total 2 _ 2 _ 1 _ 3 ", Text(sEffort))
         Assert.Contains("Coding 2 100% 25% 300% ", Text(sEffort))
         Assert.Contains("Coding: 2", sEffort)
+        ' A legend label with an apostrophe stays whole in the slice's title and in the legend.
+        Dim sPie As String = s.Pie("Users' tests")
+        Assert.Contains("title='Users&#39; tests", sPie)
+        Assert.Contains(">Users&#39; tests", sPie)
         ' Quality: bug weights by phase, bugs per hour, by severity, and the VML bars.
         Dim sQuality As String = Text(b.PostPage("pman/quality_report.aspx", Site.Form("selProj", p, "selVer", "")))
         Assert.Contains("Coding _ _ _ 3 3 3 100.00% 85.00% 17.65% ", sQuality)
