@@ -189,6 +189,29 @@ Public Class Job09_BugRecordTests
         Assert.Contains("1 records", b.GetPage("pprm/bugr_list.aspx"))
     End Sub
 
+    ' The admin of one project sees its names as written on the copy form, and neither copies a
+    ' report of another project nor lists that report's requirements.
+    <Fact>
+    Public Sub ProjectAdminReachesOnlyHisOwnProjectsReportsAndSeesItsNamesAsWritten()
+        Dim sGuid As String = Nothing
+        Dim u As Site = UserProbe.SignIn("J09PADM", "pw", sGuid)
+        Dim b As Site = Site.Admin()
+        Dim pMine As String() = NewProject(b, "J09 mine", "R&D", "Q&A")
+        Form(b, "pman/proj_edit.aspx", "acttype=MODIFY&act=EDIT&pguid=" & Q(pMine(0)), "frmprojadd").SetField("padmin", sGuid).Submit(b)
+        Dim sMine As String = NewBug(b, pMine(1), "My crash", "Bang")
+        Dim pTheirs As String() = NewProject(b, "J09 theirs", "V1.0", "Core")
+        Dim sTheirs As String = NewBug(b, pTheirs(1), "Their crash", "Boom")
+        Dim sForm As String = u.GetPage("pprm/bugr_copy.aspx", "pguid=" & Q(pMine(0)) & "&bguid=" & Q(sMine))
+        Assert.Contains(">R&amp;D</font>", sForm)
+        Assert.Contains(">Q&amp;A</font>", sForm)
+        Assert.DoesNotContain("Bug copy success", u.PostPage("pprm/bugr_copy.aspx", Site.Form("iscopy", "Y", "version", pMine(1), "module", pMine(2), "language", "EN"), "pguid=" & Q(pMine(0)) & "&bguid=" & Q(sTheirs)))
+        Assert.Equal(1, Regex.Matches(b.GetPage("pprm/bugr_list.aspx", "kwd=Their+crash"), "title=""Their crash""").Count)
+        Form(b, "pprm/bugr_edit.aspx", "bguid=" & Q(sTheirs) & "&state=N&acttype=CONVERT&act=B_CONVERT_Z", "frmbgadd").SetField("checkresult", "A feature").Submit(b)
+        Assert.Matches("showdetailreqr\(\d+", b.GetPage("pprm/bugr_link_reqr.aspx", "bguid=" & Q(sTheirs)))
+        Assert.DoesNotMatch("showdetailreqr\(\d+", u.GetPage("pprm/bugr_link_reqr.aspx", "pguid=" & Q(pMine(0)) & "&bguid=" & Q(sTheirs)))
+        UserProbe.SignOut(u)
+    End Sub
+
     ' A bug turned into a requirement keeps its description (through the field codec) and its
     ' user-defined field, and the requirement links back to it.
     <Fact>

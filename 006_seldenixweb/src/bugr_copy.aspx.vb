@@ -48,7 +48,8 @@ Public Class bugr_copy
             msPGuid = Trim(Request.QueryString("curpguid") & "")
         End If
         msPName = common.utils.getProjValue(msPGuid, "pname")
-        ' Copying needs bugr_badmin on the resolved project.
+        ' Copying needs bugr_badmin on the resolved project, and only a report of that project is
+        ' read.
         If Not common.utils.getPerm(msPGuid, "bugr_badmin") Then
             common.utils.NoPermEnd(msPGuid, "bugr_badmin")
         End If
@@ -59,7 +60,7 @@ Public Class bugr_copy
             sBugrGuid = Request.Form("bguid") & ""
         End If
 
-        strSql = "select * from bugr where gguid=" & common.utils.SqlEncode(sBugrGuid)
+        strSql = "select * from bugr where gguid=" & common.utils.SqlEncode(sBugrGuid) & " and pguid=" & common.utils.SqlEncode(msPGuid)
         ' Any nonzero return from OpenDbRst is treated as failure and ends the response.
         If common.db.OpenDbRst("", strSql, objRst, False) <> 0 Then
             Response.Write("DataBase Error!")
@@ -281,7 +282,7 @@ Public Class bugr_copy
                                 version = "black"
                             End If
 
-                            sHtml = sHtml & "<td width=""33%""><font color=""" & version & """><input type=checkbox name=version id=version value=""" & vClone(i)(0) & """>" & vClone(i)(1) & "</font></td>"
+                            sHtml = sHtml & "<td width=""33%""><font color=""" & version & """><input type=checkbox name=version id=version value=""" & vClone(i)(0) & """>" & common.utils.HtmlEncode(vClone(i)(1)) & "</font></td>"
                         Else
                             sHtml = sHtml & "<td width=""33%"">&nbsp;</td>"
                         End If
@@ -300,9 +301,9 @@ Public Class bugr_copy
                             ' A module at level 1 gets the bullet image; other levels are indented
                             ' by PModLeftSpace.
                             If aPMod(i)(0) = 1 Then
-                                sHtml = sHtml & "<img src=""../images/point.gif"" WIDTH=""13"" HEIGHT=""13"">&nbsp;<input type=checkbox name=module id=module value=""" & aPMod(i)(2) & """><font color=""" & version & """>" & aPMod(i)(4) & "</font>"
+                                sHtml = sHtml & "<img src=""../images/point.gif"" WIDTH=""13"" HEIGHT=""13"">&nbsp;<input type=checkbox name=module id=module value=""" & aPMod(i)(2) & """><font color=""" & version & """>" & common.utils.HtmlEncode(aPMod(i)(4)) & "</font>"
                             Else
-                                sHtml = sHtml & seldenix.common.utils.PModLeftSpace(aPMod(i)(0)) & "<input type=checkbox name=module id=module value=""" & aPMod(i)(2) & """><font color=""" & version & """>" & aPMod(i)(4) & "</font>"
+                                sHtml = sHtml & seldenix.common.utils.PModLeftSpace(aPMod(i)(0)) & "<input type=checkbox name=module id=module value=""" & aPMod(i)(2) & """><font color=""" & version & """>" & common.utils.HtmlEncode(aPMod(i)(4)) & "</font>"
                             End If
                             sHtml = sHtml & "</td>"
                         Else
@@ -319,7 +320,7 @@ Public Class bugr_copy
                             Else
                                 version = "black"
                             End If
-                            sHtml = sHtml & "<td width=""33%""><input type=checkbox name=language id=language value=""" & aLang(i)(0) & """><font color=""" & version & """>" & aLang(i)(1) & "</font></td>"
+                            sHtml = sHtml & "<td width=""33%""><input type=checkbox name=language id=language value=""" & aLang(i)(0) & """><font color=""" & version & """>" & common.utils.HtmlEncode(aLang(i)(1)) & "</font></td>"
                         Else
                             sHtml = sHtml & "<td width=""33%"">&nbsp;</td>"
                         End If
@@ -332,7 +333,7 @@ Public Class bugr_copy
                 Next
             End If
         Else
-            ' When no report matches the guid, only the no-record message is set.
+            ' When no report of the project matches the guid, only the no-record message is set.
             sNoRecordMsg = common.utils.getRes("pub_res", "gsMSG_ComNoRecord")
         End If
 
