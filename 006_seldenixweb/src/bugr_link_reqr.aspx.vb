@@ -88,7 +88,8 @@ Public Class bugr_link_reqr
         listlib.WGAddSearch("uguid", "text", sUGuid)
 
         '构造SQL
-        strWhere = "bugrguid='" & Replace(sBguid, "'", "''") & "' and state <>''"
+        ' Only requirements of the project whose rights were checked above are listed.
+        strWhere = "bugrguid='" & Replace(sBguid, "'", "''") & "' and reqr.pguid='" & Replace(msPGuid, "'", "''") & "' and state <>''"
 
         '权限（缺省为可查看所有人）
         If Not utils.getPerm(msPGuid, "reqr_rallbrow") Then
