@@ -62,6 +62,14 @@ Public Class Job16_CustomerTests
         Dim b As Site = Site.Admin()
         Dim sKept As String = AddCustomer(b, "J16 Kept", "CUSTOMER", "country_CN_SH")
         b.PostPage("pcrm/cevent_edit.aspx", Site.Form("txtcustid1", sKept, "eoutline", "J16 call", "eventtype", "PHONE", "eventdate", "2026-04-01", "custmember", Site.AdminGuid), "acttype=SUBMIT&act=ADD&submit=Y&" & Q(sKept))
+        ' A user without event rights who is not the event's member neither edits nor deletes it.
+        Dim sEvent As String = Uri.EscapeDataString(Regex.Match(b.GetPage("pcrm/cust_link_event.aspx", Q(sKept)), "showdetailcevent\('([^']+)'").Groups(1).Value)
+        Dim sGuid As String = Nothing
+        Dim u As Site = UserProbe.SignIn("J16U", "pw", sGuid)
+        u.PostPage("pcrm/cevent_edit.aspx", Site.Form("txtcustid1", sKept, "eoutline", "J16 changed", "eventtype", "PHONE", "eventdate", "2026-04-01", "custmember", sGuid), "acttype=MODIFY&act=EDIT&submit=Y&eguid=" & sEvent)
+        u.GetPage("pcrm/cevent_edit.aspx", "acttype=DELETE&act=DELETE&eguid=" & sEvent)
+        UserProbe.SignOut(u)
+        Assert.Contains("J16 call", b.GetPage("pcrm/cevent_edit.aspx", "eguid=" & sEvent))
         Dim sGone As String = AddCustomer(b, "J16 Gone", "CUSTOMER", "country_CN_SH")
         Assert.Contains("Cust D error event", b.GetPage("pcrm/cust_edit.aspx", "acttype=DELETE&act=DELETE&" & Q(sKept)))
         b.GetPage("pcrm/cust_edit.aspx", "acttype=DELETE&act=DELETE&" & Q(sGone))

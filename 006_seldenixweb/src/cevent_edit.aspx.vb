@@ -75,6 +75,11 @@ Public Class cevent_edit : Inherits System.Web.UI.Page
 
         bDeleteFlag = False
 
+        ' Editing or deleting an event needs cust_eventadmin or being its member, as on the list page.
+        If (sAction = "EDIT" Or sAction = "DELETE") AndAlso Not utils.getPerm("", "cust_eventadmin") AndAlso getSQLCount2("", "select count(gguid) from cust_event where gguid='" & Replace(eguid & "", "'", "''") & "' and custmember='" & Replace(utils.getLoginInfo("gguid") & "", "'", "''") & "'") = 0 Then
+            utils.NoPermEnd("", "cust_eventadmin")
+        End If
+
         oEdit.WEInit(cguid, "frmbgadd", "../")
 
         oEdit.WEResetActionsArray(4)
