@@ -72,6 +72,11 @@ Public Class Job19_MessagesTests
         Dim v As Site = UserProbe.SignIn("J19E", "pw", sOther)
         Assert.DoesNotContain("act=edit&gguid=", v.GetPage("lib/comment_detail.aspx", "objguid={J19-OBJ}&objtp=BUGR"))
         Assert.Contains("alert('No such record.')", v.GetPage("lib/comment_add.aspx", "act=edit&gguid={J19-NONE}"))
+        ' Nor does the page let him change or delete it.
+        Dim sComment As String = System.Text.RegularExpressions.Regex.Match(sMine, "act=edit&gguid=([^&]+)").Groups(1).Value
+        v.PostPage("lib/comment_add.aspx", "txt_title=J19E+note&ta_Desc=J19E+says", "act=edit&upd=1&gguid=" & sComment & "&objguid={J19-OBJ}&objtp=BUGR")
+        v.GetPage("lib/comment_add.aspx", "act=del&gguid=" & sComment & "&objguid={J19-OBJ}&objtp=BUGR")
+        Assert.Contains("J19D says", u.GetPage("lib/comment_detail.aspx", "objguid={J19-OBJ}&objtp=BUGR"))
         UserProbe.SignOut(u, v)
     End Sub
 

@@ -44,6 +44,11 @@ Public Class comment_add
         sAction = Request.QueryString("act")
         sGguid = Request.QueryString("gguid")
 
+        ' Deleting or editing another author's comment needs g_admin, as on the comment list.
+        If (sAction = "del" Or sAction = "edit") AndAlso Not utils.getPerm("", "g_admin") AndAlso db.getSQLCount2("", "select count(gguid) from prm_comments where gguid=" & utils.SqlEncode(sGguid) & " and uguid<>" & utils.SqlEncode(gUguid)) > 0 Then
+            utils.NoPermEnd("", "g_admin")
+        End If
+
         If sAction = "del" Then
             objUpload.delAllFile("COMMENT", sGguid)
             '删除上传的附件和图片
