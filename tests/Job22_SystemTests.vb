@@ -66,9 +66,14 @@ Public Class Job22_SystemTests
         Assert.Contains(">J22 Sub</a>", b.GetPage("prm_menu.aspx", "m1=" & sHead))
         b.GetPage("app/resbuild.aspx", "frame=fleft&cacheupdate=Y")
         Assert.Contains(">J22 Renamed</a>", b.GetPage("prm_menu.aspx", "m1=" & sHead))
+        ' The admin gives the top entry a new code: the sub entry's form names it as parent.
+        Assert.Equal(sHead, J09Steps.Form(b, "sysconfig/menu_edit.aspx", "action=edit&showcd=&menucd=" & sKid, "frmmenu").Value("mparent"))
+        J09Steps.Form(b, "sysconfig/menu_edit.aspx", "action=edit&showcd=&admin=Y&menucd=" & sHead, "frmmenu").SetField("mcd", "J22TOP").Submit(b)
+        Assert.Equal("J22TOP", J09Steps.Form(b, "sysconfig/menu_edit.aspx", "action=edit&showcd=&menucd=" & sKid, "frmmenu").Value("mparent"))
         b.GetPage("sysconfig/menu_edit.aspx", "action=delete&showcd=&menucd=" & sKid)
-        b.GetPage("sysconfig/menu_edit.aspx", "action=delete&showcd=&menucd=" & sHead)
+        b.GetPage("sysconfig/menu_edit.aspx", "action=delete&showcd=&menucd=J22TOP")
         Assert.DoesNotContain("J22 Top", b.GetPage("sysconfig/menu_list.aspx"))
+
     End Sub
 
     <Fact>

@@ -242,7 +242,7 @@ Public Class menu_edit
 					db.ExecuteSQL("",Sql_Edit_ChildRen)
 					
 					'再做所有子菜单的修改！！！
-					Sql_Querys = "select menucd from sys_menu where menuparent=" & utils.SqlEncode(sMenucd) & ""
+					Sql_Querys = "select menucd from sys_menu where menuparent=" & utils.SqlEncode(sMcd) & ""
 		
 					Call db.OpenDbRst("",Sql_Querys,ORstQuery,True)
 
