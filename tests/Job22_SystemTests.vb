@@ -74,6 +74,10 @@ Public Class Job22_SystemTests
         b.GetPage("sysconfig/menu_edit.aspx", "action=delete&showcd=&menucd=J22TOP")
         Assert.DoesNotContain("J22 Top", b.GetPage("sysconfig/menu_list.aspx"))
 
+        ' A module delete asked under another project leaves that project's module.
+        Dim p As String() = J09Steps.NewProject(b, "J22 Mods", "", "J22 Mod")
+        b.GetPage("sysconfig/menu_list.aspx", "type=delete&pguid=" & J09Steps.Q(J09Steps.NewProject(b, "J22 Other", "", "")(0)) & "&mguid=" & J09Steps.Q(p(2)))
+        Assert.Contains(">J22 Mod (0)</a>", b.GetPage("pprm/pmod_treeshow.aspx", "type=bugr&pguid=" & J09Steps.Q(p(0))))
     End Sub
 
     <Fact>

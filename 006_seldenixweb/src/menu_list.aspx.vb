@@ -177,7 +177,7 @@ Public Class menu_list
                         ExecuteSql("", lSql)
                     End If
 
-                    lSql = "delete from sys_pmodule where gguid=" & SqlEncode(mguid) & ""
+                    lSql = "delete from sys_pmodule where pguid=" & SqlEncode(pguid) & " and gguid=" & SqlEncode(mguid) & ""
                     ExecuteSql("", lSql)
                     resetProjModInfo(pguid, mguid)
                     writeLog2("MODMANAGE", getRes("pman_res", "LOGTP_PMODDEL"), 3, pguid)
