@@ -62,5 +62,9 @@ Public Class Job06_VersionsModulesTests
 
         Assert.Contains("Module delete child", b.GetPage("pman/pmod_edit.aspx", "acttype=DELETE&act=DELETE&pguid=" & p & "&mguid=" & m1))
         Assert.Contains(">J6 Root (0)</a>", b.GetPage("pprm/pmod_treeshow.aspx", "type=bugr&pguid=" & p))
+        ' A delete asked under another project leaves this project's module.
+        Dim m2 As String = AddModule(b, p, "J6 Spare", "")
+        b.GetPage("pman/pmod_list.aspx", "type=delete&pguid=" & AddProject(b, "J6 Other") & "&mguid=" & m2)
+        Assert.Contains(">J6 Spare (0)</a>", b.GetPage("pprm/pmod_treeshow.aspx", "type=bugr&pguid=" & p))
     End Sub
 End Class

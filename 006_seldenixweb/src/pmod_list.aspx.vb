@@ -160,7 +160,7 @@ Public Class pmod_list
 			ExecuteSQL(tMsg, sSQL)
 		end if
 		'删除
-		sSQL = "delete from sys_pmodule where gguid=" & SqlEncode(mguid) & ""
+		sSQL = "delete from sys_pmodule where pguid=" & SqlEncode(pguid) & " and gguid=" & SqlEncode(mguid) & ""
 		tMsg=""
 		ExecuteSQL(tMsg, sSQL)
 		Call resetProjModInfo(pguid,mguid)
