@@ -68,7 +68,7 @@ Public Class message_send
         End If
         
         IF (Action="reply") or (Action="forward") Then 'need get the original message detail to display
-            sSql="select * from user_message where gguid = '" & Replace(sGuid & "", "'", "''") & "'"
+            sSql="select * from user_message where gguid = '" & Replace(sGuid & "", "'", "''") & "' and (receiver='" & Replace(utils.getLoginInfo("guid") & "", "'", "''") & "' or sender='" & Replace(utils.getLoginInfo("guid") & "", "'", "''") & "')"
             db.OpenDbRst("",sSql,objRst,False)
             IF NOT objRst.EOF Then
                 sOriginTitle= objRst.Fields.Item("title").Value
