@@ -36,6 +36,21 @@ Public Class Job19_MessagesTests
         b.PostPage("lib/comment_add.aspx", "txt_title=J19+note&ta_Desc=J19+comment&chkDefaultReceiver=on&uname=" & sGuid2, "act=add&upd=1&objguid=" & sPguid & "&objtp=PROJ")
         Assert.Contains("J19 comment", u1.GetPage("lib/comment_detail.aspx", "objguid=" & sPguid & "&objtp=PROJ"))
         Assert.Contains("J19 Proj==&gt;", u2.GetPage("personal/message_list.aspx"))
+
+        ' A message with an attachment to J19A: J19B neither reads nor quotes it, nor deletes its attachment;
+        ' its sender still reads and forwards it, and his delete (only the receiver's is done) says no success.
+        CType(Site.Host().InSite(GetType(Job20Raw)), Job20Raw).Post("personal/message_send.aspx", "action=send", b.Cookie, _
+            New String() {"uname", sGuid1, "txtTitle", "J19 file", "txtContent", "J19 attached", "Url", ""}, New Object() {"file1", "j19.txt", Text.Encoding.ASCII.GetBytes("a")})
+        Dim sMsg As String = System.Text.RegularExpressions.Regex.Match(u1.GetPage("personal/message_list.aspx"), "message_detail\.aspx\?guid=([^']*)'[^>]*>J19 file").Groups(1).Value
+        Assert.NotEqual("", sMsg)
+        Assert.DoesNotContain("J19 attached", u2.GetPage("personal/message_detail.aspx", "guid=" & sMsg))
+        Assert.DoesNotContain("J19 file", u2.GetPage("personal/message_send.aspx", "action=forward&guid=" & sMsg))
+        u2.GetPage("personal/message_detail.aspx", "action=delete&guid=" & sMsg)
+        Assert.Contains("j19.txt", u1.GetPage("personal/message_detail.aspx", "guid=" & sMsg))
+        Dim sSent As String = b.GetPage("personal/message_detail.aspx", "action=delete&guid=" & sMsg)
+        Assert.Contains("J19 attached", sSent)
+        Assert.DoesNotContain("Message delete success", sSent)
+        Assert.Contains("J19 file", b.GetPage("personal/message_send.aspx", "action=forward&guid=" & sMsg))
         UserProbe.SignOut(u1, u2)
     End Sub
 

@@ -28,7 +28,6 @@ Public Class message_detail
 		bDeleted = False
 		If sGuid <> "" And UCase(Request.QueryString("action") & "") = "DELETE" Then
 			DeleteMessage(sGuid)
-			bDeleted = True
 		End If
 
 		If sGuid = "" Then
@@ -41,7 +40,7 @@ Public Class message_detail
 		End If
 
 		If Not bDeleted And sGuid <> "" Then
-			sSQL = "select * from user_message where gguid = '" & Replace(sGuid & "", "'", "''") & "'"
+			sSQL = "select * from user_message where gguid = '" & Replace(sGuid & "", "'", "''") & "' and (receiver='" & Replace(utils.getLoginInfo("guid") & "", "'", "''") & "' or sender='" & Replace(utils.getLoginInfo("guid") & "", "'", "''") & "')"
 			db.OpenDbRst("", sSQL, objRst, False)
 			If Not objRst.eof Then
 				If objRst("receiver").Value.ToString = utils.getLoginInfo("guid") And objRst("status").Value.ToString = "N" Then
@@ -58,10 +57,13 @@ Public Class message_detail
 
 	Function DeleteMessage(ByVal smguid)
 		Dim sSQL
+		sSQL = "select count(*) from user_message where gguid='" & Replace(smguid & "", "'", "''") & "' and receiver='" & Replace(utils.getLoginInfo("guid") & "", "'", "''") & "'"
+		If db.getSQLCount2("", sSQL) = 0 Then Return ""
 		sSQL = "delete from user_message where gguid='" & Replace(smguid & "", "'", "''") & "' and receiver='" & Replace(utils.getLoginInfo("guid") & "", "'", "''") & "'"
 		db.ExecuteSQL("", sSQL)
 		sSQL = "delete from prm_files where mainguid='" & Replace(smguid & "", "'", "''") & "' and rpttp=" & utils.SqlEncodeUnicode("MESSAGE")
 		db.ExecuteSQL("", sSQL)
+		bDeleted = True
 		DeleteMessage = ""
 	End Function
 End Class
