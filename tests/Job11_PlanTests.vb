@@ -76,6 +76,18 @@ Public Class Job11_PlanTests
         Assert.Matches("J11 Phase[\s\S]*?26-03-02[\s\S]*?26-03-27[\s\S]*?J11 Build2", sList)
         Assert.Contains("J11 Phase", b.GetPage("pprm/plan_detail.aspx", "pguid=" & p & "&tiid=" & tC))
         Assert.Contains("J11 Build2", b.GetPage("pprm/progressbar.aspx", "issubmit=Y&selpguid=" & p))
+        ' Rows of a second project's tasks posted to this project's batch form leave those tasks as they were.
+        Dim p2 As String = PageForm.AddProject(b, "J11 Other")
+        Dim tD As String = AddTask(b, p2, "", "J11 Other dir", "", "2026-03-02", "2026-03-13", "8")
+        Dim tE As String = AddTask(b, p2, tD, "J11 Other task", "workcate__DEV", "2026-03-02", "2026-03-13", "8")
+        b.PostPage("pprm/plan_edit_batch.aspx", "issubmit=Y&sltTGuid=all&DIR_gguid=&DIR_gguid=" & tD & "&DIR_task_name=&DIR_task_name=J11 Dir2&DIR_version=&DIR_version=" & _
+            "&DIR_taskphase=&DIR_taskphase=TPCODING&DIR_state=&DIR_state=P&DIR_testuguid=&DIR_testuguid=" & PlanAdmin & "&gguid=&gguid=" & tE & "&task_name=&task_name=J11 Task2" & _
+            "&version=&version=&taskphase=&taskphase=TPCODING&tasktype=&tasktype=workcate__DEV&txtdtbegin=&txtdtbegin=2026-03-02" & _
+            "&txtdtend=&txtdtend=2026-03-27&progress=&progress=50&pduration=&pduration=100&old_worktime=&old_worktime=0" & _
+            "&new_worktime=&new_worktime=0&state=&state=P&testuguid=&testuguid=" & PlanAdmin, "lastpcd=" & p)
+        sList = b.GetPage("pprm/plan_list.aspx", "lastpcd=" & p2)
+        Assert.Contains("J11 Other task", sList)
+        Assert.DoesNotContain("J11 Dir2", sList)
     End Sub
 
     <Fact>

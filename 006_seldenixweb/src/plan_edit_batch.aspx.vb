@@ -95,7 +95,7 @@ Public Class plan_edit_batch
                                     & " and testuguid=" & utils.SqlEncode(t9(i))
                     tWbsguid = ""
                     If db.getSQLCount2(tWbsguid, "select count(*) from prm_task where gguid=" _
-                                    & utils.SqlEncode(t1(i))) > 0 Then
+                                    & utils.SqlEncode(t1(i)) & " and pguid=" & utils.SqlEncode(mPguid)) > 0 Then
                         tRelationguid = ""
                         If db.getSQLCount2(tRelationguid, mrst) = 0 Then
                             mrst = "update prm_task set name=" & utils.SqlEncodeUnicode(t2(i)) & ",vguid=" & utils.SqlEncode(t8(i)) _
@@ -141,7 +141,7 @@ Public Class plan_edit_batch
                 If j(m) & "" <> "" Then
                     tRelationguid = ""
                     If db.getSQLCount2(tRelationguid, "select count(*) from prm_task where gguid=" _
-                                 & utils.SqlEncode(j(m))) > 0 Then
+                                 & utils.SqlEncode(j(m)) & " and pguid=" & utils.SqlEncode(mPguid)) > 0 Then
                         tWbsguid = ""
                         If db.getSQLCount2(tWbsguid, mrst) = 0 Then
                             taskoverload = utils.CalculateAverageWorkTime(t6(m) * 60, t10(m), t11(m), "", spandate)
