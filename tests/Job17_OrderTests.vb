@@ -58,6 +58,12 @@ Public Class Job17_OrderTests
             a.Add(m.Groups(1).Value & "=" & WorkTime(b, p, m.Groups(1).Value, "2026-03-01", "2026-03-15"))
         Next
         Assert.Equal("P=3 V=3 D=2 N=0", String.Join(" ", a.ToArray()))
+        ' Neither a visitor who is not signed in nor a plain user without order rights gets the figure.
+        Assert.Equal("", WorkTime(New Site, p, "P", "", ""))
+        Dim sGuid As String = Nothing
+        Dim u As Site = UserProbe.SignIn("J17USER", "pw17", sGuid)
+        Assert.Equal("", WorkTime(u, p, "P", "", ""))
+        UserProbe.SignOut(u)
     End Sub
 
     <Fact>

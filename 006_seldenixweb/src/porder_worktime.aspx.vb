@@ -21,6 +21,10 @@ Public Class porder_worktime
     End Sub
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        Call utils.LoginCheck()
+        If Not (utils.getPerm("", "sys_order_admin") Or utils.getPerm("", "sys_order_view")) Then
+            Call utils.NoPermEnd("", "sys_order_view")
+        End If
         sFormName = Request.Form("formname") & ""
         sDurName = Request.Form("durname") & ""
         sCalType = request.Form("caltype") & ""
