@@ -108,9 +108,12 @@ Public Class Job22_SystemTests
 
         Dim r As Job20Raw = Raw()
         Dim sEnc As Text.Encoding = Text.Encoding.UTF8
-        Assert.Contains("Fail<BR><BR>", sEnc.GetString(r.GetBytes("sysconfig/selfcheck.aspx", "pcode=MYTASK", "")))
-        Assert.Contains("My task list report", sEnc.GetString(r.GetBytes("sysconfig/selfcheck.aspx", "pcode=MYTASK", "", "PRM_Tear")))
-        Assert.Contains("Error<BR><BR>", sEnc.GetString(r.GetBytes("sysconfig/selfcheck.aspx", "pcode=NONE", "", "PRM_Tear")))
+        Assert.Contains("Fail<BR><BR>", sEnc.GetString(r.GetBytes("sysconfig/selfcheck.aspx", "ucd=ADMIN&pwd=admin&pcode=MYTASK", "")))
+        ' The scheduler's agent signs each call with a user's code and password.
+        Assert.Contains("Fail<BR><BR>", sEnc.GetString(r.GetBytes("sysconfig/selfcheck.aspx", "pcode=MYTASK", "", "PRM_Tear")))
+        Assert.Contains("Fail<BR><BR>", sEnc.GetString(r.GetBytes("sysconfig/selfcheck.aspx", "ucd=ADMIN&pwd=wrong&pcode=MYTASK", "", "PRM_Tear")))
+        Assert.Contains("My task list report", sEnc.GetString(r.GetBytes("sysconfig/selfcheck.aspx", "ucd=ADMIN&pwd=admin&pcode=MYTASK", "", "PRM_Tear")))
+        Assert.Contains("Error<BR><BR>", sEnc.GetString(r.GetBytes("sysconfig/selfcheck.aspx", "ucd=ADMIN&pwd=admin&pcode=NONE", "", "PRM_Tear")))
 
         ' A message waiting on a working day: the report and the mail list it.
         Dim sUser As String = CType(Site.Host().InSite(GetType(UserProbe)), UserProbe).AddUser("J22M", "pw")
@@ -120,7 +123,7 @@ Public Class Job22_SystemTests
         Dim sDir As String = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "j22mail" & Guid.NewGuid().ToString("N"))).FullName
         CType(Site.Host().InSite(GetType(MailProbe)), MailProbe).SetMailServer(sDir)
         Try
-            Assert.Matches("(?s)New messages for J22M name\.<table.*>J22 waiting</a>", sEnc.GetString(r.GetBytes("sysconfig/selfcheck.aspx", "pcode=MSGLIST_NOTIFY&sendmail=Y", "", "PRM_Tear")))
+            Assert.Matches("(?s)New messages for J22M name\.<table.*>J22 waiting</a>", sEnc.GetString(r.GetBytes("sysconfig/selfcheck.aspx", "ucd=ADMIN&pwd=admin&pcode=MSGLIST_NOTIFY&sendmail=Y", "", "PRM_Tear")))
             Dim sMail As String = Array.Find(IO.Directory.GetFiles(sDir), Function(f) IO.File.ReadAllText(f).Contains("j22m@localhost"))
             Assert.Contains(">J22 waiting</a>", sEnc.GetString(Convert.FromBase64String(IO.File.ReadAllText(sMail).Split(New String() {vbCrLf & vbCrLf}, 2, StringSplitOptions.None)(1))))
         Finally

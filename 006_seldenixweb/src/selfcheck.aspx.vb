@@ -41,7 +41,7 @@ Public Class selfcheck
         dim starttime, remark
         starttime = Now
         remark = utils.getRes("selfcheck_res","scSTART_DEAL_TIME") & ":" & starttime & "<BR><BR>" & vbcrlf
-        if Not trim(Request.Headers("User-Agent") & "")="PRM_Tear" then
+        if Not trim(Request.Headers("User-Agent") & "")="PRM_Tear" orelse db.getSQLCount2("", "select count(*) from sys_user where ucd=" & utils.SqlEncodeUnicode(ucd) & " and pwd=" & utils.SqlEncode(utils.DordatraEncode(pwd)) & " and isvalid='Y'") <= 0 then
             remark = remark & utils.getRes("selfcheck_res","scFAIL")
             result = remark & "<BR><BR>" & utils.getRes("selfcheck_res","scEND_DEAL_TIME") & ":" & Now & "<BR>" & _
                     utils.getRes("selfcheck_res","scTIME_USED") & ":" & DateDiff("s",starttime,Now) & utils.getRes("selfcheck_res","scSECOND") & "<BR>" & vbcrlf
