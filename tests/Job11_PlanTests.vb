@@ -75,6 +75,12 @@ Public Class Job11_PlanTests
         ' The directory task spans its children's dates: it now ends with the build task.
         Assert.Matches("J11 Phase[\s\S]*?26-03-02[\s\S]*?26-03-27[\s\S]*?J11 Build2", sList)
         Assert.Contains("J11 Phase", b.GetPage("pprm/plan_detail.aspx", "pguid=" & p & "&tiid=" & tC))
+        ' The detail page's delete, followed by a plain user, leaves the task.
+        Dim sGuid As String = Nothing
+        Dim u As Site = UserProbe.SignIn("J11USER", "pw11", sGuid)
+        u.GetPage("pprm/plan_detail.aspx", "act=del&pguid=" & p & "&tiid=" & tC)
+        UserProbe.SignOut(u)
+        Assert.Contains("J11 Check", b.GetPage("pprm/plan_list.aspx", "lastpcd=" & p))
         Assert.Contains("J11 Build2", b.GetPage("pprm/progressbar.aspx", "issubmit=Y&selpguid=" & p))
         ' Rows of a second project's tasks posted to this project's batch form leave those tasks as they were.
         Dim p2 As String = PageForm.AddProject(b, "J11 Other")
