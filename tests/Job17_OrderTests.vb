@@ -71,6 +71,13 @@ Public Class Job17_OrderTests
         Dim b As Site = Site.Admin()
         Dim p As String = AddProject(b, "J17 Gone")
         Dim q As String = AddOrder(b, p, "J17 dropped", "1", "1")
+        ' The page's delete link, followed by a user who may only view orders, leaves the order.
+        Dim sGuid As String = Nothing
+        Dim u As Site = UserProbe.SignIn("J17VIEW", "pw17", sGuid)
+        CType(Site.Host().InSite(GetType(Job20Raw)), Job20Raw).Sql("insert into sys_permission(uguid,pguid,funcid) values('" & sGuid & "','','sys_order_view')")
+        u.GetPage("pman/porder_edit.aspx", "act=DELETE&acttype=DELETE&" & q)
+        UserProbe.SignOut(u)
+        Assert.Contains("J17 dropped", b.GetPage("pman/porder_report.aspx", "kwd=J17"))
         b.GetPage("pman/porder_edit.aspx", "act=DELETE&acttype=DELETE&" & q)
         Assert.DoesNotContain("J17 dropped", b.GetPage("pman/porder_report.aspx", "kwd=J17"))
         Assert.Contains("No such record.", b.GetPage("pman/porder_edit.aspx", "act=view&acttype=view&" & q))
