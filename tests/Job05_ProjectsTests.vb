@@ -91,6 +91,12 @@ Public Class Job05_ProjectsTests
         Assert.Contains("J5 V1*", sMonitor)
         Assert.Matches("name=threshold1 [^>]*value=10>", sMonitor)
         Assert.Contains("proj_report.aspx?rguid=", b.GetPage("pman/proj_report_back.aspx", "pguid=" & p1) & b.Headers)
+        ' The report's header keeps its creator; a version-member report lists Alpha's version with its member.
+        Dim d As J78Data = J78.Data()
+        b.GetPage("pman/proj_report_back.aspx", "rpttp=PROJ&pguid=" & p1)
+        Assert.Equal(PageForm.AdminGuid, d.Value("select uguid from proj_report where pguid=?", p1))
+        Assert.Contains("proj_report.aspx?rguid=", b.GetPage("pman/proj_report_back.aspx", "rpttp=PVMEM&pguid=" & p1) & b.Headers)
+        Assert.Equal(v1, d.Value("select pvguid from proj_report_data where prpttp='PVMEM' and puguid=?", PageForm.AdminGuid))
     End Sub
 
     <Fact>

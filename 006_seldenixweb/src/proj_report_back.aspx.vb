@@ -53,7 +53,7 @@ Public Class proj_report_back
         Dim sEventGGuid, sPWorkTime1, sPWorkTime2, sWorkTimeFee, sContractFee, sWorkTime, sWorkTime2, sPType, sPMguid
         Dim sPDuration, sFScale, sTProgress, sTLevel, sRealDailyDate, sProgress
         Dim aryPRptType(), sPVGuid, sPGGuid, sTcd
-        Dim sTGGuid, sPEvnetGGuid
+        Dim sTGGuid, sPEvnetGGuid, sRptUguid
         Dim lngDtl As Integer
         Dim lngTask
         Dim sTCt, sTCt2
@@ -65,6 +65,7 @@ Public Class proj_report_back
 
         sVer = ""
         sPEvnetGGuid = ""
+        sRptUguid = sPUguid
         sPUguid = ""
         sPVerCd = "DEFAULT"
         sRptDesc = ""
@@ -159,8 +160,8 @@ Public Class proj_report_back
             ElseIf sPType = "PTASK" Then
                 strSQL = "select gguid,gguidp from prm_task where pguid='" & sPGuid & "'"
             ElseIf sPType = "PVMEM" Then
-                strSQL = "select uguid from sys_pmember where pguid='" & sPGuid & "'"
-                strSQL = strSQL + " union select padmin from sys_project where pguid='" & sPGuid & "'"
+                strSQL = "select v.gguid,m.uguid from sys_pver v,sys_pmember m where v.pguid=m.pguid and m.pguid='" & sPGuid & "'"
+                strSQL = strSQL + " union select v.gguid,p.padmin from sys_pver v,sys_project p where v.pguid=p.gguid and p.gguid='" & sPGuid & "'"
             Else
                 strSQL = "select gguid from sys_project where gguid='" & sPGuid & "'"
             End If
@@ -265,7 +266,7 @@ Public Class proj_report_back
             Loop
         Next
         strSQL = "insert proj_report(gguid,pguid,prptcd,prptdesc,uguid,btime) " & _
-            " values(" & SqlEncode(sRGuid) & "," & SqlEncode(sPGuid) & "," & SqlEncodeUnicode(sPVerCd) & "," & SqlEncodeUnicode(sRptDesc) & "," & SqlEncode(sPUguid) & "," & SDateTimeEnc(DateTime.Now) & ")"
+            " values(" & SqlEncode(sRGuid) & "," & SqlEncode(sPGuid) & "," & SqlEncodeUnicode(sPVerCd) & "," & SqlEncodeUnicode(sRptDesc) & "," & SqlEncode(sRptUguid) & "," & SDateTimeEnc(DateTime.Now) & ")"
         Call ExecuteSQL("", strSQL)
         rstV = Nothing
         Call SubTotalTask(conn, sRGuid, sPGuid)
