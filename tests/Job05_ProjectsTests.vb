@@ -144,6 +144,9 @@ Public Class Job05_ProjectsTests
         Dim sEnter As String = b.GetPage("sysconfig/uproj_edit.aspx", "type=ENTER&caller=proj&pguid=" & p)
         Dim sBody As String = Fields(sEnter, "frmModify", "uguid=" & PageForm.AdminGuid, "memberposition=TEST", "type=ENTER")
         Dim sQuery As String = "submit=Y&caller=PROJ&type=ENTER&uguid=&pguid=" & p & "&url="
+        ' Editing a user who is not yet a member changes nothing and says no success.
+        Assert.DoesNotContain("success", b.PostPage("sysconfig/uproj_edit.aspx", sBody.Replace("type=ENTER", "type=EDIT"), sQuery.Replace("type=ENTER", "type=EDIT")))
+        Assert.Equal(200, b.Status)
         Assert.Contains("Insert success", b.PostPage("sysconfig/uproj_edit.aspx", sBody, sQuery))
         Assert.Contains("Member Administrator exists", b.PostPage("sysconfig/uproj_edit.aspx", sBody, sQuery))
 

@@ -395,6 +395,8 @@ Public Class uproj_edit
                 bErr = True
                 UpdateProjMember = strMsg
                 Exit Function
+            Else
+                UpdateProjMember = False
             End If
         ElseIf sType = "EXIT" Then
             If bCheck Then
@@ -420,6 +422,8 @@ Public Class uproj_edit
                 , 200, 1, 50, pguid))
             command.Parameters.Append(command.CreateParameter( _
                 , 200, 1, 50, uguid))
+        Else
+            UpdateProjMember = False
         End If
 
         If UpdateProjMember Then
