@@ -91,6 +91,17 @@ Public Class Job22_SystemTests
     End Sub
 
     <Fact>
+    Public Sub AProjectPhaseWithEmptyNumbersIsAddedAndEdited()
+        Dim b As Site = Site.Admin()
+        b.PostPage("sysconfig/info_edit.aspx", "infovalue_code=&new_res_1250=J22+Phase&sort_id=9&isvalid=on&memo=&orgStand_bugs_killrate=", "infocode=PROJPHASE&infovalue=&action=add&upd=1")
+        Assert.Contains("Location: /prm/sysconfig/info_list.aspx?infocode=PROJPHASE", b.Headers)
+        b.PostPage("sysconfig/info_edit.aspx", "new_res_1250=J22+Phase2&sort_id=9&isvalid=on&memo=&orgStand_bugs_killrate=", "infocode=PROJPHASE&action=edit&upd=1&infovalue=PROJPHASE4")
+        Assert.Contains("Location: /prm/sysconfig/info_list.aspx?infocode=PROJPHASE", b.Headers)
+        Assert.Contains("value=""J22 Phase2""", b.GetPage("sysconfig/info_edit.aspx", "infocode=PROJPHASE&action=edit&infovalue=PROJPHASE4"))
+        b.GetPage("sysconfig/info_edit.aspx", "infocode=PROJPHASE&action=delete&infovalue=PROJPHASE4")
+    End Sub
+
+    <Fact>
     Public Sub ADefaultUserFieldEditedIsImportedIntoAProject()
         Dim b As Site = Site.Admin()
         b.PostPage("pman/pudf_edit.aspx", "shortdesc=Cost&longdesc=Cost+of+fix&udftype=INPUT_DOUBLE&udfdefault=0&udfnull=Y&isvalid=Y&udflength=10", _

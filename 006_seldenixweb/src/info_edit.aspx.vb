@@ -114,11 +114,11 @@ Public Class info_edit
             Sql_Insert = Sql_Insert & "'infolist_res'," & utils.SqlEncode(InfoCD & "_" & AutoValue) & ","
             Sql_Insert = Sql_Insert & sValue & CuTime & ")"
 
-            ' For PROJPHASE both numbers are stored times 100, e.g. 0.85 is saved as 85; the
-            ' inputs must therefore be numeric.
+            ' For PROJPHASE both numbers are stored times 100, e.g. 0.85 is saved as 85; Val turns
+            ' an empty or non-numeric input into 0.
             If InfoCD = "PROJPHASE" Then
-                sMemo = sMemo * 100
-                sOrgStand_bugs_killrate = sOrgStand_bugs_killrate * 100
+                sMemo = Val(sMemo & "") * 100
+                sOrgStand_bugs_killrate = Val(sOrgStand_bugs_killrate & "") * 100
             End If
 
             Sql_Insert_infolist = "insert into sys_infolist(gguid,infocode,infovalue,infodesc,infosort,isvalid,btime,managedesc,canedit) "
@@ -165,8 +165,8 @@ Public Class info_edit
                 strSql3 = strSql3 & "isvalid='" & isVL & "',"
 
                 If InfoCD = "PROJPHASE" Then
-                    sMemo = sMemo * 100
-                    sOrgStand_bugs_killrate = sOrgStand_bugs_killrate * 100
+                    sMemo = Val(sMemo & "") * 100
+                    sOrgStand_bugs_killrate = Val(sOrgStand_bugs_killrate & "") * 100
                 End If
 
                 strSql3 = strSql3 & "canedit='" & sCanEdit & "',"
