@@ -102,6 +102,15 @@ Public Class Job22_SystemTests
     End Sub
 
     <Fact>
+    Public Sub AResourceWithAnEntityComesBackInTheFormAsStored()
+        Dim b As Site = Site.Admin()
+        ' A stored entity comes back in the form as the same text, so a save keeps it.
+        Dim sForm As String = b.PostPage("app/resbuild.aspx", "fieldname=&del=&resgroup=j22_res&rescode=j22_amp&res_1250=R%26amp%3BD&res_936=&res_932=", "frame=fdata&resgroup=&rescode=&fieldname=")
+        Assert.Equal("R&amp;D", Net.WebUtility.HtmlDecode(Regex.Match(sForm, "name=""res_1250"" style=""WIDTH:650px"" value=""([^""]*)""").Groups(1).Value))
+        b.PostPage("app/resbuild.aspx", "fieldname=&del=Y&resgroup=j22_res&rescode=j22_amp", "frame=fdata&resgroup=&rescode=&fieldname=")
+    End Sub
+
+    <Fact>
     Public Sub ADefaultUserFieldEditedIsImportedIntoAProject()
         Dim b As Site = Site.Admin()
         b.PostPage("pman/pudf_edit.aspx", "shortdesc=Cost&longdesc=Cost+of+fix&udftype=INPUT_DOUBLE&udfdefault=0&udfnull=Y&isvalid=Y&udflength=10", _

@@ -325,10 +325,10 @@ Partial Public Class resbuild
                     If sResGroup = "" Or objRst.EOF Then
                         strHTML = strHTML & """></td>"
                     Else
-                        ' Only double quotes are escaped here, which is enough to keep the value
-                        ' inside the attribute. The column's change time is written after the
-                        ' input.
-                        strHTML = strHTML & Replace(objRst(arrRES(i)).value.tostring & "", """", "&quot;") & """>"
+                        ' The value is HTML-encoded, so it stays inside the attribute and an entity
+                        ' such as &amp; comes back unchanged on submit. The column's change time is
+                        ' written after the input.
+                        strHTML = strHTML & Server.HtmlEncode(objRst(arrRES(i)).value.tostring & "") & """>"
                         strHTML = strHTML & objRst(arrMD(i)).value.tostring & "</td>" & vbCrLf
                     End If
                     strHTML = strHTML & vbTab & "</tr>" & vbCrLf
