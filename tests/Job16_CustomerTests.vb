@@ -85,5 +85,11 @@ Public Class Job16_CustomerTests
         b.PostPage("pcrm/province_edit.aspx", sForm, "gp=country&catecode=CN&action=add&upd=1")
         Assert.Contains("Database error.", b.PostPage("pcrm/province_edit.aspx", sForm, "gp=country&catecode=CN&action=add&upd=1"))
         Assert.Equal(1, Regex.Matches(b.GetPage("pcrm/province_list.aspx", "gp=country&catecode=CN"), "Twiceland").Count)
+        ' Another entry edited to the same code gets the message too; an entry keeps its own code.
+        b.PostPage("pcrm/province_edit.aspx", Site.Form("catecode", "J16Y", "new_res_1250", "Onceland", "sort_id", "4", "isvalid", "on"), "gp=country&catecode=CN&action=add&upd=1")
+        Assert.Contains("Database error.", b.PostPage("pcrm/province_edit.aspx", Site.Form("catecode", "J16X", "new_res_1250", "Onceland", "sort_id", "4", "isvalid", "on"), "gp=country&catecode=CN&action=edit&upd=1&rescode=country_CN_J16Y"))
+        b.PostPage("pcrm/province_edit.aspx", Site.Form("catecode", "J16Y", "new_res_1250", "Onceland2", "sort_id", "4", "isvalid", "on"), "gp=country&catecode=CN&action=edit&upd=1&rescode=country_CN_J16Y")
+        Assert.Contains("Onceland2", b.GetPage("pcrm/province_list.aspx", "gp=country&catecode=CN"))
+        Assert.Equal(1, Regex.Matches(b.GetPage("pcrm/province_list.aspx", "gp=country&catecode=CN"), "Twiceland").Count)
     End Sub
 End Class

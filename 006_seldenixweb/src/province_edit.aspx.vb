@@ -116,12 +116,20 @@ Public Class province_edit
             sUpdCate = sUpdCate & "isvalid='" & isVL & "', catecode=" & SqlEncodeUnicode(Request.Form("catecode")) & ", "
             sUpdCate = sUpdCate & " rescode=" & SqlEncodeUnicode(sGP & "_" & InfoCD & "_" & Request.Form("catecode")) & ", mtime=" & SDateTimeEnc(Now) & " "
             sUpdCate = sUpdCate & "where rescode=" & SqlEncodeUnicode(rsCode) & ""
-            ' Both updates match on the old rsCode, so each must run before anything else changes
-            ' that key.
-            db.ExecuteSQL("", sUpdCate)
-            db.ExecuteSQL("", sUpdRes)
-            utils.ResetCateTreeList(sGP, InfoCD, Request.Form("catecode"))
-            Response.Redirect("province_list.aspx?gp=" & sGP & "&catecode=" & InfoCD & "")
+            ' As on add, a new key that another entry already holds leaves both tables untouched
+            ' and shows the database error message; the entry's own old key does not count.
+            Sql_Query = "select count(rescode) from sys_resource where resgroup='catetree_res' and rescode=" & SqlEncode(sGP & "_" & InfoCD & "_" & Request.Form("catecode")) & " and rescode<>" & SqlEncode(rsCode) & " "
+            Sql_Query_catetree = "select count(catecode) from sys_catetree where rescode=" & SqlEncodeUnicode(sGP & "_" & InfoCD & "_" & Request.Form("catecode")) & " and rescode<>" & SqlEncodeUnicode(rsCode) & ""
+            If db.getSQLCount2("", Sql_Query_catetree) > 0 Or db.getSQLCount2("", Sql_Query) > 0 Then
+                insMsg = utils.getRes("pub_res", "gsDataBaseError")
+            Else
+                ' Both updates match on the old rsCode, so each must run before anything else
+                ' changes that key.
+                db.ExecuteSQL("", sUpdCate)
+                db.ExecuteSQL("", sUpdRes)
+                utils.ResetCateTreeList(sGP, InfoCD, Request.Form("catecode"))
+                Response.Redirect("province_list.aspx?gp=" & sGP & "&catecode=" & InfoCD & "")
+            End If
         End If
 
         If Sact = "delete" Then
