@@ -78,6 +78,8 @@ Public Class Job21_UsersTests
         b.PostPage("sysconfig/user_addtext.aspx", "tainfor=" & Uri.EscapeDataString("J21E,pe,Eve,,,e@x" & vbCrLf & "J21F,pf,Fay,,,f@x"), "type=addm")
         Assert.Contains("J21E,,Eve,,,e@x", b.GetPage("sysconfig/user_listtext.aspx"))
         Assert.Contains(">J21F</a>", b.GetPage("sysconfig/user_listaddr.aspx", "kwd=J21F"))
+        ' Each row added is logged with the signed-in user and the client address.
+        Assert.Equal("0", J78.Data().Value("select count(*) from sys_log where logtp='USERMANAGE' and (uguid='' or uip='')"))
 
         Dim g As String = UserGuid(b, "J21F")
         b.PostPage("pdaily/user_level_set.aspx", "hidAct=UPDATE&txtKwd=J21F&hidGguid=&hidGguid=" & Uri.EscapeDataString(g) & _

@@ -262,6 +262,8 @@ Public Class UserPage
 		Dim lValue As Object = 0
 		Dim sObj
 		sObj = sObjGuid
+		sLogUser = getLoginInfo("guid")
+		sLogUserIP = getLoginInfo("logip")
 		sLogstatus = getConfigInfo("sys_logstatus")
 		If sLogstatus = "" Then sLogstatus = 1
 		If CLng(nActionType) >= CLng(sLogstatus) Then
