@@ -11,6 +11,8 @@ Public Class LoginTests
         Assert.Equal(302, b.Status)
         Assert.Contains("Location: /prm/main.aspx", b.Headers)
         Assert.Contains("register", b.GetPage("main.aspx").ToLower())
+        ' The debug page lists the request's cookies with their values.
+        Assert.Contains("<TD>USERLOGIN</TD><TD>guid=" & Site.AdminGuid, b.GetPage("lib/showcatch.aspx"))
     End Sub
 
     <Fact>

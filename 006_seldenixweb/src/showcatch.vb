@@ -74,7 +74,7 @@ Public Class showcatch
 		Response.Write("Cookies<BR>" & vbCrLf)
 		Response.Write("<TABLE bgcolor=blank>")
 		For Each item In Request.Cookies
-			Response.Write("<TR><TD>" & HtmlEncode(item) & "</TD><TD>" & HtmlEncode(Request.Cookies.Item(item)) & "</TD></TR>" & vbCr & vbLf)
+			Response.Write("<TR><TD>" & HtmlEncode(item) & "</TD><TD>" & HtmlEncode(Request.Cookies.Item(item).Value) & "</TD></TR>" & vbCr & vbLf)
 		Next
 		Response.Write("</TABLE>" & vbCrLf)
 	End Function
