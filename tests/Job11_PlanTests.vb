@@ -176,4 +176,19 @@ Public Class Job11_PlanTests
         Assert.Matches("J11 Batch[\s\S]*?J11 V1", b.GetPage("pprm/plan_list.aspx", "lastpcd=" & p))
     End Sub
 
+    ' A batch row whose progress, duration and work time boxes were emptied is saved with 0s.
+    <Fact>
+    Public Sub BatchRowWithEmptiedNumberBoxesIsSaved()
+        Dim b As Site = Site.Admin()
+        Dim p As String = PageForm.AddProject(b, "J11 Empty")
+        Dim t As String = AddTask(b, p, "", "J11 Emptied", "workcate__DEV", "2026-03-02", "2026-03-13", "60")
+        Dim s As String = b.PostPage("pprm/plan_edit_batch.aspx", "issubmit=Y&sltTGuid=all&gguid=&gguid=" & t & "&task_name=&task_name=J11 Emptied2" & _
+            "&version=&version=&taskphase=&taskphase=TPCODING&tasktype=&tasktype=workcate__DEV&txtdtbegin=&txtdtbegin=2026-03-02" & _
+            "&txtdtend=&txtdtend=2026-03-13&progress=&progress=&pduration=&pduration=&old_worktime=&old_worktime=0" & _
+            "&new_worktime=&new_worktime=&state=&state=P&testuguid=&testuguid=" & PlanAdmin, "lastpcd=" & p)
+        Assert.Equal(200, b.Status)
+        Assert.Contains(utils.SFormat1(Res("plan_res", "TotalUpdateTask"), 1), s)
+        Assert.Contains("J11 Emptied2", b.GetPage("pprm/plan_list.aspx", "lastpcd=" & p))
+    End Sub
+
 End Class

@@ -126,6 +126,10 @@ Public Class plan_edit_batch
             For m = 1 To UBound(j)
                 '20101206 add 解决单引号存在数据库导入时出现的一些问题
                 t2(m) = Replace(t2(m), "anihcfocilbuperselpoep", ",")
+                ' An emptied or non-numeric progress, duration or work time box counts as 0.
+                t5(m) = Val(t5(m))
+                t6(m) = Val(t6(m))
+                tmplevel(m) = Val(tmplevel(m))
                 mrst = "select count(*) from prm_task where gguid=" _
                                     & utils.SqlEncode(j(m)) & " and name=" & utils.SqlEncodeUnicode(t2(m)) _
                                     & " and vguid=" & utils.SqlEncode(t9(m)) _
