@@ -233,4 +233,19 @@ Public Class Job09_BugRecordTests
         Assert.Contains("Wanted by 客户", b.GetPage("pprm/reqr_edit.aspx", "rguid=" & Q(sRguid)))
     End Sub
 
+    ' With the last version made invalid (listed first on the copy form), every valid version is still offered.
+    <Fact>
+    Public Sub CopyFormOffersEachValidVersionPastAnInvalidOne()
+        Dim b As Site = Site.Admin()
+        Dim p As String() = NewProject(b, "J09 versions", "V1", "")
+        For Each sV As String In New String() {"V2", "V3", "V4 old"}
+            Form(b, "pman/pver_edit.aspx", "acttype=SUBMIT&act=ADD&pguid=" & Q(p(0)), "frmpveradd").SetField("pvname", sV) _
+                .SetField("isvalid", If(sV = "V4 old", "N", "Y")).Submit(b)
+        Next
+        Dim sForm As String = b.GetPage("pprm/bugr_copy.aspx", "bguid=" & Q(NewBug(b, p(1), "Copy me", "Anywhere")))
+        Assert.Contains("value=""" & p(1) & """>V1</font>", sForm)
+        Assert.Contains(">V3</font>", sForm)
+        Assert.DoesNotContain("V4 old", sForm)
+    End Sub
+
 End Class

@@ -208,7 +208,8 @@ Public Class bugr_copy
                     Next
                 Next
             Else
-                ' Counts active versions (flag Y at index 3) to size the table.
+                ' Sizes the table: since row i shows entry i of each list, a list with an active entry
+                ' (flag Y, at index 3 for versions) needs a row for each of its entries.
                 Dim aVer = common.utils.getPVerList(msPGuid)
                 Dim s35 As Long
                 s35 = 0
@@ -217,7 +218,7 @@ Public Class bugr_copy
                     For Each aV In aVer
                         If IsArray(aV) Then
                             If aV(3) & "" = "Y" Then
-                                s35 = s35 + 1
+                                s35 = UBound(aVer) + 1
                             End If
                         End If
                     Next
@@ -239,12 +240,12 @@ Public Class bugr_copy
                     For Each aP In aPMod
                         If IsArray(aP) Then
                             If aP(6) & "" = "Y" Then
-                                g3 = g3 + 1
+                                g3 = UBound(aPMod) + 1
                             End If
                         End If
                     Next
                 End If
-                ' The row count is the largest of the three active counts.
+                ' The row count is the largest of the three counts.
                 If s35 < g3 Then
                     s35 = g3
                 End If
@@ -256,7 +257,7 @@ Public Class bugr_copy
                     For Each aLa In aLang
                         If IsArray(aLa) Then
                             If aLa(2) & "" = "Y" Then
-                                s40 = s40 + 1
+                                s40 = UBound(aLang) + 1
                             End If
                         End If
                     Next
